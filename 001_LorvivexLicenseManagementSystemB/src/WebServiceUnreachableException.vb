@@ -1,0 +1,8 @@
+Public Class WebServiceUnreachableException
+    Inherits ApplicationException
+
+    Public Sub New(ByVal message As String)
+        MyBase.New(message)
+    End Sub
+
+End Class

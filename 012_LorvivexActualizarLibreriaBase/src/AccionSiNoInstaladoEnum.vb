@@ -1,0 +1,7 @@
+Imports System.Runtime.InteropServices
+
+<Guid("BEF9C18B-37BA-49C4-8123-CFAFBCBF30F4")>
+Public Enum AccionSiNoInstaladoEnum
+    None
+    Instalar
+End Enum

@@ -1,0 +1,10 @@
+Namespace Agente
+    Public Enum EnumProductMode
+        None
+        Lite
+        Standard
+        Pro
+        Full
+        Ultimate
+    End Enum
+End Namespace

@@ -1,0 +1,8 @@
+Public Enum CheckDownloadinstallResultEnum
+    OK
+    CheckUpdatesError
+    DownloadError
+    InstallError
+    UnkownError
+    UserCancelled
+End Enum

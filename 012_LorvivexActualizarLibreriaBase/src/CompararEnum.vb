@@ -1,0 +1,5 @@
+Public Enum CompararEnum
+    Igual = 0
+    Menor = -1
+    Mayor = 1
+End Enum

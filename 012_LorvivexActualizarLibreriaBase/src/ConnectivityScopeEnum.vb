@@ -1,0 +1,5 @@
+Public Enum ConnectivityScopeEnum
+    Internet
+    Local
+    None
+End Enum

@@ -1,0 +1,8 @@
+Public Enum EnumIdxdlOption
+    Title
+    Simple
+    Label
+    Description
+    Language
+    Smallwizardimage
+End Enum

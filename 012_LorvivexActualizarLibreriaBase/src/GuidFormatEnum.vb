@@ -1,0 +1,6 @@
+Public Enum GuidFormatEnum
+    Clean
+    Guiones
+    LLavesGuiones
+    ParentesisGuiones
+End Enum

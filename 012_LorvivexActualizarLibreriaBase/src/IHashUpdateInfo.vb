@@ -1,0 +1,3 @@
+Public Interface IHashUpdateInfo
+    Property UpdatesInfo As UpdatesInfo
+End Interface

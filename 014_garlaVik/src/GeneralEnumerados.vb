@@ -1,0 +1,44 @@
+Imports System.Windows
+''' <summary>
+''' Values run from 0 in declaration order, so inserting or reordering members shifts every
+''' later value.
+''' </summary>
+Public Enum EnumControlEditImage
+    CrearZona
+    Seleccion
+    CopiarRectangulo
+
+    Scroll
+    ZoomRectangulo
+
+End Enum
+
+Public Enum EnumAjusteImagen
+    Horizontal
+    Vertical
+    Tamanno
+    ZoomInicial
+
+End Enum
+Public Enum EnumMouseWheelAction
+    Zoom
+    Scrooll
+End Enum
+Public Enum EnumGetZonasMode
+    ListaRectangulos
+    ListaBitmap
+    Ambas
+End Enum
+Public Enum EnumZonasVisibilidad
+    Visible
+    Ocultas
+    VisibleVerde
+End Enum
+''' <summary>
+''' An unset field defaults to Encontrada, the zero member.
+''' </summary>
+Public Enum EnumTipoZonaAutomatica
+    Encontrada
+    NoEncontrada
+    NoLeida
+End Enum

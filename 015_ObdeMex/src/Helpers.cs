@@ -1,0 +1,83 @@
+using iTextSharp.text.pdf;
+using iTextSharp.text.pdf.parser;
+using System;
+using System.Drawing.Imaging;
+
+namespace ObdeMex
+{
+    public partial class Helpers
+    {
+        /// <summary>
+        /// Both overloads return whatever the extraction routine produces; callers should check
+        /// MsgError before trusting DPI or Compression.
+        /// </summary>
+        public PdfData GetDataFromPDF(string filepath)
+        {
+            var pdfData = ExtractImagesFromPDF(filepath);
+            return pdfData;
+        }
+        public PdfData GetDataFromPDF(byte[] fileByte, string Pwd)
+        {
+            var pdfData = ExtractImagesFromPDFByte(fileByte, Pwd);
+            return pdfData;
+        }
+        public class PdfData
+        {
+            public float DPI { get; set; }
+            public string Compression { get; set; }
+            public string MsgError { get; set; }
+        }
+        /// <summary>
+        /// Returns the first indirect image XObject found on the page. The search follows forms and
+        /// groups, but it returns whatever the first such entry yields, even null, without checking
+        /// later entries.
+        /// </summary>
+        private PdfObject FindImageInPDFDictionary(PdfDictionary pg)
+        {
+            // Throws if the page has no Resources dictionary, because res is dereferenced without
+            // a null check.
+            PdfDictionary res = (PdfDictionary)PdfReader.GetPdfObject(pg.Get(PdfName.RESOURCES));
+            PdfDictionary xobj = (PdfDictionary)PdfReader.GetPdfObject(res.Get(PdfName.XOBJECT));
+            if (xobj != null)
+            {
+                foreach (PdfName name in xobj.Keys)
+                {
+                    PdfObject obj = xobj.Get(name);
+                    // Only indirect references are examined; direct objects in the XObject
+                    // dictionary are skipped.
+                    if (obj.IsIndirect())
+                    {
+                        PdfDictionary tg = (PdfDictionary)PdfReader.GetPdfObject(obj);
+
+                        PdfName type = (PdfName)PdfReader.GetPdfObject(tg.Get(PdfName.SUBTYPE));
+                        if (PdfName.IMAGE.Equals(type))
+                        {
+                            return obj;
+                        }
+                        else if (PdfName.FORM.Equals(type))
+                            return FindImageInPDFDictionary(tg);
+                        else if (PdfName.GROUP.Equals(type))
+                            return FindImageInPDFDictionary(tg);
+                    }
+                }
+            }
+            return null;
+        }
+        /// <summary>
+        /// Returns null when no installed encoder matches the MIME type exactly, so callers must
+        /// handle that case.
+        /// </summary>
+        private ImageCodecInfo GetEncoderInfo(string mimeType)
+        {
+            int i;
+            ImageCodecInfo[] encoders;
+            encoders = ImageCodecInfo.GetImageEncoders();
+            for (i = 0; i < encoders.Length; ++i)
+            {
+                if (encoders[i].MimeType == mimeType)
+                    return encoders[i];
+            }
+            return null;
+        }
+    }
+}

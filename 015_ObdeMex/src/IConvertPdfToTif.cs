@@ -1,0 +1,15 @@
+using System.Collections.Generic;
+using System.Drawing;
+
+namespace ObdeMex
+{
+    /// <summary>
+    /// Only these three overloads are exposed; the other Convert overloads need the concrete class.
+    /// </summary>
+    public interface IConvertPdfToTif
+    {
+        List<Bitmap> Convert(string pdfPath);
+        List<Bitmap> Convert(string pfdPath, float horizontalResolution, float verticalResolution);
+        List<Bitmap> Convert(byte[] pfdByte, float horizontalResolution, float verticalResolution, string password);
+    }
+}

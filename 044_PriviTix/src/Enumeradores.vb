@@ -1,0 +1,67 @@
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' 0 means no licence. Within each channel, the demo value is odd and the final value is the next
+''' even number.
+''' </summary>
+Public Enum EnumlicenseType
+    None = 0
+    DemoCliente = 1
+    FinalCliente = 2
+    DemoDistribuidor = 3
+    FinalDistribuidor = 4
+    DemoIntegrador = 5
+    FinalIntegrador = 6
+End Enum
+
+
+''' <summary>
+''' Enumerado que identifica el nivel de producto licenciado de forma relativa a la consulta provocada
+''' </summary>
+''' <remarks></remarks>
+Public Enum ENivelLicencia As UInteger
+    ''' <summary>
+    ''' The values are not consecutive and differ from EnumModalidad for the same names, so casting
+    ''' one enumeration to the other does not map them.
+    ''' </summary>
+    Buscador = 8
+    Lite = 9
+    Completa = 11
+End Enum
+
+Public Enum EnumModalidad
+    Buscador = -1
+    Lite = 1
+    Completa = 5
+End Enum
+
+''' <summary>
+''' The Guid fixes the COM identity of this enumeration, so it must stay unchanged for registered
+''' clients.
+''' </summary>
+<Guid("1B064FB9-C590-4694-B9B6-67F6F5ABB5F2")>
+Public Enum EnumResultadoPresolicitud
+    Ok = 0
+    LicenciaNoDisponible = 1
+    LoginErroneo = 2
+    FalloDeSistema = 3
+End Enum
+
+''' <summary>
+''' Values are explicit, so changing one changes the meaning of any stored or transmitted code.
+''' </summary>
+Public Enum EnumResponseCode
+    NothingValue = 0
+    IOFail = 1
+    UnauthorizedAccess = 2
+    WebserviceTimeOut = 3
+    AgentNotFound = 4
+    ProblemSerializingLicenseFile = 5
+    ThisFileIsNotForMe = 6
+    Unauthorized = 7
+    OperationGranted = 8
+    CancelledByUser = 9
+    WebOperations = 10
+    NotImplementedRequest = 11
+    PreactivatedKeyRejected = 12
+End Enum

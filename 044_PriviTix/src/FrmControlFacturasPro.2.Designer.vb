@@ -1,0 +1,51 @@
+Partial Class FrmControlFacturasPro
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents cmbTipoDocumento As System.Windows.Forms.ComboBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents lbProveedor As System.Windows.Forms.Label
+    Public WithEvents cmbProveedor As System.Windows.Forms.ComboBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Public WithEvents cmbPlantillas As System.Windows.Forms.ComboBox
+    Friend WithEvents btnOCR As System.Windows.Forms.Button
+    Friend WithEvents btnSaltarDoc As System.Windows.Forms.Button
+    Friend WithEvents btnEliminarDoc As System.Windows.Forms.Button
+    Friend WithEvents btnFinalizarLote As System.Windows.Forms.Button
+    Friend WithEvents RectangleShape1 As Microsoft.VisualBasic.PowerPacks.RectangleShape
+    Friend WithEvents ShapeContainer2 As Microsoft.VisualBasic.PowerPacks.ShapeContainer
+    Friend WithEvents btnEdPlantillas As System.Windows.Forms.Button
+    Friend WithEvents BarraEstado As System.Windows.Forms.StatusStrip
+    Friend WithEvents statusEtiqueta As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents btnEdTipoDoc As System.Windows.Forms.Button
+    Friend WithEvents btnEdProveedor As System.Windows.Forms.Button
+    Friend WithEvents btnEdCuentas As System.Windows.Forms.Button
+    Public WithEvents cmbCuentasExplotacion As System.Windows.Forms.ComboBox
+    Friend WithEvents lbCuentaExplotacion As System.Windows.Forms.Label
+    Friend WithEvents pnDisplay As System.Windows.Forms.Panel
+    Friend WithEvents cnMenuProveedor As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents btnDesplazamiento As System.Windows.Forms.Button
+    Friend WithEvents ToolTip As System.Windows.Forms.ToolTip
+    Friend WithEvents rtBInfo As System.Windows.Forms.RichTextBox
+    Friend WithEvents pctAyuda As System.Windows.Forms.PictureBox
+    Friend WithEvents cntrlEdImg As PriviTix.CntrlEditImaging
+    Friend WithEvents ToolStripStatusLabel1 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tsstalbImgOCR As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tsstabpOCR As System.Windows.Forms.ToolStripProgressBar
+    Friend WithEvents cnMenuAdquirir As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents tsmnNumeroPagina As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tsmnDriverTwain As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnDesplazamiento1 As System.Windows.Forms.Button
+    Friend WithEvents pnDerecha As System.Windows.Forms.Panel
+    Friend WithEvents btnDocSiguiente As System.Windows.Forms.Button
+    Friend WithEvents btnDocAnterior As System.Windows.Forms.Button
+    Friend WithEvents pnZonas As System.Windows.Forms.Panel
+    Friend WithEvents btnRegistrar As System.Windows.Forms.Button
+    Friend WithEvents lbNumDocs As System.Windows.Forms.Label
+    Friend WithEvents btnMasProv As System.Windows.Forms.Button
+    Friend WithEvents AutoDetectarToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CorregirSeguirBuscandoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tsmnAutodetectarProveedores As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cnMenuEliminar As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents tsmnEliminarDocumentos As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnMasEliminar As System.Windows.Forms.Button
+End Class

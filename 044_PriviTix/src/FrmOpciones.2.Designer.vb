@@ -1,0 +1,57 @@
+Partial Class FrmOpciones
+	Inherits System.Windows.Forms.Form
+
+	Friend WithEvents cmdCancel As Button
+	Friend WithEvents btnGuardarCambios As Button
+	Friend WithEvents PctAyuda As PictureBox
+	Friend WithEvents tpEscaner As TabPage
+	Friend WithEvents txtEscanerAsociado As TextBox
+	Friend WithEvents grpEscaner As GroupBox
+	Friend WithEvents btnModificarDT As Button
+	Friend WithEvents ChkPreguntar As CheckBox
+	Friend WithEvents grpAdf As GroupBox
+	Friend WithEvents numDApartirDe As NumericUpDown
+	Friend WithEvents Label6 As Label
+	Friend WithEvents ChkDuplex As CheckBox
+	Friend WithEvents chkShowUI As CheckBox
+	Friend WithEvents btnSelecEscanerAsociado As Button
+	Friend WithEvents tpOpAvanzadas As TabPage
+	Friend WithEvents tPOpGenerales As TabPage
+	Friend WithEvents grpBDatosEmpresa As GroupBox
+	Friend WithEvents btnEdTipoDocs As Button
+	Friend WithEvents btnEdDatosEmpresa As Button
+	Friend WithEvents cmbTipoGestion As ComboBox
+	Friend WithEvents lbSelecTipoGestion As Label
+	Friend WithEvents btnEdDatosProveedores As Button
+	Friend WithEvents TbControl As TabControl
+	Friend WithEvents grpVarios As GroupBox
+	Friend WithEvents chkMostrarInfo As CheckBox
+	Friend WithEvents chkAutoCorregir As CheckBox
+	Friend WithEvents btnDirPlantillas As Button
+	Friend WithEvents cmbAnyoCurso As ComboBox
+	Friend WithEvents lbAnyoEnCurso As Label
+	Friend WithEvents lbFecha As Label
+	Friend WithEvents cmbMesCurso As ComboBox
+	Friend WithEvents Label4 As Label
+	Friend WithEvents chkIntegracionSap As CheckBox
+	Friend WithEvents btnArchDemo As Button
+    Friend WithEvents tpActualizaciones As TabPage
+    Friend WithEvents chkResultadoOCR As CheckBox
+    Friend WithEvents chkAutoProveedores As CheckBox
+    Friend WithEvents GroupBox3 As GroupBox
+    Friend WithEvents lbCarpetaBase As Label
+	Friend WithEvents txtCarpetaBase As TextBox
+	Friend WithEvents btnCombinarbaseDeDatos As Button
+	Friend WithEvents btnCambiarCarpeta As Button
+	Friend WithEvents chkLeerImportes As CheckBox
+    Friend WithEvents btnConfigADP As Button
+    Friend WithEvents tpArchivos As TabPage
+    Friend WithEvents gpCarpetaConfiguracion As GroupBox
+    Friend WithEvents txtCarpetaConfiguracion As TextBox
+    Friend WithEvents btnSeleccCarpetaConfiguracion As Button
+    Friend WithEvents grpArchivosConfiguracion As GroupBox
+    Friend WithEvents lbCuentaExplotacion As Label
+    Friend WithEvents btnImportarTipoDocumentos As Button
+    Friend WithEvents btnExportarTipoDocumentos As Button
+    Friend WithEvents txtTipoDocumentos As TextBox
+End Class

@@ -1,0 +1,56 @@
+Partial Class FrmOpciones
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents btnSeleccTipoDocumentos As System.Windows.Forms.Button
+    Friend WithEvents lbTiposDocumentos As System.Windows.Forms.Label
+    Friend WithEvents btnImportarImpuestos As System.Windows.Forms.Button
+    Friend WithEvents btnExportarImpuestos As System.Windows.Forms.Button
+    Friend WithEvents txtImpuestos As System.Windows.Forms.TextBox
+    Friend WithEvents btnSeleccImpuestos As System.Windows.Forms.Button
+    Friend WithEvents lbImpuestos As System.Windows.Forms.Label
+    Friend WithEvents btnImportarProveedores As System.Windows.Forms.Button
+    Friend WithEvents btnExportarProveedores As System.Windows.Forms.Button
+    Friend WithEvents txtProveedores As System.Windows.Forms.TextBox
+    Friend WithEvents btnSeleccProveedores As System.Windows.Forms.Button
+    Friend WithEvents lbProveedores As System.Windows.Forms.Label
+    Friend WithEvents btnImportarCuentaExplotacion As System.Windows.Forms.Button
+    Friend WithEvents btnExportarCuentaExplotacion As System.Windows.Forms.Button
+    Friend WithEvents txtCuentaExplotacion As System.Windows.Forms.TextBox
+    Friend WithEvents btnSeleccCuentaExplotacion As System.Windows.Forms.Button
+    Friend WithEvents chkExtenPlugins As System.Windows.Forms.CheckBox
+    Friend WithEvents btnConfigExtenPlugins As System.Windows.Forms.Button
+    Friend WithEvents lbTitulo As System.Windows.Forms.Label
+    Friend WithEvents btnOpcionePlugin As System.Windows.Forms.Button
+    Friend WithEvents btnImprimirPaginaSeparadora As System.Windows.Forms.Button
+    Friend WithEvents chkPaginaSeparadora As System.Windows.Forms.CheckBox
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents TxtTiposDatos As System.Windows.Forms.TextBox
+    Friend WithEvents btnSeleccTipoDatos As System.Windows.Forms.Button
+    Friend WithEvents lbTiposDatos As System.Windows.Forms.Label
+    Friend WithEvents tpCertificacion As System.Windows.Forms.TabPage
+    Friend WithEvents grpDigitalizacionCertificada As System.Windows.Forms.GroupBox
+    Friend WithEvents chkSeleccionarCertificadoAlEscanear As System.Windows.Forms.CheckBox
+    Friend WithEvents btnSelecCert As System.Windows.Forms.Button
+    Friend WithEvents btnExportCert As System.Windows.Forms.Button
+    Friend WithEvents btnBuscarCertificado As System.Windows.Forms.Button
+    Friend WithEvents txtCertificado As System.Windows.Forms.TextBox
+    Private WithEvents RectangleShape1 As Microsoft.VisualBasic.PowerPacks.RectangleShape
+    Private WithEvents ShapeContainer1 As Microsoft.VisualBasic.PowerPacks.ShapeContainer
+    Friend WithEvents grpExportarDatos As System.Windows.Forms.GroupBox
+    Friend WithEvents btnRutaCSV As System.Windows.Forms.Button
+    Friend WithEvents txtRutaCSV As System.Windows.Forms.TextBox
+    Friend WithEvents btnRutaFacturaE As System.Windows.Forms.Button
+    Friend WithEvents txtRutaFacturae As System.Windows.Forms.TextBox
+    Friend WithEvents chkFormatoCSV As System.Windows.Forms.CheckBox
+    Friend WithEvents chkFormatoFacturaE As System.Windows.Forms.CheckBox
+    Friend WithEvents CmdSelCarpetaSinProcesar As System.Windows.Forms.Button
+    Friend WithEvents txtCarpetaNoProcesadas As System.Windows.Forms.TextBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents gpActualizacionAutmatica As System.Windows.Forms.GroupBox
+    Friend WithEvents btnActualizarVersion As System.Windows.Forms.Button
+    Friend WithEvents btnAbrirPaginaActualizacion As System.Windows.Forms.Button
+    Friend WithEvents btncomprobarVersion As System.Windows.Forms.Button
+    Friend WithEvents txtActualizaciones As System.Windows.Forms.TextBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+End Class

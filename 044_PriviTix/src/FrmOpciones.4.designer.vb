@@ -1,0 +1,57 @@
+Partial Class FrmOpciones
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ndUltimaComprobacion As System.Windows.Forms.NumericUpDown
+    Friend WithEvents ChkActualizarAutomaticamente As System.Windows.Forms.CheckBox
+    Friend WithEvents gpEventos As System.Windows.Forms.GroupBox
+    Friend WithEvents btnEnviarLogs As System.Windows.Forms.Button
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents numdNivelRegistro As System.Windows.Forms.NumericUpDown
+    Friend WithEvents chkRegEventos As System.Windows.Forms.CheckBox
+    Friend WithEvents chkGestionPeriodosCerrados As System.Windows.Forms.CheckBox
+    Friend WithEvents btnActualizar As System.Windows.Forms.Button
+    Friend WithEvents grpImpuestos As System.Windows.Forms.GroupBox
+    Friend WithEvents btnTipoImpuestos As System.Windows.Forms.Button
+    Friend WithEvents lbTipoImpuestos As System.Windows.Forms.Label
+    Friend WithEvents cmbTipoImpuestos As System.Windows.Forms.ComboBox
+    Friend WithEvents btnDesplazamiento As System.Windows.Forms.Button
+    Friend WithEvents pnDisplay As System.Windows.Forms.Panel
+    Friend WithEvents rtBInfo As System.Windows.Forms.RichTextBox
+    Friend WithEvents GroupBox5 As System.Windows.Forms.GroupBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents shaComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents chkConvertirPDF_A_PDFA As System.Windows.Forms.CheckBox
+    Friend WithEvents btnEncriptacion As System.Windows.Forms.Button
+    Friend WithEvents chkEncriptacion As System.Windows.Forms.CheckBox
+    Friend WithEvents btnAbrirMetadatos As System.Windows.Forms.Button
+    Friend WithEvents chkMetadatosArchivo As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents hacerFirmaVisibleCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents abrirOpcionesFirmaVisibleButton As System.Windows.Forms.Button
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents btnConfSelladoTiempo As System.Windows.Forms.Button
+    Friend WithEvents rdBTimeStamping As System.Windows.Forms.RadioButton
+    Friend WithEvents rdBSincronizacionROA As System.Windows.Forms.RadioButton
+    Friend WithEvents rdBHoraSistema As System.Windows.Forms.RadioButton
+    Friend WithEvents gpModalidad As System.Windows.Forms.GroupBox
+    Friend WithEvents btnCambiarModalidad As System.Windows.Forms.Button
+    Friend WithEvents lbModalidad As System.Windows.Forms.Label
+    Friend WithEvents chkMostrarAdvertenciasOCR As System.Windows.Forms.CheckBox
+    Friend WithEvents chkCodigodebarras As System.Windows.Forms.CheckBox
+    Friend WithEvents cbFormatoCodigoBarras As System.Windows.Forms.ComboBox
+    Friend WithEvents cbPosicionCodigoBarras As System.Windows.Forms.ComboBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents gbBSQLITE As System.Windows.Forms.GroupBox
+    Friend WithEvents chkBBDD As System.Windows.Forms.CheckBox
+    Friend WithEvents bCopiarCExpABd As System.Windows.Forms.Button
+    Friend WithEvents copiarBd As System.Windows.Forms.Button
+    Friend WithEvents txtBaseDatos As System.Windows.Forms.TextBox
+    Friend WithEvents bCambiarBaseDatos As System.Windows.Forms.Button
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents chkOmitirTIFF As System.Windows.Forms.CheckBox
+    Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
+    Friend WithEvents PrintDocument1 As System.Drawing.Printing.PrintDocument
+    Friend WithEvents btnObtenerLicencia As Button
+    Friend WithEvents DeshabilitarZoomCheckBox As CheckBox
+End Class
