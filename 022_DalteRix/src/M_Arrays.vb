@@ -1,4 +1,4 @@
-Module M_Arrays
+Public Module M_Arrays
 
     ''' <summary>
     ''' Moves non-Nothing entries to the front, keeping their order. The array is not resized, so
