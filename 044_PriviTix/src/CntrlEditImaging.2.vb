@@ -204,7 +204,12 @@ Partial Friend Class CntrlEditImaging
         End Set
     End Property
     Public Property EsPlantillaMinima() As Boolean
-    Public Property TextoPDF As String
+    ''' <summary>
+    ''' Shared, so this text is a single copy for every instance of this control; two viewers open
+    ''' at once read and overwrite the same value. It starts as an empty string, while the instance
+    ''' string fields start as Nothing.
+    ''' </summary>
+    Public Shared Property TextoPDF As String = ""
 
     Public Property PDFLeido As Boolean
 #End Region

@@ -129,12 +129,6 @@ Partial Friend Class CntrlEditImaging
 
 #Region "Impresora"
     ''' <summary>
-    ''' Shared, so this text and the flag below are a single copy for every instance of this
-    ''' control; two viewers open at once read and overwrite the same values. It starts as an empty
-    ''' string, while the instance string fields start as Nothing.
-    ''' </summary>
-    Private Shared _TextoPDF As String = ""
-    ''' <summary>
     ''' A form field rather than a local, so the image and the page counters below keep their values
     ''' between calls.
     ''' </summary>

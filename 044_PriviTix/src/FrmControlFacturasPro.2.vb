@@ -52,9 +52,6 @@ Partial Friend Class FrmControlFacturasPro
 
     Private RecargarPlantillaCambioProvedor As Boolean = True
 
-    Public WithEvents cmbTipoDocumento As System.Windows.Forms.ComboBox
-    Public WithEvents cmbCuentasExplotacion As System.Windows.Forms.ComboBox
-    Friend WithEvents cntrlEdImg As CntrlEditImaging
 
     Friend Property CuentaExplotacion() As CCuentaExplotacion
         Get

@@ -3,8 +3,6 @@ Imports System.IO
 Partial Class FrmControlFacturasPro
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents cmbProveedorNIF As ComboBox
-    Public WithEvents cmbCuentasExplotacionNIF As ComboBox
 
     ''' <summary>
     ''' This can be called from any thread. It re-enters itself on the UI thread through Invoke,

@@ -57,27 +57,6 @@ Partial Friend Class FrmControlFacturasPro
     'Se puede modificar usando el Diseñador de Windows Forms.  
     'No lo modifique con el editor de código.
 
-    Friend WithEvents btnMasRegistrar As System.Windows.Forms.Button
-    Friend WithEvents cnMenuRegistrar As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents tsmnEnviarAlRegistrar As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents tsmnEnviarAlRegistrarUltimaFactura As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents tsmnNoEnviar As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents tsmnMostrarPorNIF As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents tsmnImportarPDF As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents tsmnImportarPDFsCarpeta As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents tsmnUtilizarPaginaSeparadora As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ShapeContainer1 As Microsoft.VisualBasic.PowerPacks.ShapeContainer
-    Friend WithEvents ShapeContainer3 As Microsoft.VisualBasic.PowerPacks.ShapeContainer
-    Friend WithEvents tsmnUtilizarCodigoBarras As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents numFacturaTotal As System.Windows.Forms.TextBox
-    Friend WithEvents numFacturaActual As System.Windows.Forms.TextBox
-    Friend WithEvents Panel2 As System.Windows.Forms.Panel
-    Friend WithEvents Panel1 As System.Windows.Forms.Panel
-    Friend WithEvents btnAdquirir As System.Windows.Forms.Button
-    Friend WithEvents btnConfAdq As System.Windows.Forms.Button
-    Friend WithEvents btnProcesarDoc As System.Windows.Forms.Button
-    Friend WithEvents btnProcesarDir As System.Windows.Forms.Button
-    Friend WithEvents btnDocDigitizer As System.Windows.Forms.Button
 
 #End Region
 
@@ -86,13 +65,11 @@ Partial Friend Class FrmControlFacturasPro
     ''' </summary>
     Const C_TOP_PNZONAS = 31
 
-    Private C_PORTAPAPELES As Boolean
 
     Private Proveedor As DLLCOM.CProveedor
     Private TipoDoc As DLLCOM.CTipoDocumento
     Private Factura As DLLCOM.CFactura
 
-    Private m_CuentaExplotacion As DLLCOM.CCuentaExplotacion
     Private Centro_Sel As DLLCOM.CCuentaExplotacion.CCentro
 
     Private bEditandoProveedor As Boolean
@@ -155,7 +132,6 @@ Partial Friend Class FrmControlFacturasPro
     Private bRealizandoDetectProveedores As Boolean
 
     Private zNumerRegIVA As String
-    Private RecargarPlantillaCambioProvedor As Boolean
 
 #Region " PosIniciales del Formulario "
 

@@ -17,9 +17,6 @@ Partial Friend Class FrmControlFacturasPro
     Inherits System.Windows.Forms.Form
 
 #Region "  ----------------- VARIABLES -----------------------  "
-    Private WithEvents bordeInfo As Microsoft.VisualBasic.PowerPacks.RectangleShape
-    Private WithEvents rctPnZonas As Microsoft.VisualBasic.PowerPacks.RectangleShape
-    Private WithEvents Plantilla As DLLCOM.CPlantillaOCR
 
 
 

@@ -23,7 +23,6 @@ Partial Friend Class FrmControlFacturasPro
     Inherits System.Windows.Forms.Form
 
     Private Delegate Sub _generico()
-    Private Delegate Sub _genericoConParametroBooleano(ByVal opcion As Boolean)
     Private Delegate Sub _ponerCuentaEx(ByVal cuenta As CCuentaExplotacion)
     Private Delegate Sub _ponerProveedor(ByVal proveedor As CProveedor)
 

@@ -736,7 +736,7 @@ Namespace DLLCOM
             End Set
         End Property
 
-        Private Property BackupManager As ControlCopiasSeguridad
+        Private Property BackupManager As New ControlCopiasSeguridad()
 
     End Class
 End Namespace

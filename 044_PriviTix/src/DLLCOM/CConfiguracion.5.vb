@@ -7,8 +7,6 @@ Imports PriviTix.DLLCOM
 Namespace DLLCOM
 Partial Public Class CConfiguracion
 
-        Friend WithEvents Actualizador As CActualizador
-
         Public Function ComprobarVersion() As Integer
 
             ' A nonzero license permission is returned as the result code, so no version check

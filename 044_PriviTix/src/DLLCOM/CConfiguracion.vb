@@ -6,13 +6,12 @@ Imports PrileZo
 
 Namespace DLLCOM
 <Global.System.Runtime.InteropServices.Guid("6EA62038-707E-4f19-BD05-346CB3706EBE"),
-System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None),
-Microsoft.VisualBasic.ComClass("6EA62038-707E-4f19-BD05-346CB3706EBE", "9EBD1ADC-53DA-47f7-85E6-D81D0CA16797", "EF2C90BD-0F53-46c3-B06F-B230D64D15BF")>
+System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)>
 Partial Public Class CConfiguracion
     Implements _CConfiguracion
 
     ''' <summary>
-    ''' These three must match the GUIDs in the ComClass attribute. Changing them gives the class a
+    ''' These three are the GUIDs of the class and of _CConfiguracion. Changing them gives the class a
     ''' new COM identity, and clients registered against the old one no longer find it.
     ''' </summary>
     Friend Const ClassId As String = "6EA62038-707E-4f19-BD05-346CB3706EBE"
@@ -176,7 +175,6 @@ Partial Public Class CConfiguracion
 
     Private Const C_SELECCIONARCERTIFICADOALESCANEAR As String = "seleccionarcertificadoalescanear"
 
-    Private WithEvents _BackupManager As ControlCopiasSeguridad
 
     'Permisos
 
@@ -225,20 +223,15 @@ Partial Public Class CConfiguracion
     Private Const C_POSICIONTAMANORECTANGULOCOORDENADASDIMENSIONES_DIMENSIONANCHO As String = "posiciontamanorectangulocoordenadasdimensionesdimensionancho"
     Dim _posicionTamanoRectanguloCoordenadasDimensiones_DimensionAncho As Decimal
     Private Const C_POSICIONTAMANORECTANGULOCOORDENADASDIMENSIONES_DIMENSIONALTO As String = "posiciontamanorectangulocoordenadasdimensionesdimensionalto"
-    Dim _posicionTamanoRectanguloCoordenadasDimensiones_DimensionAlto As Decimal
 
 
     Private Const C_IMAGENFIRMAPATH As String = "imagenfirmapath"
-    Dim _imagenFirmaPath As String
 #End Region
 
     'ENI
     Private Const C_ENI As String = "eni"
-    Dim _ENI As Boolean
     Private Const C_ORGANO As String = "eni_organo"
-    Dim _ENI_Organo As String
     Private Const C_TIPODOCUMENTAL As String = "eni_tipodocumental"
-    Dim _ENI_TipoDocumental As String
 
 
     'PdfNet

@@ -9,7 +9,7 @@ Namespace DLLCOM
 
 #Region "Campos de CEmpresa"
         Friend m_Tipo As CEmpresa.Persona = CEmpresa.Persona.Juridica
-        Public Property Tipo As CEmpresa.Persona
+        Public Property Tipo As CEmpresa.Persona Implements CEmpresa.Tipo
             Get
                 Return m_Tipo
             End Get
@@ -19,7 +19,7 @@ Namespace DLLCOM
         End Property
 
         Friend m_NIF As String
-        Public Property NIF As String
+        Public Property NIF As String Implements CEmpresa.NIF
             Get
                 Return m_NIF
             End Get
@@ -37,7 +37,7 @@ Namespace DLLCOM
         End Property
 
         Friend m_Nombre As String
-        Public Property Nombre As String
+        Public Property Nombre As String Implements CEmpresa.Nombre
             Get
                 Return m_Nombre
 
@@ -48,7 +48,7 @@ Namespace DLLCOM
         End Property
 
         Friend m_Direccion As String
-        Public Property Direccion As String
+        Public Property Direccion As String Implements CEmpresa.Direccion
             Get
                 Return m_Direccion
             End Get
@@ -58,7 +58,7 @@ Namespace DLLCOM
         End Property
 
         Friend m_codPostal As String
-        Public Property codPostal As String
+        Public Property codPostal As String Implements CEmpresa.codPostal
             Get
                 Return m_codPostal
             End Get
@@ -68,7 +68,7 @@ Namespace DLLCOM
         End Property
 
         Friend m_Ciudad As String
-        Public Property Ciudad As String
+        Public Property Ciudad As String Implements CEmpresa.Ciudad
             Get
                 Return m_Ciudad
             End Get
@@ -78,7 +78,7 @@ Namespace DLLCOM
         End Property
 
         Friend m_Provincia As String
-        Public Property Provincia As String
+        Public Property Provincia As String Implements CEmpresa.Provincia
             Get
                 Return m_Provincia
             End Get
@@ -88,7 +88,7 @@ Namespace DLLCOM
         End Property
 
         Friend m_Pais As String = "ESP - España"
-        Public Property Pais As String
+        Public Property Pais As String Implements CEmpresa.Pais
             Get
                 Return m_Pais
             End Get

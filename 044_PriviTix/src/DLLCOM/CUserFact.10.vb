@@ -233,25 +233,25 @@ Partial Public Class CUserFact
         Return sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
     End Function
 
-    Public ReadOnly Property FirmarWebApi As Boolean
+    Public ReadOnly Property FirmarWebApi As Boolean Implements _CUserFact.FirmarWebApi
         Get
             ' A missing registry value falls back to False.
             Return CBool(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "SIGN", False))
         End Get
     End Property
 
-    Public ReadOnly Property SubirWebApi As Boolean
+    Public ReadOnly Property SubirWebApi As Boolean Implements _CUserFact.SubirWebApi
         Get
             Return CBool(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "SENDSERVICE", False))
         End Get
     End Property
-    Public ReadOnly Property ArchivosDigitalizados As String()
+    Public ReadOnly Property ArchivosDigitalizados As String() Implements _CUserFact.ArchivosDigitalizados
         Get
             Return FacturasDigitalizadas
         End Get
     End Property
 
-    Public ReadOnly Property OpcionesSubirWebApi As OpcionesSubidaWebApi
+    Public ReadOnly Property OpcionesSubirWebApi As OpcionesSubidaWebApi Implements _CUserFact.OpcionesSubirWebApi
         Get
             If _OpcionesSubirWebApi Is Nothing Then
                 _OpcionesSubirWebApi = New OpcionesSubidaWebApi
@@ -263,7 +263,7 @@ Partial Public Class CUserFact
     ''' On any failure this returns an empty list, and the reason is left in m_UltimaExcepcion
     ''' prefixed with PdfDestino.
     ''' </summary>
-    Public Function ProcesarArchivoHotFolder(ByVal FilePDF() As Byte, ByVal Token As String, tipoDocumento As String, ByVal Separador As String, ByVal PwdEncrip As String, ByVal ResolucionImagenes As Single, ByVal PdfDestino As String, Optional ByVal carpetaDestino As String = "", Optional ByVal EniOrgano As String = "", Optional ByVal EniTipoDocumental As String = "", Optional ByVal AddColetillaPdfCertificado As Boolean = False) As List(Of String)
+    Public Function ProcesarArchivoHotFolder(ByVal FilePDF() As Byte, ByVal Token As String, tipoDocumento As String, ByVal Separador As String, ByVal PwdEncrip As String, ByVal ResolucionImagenes As Single, ByVal PdfDestino As String, Optional ByVal carpetaDestino As String = "", Optional ByVal EniOrgano As String = "", Optional ByVal EniTipoDocumental As String = "", Optional ByVal AddColetillaPdfCertificado As Boolean = False) As List(Of String) Implements _CUserFact.ProcesarArchivoHotFolder
         Dim ListaArchivos As New List(Of String)
         Dim RutaPdfCertificado As String = ""
         Dim Resultado As New List(Of String)
@@ -325,7 +325,7 @@ Partial Public Class CUserFact
         Return Resultado
     End Function
 
-    Public Function EnvioWebapiPDF(ByVal fileToUpload As String, Optional ByVal carpetaServidor As String = "", Optional ByVal ArchivoServidor As String = "") As Integer
+    Public Function EnvioWebapiPDF(ByVal fileToUpload As String, Optional ByVal carpetaServidor As String = "", Optional ByVal ArchivoServidor As String = "") As Integer Implements _CUserFact.EnvioWebapiPDF
         Dim result As Integer = 0
         ' An empty path returns 200 without any request.
         If Not String.IsNullOrEmpty(fileToUpload) Then

@@ -37,7 +37,7 @@ Namespace DLLCOM
         ''' 500 (upload failed or exception). The message for the caller is left in
         ''' m_UltimaExcepcion.
         ''' </summary>
-        Public Function DigitalizarFacturas(ByVal TipoFactura As CTipoDocumento, ByVal CarpetaResultados As String, Optional ByVal MetadatoSeguro As Boolean = False) As Integer
+        Public Function DigitalizarFacturas(ByVal TipoFactura As CTipoDocumento, ByVal CarpetaResultados As String, Optional ByVal MetadatoSeguro As Boolean = False) As Integer Implements _CUserFact.DigitalizarFacturas
             ' The limited-licence and per-seat blocks are checked before the scanner or any form
             ' is touched, so a blocked install never opens a dialog.
             If EstadoLicencia.MaxDocumentos > 0 Then
@@ -513,12 +513,12 @@ Namespace DLLCOM
         ''' <summary>
         ''' Wraps the name in a CTipoDocumento and uses the default results folder.
         ''' </summary>
-        Public Function DigitalizarFacturas(ByVal TipoFactura As String) As Integer
+        Public Function DigitalizarFacturas(ByVal TipoFactura As String) As Integer Implements _CUserFact.DigitalizarFacturas
             Dim Resultado As Integer = DigitalizarFacturas(New CTipoDocumento(TipoFactura), Nothing, False)
             Return Resultado
         End Function
 
-        Public Function DigitalizarFacturas(ByVal TipoFactura As String, ByVal CarpetaResultados As String) As Integer
+        Public Function DigitalizarFacturas(ByVal TipoFactura As String, ByVal CarpetaResultados As String) As Integer Implements _CUserFact.DigitalizarFacturas
             Dim Resultado As Integer = DigitalizarFacturas(New CTipoDocumento(TipoFactura), CarpetaResultados, False)
             Return Resultado
         End Function
@@ -526,7 +526,7 @@ Namespace DLLCOM
         ''' <summary>
         ''' No type and no folder, so the user picks the type and results go to NoProcesadas.
         ''' </summary>
-        Public Function DigitalizarFacturas() As Integer
+        Public Function DigitalizarFacturas() As Integer Implements _CUserFact.DigitalizarFacturas
             Dim Resultado As Integer = DigitalizarFacturas(Nothing, Nothing, False)
             Return Resultado
         End Function

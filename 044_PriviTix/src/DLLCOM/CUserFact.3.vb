@@ -673,7 +673,7 @@ Partial Public Class CUserFact
     ''' </summary>
     ''' <returns>Nos devolverá si se ha realizado sin problemas, la carga del formulario.</returns>
     ''' <remarks>Es necesaria la licencia de DigiFactIn o bien DigiFactInp.</remarks>
-    Public Function MostrarFormProcesarFacturas() As Boolean
+    Public Function MostrarFormProcesarFacturas() As Boolean Implements _CUserFact.MostrarFormProcesarFacturas
         If nombreProducto <> "DigiFactIn" Then
             m_UltimaExcepcion = Excepciones(14)
             Return False

@@ -118,7 +118,7 @@ Namespace DLLCOM
         ''' 12: La estructura del archivo XML no es válida
         ''' 500: Otro error no clasificado
         ''' </returns>
-        Public Function RecuperarDatosProveedoresERP(ByVal ArchivoXML As String) As Integer
+        Public Function RecuperarDatosProveedoresERP(ByVal ArchivoXML As String) As Integer Implements _CUserFact.RecuperarDatosProveedoresERP
             ' The checks run in this order, and each one returns its own code before the file is
             ' opened.
             If M_Global.nombreProducto <> "DigiFactIn" Then
@@ -403,7 +403,7 @@ Namespace DLLCOM
         ''' This imports CUENTAEXPLOTACION nodes like the supplier import, with a licence count
         ''' check before any change. It returns 0, 8, 9, 10, 11, 12 or 500.
         ''' </summary>
-        Public Function RecuperarDatosCuentasExplotacionERP(ByVal ArchivoXML As String) As Integer
+        Public Function RecuperarDatosCuentasExplotacionERP(ByVal ArchivoXML As String) As Integer Implements _CUserFact.RecuperarDatosCuentasExplotacionERP
             If M_Global.nombreProducto <> "DigiFactIn" Then
                 m_UltimaExcepcion = Excepciones(14)
                 Return 0

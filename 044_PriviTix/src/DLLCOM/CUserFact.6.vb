@@ -15,7 +15,7 @@ Partial Public Class CUserFact
     ''' <summary>
     ''' Permite abrir el buscador de facturas
     ''' </summary>
-    Function MostrarFormBuscadorFacturas() As Boolean
+    Function MostrarFormBuscadorFacturas() As Boolean Implements _CUserFact.MostrarFormBuscadorFacturas
         ' Every entry point checks this flag before any licence or account check.
         If PriviTix.M_Global.SalirDeDigiFactIn Then
             m_UltimaExcepcion = Excepciones(9)
@@ -73,14 +73,14 @@ Partial Public Class CUserFact
     ''' <summary>
     ''' Firmar Periodos de liquidación tributaria
     ''' </summary>
-    Function MostrarFormFirmarPeriodos()
+    Function MostrarFormFirmarPeriodos() Implements _CUserFact.MostrarFormFirmarPeriodos
         Return MostrarFormFirmarPeriodos(Nothing)
     End Function
 
     ''' <summary>
     ''' Firmar Periodos de liquidación tributaria
     ''' </summary>
-    Function MostrarFormFirmarPeriodos(CuentaExplotacion As CCuentaExplotacion) As Boolean
+    Function MostrarFormFirmarPeriodos(CuentaExplotacion As CCuentaExplotacion) As Boolean Implements _CUserFact.MostrarFormFirmarPeriodos
 
         ' Only the DigiFactIn product may use this entry point.
         If nombreProducto <> "DigiFactIn" Then
@@ -162,7 +162,7 @@ Partial Public Class CUserFact
     ''' <summary>
     ''' Verificar Periodos de liquidación tributaria
     ''' </summary>
-    Function MostrarFormVerificarPeriodos() As Boolean
+    Function MostrarFormVerificarPeriodos() As Boolean Implements _CUserFact.MostrarFormVerificarPeriodos
 
 
         If nombreProducto <> "DigiFactIn" Then
@@ -221,7 +221,7 @@ Partial Public Class CUserFact
     ''' <summary>
     ''' Permite Editar las Cuentas de Explotación
     ''' </summary>
-    Sub MostrarFormEditarCuentasExplotacion()
+    Sub MostrarFormEditarCuentasExplotacion() Implements _CUserFact.MostrarFormEditarCuentasExplotacion
 
         If PriviTix.M_Global.SalirDeDigiFactIn Then
             m_UltimaExcepcion = Excepciones(9)
@@ -247,7 +247,7 @@ Partial Public Class CUserFact
     ''' <summary>
     ''' Permite Editar las Proveedores
     ''' </summary>
-    Sub MostrarFormEditarProveedores()
+    Sub MostrarFormEditarProveedores() Implements _CUserFact.MostrarFormEditarProveedores
 
         If PriviTix.M_Global.SalirDeDigiFactIn Then
             m_UltimaExcepcion = Excepciones(9)
@@ -294,7 +294,7 @@ Partial Public Class CUserFact
     ''' <summary>
     ''' Permite Editar los tipos de documentos
     ''' </summary>
-    Sub MostrarFormEditarTiposDocumentos()
+    Sub MostrarFormEditarTiposDocumentos() Implements _CUserFact.MostrarFormEditarTiposDocumentos
 
         If PriviTix.M_Global.SalirDeDigiFactIn Then
             m_UltimaExcepcion = Excepciones(9)
@@ -318,7 +318,7 @@ Partial Public Class CUserFact
     ''' <summary>
     ''' Permite editar los directorios plantillas
     ''' </summary>
-    Sub MostrarFormEditarDirectoriosPlantillas()
+    Sub MostrarFormEditarDirectoriosPlantillas() Implements _CUserFact.MostrarFormEditarDirectoriosPlantillas
 
         If PriviTix.M_Global.SalirDeDigiFactIn Then
             m_UltimaExcepcion = Excepciones(9)
@@ -342,7 +342,7 @@ Partial Public Class CUserFact
     ''' <summary>
     ''' Permite Editar Opciones
     ''' </summary>
-    Function MostrarFormOpciones() As Boolean
+    Function MostrarFormOpciones() As Boolean Implements _CUserFact.MostrarFormOpciones
 
         If PriviTix.M_Global.SalirDeDigiFactIn Then
             m_UltimaExcepcion = Excepciones(9)
@@ -389,7 +389,7 @@ Partial Public Class CUserFact
         Application.Run(m_opciones)
     End Sub
 
-    Sub MostrarFormAcercade()
+    Sub MostrarFormAcercade() Implements _CUserFact.MostrarFormAcercade
 
         If PriviTix.M_Global.SalirDeDigiFactIn Then
             m_UltimaExcepcion = Excepciones(9)
@@ -511,7 +511,7 @@ Partial Public Class CUserFact
         End Try
     End Function
 
-    Public Function DeteccionCompletaDocumento(ruta As String, Optional ByRef ProveedorEncontrado As CProveedor = Nothing) As CDatoFactura()
+    Public Function DeteccionCompletaDocumento(ruta As String, Optional ByRef ProveedorEncontrado As CProveedor = Nothing) As CDatoFactura() Implements _CUserFact.DeteccionCompletaDocumento
         If nombreProducto <> "DigiFactIn" Then
             m_UltimaExcepcion = Excepciones(14)
             Exit Function
@@ -592,7 +592,7 @@ Partial Public Class CUserFact
     ''' Función que detecta los datos de un proveedor desde una factura físicamente.
     ''' </summary>
     ''' <param name="factura">Ruta en la que se encuentra la factura.</param>
-    Public Function DetectarDatosProveedorCompleto(factura As String, cif As String, pagina As Integer) As CDatoFactura()
+    Public Function DetectarDatosProveedorCompleto(factura As String, cif As String, pagina As Integer) As CDatoFactura() Implements _CUserFact.DetectarDatosProveedorCompleto
 
         If nombreProducto <> "DigiFactIn" Then
             m_UltimaExcepcion = Excepciones(14)
@@ -739,7 +739,7 @@ Partial Public Class CUserFact
 
     End Function
 
-    Function DetectarDatosProveedorDesdePlantilla(rutaFactura As String, rutaPlantilla As String, proveedor As String, tipo As String, periodo As String) As CDatoFactura()
+    Function DetectarDatosProveedorDesdePlantilla(rutaFactura As String, rutaPlantilla As String, proveedor As String, tipo As String, periodo As String) As CDatoFactura() Implements _CUserFact.DetectarDatosProveedorDesdePlantilla
 
         If nombreProducto <> "DigiFactIn" Then
             m_UltimaExcepcion = Excepciones(14)

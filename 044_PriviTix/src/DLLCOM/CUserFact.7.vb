@@ -44,7 +44,7 @@ Namespace DLLCOM
         ''' <param name="periodo">Mensual o Trimestral dependiendo de lo que corresponda a la plantilla a aplicar</param>
         ''' <returns>Devuelve <code>false</code> si la licencia no es adecuada o no existe la factura o la plantilla, <code>true</code> en caso contrario.
         ''' La información de error se puede obtener con la propiedad <see cref="UltimaExcepcion"/></returns>
-        Public Function DetectarDatosProveedorDesdePlantillaCarlos(ByVal rutaFactura As String, ByVal rutaPlantilla As String, ByVal proveedor As String, ByVal tipo As String, ByVal periodo As String) As Boolean
+        Public Function DetectarDatosProveedorDesdePlantillaCarlos(ByVal rutaFactura As String, ByVal rutaPlantilla As String, ByVal proveedor As String, ByVal tipo As String, ByVal periodo As String) As Boolean Implements _CUserFact.DetectarDatosProveedorDesdePlantillaCarlos
 
             ' The product name is checked before any work; a mismatch returns False with
             ' Excepciones(14).
@@ -104,7 +104,7 @@ Namespace DLLCOM
         ''' <summary>
         ''' Values below 10 get a leading zero: 3 gives "03", 0 gives "00", and 11 gives "11".
         ''' </summary>
-        Public Function TratarMes(ByVal mes As Integer) As String
+        Public Function TratarMes(ByVal mes As Integer) As String Implements _CUserFact.TratarMes
             If mes < 10 Then
                 Return "0" & mes
             Else
@@ -217,7 +217,7 @@ Namespace DLLCOM
 
 
 
-        Public Function MostrarFormGestionPeriodosCerrados(ByVal CuentaExplotacion As CCuentaExplotacion) As Boolean
+        Public Function MostrarFormGestionPeriodosCerrados(ByVal CuentaExplotacion As CCuentaExplotacion) As Boolean Implements _CUserFact.MostrarFormGestionPeriodosCerrados
 
             If nombreProducto <> "DigiFactIn" Then
                 m_UltimaExcepcion = Excepciones(14)
@@ -351,7 +351,7 @@ Namespace DLLCOM
 #End Region
 
 #Region "Metodos de firma"
-        Public Function SubirArchivoWebapi(rutaPDF As String, Optional carpetaServidor As String = "", Optional ArchivoServidor As String = "") As WebApiResponse
+        Public Function SubirArchivoWebapi(rutaPDF As String, Optional carpetaServidor As String = "", Optional ArchivoServidor As String = "") As WebApiResponse Implements _CUserFact.SubirArchivoWebapi
             Dim response As New WebApiResponse
             Try
 
@@ -443,7 +443,7 @@ Namespace DLLCOM
             Return response
         End Function
 
-        Public Function FirmarArchivoWebapi(rutaPDF As String, Optional carpetaServidor As String = "", Optional ArchivoServidor As String = "") As WebApiResponse
+        Public Function FirmarArchivoWebapi(rutaPDF As String, Optional carpetaServidor As String = "", Optional ArchivoServidor As String = "") As WebApiResponse Implements _CUserFact.FirmarArchivoWebapi
             Dim response As New WebApiResponse
             Try
 
@@ -544,7 +544,7 @@ Namespace DLLCOM
         ''' <param name="rutaDestinoPdf">Ruta donde se debe grabar el PDF firmado</param>
         ''' <param name="firmaVisible"><code>true</code> si se debe hacer visible la firma, <code>false</code> en caso contrario</param>
         ''' <returns><code>true</code> en caso de todo OK, <code>false</code> en caso contrario</returns>
-        Public Function FirmarPdf(ByVal pdf As String, ByVal pdfpass As String, ByVal rutaDestinoPdf As String, ByVal firmaVisible As Boolean) As Boolean
+        Public Function FirmarPdf(ByVal pdf As String, ByVal pdfpass As String, ByVal rutaDestinoPdf As String, ByVal firmaVisible As Boolean) As Boolean Implements _CUserFact.FirmarPdf
             Dim stream As Byte() = File.ReadAllBytes(pdf)
             ' Signing from a file path always clears Homologado, so the byte overload called next
             ' never requests the homologation metadata.
@@ -563,7 +563,7 @@ Namespace DLLCOM
         ''' <param name="rutaDestinoPdf">Ruta donde se debe grabar el PDF firmado</param>
         ''' <param name="firmaVisible"><code>true</code> si se debe hacer visible la firma, <code>false</code> en caso contrario</param>
         ''' <returns><code>true</code> en caso de todo OK, <code>false</code> en caso contrario</returns>
-        Public Function FirmarPdf(ByVal pdf As Stream, ByVal pdfpass As String, ByVal rutaDestinoPdf As String, ByVal firmaVisible As Boolean) As Boolean
+        Public Function FirmarPdf(ByVal pdf As Stream, ByVal pdfpass As String, ByVal rutaDestinoPdf As String, ByVal firmaVisible As Boolean) As Boolean Implements _CUserFact.FirmarPdf
 
             ' Unlike the byte overload, this one leaves Homologado as it is and never adds ENI
             ' metadata, since it passes False in that position. It also does not copy lastError
@@ -581,7 +581,7 @@ Namespace DLLCOM
             Return resultado
         End Function
 
-        Public Function FirmarPdf(ByVal pdf As Byte(), ByVal pdfpass As String, ByVal rutaDestinoPdf As String, ByVal firmaVisible As Boolean) As Boolean
+        Public Function FirmarPdf(ByVal pdf As Byte(), ByVal pdfpass As String, ByVal rutaDestinoPdf As String, ByVal firmaVisible As Boolean) As Boolean Implements _CUserFact.FirmarPdf
             Dim sfp As New GalreTec.SignPdf
             sfp.ValidarLicencia(M_Global.ControlLicencia._VersionId, M_Global.ControlLicencia._MayorVersion, M_Global.ControlLicencia._ModeId, M_Global.ControlLicencia._ProductName)
             sfp.metadatosObligatoriosHomologacionDigiFactIn = Homologado
@@ -618,7 +618,7 @@ Namespace DLLCOM
         ''' </summary>
         ''' <param name="fileToConvert">Ruta del archivo</param>
         ''' <returns>Array de bytes con el PDF resultante</returns>
-        Public Function ConvertirImagenAPdf(ByVal fileToConvert As String, ByVal extensionArchivo As String) As Byte()
+        Public Function ConvertirImagenAPdf(ByVal fileToConvert As String, ByVal extensionArchivo As String) As Byte() Implements _CUserFact.ConvertirImagenAPdf
             ' Any failure returns Nothing, and no error text is stored.
             Try
                 Dim ms As New IO.MemoryStream()

@@ -17,7 +17,7 @@ Imports System.Windows.Forms
 Namespace DLLCOM
 Partial Public Class CUserFact
 
-    Public Function ConvertirImagenAPdf(fileToConvert As System.IO.Stream, ByVal extensionArchivo As String) As Byte()
+    Public Function ConvertirImagenAPdf(fileToConvert As System.IO.Stream, ByVal extensionArchivo As String) As Byte() Implements _CUserFact.ConvertirImagenAPdf
         Try
             Dim pdfnet As New RalraNix.PdfNet
             Dim securepdf As New PrileZo.SecureDoc
@@ -39,7 +39,7 @@ Partial Public Class CUserFact
             Return Nothing
         End Try
     End Function
-    Public Function CrearTifDesdePdf(ByVal sourcePDF As String, ByVal outputPath As String, Optional password As String = "") As Boolean
+    Public Function CrearTifDesdePdf(ByVal sourcePDF As String, ByVal outputPath As String, Optional password As String = "") As Boolean Implements _CUserFact.CrearTifDesdePdf
         Try
             Dim signpdf As New SignPdf
             signpdf.ValidarLicencia(ControlLicencia._VersionId, ControlLicencia._MayorVersion, ControlLicencia._ModeId, ControlLicencia._ProductName)
@@ -49,7 +49,7 @@ Partial Public Class CUserFact
         End Try
         Return False
     End Function
-    Public Function SepararDocumentoPorCodigodeBarras(ByVal rutaImagen As String, ByVal firmar As Boolean, eliminarArchivoOrigen As Boolean, tipoDocumento As String, ENI As Boolean, ENIOrgano As SignPdf.MetadatosENI, ENITipoDocumental As SignPdf.MetadatosENI, Optional MetadataAdicional As List(Of String) = Nothing) As Boolean
+    Public Function SepararDocumentoPorCodigodeBarras(ByVal rutaImagen As String, ByVal firmar As Boolean, eliminarArchivoOrigen As Boolean, tipoDocumento As String, ENI As Boolean, ENIOrgano As SignPdf.MetadatosENI, ENITipoDocumental As SignPdf.MetadatosENI, Optional MetadataAdicional As List(Of String) = Nothing) As Boolean Implements _CUserFact.SepararDocumentoPorCodigodeBarras
         Dim sep As New MeltaVel.Separador
         sep.Certificado = Configuracion.Certificado
 
@@ -72,7 +72,7 @@ Partial Public Class CUserFact
         ' exceptions.
         Return True
     End Function
-    Public Function SepararDocumentoPorCodigodeBarras(documento As Byte()) As String
+    Public Function SepararDocumentoPorCodigodeBarras(documento As Byte()) As String Implements _CUserFact.SepararDocumentoPorCodigodeBarras
         Dim nRet As String
         Dim codigosBarras = New ValneRo.CodigosDeBarras
         ' Fixed settings are used here: an empty expression, whole-document search and
@@ -89,7 +89,7 @@ Partial Public Class CUserFact
 
         Return nRet
     End Function
-    Public Function SepararDocumentoPorCodigodeBarras(memImage As MemoryStream, ByVal firmar As Boolean, certificate As String, folder As String) As List(Of String)
+    Public Function SepararDocumentoPorCodigodeBarras(memImage As MemoryStream, ByVal firmar As Boolean, certificate As String, folder As String) As List(Of String) Implements _CUserFact.SepararDocumentoPorCodigodeBarras
         Dim aRutas As New List(Of String)
         Dim sep As New MeltaVel.Separador
         sep.Certificado = certificate
@@ -106,7 +106,7 @@ Partial Public Class CUserFact
         Next
         Return aRutas
     End Function
-    Public Function SepararDocumentoPorPaginaSeparadora(ByVal rutaImagen As String, ByVal firmar As Boolean, eliminarArchivoOrigen As Boolean, ByVal caras As String, tipoDocumento As String, ENI As Boolean, ENIOrgano As SignPdf.MetadatosENI, ENITipoDocumental As SignPdf.MetadatosENI, Optional MetadataAdicional As List(Of String) = Nothing) As Boolean
+    Public Function SepararDocumentoPorPaginaSeparadora(ByVal rutaImagen As String, ByVal firmar As Boolean, eliminarArchivoOrigen As Boolean, ByVal caras As String, tipoDocumento As String, ENI As Boolean, ENIOrgano As SignPdf.MetadatosENI, ENITipoDocumental As SignPdf.MetadatosENI, Optional MetadataAdicional As List(Of String) = Nothing) As Boolean Implements _CUserFact.SepararDocumentoPorPaginaSeparadora
         Dim sep As New MeltaVel.Separador
         sep.Certificado = Configuracion.Certificado
 
@@ -125,7 +125,7 @@ Partial Public Class CUserFact
         End If
         Return True
     End Function
-    Public Function SepararDocumentoPorPaginaSeparadora(ByVal imageStream As System.IO.MemoryStream, filename As String, ByVal firmar As Boolean, caras As Integer, certificate As String, folder As String) As List(Of String)
+    Public Function SepararDocumentoPorPaginaSeparadora(ByVal imageStream As System.IO.MemoryStream, filename As String, ByVal firmar As Boolean, caras As Integer, certificate As String, folder As String) As List(Of String) Implements _CUserFact.SepararDocumentoPorPaginaSeparadora
         Dim aRutas As New List(Of String)
         Dim sep As New MeltaVel.Separador
         sep.Certificado = certificate
@@ -143,7 +143,7 @@ Partial Public Class CUserFact
         imageStream.Dispose()
         Return aRutas
     End Function
-    Public Function SepararDocumentoPorNumeroPaginas(ByVal rutaImagen As String, ByVal num As Integer, eliminarArchivoOrigen As Boolean, tipoDocumento As String, ENI As Boolean, ENIOrgano As SignPdf.MetadatosENI, ENITipoDocumental As SignPdf.MetadatosENI, Optional MetadataAdicional As List(Of String) = Nothing) As Boolean
+    Public Function SepararDocumentoPorNumeroPaginas(ByVal rutaImagen As String, ByVal num As Integer, eliminarArchivoOrigen As Boolean, tipoDocumento As String, ENI As Boolean, ENIOrgano As SignPdf.MetadatosENI, ENITipoDocumental As SignPdf.MetadatosENI, Optional MetadataAdicional As List(Of String) = Nothing) As Boolean Implements _CUserFact.SepararDocumentoPorNumeroPaginas
         Dim sep As New MeltaVel.Separador
         sep.Certificado = Configuracion.Certificado
 
@@ -158,7 +158,7 @@ Partial Public Class CUserFact
 
         Return True
     End Function
-    Public Function SepararDocumentoPorNumeroPaginas(ByVal msImagen As System.IO.MemoryStream, ByVal num As Integer, eliminarArchivoOrigen As Boolean, certSerial As String, folder As String, Optional fileExtension As String = "", Optional filename As String = "") As List(Of String)
+    Public Function SepararDocumentoPorNumeroPaginas(ByVal msImagen As System.IO.MemoryStream, ByVal num As Integer, eliminarArchivoOrigen As Boolean, certSerial As String, folder As String, Optional fileExtension As String = "", Optional filename As String = "") As List(Of String) Implements _CUserFact.SepararDocumentoPorNumeroPaginas
         Dim aRutas As New List(Of String)
         Dim sep As New MeltaVel.Separador
         ' An exception during separation is logged and leaves aRutas as the empty list. An
@@ -185,7 +185,7 @@ Partial Public Class CUserFact
     Public Shared Function ObtenerLicencia(ByRef mensaje As String) As Boolean
         Return ControlLicencia.comprobarActualizacionCondiciones(mensaje)
     End Function
-    Public Function GetDatosLicencia() As String
+    Public Function GetDatosLicencia() As String Implements _CUserFact.GetDatosLicencia
         Try
             Dim dtos As New DatosLicencia
             dtos.LimiteDocumentos = EstadoLicencia.MaxDocumentos
@@ -203,7 +203,7 @@ Partial Public Class CUserFact
             Return Nothing
         End Try
     End Function
-    Public Function GetDataLicenseHotFolder() As String()
+    Public Function GetDataLicenseHotFolder() As String() Implements _CUserFact.GetDataLicenseHotFolder
         ' The upper bound is 1, so there are two slots: 0 for the hot folder and 1 for the maximum
         ' connected devices.
         Dim dataHF(1) As String
@@ -257,7 +257,7 @@ Partial Public Class CUserFact
         End If
         Return certificates
     End Function
-    Public Function LocalizarProveedor(ByVal datosFactura As BelraFen.clsDatosFacturas) As Boolean
+    Public Function LocalizarProveedor(ByVal datosFactura As BelraFen.clsDatosFacturas) As Boolean Implements _CUserFact.LocalizarProveedor
         Try
             Try
                 Dim indice As Integer = 0

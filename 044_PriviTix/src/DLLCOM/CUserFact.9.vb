@@ -14,7 +14,7 @@ Namespace DLLCOM
         ''' stores it in Proveedor. Returns True only when exactly one usable NIF results and that
         ''' NIF resolves to a supplier. On any exception it logs and returns False.
         ''' </summary>
-        Public Function LocalizarEnDicXML(XMLD As XmlDocument, nombreCol As String, razonBusqueda As String)
+        Public Function LocalizarEnDicXML(XMLD As XmlDocument, nombreCol As String, razonBusqueda As String) Implements _CUserFact.LocalizarEnDicXML
             Try
 
                 Dim TextoMay As String
@@ -150,7 +150,7 @@ Namespace DLLCOM
             Return False
         End Function
 
-        Public Function incrementarDigitalizaciones(imagenesTiff As Integer) As Boolean
+        Public Function incrementarDigitalizaciones(imagenesTiff As Integer) As Boolean Implements _CUserFact.incrementarDigitalizaciones
 
             ' The Lite counter is updated only when a Lite limit is set and at least one image is
             ' being counted.
@@ -382,7 +382,7 @@ Namespace DLLCOM
             Return True
         End Function
 
-        Public Function ImportarFacturas(fileName As String) As Boolean
+        Public Function ImportarFacturas(fileName As String) As Boolean Implements _CUserFact.ImportarFacturas
             ' Only the "DigiFactIn" product may use this. Other products get message 14.
             If nombreProducto <> "DigiFactIn" Then
                 m_UltimaExcepcion = Excepciones(14)
@@ -395,14 +395,14 @@ Namespace DLLCOM
         End Function
 
 
-        Public Function FirmarPeriodoXML(rutaXML As String, nifCExpl As String, periodo As Date) As Boolean
+        Public Function FirmarPeriodoXML(rutaXML As String, nifCExpl As String, periodo As Date) As Boolean Implements _CUserFact.FirmarPeriodoXML
             If nombreProducto <> "DigiFactIn" Then
                 m_UltimaExcepcion = Excepciones(14)
                 Return False
             End If
             Return FirmarPeriodoXML_(File.ReadAllBytes(rutaXML), nifCExpl, periodo)
         End Function
-        Public Function FirmarPeriodoXML(XML As Byte(), nifCExpl As String, periodo As Date) As Boolean
+        Public Function FirmarPeriodoXML(XML As Byte(), nifCExpl As String, periodo As Date) As Boolean Implements _CUserFact.FirmarPeriodoXML
             If nombreProducto <> "DigiFactIn" Then
                 m_UltimaExcepcion = Excepciones(14)
                 Return False

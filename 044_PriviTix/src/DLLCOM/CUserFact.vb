@@ -6,12 +6,12 @@ Imports System.Web.Services.Protocols
 Imports System.Windows.Forms
 
 Namespace DLLCOM
-    <ComClass("998D3072-E1FF-4fb7-9C24-67FB7E67241A", "0BCFFB7A-3E5F-4985-B4F4-2E1821FA9081", "DEF63017-A77E-40bd-9DD8-09A003DF49D6")>
+    <Runtime.InteropServices.Guid(CUserFact.ClassId), Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None), Runtime.InteropServices.ComVisible(True)>
     Partial Public Class CUserFact
 
 #Region "Dim Privadas o Amistosas"
         ''' <summary>
-        ''' These must stay equal to the GUIDs in the ComClass attribute. COM clients bind to the
+        ''' These are the GUIDs of the Guid attribute and of _CUserFact. COM clients bind to the
         ''' class, interface and event ids.
         ''' </summary>
         Friend Const ClassId As String = "998D3072-E1FF-4fb7-9C24-67FB7E67241A"
@@ -419,7 +419,7 @@ Namespace DLLCOM
 
 #Region "PROPIEDADES"
 
-        Public Property Configuracion As CConfiguracion
+        Public Property Configuracion As CConfiguracion Implements _CUserFact.Configuracion
             Get
                 Return m_Configuracion
             End Get
@@ -503,7 +503,7 @@ Namespace DLLCOM
             End Get
         End Property
 
-        Public ReadOnly Property UltimaExcepcion As String
+        Public ReadOnly Property UltimaExcepcion As String Implements _CUserFact.UltimaExcepcion
             Get
                 Try
                     ' Assigning to the property name sets the value this getter returns.
@@ -522,7 +522,7 @@ Namespace DLLCOM
         ''' Code 500 is reserved for the last free-text message. Any other code must be a valid
         ''' index into Excepciones.
         ''' </summary>
-        Public Function CasoExcepcion(ByVal Codigo As Integer) As String
+        Public Function CasoExcepcion(ByVal Codigo As Integer) As String Implements _CUserFact.CasoExcepcion
             If Codigo = 500 Then
                 Return UltimaExcepcion
             Else
@@ -535,7 +535,7 @@ Namespace DLLCOM
         ''' first entry. A known text gives its first index. Anything else is stored as the last
         ''' exception and gives 500.
         ''' </summary>
-        Public Function CasoExcepcion(ByVal strExcepcion As String) As Integer
+        Public Function CasoExcepcion(ByVal strExcepcion As String) As Integer Implements _CUserFact.CasoExcepcion
 
             If String.IsNullOrEmpty(strExcepcion) Then Return 0
 
@@ -548,7 +548,7 @@ Namespace DLLCOM
 
 #Region "Funcione MostrarFormularios"
 
-        Public Function MostrarFormPanelPrincipal(cuentaExplotacion As CCuentaExplotacion) As Boolean
+        Public Function MostrarFormPanelPrincipal(cuentaExplotacion As CCuentaExplotacion) As Boolean Implements _CUserFact.MostrarFormPanelPrincipal
             ' Excepciones(14) reports the wrong product and Excepciones(8) a licence problem.
             ' CasoExcepcion relies on these indices.
             If M_Global.nombreProducto <> "DigiFactIn" Then
@@ -616,7 +616,7 @@ Namespace DLLCOM
 
         End Function
 
-        Public Function MostrarFormPanelPrincipal() As Boolean
+        Public Function MostrarFormPanelPrincipal() As Boolean Implements _CUserFact.MostrarFormPanelPrincipal
             If M_Global.nombreProducto <> "DigiFactIn" Then
                 m_UltimaExcepcion = Excepciones(14)
                 Return False

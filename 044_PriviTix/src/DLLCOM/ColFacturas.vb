@@ -6,9 +6,7 @@ Namespace DLLCOM
 ''' Exposed to COM with fixed class, interface and event GUIDs. Items are kept in one array that
 ''' grows by one slot on each Add. Nothing stands for an empty collection.
 ''' </summary>
-<Guid("DF1FB26B-52CB-4109-9D6A-3E2BC81A30F2"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass("DF1FB26B-52CB-4109-9D6A-3E2BC81A30F2", "F7EAE906-9642-4087-83FF-AC5D13ED7B49", "E774221B-F6C5-4c6f-8AC3-2394FC32E6B3")> _
+<ComClass("DF1FB26B-52CB-4109-9D6A-3E2BC81A30F2", "F7EAE906-9642-4087-83FF-AC5D13ED7B49", "E774221B-F6C5-4c6f-8AC3-2394FC32E6B3")> _
 Public Class ColFacturas
     Implements ICollection(Of CFactura)
 
@@ -166,9 +164,7 @@ Public Class ColFacturas
         Return New CEnumerador_Facturas(m_ArrayFacturas)
     End Function
 
-    <Guid("BAA95B40-33C9-405b-B2FA-6CD569A6EF2C"), _
-     ClassInterface(ClassInterfaceType.None), _
-     ComClass("BAA95B40-33C9-405b-B2FA-6CD569A6EF2C", "07D5D657-8FFD-45d9-8A58-6BA328A12F24", "53C8CEEC-E00B-4076-A7C6-022F3FEC605C")> _
+    <ComClass("BAA95B40-33C9-405b-B2FA-6CD569A6EF2C", "07D5D657-8FFD-45d9-8A58-6BA328A12F24", "53C8CEEC-E00B-4076-A7C6-022F3FEC605C")> _
     Public Class CEnumerador_Facturas : Implements IEnumerator(Of CFactura)
         Private m_TodasFacturas() As CFactura
         ''' <summary>

@@ -6,7 +6,7 @@ Namespace DLLCOM
 ''' Se resuelven los problemas derivados de solo poder tener una dimensión en los arrays que se tratan mediante interoperabilidad, ofreciendo una 
 ''' colección optimizada para dicho entorno
 ''' </summary>
-<ComClass("5BA4318F-A9D0-4a10-9F0C-2B45017B33F4", "C6D03CEB-A131-4889-A114-2BC19B379A0C", "8476D67A-DF14-4357-BE10-FC7D782A84E5")> _
+<System.Runtime.InteropServices.Guid("5BA4318F-A9D0-4a10-9F0C-2B45017B33F4"), System.Runtime.InteropServices.ComVisible(True)> _
 Public Class ColProveedores
     Implements System.Collections.Generic.ICollection(Of CProveedor)
 

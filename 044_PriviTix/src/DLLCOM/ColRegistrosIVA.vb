@@ -6,9 +6,7 @@ Namespace DLLCOM
 ''' VAT lines for an invoice, exposed to COM. Storage matches ColFacturas: one array that grows by
 ''' one per Add, with Nothing meaning empty.
 ''' </summary>
-<Guid("7087fd63-dd33-4b9f-b132-a667ac5bf4e6"), _
-           ClassInterface(ClassInterfaceType.None), _
-           ComClass("7087fd63-dd33-4b9f-b132-a667ac5bf4e6", "88ba99cf-5093-4a3a-96c3-3dae9b47714f", "6a992b7d-769c-49bb-937b-2195fb45ec59")> _
+<ComClass("7087fd63-dd33-4b9f-b132-a667ac5bf4e6", "88ba99cf-5093-4a3a-96c3-3dae9b47714f", "6a992b7d-769c-49bb-937b-2195fb45ec59")> _
 Public Class ColRegistrosIVA
     Implements ICollection(Of CRegistroIva)
 
@@ -239,9 +237,7 @@ Public Class ColRegistrosIVA
     End Function
 #End Region
 
-    <Guid("62B3146B-CD89-4b4c-8C42-5B3521CD9B5D"), _
-           ClassInterface(ClassInterfaceType.None), _
-           ComClass("62B3146B-CD89-4b4c-8C42-5B3521CD9B5D", "94EB4EC3-3896-4cfb-897F-5C6EFC9255A6", "07A79D58-DDBC-43fa-8854-E8E84741810A")> _
+    <ComClass("62B3146B-CD89-4b4c-8C42-5B3521CD9B5D", "94EB4EC3-3896-4cfb-897F-5C6EFC9255A6", "07A79D58-DDBC-43fa-8854-E8E84741810A")> _
     Public Class CEnumerador_RegistroIva : Implements IEnumerator(Of CRegistroIva)
 #Region " Enumerados "
         Private m_TodosRegistrosIva() As CRegistroIva = Nothing

@@ -22,7 +22,7 @@ Namespace DLLCOM
 
 #Region "Interfaz con ERP"
 
-        Public Function RecuperarDatosDocumentosERP(ArchivoXML As String) As Integer
+        Public Function RecuperarDatosDocumentosERP(ArchivoXML As String) As Integer Implements _CUserFact.RecuperarDatosDocumentosERP
             If nombreProducto <> "DigiFactIn" Then
                 m_UltimaExcepcion = Excepciones(14)
                 Return 0
