@@ -12,7 +12,7 @@ Friend Class ControlLicencias
     Private ReadOnly _CanIRun As String = "CanIRun"
     Private ReadOnly _ComportamientoLicencias As New ComportamientoLicencias
     Private ReadOnly _Acciones As New Dictionary(Of EnumResponseCode, GestordeIResponses)
-    Private ReadOnly _Agente As New Lorvivex.LicenseManagementSystem.ObmezaAgent.Main.Agent
+    Private ReadOnly _Agente As New Lorvivex.LicenseManagementSystem.ZaldaRen.Main.Agent
     Private Delegate Sub GestordeIResponses()
     Private rutaArchivoLicencias As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Lorvivex\Licenses\obmezaLicenseFile.bin")
     Private params(3) As String
@@ -67,7 +67,7 @@ Friend Class ControlLicencias
 
         params(3) = _ModeId.ToString
 
-        _Agente = New Lorvivex.LicenseManagementSystem.ObmezaAgent.Main.Agent
+        _Agente = New Lorvivex.LicenseManagementSystem.ZaldaRen.Main.Agent
 
         llenarDiccionarioConGestores()
 
@@ -111,7 +111,7 @@ Friend Class ControlLicencias
 
             Try
 
-                Dim resp As Lorvivex.LicenseManagementSystem.ObmezaAgent.Interfaces.IResponse = _Agente.InvokeFunction(_CanIRun, params)
+                Dim resp As Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces.IResponse = _Agente.InvokeFunction(_CanIRun, params)
 
                 'Recogemos los datos que nos hayan podido traer del Servidor
                 If Not almacenarDatos(resp) Then
@@ -590,7 +590,7 @@ Friend Class ControlLicencias
     ''' 25/07/2023 Almacena los parámtetros de la licencia en memoria
     ''' </summary>
     ''' <param name="respuesta"></param>
-    Private Function almacenarDatos(ByVal respuesta As Lorvivex.LicenseManagementSystem.ObmezaAgent.Interfaces.IResponse) As Boolean
+    Private Function almacenarDatos(ByVal respuesta As Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces.IResponse) As Boolean
 
         ' paramsErrores counts MaxDocumentos and FechaAltaServicio entries, and fewer than two
         ' fails the load. Limits are reset first so that values from an earlier response never add

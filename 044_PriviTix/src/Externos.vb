@@ -2,8 +2,8 @@ Imports System.Collections.Generic
 Imports System.Data
 Imports System.Text
 Imports System.Reflection
-Imports ObmezaAgent
-Imports ObmezaAgent.Interfaces
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
 Imports ObmezaAgent.Util
 Imports ObmezaAgent.Model
 Imports System.Windows.Forms
@@ -94,7 +94,7 @@ Friend Class PreSolicitudLicencia
 
             ' Declared As Object, so InvokeFunction, Response and AdditionalData are resolved
             ' at run time. A missing member throws and is reported as FalloDeSistema.
-            Dim controlAgente As Object = New Lorvivex.LicenseManagementSystem.ObmezaAgent.Main.Agent()
+            Dim controlAgente As Object = New Lorvivex.LicenseManagementSystem.ZaldaRen.Main.Agent()
             Dim reader As New LectorDeModalidad()
             Dim infoPrograma As New ControlLicencias(reader.ObtenerModalidad())
             Dim response As Object

@@ -5,8 +5,8 @@ Imports iTextSharp.text.pdf
 Imports ObmezaFrormRecognitionNETF
 Imports ObmezaConectores
 Imports PririLia
-Imports ObmezaAgent.Interfaces
-Imports ObmezaAgent
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen
 Imports BelraFen
 Imports GartaRia.M_Arrays
 

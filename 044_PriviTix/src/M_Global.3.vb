@@ -30,7 +30,7 @@ Imports System.Data.SQLite
 
 Imports System.Text.Json
 Imports DalteRix
-Imports ObmezaAgent.Interfaces
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
 Imports FenbeNia
 
 Partial Module M_Global

@@ -4,7 +4,7 @@ Imports MeltaVel.clSeparadorDoc
 Imports ObmezaTWAIN
 Imports System.ServiceModel
 Imports System.Math
-Imports ObmezaAgent.Interfaces
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
 
 Partial Module M_Global
 

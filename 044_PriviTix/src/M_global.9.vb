@@ -15,7 +15,7 @@ Imports LorroRa
 Imports RestSharp
 Imports System.Data.SqlTypes
 Imports System.Web
-Imports ObmezaAgent
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen
 Imports System.Media
 
 Friend Module M_Global

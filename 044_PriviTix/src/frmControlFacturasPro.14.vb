@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Runtime.InteropServices.ComTypes
 Imports DigiFactIn.DatosAInterpretar
 Imports ObmezaAgent.Agente
-Imports ObmezaAgent.Interfaces
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
 Imports PririLia
 Imports PriviTix.DLLCOM
 Imports PriviTix.DLLCOM.CDatoFactura

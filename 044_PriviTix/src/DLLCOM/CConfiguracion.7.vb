@@ -1,5 +1,5 @@
 Option Strict Off
-Imports ObmezaAgent.Interfaces
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
 Imports GartaRia
 
 Namespace DLLCOM
