@@ -88,7 +88,18 @@ namespace TorneTra
             Siete = 7,
             SinFiltro = 8,
             NoSeLee = 9,
-            Enderezamiento = 10
+            Enderezamiento = 10,
+            // Names the callers of the library use: sets chosen or stored per zone, and how a reading ended.
+            SinFiltros = SinFiltro,
+            Desconocido = 11,
+            FiltroSencilloCeo = 12,
+            NoTexto = 13,
+            TodosFiltrosSalpicadoSapC = 14,
+            ConFiltros_Salpicado = 15,
+            Defecto = 16,
+            ExactamenteEstos = 17,
+            ImagenPequeña = 18,
+            Inferior = 19
         }
         /// <summary>
         /// Works on a copy of the caller's bitmap, so the caller keeps ownership of the original
@@ -396,6 +407,15 @@ namespace TorneTra
         {
             using (MemoryStream stream = new MemoryStream())
             {
+                if ((bitmap.PixelFormat & PixelFormat.Indexed) != 0)
+                {
+                    // libgdiplus (Mono) writes no indexed TIFF: the page goes as a 32 bpp copy.
+                    using (Bitmap copia = new Bitmap(bitmap))
+                    {
+                        copia.Save(stream, System.Drawing.Imaging.ImageFormat.Tiff);
+                        return stream.ToArray();
+                    }
+                }
                 bitmap.Save(stream, System.Drawing.Imaging.ImageFormat.Tiff);
                 return stream.ToArray();
             }
