@@ -350,7 +350,8 @@ Public Class CSystemLog
         Dim pass As String = "<SMTP_PASSWORD>"
         Dim user As String = "<SMTP_USER>"
         smSmtp.Credentials = New System.Net.NetworkCredential(user, pass)
-        smSmtp.Host = "smtp.empresa.example"
+        ' The server of the application's configuration (system.net/mailSettings) is used where one is set.
+        If String.IsNullOrEmpty(smSmtp.Host) Then smSmtp.Host = "smtp.empresa.example"
 
 
         Try

@@ -4,9 +4,7 @@ Partial Public Class ColParametros
     Implements ICollection(Of CParametro)
 
     ' Implementar el Enumerador
-    <ClassInterface(ClassInterfaceType.None),
-   Guid("5B345D94-0C6E-4467-9760-4AD54D4A9D8A"),
-   ComClass("5B345D94-0C6E-4467-9760-4AD54D4A9D8A",
+    <ComClass("5B345D94-0C6E-4467-9760-4AD54D4A9D8A",
    "04536EB0-5A7B-4a89-B130-2C0E36F1701E",
    "9BD13D05-AEDE-4be8-BAC4-C8A650112DD8")>
     Public Class CEnumerador_Parametros

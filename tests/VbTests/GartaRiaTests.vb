@@ -74,4 +74,17 @@ Public Class GartaRiaTests
         Assert.Single(IO.Directory.GetFiles(carpeta, "LogSistema - *.log"))
         Assert.Contains("mensaje", IO.File.ReadAllText(IO.Path.Combine(carpeta, "Registro.log")))
     End Sub
+    <Fact>
+    Public Sub M_Arrays_EliminaNulosYEscapaNombresDeFichero()
+        Dim arr As Object() = {"a", Nothing, "b"}
+        Assert.Equal(1, M_Arrays.EliminarNulos(arr))
+        Assert.Equal("b", arr(1))
+        Assert.Equal("X1234567L", M_Arrays.NIFCIF("x-1234567-ñl"))
+        Dim nombre As String = "a/b_c:d*e?f<g>h|i""j\k" & vbTab
+        Assert.Equal("a_b_b__c_d_d", M_Arrays.adaptStrANombreFichero(nombre).Substring(0, 12))
+        Assert.Equal(nombre, M_Arrays.convNombreFicheroAStr(M_Arrays.adaptStrANombreFichero(nombre)))
+        Dim ruta As String = IO.Path.Combine(CarpetaTemporal(), "x", "y")
+        Assert.Equal(ruta, M_Arrays.CreaRuta(ruta))
+        Assert.True(IO.Directory.Exists(ruta))
+    End Sub
 End Class
