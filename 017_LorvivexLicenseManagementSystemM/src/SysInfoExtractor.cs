@@ -10,7 +10,7 @@ using Microsoft.Win32;
 using System.Diagnostics;
 using System.IO;
 using Lorvivex.LicenseManagementSystem.Misc;
-using Microsoft.Practices.Unity;
+using Unity;
 
 namespace Lorvivex.LicenseManagementSystem.Misc.Main
 {

@@ -16,6 +16,13 @@ namespace Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
         DemoDistribuidor=3,
         FinalDistribuidor=4,
         DemoIntegrador=5,
-        FinalIntegrador=6
+        FinalIntegrador=6,
+        NoDefined = None,
+        Demo_Client = DemoCliente,
+        Final_Client = FinalCliente,
+        Demo_Distributor = DemoDistribuidor,
+        Final_Distributor = FinalDistribuidor,
+        Demo_Integrator = DemoIntegrador,
+        Final_Integrator = FinalIntegrador
     }
 }

@@ -14,5 +14,6 @@ namespace Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
         Pro = 3,
         Full = 4,
         Ultimate =5,
+        NoDefined = None,
     }
 }

@@ -26,6 +26,38 @@ namespace Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
         NotImplementedRequest = 11,
         PreactivatedKeyRejected = 12,
         LicenseFileNotFound = 13,
-        YouHaveNotRights = 14
+        YouHaveNotRights = 14,
+
+        /// <summary>
+        /// The agent's names for the same codes; each keeps the number of the name above it.
+        /// </summary>
+        OK = NothingValue,
+        ReplyToCaller = NothingValue,
+        IOError = IOFail,
+        WriteToFileFailed = IOFail,
+        UnauthorizedAccessException = UnauthorizedAccess,
+        UnathorizedAccessToDiskOperation = UnauthorizedAccess,
+        WebserviceFailed = WebserviceTimeOut,
+        ConnectionToServerFail = WebserviceTimeOut,
+        SecurityError = AgentNotFound,
+        SoapExceptionProblemSerializing = ProblemSerializingLicenseFile,
+        FileCheckFailIntegrity = ProblemSerializingLicenseFile,
+        LicenseFileNotForMe = ThisFileIsNotForMe,
+        FileIsNoForMe = ThisFileIsNotForMe,
+        OperationUnauthorized = Unauthorized,
+        LoginFailed = Unauthorized,
+        FileCheckPassed = OperationGranted,
+        OperationCancelledByUser = CancelledByUser,
+        OperationCanceled = CancelledByUser,
+        WebOperationDelayed = WebOperations,
+        CantExecuteAndUserNeedToDecide = WebOperations,
+        OperationNotImplemented = NotImplementedRequest,
+        FunctionDoesNotExist = NotImplementedRequest,
+        PreactivateKeyRejected = PreactivatedKeyRejected,
+        FileCheckFailAccessDenied = PreactivatedKeyRejected,
+        FileCheckFailLicenseFileNotFound = LicenseFileNotFound,
+        LicenseNotFound = YouHaveNotRights,
+        FileCheckFailAccessDeniedForAIdUnique = YouHaveNotRights,
+        VersionNotFound = YouHaveNotRights
     }
 }

@@ -1,5 +1,6 @@
 Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
 
+Namespace Interfaces
 ''' <summary>
 ''' Every query returns an IResponse, so callers read each outcome from that object.
 ''' </summary>
@@ -23,3 +24,4 @@ Public Interface IImplementedFunctions
     Function GetServerInformation() As IResponse
 
 End Interface
+End Namespace

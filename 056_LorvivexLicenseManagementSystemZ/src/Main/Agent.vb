@@ -5,7 +5,7 @@ Namespace Main
     <Guid("1A425ACB-1D90-4E91-BB8B-02CCF4477641")>
     Public Class Agent : Implements Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces.IAgent
 
-        Private ReadOnly _ImplementedFunctions As IImplementedFunctions = AgentIoC.Container.Resolve(Of IImplementedFunctions)()
+        Private ReadOnly _ImplementedFunctions As Interfaces.IImplementedFunctions = AgentIoC.Container.Resolve(Of Interfaces.IImplementedFunctions)()
 
         ''' <summary>
         ''' Crea un agente de licencias
@@ -54,7 +54,7 @@ Namespace Main
         End Function
 
         Public Function ImplementedFunctions() As String() Implements Interfaces.IAgent.ImplementedFunctions
-            Dim Methods = GetType(IImplementedFunctions).GetMethods()
+            Dim Methods = GetType(Interfaces.IImplementedFunctions).GetMethods()
             Return Methods.Select(Function(f) f.Name).ToArray
         End Function
 

@@ -71,7 +71,7 @@ Namespace Main
         End Function
 
         <ComVisible(False)>
-        Public ReadOnly Property DataValuesCount() As Integer
+        Public ReadOnly Property DataValuesCount() As Integer Implements IResponse.DataValuesCount
             Get
                 ' Key stays Nothing until the first AddDataValue, so reading Length throws and the
                 ' count reports 0 for an empty list.
