@@ -113,6 +113,13 @@ Partial Module M_Global
 
     Public NivelLicencia As ENivelLicencia
 
+    ''' <summary>
+    ''' Level thresholds the panel compares NivelLicencia with: NIVEL_PROBAR is the search-only level.
+    ''' </summary>
+    Public Enum NivelesLicencia As UInteger
+        NIVEL_PROBAR = ENivelLicencia.Buscador
+    End Enum
+
      
     Friend Modalidad As String = String.Empty
 

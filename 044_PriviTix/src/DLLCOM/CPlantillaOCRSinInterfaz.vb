@@ -164,11 +164,11 @@ Namespace DLLCOM
     End Property
 
 
-    Public Property ColDatos() As PriviTix.ColDatosFactura
+    Public Property ColDatos() As DLLCOM.ColDatosFactura
         Get
             Return Me.m_ColDatos
         End Get
-        Set(ByVal Value As PriviTix.ColDatosFactura)
+        Set(ByVal Value As DLLCOM.ColDatosFactura)
             Me.m_ColDatos = Value
         End Set
     End Property

@@ -31,6 +31,15 @@ Namespace DLLCOM
         Friend Shared oGestorPlugins As FenbeNia.CGestPlug
 
         Friend Shared m_Configuracion As CConfiguracion
+        Friend Shared m_Proveedores As ColProveedores
+        Friend Shared m_CuentasExplotacion As ColCuentasExplotacion
+        Friend Shared m_TiposDatos As ColTiposDatos
+        Friend Shared m_TiposDocumentos As ColTiposDocumentos
+        Friend Shared m_ColTiposIVA As ColTiposIVA()
+        Friend Shared m_Facturas As ColFacturas
+        Friend Shared factAEnviar As ColFacturas
+        Friend Shared ProveedoresSesion As ColProveedores
+        Friend Shared TiposDocumentosSesion As ColTiposDocumentos
 
         Private m_UltimaExcepcion As String
 

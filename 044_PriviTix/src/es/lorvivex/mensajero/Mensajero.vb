@@ -21,5 +21,26 @@ Namespace es.lorvivex.mensajero
     ''' </summary>
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.18408")>  _
     Public Delegate Sub EnviarMensajeSyncCompletedEventHandler(ByVal sender As Object, ByVal e As PriviTix.es.lorvivex.mensajero.EnviarMensajeSyncCompletedEventArgs)
+
+    ''' <summary>
+    ''' Result of the asynchronous EnviarMensajeSync call.
+    ''' </summary>
+    Public Class EnviarMensajeSyncCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+
+        Private ReadOnly results() As Object
+
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+
+        Public ReadOnly Property Result() As Boolean
+            Get
+                Me.RaiseExceptionIfNecessary()
+                Return CType(Me.results(0), Boolean)
+            End Get
+        End Property
+    End Class
     
 End Namespace
