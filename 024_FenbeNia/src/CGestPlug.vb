@@ -810,11 +810,11 @@ Imports System.Reflection
         Return CargarDocumento(RutaDocumento, New Object() {RutaDocumento, ColAdjuntos})
     End Function
     Public Function CargarDocumento(ByVal RutaDocumento As String, ByVal TipoDocumento As ETipoDocumento) As Integer
-        Return CargarDocumento(RutaDocumento, New Object() {RutaDocumento, TipoDocumento})
+        Return CargarDocumento(RutaDocumento, New Object() {RutaDocumento, CInt(TipoDocumento)})
     End Function
     Public Function CargarDocumento(ByVal RutaDocumento As String, ByVal TipoDocumento As ETipoDocumento, _
                                         ByVal ColAdjuntos As ColItem) As Integer
-        Return CargarDocumento(RutaDocumento, New Object() {RutaDocumento, TipoDocumento, ColAdjuntos})
+        Return CargarDocumento(RutaDocumento, New Object() {RutaDocumento, CInt(TipoDocumento), ColAdjuntos})
     End Function
 
     ''' <summary>
@@ -865,7 +865,7 @@ Imports System.Reflection
     End Function
     Public Function CargarCarpetaDocumentos(ByVal RutaCarpeta As String, ByVal Patron As String, _
                                             ByVal TipoDocumento As ETipoDocumento) As Integer
-        Return CargarCarpetaDocumentos(RutaCarpeta, New Object() {RutaCarpeta, Patron, TipoDocumento})
+        Return CargarCarpetaDocumentos(RutaCarpeta, New Object() {RutaCarpeta, Patron, CInt(TipoDocumento)})
     End Function
 
     ''' <summary>

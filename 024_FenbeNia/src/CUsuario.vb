@@ -3,8 +3,6 @@ Imports System
 Imports System.Xml
 
 
-<System.Runtime.InteropServices.Guid("df0ef4b3-8c4f-4852-86cb-80ee7bedc279")> _
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
 <Microsoft.VisualBasic.ComClass("df0ef4b3-8c4f-4852-86cb-80ee7bedc279", "65c0c12d-5c05-4c12-9f5f-44fd00867e09", "f49b4e50-3a4e-43a3-8ad4-f42fc85365b1")> _
 Public Class CUsuario
 
@@ -14,7 +12,7 @@ Public Class CUsuario
 
     Private m_CodUsuario As String
 
-    Private m_Conectores() As CConector
+    Friend m_Conectores() As CConector
 
 
     Private Sub New()
@@ -29,7 +27,7 @@ Public Class CUsuario
 
     Public ReadOnly Property Conectores() As CConector()
         Get
-            Return CType(Conectores, FenbeNia.CConector())
+            Return m_Conectores
         End Get
     End Property
 
