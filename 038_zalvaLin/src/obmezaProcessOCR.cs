@@ -42,7 +42,13 @@ namespace zalvaLin
             NoLeido,
             ErrorServicio,
             SinClave,
-            ErrorExcepcion
+            ErrorExcepcion,
+            // Names the callers use; ProOk and SinTexto are the success and no-text states above.
+            NoOCrIniciado,
+            ClaveExpirada,
+            MensageError,
+            ProOk = Ok,
+            SinTexto = NoLeido
         }
 
         [StructLayout(LayoutKind.Sequential)]

@@ -191,7 +191,7 @@ Public Class obmezaQuery
     ''' Same corner rule as createRectFromListBounding, applied to the polygon of one bounding
     ''' region. CInt rounds halves to even, so 12.5 becomes 12 and 13.5 becomes 14.
     ''' </summary>
-    Private Function createBoundingFromRegion(reg As FormRecognizerJsonParrafos.BoundingRegion) As Rectangle
+    Private Function createBoundingFromRegion(reg As BoundingRegion) As Rectangle
         Dim rx As Double = ConvertInchtoPixels(reg.BoundingPolygon(0).X)
         Dim ry As Double = ConvertInchtoPixels(reg.BoundingPolygon(0).Y)
         Dim rwidth As Double = ConvertInchtoPixels(reg.BoundingPolygon(1).X) - rx
@@ -204,7 +204,7 @@ Public Class obmezaQuery
     ''' 30). A polygon with fewer than three points throws. The HTML methods have no Try, so that
     ''' error goes straight to the COM caller.
     ''' </summary>
-    Private Function createRectFromListBounding(reg As List(Of FormRecognizerJsonParrafos.BoundingPolygon)) As Rectangle
+    Private Function createRectFromListBounding(reg As List(Of BoundingPolygon)) As Rectangle
         Dim rx As Double = ConvertInchtoPixels(reg(0).X)
         Dim ry As Double = ConvertInchtoPixels(reg(0).Y)
         Dim rwidth As Double = ConvertInchtoPixels(reg(1).X) - rx
@@ -212,7 +212,7 @@ Public Class obmezaQuery
         Return New Rectangle(CInt(rx), CInt(ry), CInt(rwidth), CInt(rheight))
     End Function
 
-    Private Function createRectFromBounding(reg As FormRecognizerJsonParrafos.BoundingPolygon) As Rectangle
+    Private Function createRectFromBounding(reg As BoundingPolygon) As Rectangle
         Dim rx As Double = ConvertInchtoPixels(reg.X)
         Dim ry As Double = ConvertInchtoPixels(reg.Y)
         Dim rwidth As Double = 0
@@ -227,7 +227,6 @@ Public Class obmezaQuery
         sb.AppendLine("<head><meta charset=""UTF-8""</head>")
         sb.AppendLine(String.Format("{0}<body>", vbTab))
         For Each parr In _ResultadoDatos.FormRecognizerJsonParrafos
-            Dim bh As New System.Windows.Documents.Bold
             Dim rect As Rectangle = createBoundingFromRegion(parr.BoundingRegions(0))
             sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px"">{5}</div>", vbTab, vbTab, rect.Top, rect.Left, rect.Height, System.Net.WebUtility.HtmlEncode(parr.Content)))
         Next
@@ -244,7 +243,6 @@ Public Class obmezaQuery
         Dim increse As Integer = 0
         For Each page As Pagina In _ResultadoDatos.FormRecognizerJsonPaginas
             For Each line As Pagina.Line In page.Lines
-                Dim bh As New System.Windows.Documents.Bold
                 Dim rect As Rectangle = createRectFromListBounding(line.BoundingPolygon)
                 ' The offset pushes each page below the earlier ones. maxchar is never reset
                 ' between pages, so it holds the largest shifted top seen so far.
@@ -275,7 +273,6 @@ Public Class obmezaQuery
             ' unknown number gives an empty body.
             If page.PageNumber = pag Then
                 For Each line As Pagina.Line In page.Lines
-                    Dim bh As New System.Windows.Documents.Bold
                     Dim rect As Rectangle = createRectFromListBounding(line.BoundingPolygon)
                     sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px"">{5}</div>", vbTab, vbTab, rect.Top, rect.Left, rect.Height, System.Net.WebUtility.HtmlEncode(line.Content)))
                 Next
@@ -295,7 +292,6 @@ Public Class obmezaQuery
         Dim increse As Integer = 0
         For Each page As Pagina In _ResultadoDatos.FormRecognizerJsonPaginas
             For Each palabra As Pagina.Word In page.Words
-                Dim bh As New System.Windows.Documents.Bold
                 Dim rect As Rectangle = createRectFromListBounding(palabra.BoundingPolygon)
                 Dim newtop As Integer = rect.Top + increse
                 If newtop > maxchar Then maxchar = newtop
