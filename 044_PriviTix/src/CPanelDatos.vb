@@ -2,6 +2,7 @@ Imports System.Windows.Forms
 
 Partial Friend Class CPanelDatos
     Inherits UserControl
+    Private ColDatosRef As DLLCOM.ColDatosFactura
 
     ''' <summary>
     ''' Y of the first field row. The buttons sit at Y 3 with height 22, so 31 leaves a 6 px gap

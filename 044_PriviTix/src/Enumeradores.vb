@@ -32,6 +32,10 @@ End Enum
 Public Enum EnumModalidad
     Buscador = -1
     Lite = 1
+    ''' <summary>
+    ''' Mode the scanning-only products (DigiFactIn Digitalizar, Buscador) ask the agent for.
+    ''' </summary>
+    SoloDigitalizar = 3
     Completa = 5
 End Enum
 
@@ -65,3 +69,71 @@ Public Enum EnumResponseCode
     NotImplementedRequest = 11
     PreactivatedKeyRejected = 12
 End Enum
+
+''' <summary>
+''' Result codes of the period and indexing routines: 0 is success; the two licence codes are
+''' flags the caller may add together.
+''' </summary>
+Public Enum SalidaFuncion
+    Satisfactorio = 0
+    AccesoOK = 0
+    AccesoMal = -1
+    Fallo = -2
+    MaxDocumentos = 100
+    DigiFactInBloqueado = 200
+End Enum
+
+''' <summary>
+''' State of a tax period, stored as a number in CABECERA/ESTADO (0 is open).
+''' </summary>
+Public Enum EstadoPeriodo
+    Abierto = 0
+    Verificado = 1
+    Recerrar = 2
+End Enum
+
+Public Enum SiONo
+    No = 0
+    Yes = 1
+End Enum
+
+''' <summary>
+''' Time source for certification, the values of CConfiguracion.SelladoTiempo.
+''' </summary>
+Public Enum E_TipoSellado
+    HoraSistema = 0
+    SincronizacionROA = 1
+    TimeStamping = 2
+End Enum
+
+''' <summary>
+''' Values of CConfiguracion.IntegracionSap (0/1).
+''' </summary>
+Public Enum EIntegracionSap
+    ninguna = 0
+    Sap = 1
+End Enum
+
+''' <summary>
+''' Values of CConfiguracion.LeerImporte (0/1).
+''' </summary>
+Public Enum EImportesAutomaticosOCR
+    No_permite_la_lectura = 0
+    Permite_la_lectura = 1
+End Enum
+
+''' <summary>
+''' Values of CConfiguracion.AutoCorregir.
+''' </summary>
+Public Enum EAutocorregir
+    ACP = 0
+    SoloCorreccionDeUsuario = 1
+End Enum
+
+''' <summary>
+''' Values of CConfiguracion.ControlDuplicados.
+''' </summary>
+Friend Module M_Constantes
+    Public Const e_Ninguna As Integer = 0
+    Public Const e_Todos As Integer = 1
+End Module

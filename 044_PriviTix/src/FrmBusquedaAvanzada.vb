@@ -1,5 +1,6 @@
 Imports PriviTix.DLLCOM
 Friend Class FrmBusquedaAvanzada
+    Private Resultados As DLLCOM.ColResultados
 
 #Region " Declaraciones "
     'Constantes del ordenar por columnas

@@ -1,4 +1,6 @@
 Friend Class FrmEdCuentasExplotacion
+    Friend cexannadidas As DLLCOM.ColCuentasExplotacion
+    Friend cexeliminadas As DLLCOM.ColCuentasExplotacion
     ''' <summary>
     ''' Set by the caller to keep the dialog from closing until Guardar; see FormClosing.
     ''' </summary>

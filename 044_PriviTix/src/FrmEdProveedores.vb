@@ -11,6 +11,8 @@ Imports GartaRia
 ''' btnGuardar_Click.
 ''' </summary>
 Friend Class FrmEdProveedores
+    Friend provannadidos As ColProveedores
+    Friend proveliminados As ColProveedores
 
     Private bInicializando As Boolean = True
     Private AutoCompletando As Boolean

@@ -7,6 +7,8 @@ Imports PririLia
 ''' UCGrupoEnviado per send record.
 ''' </summary>
 Public Class FrmEnviaraPlugins
+    Private Facturas As DLLCOM.ColFacturas
+    Private PeriodosLiq As DLLCOM.ColPeriodosLiquidacion
     Private bEnviarTodos As Boolean
     Private bAutoCerrar As Boolean
     Dim Imagenes(17) As Image

@@ -7,6 +7,7 @@ Imports GartaRia
 ''' is shown as open, 1 as closed, 98 as reopened and 99 as invoices added, and deletion marks -99.
 ''' </summary>
 Public Class FrmGestionPeriodosCerrados
+    Private Periodos As DLLCOM.ColPeriodosLiquidacion
 
     Const C_Tope_Info As Integer = 170
     Const C_Tamaño_Info As Integer = 158

@@ -13,6 +13,7 @@ Imports PririLia
 Imports GartaRia
 
 Friend Class FrmPeriodosLiquidacion
+    Private Periodos As DLLCOM.ColPeriodosLiquidacion
     Public NoPuedeCerrar As Boolean
 
     Private Delegate Sub _addtorejilla(ByVal resfactura As CResultado)

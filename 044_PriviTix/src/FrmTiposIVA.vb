@@ -1,6 +1,7 @@
 Imports PriviTix.DLLCOM
 
 Partial Friend Class FrmTiposIVA
+    Friend ColeTiposIva As ColTiposIVA
 
     ''' <summary>
     ''' 29-5-2014: Es para forzar que libera recursos y lo pueda detectar el buscador de fugas de memoria

@@ -1,6 +1,7 @@
 Imports System.Threading
 
 Partial Friend Class FrmVerificacionPeriodos
+    Private Periodos As DLLCOM.ColPeriodosLiquidacion
 
     ''' <summary>
     ''' Constructor del formulario.

@@ -272,6 +272,12 @@ Friend Module M_Utilidades
         End Get
     End Property
 
+    Public ReadOnly Property ConfProveedores As Boolean
+        Get
+            Return CUserFact.m_Configuracion IsNot Nothing AndAlso CUserFact.ProveedoresSesion Is Nothing
+        End Get
+    End Property
+
     Public ReadOnly Property ConfTiposDocumentos As Boolean
         Get
             Return CUserFact.m_Configuracion IsNot Nothing AndAlso CUserFact.TiposDocumentosSesion Is Nothing
@@ -347,7 +353,10 @@ Friend Module M_Utilidades
 
 #Region "Diccionarios de autodetección de proveedores"
 
-    Private ReadOnly DiccionariosAutoProv As String(,) = {{"Telefonos.xml", "TELEFONOS"}, {"CCCS.xml", "CCCS"}, {"Nombres.xml", "NOMBRES"}, {"Emails.xml", "EMAILS"}, {"Webs.xml", "WEBS"}, {"Frases.xml", "FRASES"}}
+    ''' <summary>
+    ''' Archivo, raíz y elemento de cada diccionario, en el orden de M_Global.EDiccionario.
+    ''' </summary>
+    Private ReadOnly DiccionariosAutoProv As String(,) = {{"Nombres.xml", "NOMBRES", "NOMBRE"}, {"CCCS.xml", "CCCS", "CCC"}, {"Telefonos.xml", "TELEFONOS", "TELEFONO"}, {"Webs.xml", "WEBS", "WEB"}, {"Emails.xml", "EMAILS", "EMAIL"}, {"Frases.xml", "FRASES", "FRASE"}}
 
     ''' <summary>
     ''' Deja en la carpeta los seis diccionarios XML, vacíos los que falten.
@@ -411,9 +420,47 @@ Friend Module M_Utilidades
         Next
     End Sub
 
+    ''' <summary>
+    ''' Añade el valor al diccionario para el NIF, si no estaba ya.
+    ''' </summary>
+    Public Sub AnnadirADiccionario(tipo As EDiccionario, valor As String, nif As String)
+        If String.IsNullOrEmpty(valor) Then Exit Sub
+        Dim doc As XmlDocument = Nothing
+        If Not CargarDic(doc, DiccionariosAutoProv(tipo, 0)) Then Exit Sub
+        Dim clave As String = DiccionariosAutoProv(tipo, 2)
+        For Each nodo As XmlElement In doc.DocumentElement.SelectNodes(clave & "[@nif=""" & nif & """]")
+            If nodo.GetAttribute(clave.ToLower) = valor Then Exit Sub
+        Next
+        Dim nuevo As XmlElement = doc.DocumentElement.AppendChild(doc.CreateElement(clave))
+        nuevo.SetAttribute(clave.ToLower, valor)
+        nuevo.SetAttribute("nif", nif)
+        doc.Save(Path.Combine(CUserFact.m_Configuracion.DirConfigAutoProveedores, DiccionariosAutoProv(tipo, 0)))
+    End Sub
+
+    ''' <summary>
+    ''' Quita de los diccionarios las entradas de los proveedores eliminados.
+    ''' </summary>
+    Public Sub EliminarProveedoresDelDiccionario(proveedores As ColProveedores)
+        For i As Integer = 0 To DiccionariosAutoProv.GetUpperBound(0)
+            Dim doc As XmlDocument = Nothing
+            If Not CargarDic(doc, DiccionariosAutoProv(i, 0)) Then Continue For
+            For Each p As CProveedor In proveedores
+                For Each nodo As XmlNode In doc.DocumentElement.SelectNodes("*[@nif=""" & p.NIF & """]")
+                    doc.DocumentElement.RemoveChild(nodo)
+                Next
+            Next
+            doc.Save(Path.Combine(CUserFact.m_Configuracion.DirConfigAutoProveedores, DiccionariosAutoProv(i, 0)))
+        Next
+    End Sub
+
 #End Region
 
 #Region "Comprobaciones de textos"
+
+    ''' <summary>
+    ''' Texto del último error de ValidarContraEsquema.
+    ''' </summary>
+    Public MensajeErrorValidarContraEsquema As String = ""
 
     Public Function EsNumero(dato As String) As String
         Return GartaRia.M_UtlConfiguracion.EsNumero(dato)
@@ -538,6 +585,46 @@ Friend Module M_Utilidades
         Return candidato
     End Function
 
+    ''' <summary>
+    ''' Índice de la fecha a tomar: la del par más cercano (pos) si está entera, o si no la más
+    ''' larga de las leídas.
+    ''' </summary>
+    Public Function comprobarTamanioFecha(fechas As ArrayList, posiciones As ArrayList, pos As Integer, ultima As String) As Integer
+        Dim mayor As Integer = 0
+        For i As Integer = 1 To fechas.Count - 1
+            If CStr(fechas(i)).Length > CStr(fechas(mayor)).Length Then mayor = i
+        Next
+        If pos >= 0 AndAlso pos < fechas.Count AndAlso CStr(fechas(pos)).Length >= CStr(fechas(mayor)).Length Then Return pos
+        Return mayor
+    End Function
+
+    ''' <summary>
+    ''' Copia una carpeta, y con bSubcarpetas también las que contiene.
+    ''' </summary>
+    Public Sub DirectoryCopy(origen As String, destino As String, bSubcarpetas As Boolean)
+        Directory.CreateDirectory(destino)
+        For Each archivo As String In Directory.GetFiles(origen)
+            File.Copy(archivo, Path.Combine(destino, Path.GetFileName(archivo)), True)
+        Next
+        If bSubcarpetas Then
+            For Each carpeta As String In Directory.GetDirectories(origen)
+                DirectoryCopy(carpeta, Path.Combine(destino, Path.GetFileName(carpeta)), True)
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Una carpeta base vale si está vacía o si tiene la estructura del sistema de gestión de
+    ''' períodos elegido: índice de períodos cerrados (indPeriodos) o de documentos (indx).
+    ''' </summary>
+    Public Function puedoCambiarGestionPeriodos(carpeta As String, bPeriodosCerrados As Boolean) As Boolean
+        If Not Directory.Exists(carpeta) OrElse Directory.GetFileSystemEntries(carpeta).Length = 0 Then Return True
+        If bPeriodosCerrados Then
+            Return File.Exists(Path.Combine(carpeta, "indPeriodos.xml")) OrElse File.Exists(Path.Combine(carpeta, "indPeriodosNotas.xml"))
+        End If
+        Return Directory.Exists(Path.Combine(carpeta, C_DIR_INDX))
+    End Function
+
     Public Function EsEnTipoDato(idTipo As Integer) As Boolean
         Return [Enum].IsDefined(GetType(CDatoFactura.ETipoDato), idTipo)
     End Function
@@ -586,6 +673,7 @@ Friend Module M_Utilidades
             End Using
             Return True
         Catch ex As Exception
+            MensajeErrorValidarContraEsquema = ex.Message
             Log(ex)
             Return False
         End Try
@@ -602,6 +690,7 @@ Friend Module M_Utilidades
             doc.Validate(Nothing)
             Return True
         Catch ex As Exception
+            MensajeErrorValidarContraEsquema = ex.Message
             Log(ex)
             Return False
         End Try

@@ -24,6 +24,22 @@ Partial Public Class CConfiguracion
     Dim ExcepcionYaComentada As Boolean
     Friend Const C_refHomologacion As String = "0520A319F218D85C"
 
+    ''' <summary>
+    ''' Values of IntegracionSap: the SAP integration stores its data in AS400.
+    ''' </summary>
+    Public Enum BbddActiva
+        SQLite = 0
+        AccessAS400 = 1
+    End Enum
+
+    ''' <summary>
+    ''' Values of OrdenZonasNoContablesContables.
+    ''' </summary>
+    Public Enum EOrdenZonasNoContablesContables
+        orNotasDespiezadas = 0
+        orFacturas = 1
+    End Enum
+
 #Region "Declaraciones"
 
     ''' <summary>
@@ -120,6 +136,7 @@ Partial Public Class CConfiguracion
 
     Private Const C_ACTUALIZACION_AUTOMATICA As String = "actualizacionautomatica"
     Private m_Actualizador As CActualizador
+    Private m_TiposIVA As ColTiposIVA
 
     Private Const C_INTEGRACION_SAP As String = "integracionsap"
     Private m_IntegracionSap As Integer

@@ -181,6 +181,16 @@ Namespace DLLCOM
 #Region " Campos de la cuenta explotacion"
 
         ''' <summary>
+        ''' Result codes of CambiarNIF.
+        ''' </summary>
+        Public Enum ECodigoCambioNif
+            OK = 0
+            NifVacio = 1
+            InvalidoPorFormato = 2
+            SinCambioDeCarpeta = 3
+        End Enum
+
+        ''' <summary>
         ''' Stored as integers in XML and the database, so the numeric values must not change.
         ''' </summary>
         Public Enum EPeriodoTributario

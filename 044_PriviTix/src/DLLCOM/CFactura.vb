@@ -66,6 +66,7 @@ Namespace DLLCOM
 
 #Region "Propiedades"
         Friend bFacturaFirmada As Boolean
+        Friend m_Datos As ColDatosFactura
 
         ''' <summary>
         ''' Indica si la factura está firmada por el responsable de la cuenta de explotación

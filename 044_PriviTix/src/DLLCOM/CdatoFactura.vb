@@ -15,6 +15,11 @@ Partial Public Class CDatoFactura
 #End Region
 
     ''' <summary>
+    ''' The collection that holds this datum, and through it the invoice.
+    ''' </summary>
+    Friend ColDatos As ColDatosFactura
+
+    ''' <summary>
     ''' Values are the type numbers stored in the tipo attribute and compared with idTipoDato. 15,
     ''' 35 and 36 also appear as literals in the calculations.
     ''' </summary>

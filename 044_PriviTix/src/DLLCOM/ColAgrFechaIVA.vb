@@ -16,6 +16,7 @@ Partial Public Class ColAgrFechaIVA
     ''' progress.
     ''' </summary>
     Private m_nActual As Integer = -1
+    Private m_ArrayAgrFechaIVA() As CAgrFechaIVA
 
     Friend Sub New()
         disposedValue = False

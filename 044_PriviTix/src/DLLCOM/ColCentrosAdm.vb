@@ -9,6 +9,8 @@ Namespace DLLCOM
 Partial Public Class ColCentrosAdm
     Implements System.Collections.Generic.ICollection(Of CCuentaExplotacion.CCentro)
 
+    Private m_ArrayCentros() As CCuentaExplotacion.CCentro
+
     Friend Property ArrayCentros() As CCuentaExplotacion.CCentro()
         Get
             Return Me.m_ArrayCentros

@@ -7,6 +7,8 @@ Namespace DLLCOM
 Partial Public Class ColCuentasExplotacion
     Implements ICollection(Of CCuentaExplotacion)
 
+    Private m_ArrayCuentasExplotacion() As CCuentaExplotacion
+
     ''' <summary>
     ''' Exposes the backing array itself, not a copy. Setting it to Nothing is the same as an empty
     ''' collection.
@@ -193,6 +195,10 @@ Partial Public Class ColCuentasExplotacion
     <ComClass("4468CC7C-024E-44b8-B794-176CC9E5774F", "595EE8D3-7CA9-455b-BDAF-BF6B983FED2D", "688CC12C-1BAB-44dd-B147-7214E3AAD503")> _
     Partial Public Class CEnumerador_CuentasExplotacion
         Implements IEnumerator(Of CCuentaExplotacion)
+
+        Private m_TodasCuentasExplotacion() As CCuentaExplotacion
+        Private m_nActual As Integer
+        Private disposedValue As Boolean
 
         Friend Sub New(cuentas() As CCuentaExplotacion)
             m_nActual = -1

@@ -20,7 +20,7 @@ Namespace DLLCOM
             "Dato Total Valor erróneo en base a la comprobación con los demás datos", _
             "Dato ""Número de Documento"" no captado o introducido", "Dato ""Fecha"" no captado o introducido", "Datos Corregidos Automáticamente", "Datos contables no congruentes"}
         Private m_UltimaExcepcion As String
-        Private bActivaAutoCorreccion As Boolean = False
+        Friend bActivaAutoCorreccion As Boolean = False
         Private bComprobandoFactura As Boolean
         Friend Factura As CFactura
         Friend bForzarCambios As Boolean

@@ -6,6 +6,12 @@ Namespace DLLCOM
 Partial Public Class ColTiposDatos
     Implements ICollection(Of CTipoDato)
 
+    Private m_ArrayTiposDatos() As CTipoDato
+    ''' <summary>
+    ''' The types the user file adds to the built-in ones.
+    ''' </summary>
+    Private m_ArrayTDatosAgregados() As CTipoDato
+
     Friend Sub New()
         ' Sets the culture before anything is read, so later ToLower/ToUpper comparisons follow
         ' Spanish rules.

@@ -33,6 +33,8 @@ Namespace DLLCOM
         ''' </summary>
         Private m_Seleccion As String = ""
         Private m_Descripcion As String = ""
+        Private Const C_SELECCION As String = "seleccion"
+        Private Const C_DESCRIPCION As String = "descripcion"
         Private m_ArrayTiposIVA() As CTipoIva
 
         ''' <summary>
