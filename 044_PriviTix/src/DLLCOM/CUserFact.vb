@@ -62,7 +62,7 @@ Namespace DLLCOM
         Public Shared opcUsarOCRCognitivo As Boolean
         Public Shared opcUsarFormRecognition As Boolean
         Public Shared opcGetConceptosFormRecognition As Boolean
-        Public Shared ResultadoFormRecognition As NtnFormRecognizerModel
+        Public Shared ResultadoFormRecognition As ObmezaFormRecognizerModel
         Public Shared MostrarMensajes As Boolean = True
         Public Shared FacturasDigitalizadas() As String
         Public Shared NombreArchivoWebApi As String
