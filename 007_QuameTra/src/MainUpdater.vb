@@ -4,7 +4,7 @@ Imports Lorvivex.Actualizar.LibreriaBase
 Imports System.Threading
 
 Public Class MainUpdater
-    Private ReadOnly _config As New QuameTraConfig
+    Private ReadOnly _config As QuameTraConfig = QuameTraConfig.LoadOrDefault()
     ''' <summary>
     ''' Nothing on an enum is its zero value, so flags are ORed onto an empty set.
     ''' </summary>

@@ -23,6 +23,15 @@ Module Module1
             Return
         End If
 
+        DesactivarLeasing()
+
+    End Sub
+
+    ''' <summary>
+    ''' The registry part of Main, run once the system check has passed.
+    ''' </summary>
+    Friend Sub DesactivarLeasing()
+
         SimpleLog.Log($"Abriendo clave en sólo lectura {SubKeyName} ...", False)
 
         ' Read-only access works without elevation, so the prompt is shown only when a change is

@@ -4,4 +4,8 @@ Imports System.Runtime.InteropServices
 Public Enum AccionSiNoInstaladoEnum
     None
     Instalar
+    Desinstalar
+    NoHacerNada = None
+    LoInstalo_Nunca = None
+    LoInstalo = Instalar
 End Enum

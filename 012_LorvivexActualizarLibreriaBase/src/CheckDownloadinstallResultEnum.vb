@@ -5,4 +5,10 @@ Public Enum CheckDownloadinstallResultEnum
     InstallError
     UnkownError
     UserCancelled
+    NoError = OK
+    ErrorComprobandoActualizaciones = CheckUpdatesError
+    ErrorDescargandoActualizaciones = DownloadError
+    ErrorInstalandoActualizaciones = InstallError
+    ErrorUnexpected = UnkownError
+    UserResultNo = UserCancelled
 End Enum

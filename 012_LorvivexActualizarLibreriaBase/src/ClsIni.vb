@@ -285,26 +285,108 @@ Public Class ClsIni
 
 #Region "Declaraciones KERNEL"
     ''' <summary>
-    ''' Ansi marshalling converts strings to the system code page, so characters outside it do not
-    ''' survive. The StreamReaders above use Encoding.Default to read the file the same way.
+    ''' Managed replacement of the kernel32 profile functions, which Mono lacks: same names, same
+    ''' results. Files are read and written with Encoding.Default, like the StreamReaders above.
     ''' </summary>
-    Private Declare Ansi Function GetPrivateProfileSectionNames Lib "kernel32" Alias "GetPrivateProfileSectionNamesA" _
-        (ByVal lpszReturnBuffer As String, ByVal nSize As Integer, _
-        ByVal lpFileName As String) As Integer
+    Private Shared Function LeerLineas(ByVal lpFileName As String) As List(Of String)
+        If lpFileName Is Nothing OrElse Not IO.File.Exists(lpFileName) Then Return New List(Of String)
+        Return New List(Of String)(IO.File.ReadAllLines(lpFileName, System.Text.Encoding.Default))
+    End Function
 
-    Private Declare Ansi Function GetPrivateProfileSection Lib "kernel32" Alias "GetPrivateProfileSectionA" _
-        (ByVal lpAppName As String, ByVal lpReturnedString As String, _
+    ''' <summary>
+    ''' Index of the section header, or -1; fin gets the index after its last line.
+    ''' </summary>
+    Private Shared Function BuscarSeccion(ByVal lineas As List(Of String), ByVal lpAppName As String, ByRef fin As Integer) As Integer
+        For i As Integer = 0 To lineas.Count - 1
+            If lineas(i).Trim = "[" & lpAppName & "]" Then
+                fin = i + 1
+                While fin < lineas.Count AndAlso Not lineas(fin).Trim.StartsWith("[")
+                    fin += 1
+                End While
+                Return i
+            End If
+        Next
+        Return -1
+    End Function
+
+    Private Shared Function BuscarClave(ByVal lineas As List(Of String), ByVal ini As Integer, ByVal fin As Integer, ByVal lpKeyName As String) As Integer
+        For i As Integer = ini + 1 To fin - 1
+            Dim pos As Integer = lineas(i).IndexOf("=")
+            If pos > 0 AndAlso lineas(i).Substring(0, pos).Trim = lpKeyName Then Return i
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>
+    ''' Items separated and ended by nulls, plus one more null; the count leaves out the last one.
+    ''' </summary>
+    Private Shared Function ListaConNulos(ByVal items As IEnumerable(Of String), ByRef buffer As String) As Integer
+        If Not items.Any Then Return 0
+        buffer = String.Join(vbNullChar, items) & vbNullChar & vbNullChar
+        Return buffer.Length - 1
+    End Function
+
+    Private Shared Function GetPrivateProfileSectionNames(ByRef lpszReturnBuffer As String, ByVal nSize As Integer, _
+        ByVal lpFileName As String) As Integer
+        Return ListaConNulos((From l In LeerLineas(lpFileName) Where l.Trim.StartsWith("[") AndAlso l.Trim.EndsWith("]")
+                              Select l.Trim.Substring(1, l.Trim.Length - 2)), lpszReturnBuffer)
+    End Function
+
+    Private Shared Function GetPrivateProfileSection(ByVal lpAppName As String, ByRef lpReturnedString As String, _
         ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+        Dim lineas = LeerLineas(lpFileName), fin As Integer
+        Dim ini As Integer = BuscarSeccion(lineas, lpAppName, fin)
+        If ini < 0 Then Return 0
+        Return ListaConNulos((From l In lineas.Skip(ini + 1).Take(fin - ini - 1) Where l.Contains("=") Select l.Trim), lpReturnedString)
+    End Function
 
-    ' Retrieves a string from the specified section in an initialization file 
-    Private Declare Ansi Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" _
-        (ByVal lpApplicationName As String, ByVal lpKeyName As String, _
-        ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, _
+    Private Shared Function GetPrivateProfileString(ByVal lpApplicationName As String, ByVal lpKeyName As String, _
+        ByVal lpDefault As String, ByRef lpReturnedString As String, ByVal nSize As Integer, _
         ByVal lpFileName As String) As Integer
+        Dim lineas = LeerLineas(lpFileName), fin As Integer
+        Dim valor As String = lpDefault
+        Dim ini As Integer = BuscarSeccion(lineas, lpApplicationName, fin)
+        Dim linea As Integer = If(ini < 0, -1, BuscarClave(lineas, ini, fin, lpKeyName))
+        If linea >= 0 Then
+            valor = lineas(linea).Substring(lineas(linea).IndexOf("=") + 1).Trim
+            If valor.Length > 1 AndAlso valor.StartsWith("""") AndAlso valor.EndsWith("""") Then valor = valor.Substring(1, valor.Length - 2)
+        End If
+        If valor Is Nothing Then valor = String.Empty
+        If valor.Length > nSize - 1 Then valor = valor.Substring(0, nSize - 1)
+        lpReturnedString = valor
+        Return valor.Length
+    End Function
 
-    Private Declare Ansi Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" _
-        (ByVal lpApplicationName As String, ByVal lpKeyName As String, _
+    ''' <summary>
+    ''' A Nothing key removes the section and a Nothing value removes the key; the file is created
+    ''' when missing.
+    ''' </summary>
+    Private Shared Function WritePrivateProfileString(ByVal lpApplicationName As String, ByVal lpKeyName As String, _
         ByVal lpString As String, ByVal lpFileName As String) As Integer
+        Try
+            Dim lineas = LeerLineas(lpFileName), fin As Integer
+            Dim ini As Integer = BuscarSeccion(lineas, lpApplicationName, fin)
+            If lpKeyName Is Nothing Then
+                If ini >= 0 Then lineas.RemoveRange(ini, fin - ini)
+            Else
+                Dim linea As Integer = If(ini < 0, -1, BuscarClave(lineas, ini, fin, lpKeyName))
+                If lpString Is Nothing Then
+                    If linea >= 0 Then lineas.RemoveAt(linea)
+                ElseIf linea >= 0 Then
+                    lineas(linea) = lpKeyName & "=" & lpString
+                ElseIf ini >= 0 Then
+                    lineas.Insert(fin, lpKeyName & "=" & lpString)
+                Else
+                    lineas.Add("[" & lpApplicationName & "]")
+                    lineas.Add(lpKeyName & "=" & lpString)
+                End If
+            End If
+            IO.File.WriteAllLines(lpFileName, lineas, System.Text.Encoding.Default)
+            Return 1
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
 
 #End Region
 

@@ -31,6 +31,8 @@ Public Interface IActualizarLibLorvivex
 
     Property PathActualizacion As String
 
+    Property ActualizacionIniciada(strVersion As String) As Boolean
+
     Function EstaInstalado() As Boolean
 
     Function GetPathInstalacion() As String

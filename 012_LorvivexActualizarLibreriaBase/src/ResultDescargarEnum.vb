@@ -6,4 +6,5 @@ Public Enum ResultDescargarEnum
     Ok
     [Error]
     EnCursoEnOtroEquipo
+    Descargado = Ok
 End Enum

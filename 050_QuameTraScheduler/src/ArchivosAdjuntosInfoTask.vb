@@ -133,7 +133,7 @@ Partial Public Class ArchivosAdjuntosInfoTask
         xDoc.XmlResolver = Nothing
         xDoc.Load(xmlFilePath)
 
-        Dim msg As New ntnMensaje()
+        Dim msg As New obmezaMensaje()
         msg.AccessToken = "<ACCESS_TOKEN>"
         msg.TipoMensaje = "archivos-adjuntos-v2"
         ' Only the root element's markup is sent, without the XML declaration.

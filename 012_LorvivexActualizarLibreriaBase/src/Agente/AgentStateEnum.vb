@@ -9,5 +9,6 @@ Namespace Agente
         RuntimeError
         UnknowError
         OK
+        Todo_chill_en_el_agente = OK
     End Enum
 End Namespace

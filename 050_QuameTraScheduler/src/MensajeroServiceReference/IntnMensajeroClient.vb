@@ -43,21 +43,21 @@ Namespace MensajeroServiceReference
         ''' <summary>
         ''' Unlike EnviarMensajeSync, this call hands no value back to the caller.
         ''' </summary>
-        Public Sub EnviarMensaje(ByVal mensaje As ntnMensaje) Implements QuameTra.Scheduler.MensajeroServiceReference.IntnMensajero.EnviarMensaje
+        Public Sub EnviarMensaje(ByVal mensaje As obmezaMensaje) Implements QuameTra.Scheduler.MensajeroServiceReference.IntnMensajero.EnviarMensaje
             MyBase.Channel.EnviarMensaje(mensaje)
         End Sub
         
         ''' <summary>
         ''' Returns the Boolean answer the service gives for this message.
         ''' </summary>
-        Public Function EnviarMensajeSync(ByVal mensaje As ntnMensaje) As Boolean Implements QuameTra.Scheduler.MensajeroServiceReference.IntnMensajero.EnviarMensajeSync
+        Public Function EnviarMensajeSync(ByVal mensaje As obmezaMensaje) As Boolean Implements QuameTra.Scheduler.MensajeroServiceReference.IntnMensajero.EnviarMensajeSync
             Return MyBase.Channel.EnviarMensajeSync(mensaje)
         End Function
         
         ''' <summary>
         ''' Sends one message and returns the reply message from the service.
         ''' </summary>
-        Public Function Enviar_y_Recibir(ByVal mensaje As ntnMensaje) As ntnMensaje Implements QuameTra.Scheduler.MensajeroServiceReference.IntnMensajero.Enviar_y_Recibir
+        Public Function Enviar_y_Recibir(ByVal mensaje As obmezaMensaje) As obmezaMensaje Implements QuameTra.Scheduler.MensajeroServiceReference.IntnMensajero.Enviar_y_Recibir
             Return MyBase.Channel.Enviar_y_Recibir(mensaje)
         End Function
     End Class
