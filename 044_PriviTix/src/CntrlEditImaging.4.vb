@@ -195,7 +195,7 @@ Partial Friend Class CntrlEditImaging
 
     Private Sub EditImageWpf_PulsadaKey(eKey As Key, index As Integer)
 
-        If eKey = Key.Delete AndAlso index > 0 Then
+        If eKey = System.Windows.Input.Key.Delete AndAlso index > 0 Then
         End If
 
     End Sub

@@ -17,8 +17,8 @@ Public Class EstablecerConfiguracionFirmaVisible
         ' Passwords are stored encrypted and decrypted only when encryption is on. Otherwise the
         ' existing values in OpcionesFV are left untouched.
         If DLLCOM.CUserFact.m_Configuracion.PdfEncriptar Then
-            scan.OpcionesFV.encriptarAdministador = DigifactinCrypt.M_Encriptar.Decriptar(DLLCOM.CUserFact.m_Configuracion.PdfEncriptarContrasenaPropetario, Key, IV)
-            scan.OpcionesFV.encriptarUsuario = DigifactinCrypt.M_Encriptar.Decriptar(DLLCOM.CUserFact.m_Configuracion.PdfEncriptarContrasenaUsuario, Key, IV)
+            scan.OpcionesFV.encriptarAdministador = M_Encriptar.Decriptar(DLLCOM.CUserFact.m_Configuracion.PdfEncriptarContrasenaPropetario, Key, IV)
+            scan.OpcionesFV.encriptarUsuario = M_Encriptar.Decriptar(DLLCOM.CUserFact.m_Configuracion.PdfEncriptarContrasenaUsuario, Key, IV)
         End If
         ' SelladoTiempo acts as a mode. 2 sets the timestamp server and its credentials, 1 sets
         ' sincROA instead, and any other value sets neither.

@@ -34,8 +34,8 @@ Public Class FrmConfEncriptacion
         Else
             ' Both fields are set before GuardarCambios so one save writes the pair; both go
             ' through Encriptar with the same Key and IV.
-            _currentConfigurationClass.PdfEncriptarContrasenaPropetario = DigifactinCrypt.M_Encriptar.Encriptar(txtPasswordPropietario.Text, M_Global.Key, M_Global.IV)
-            _currentConfigurationClass.PdfEncriptarContrasenaUsuario = DigifactinCrypt.M_Encriptar.Encriptar(txtPasswordUsuario.Text, M_Global.Key, M_Global.IV)
+            _currentConfigurationClass.PdfEncriptarContrasenaPropetario = M_Encriptar.Encriptar(txtPasswordPropietario.Text, M_Global.Key, M_Global.IV)
+            _currentConfigurationClass.PdfEncriptarContrasenaUsuario = M_Encriptar.Encriptar(txtPasswordUsuario.Text, M_Global.Key, M_Global.IV)
             _currentConfigurationClass.GuardarCambios()
             Me.Close()
         End If

@@ -26,6 +26,7 @@ Friend Class FrmSelecZonas
     Private TipoSeleccion As ETipoSeleccion
     Private Plantilla As CPlantillaOCR
     Private Factura As CFactura
+    Private ColDatos As ColDatosFactura
     Private bZonaManual As Boolean
 
     Public ReadOnly Property TipoDatoSeleccionado() As Object

@@ -21,7 +21,7 @@ Friend Class CommFileCreator
     Private Function GetData() As String
         Dim sameToday As Date = Date.Today
         Dim sentence As String = "Last Comunication Was ###" + sameToday.ToShortDateString + "###"
-        Dim encripted As String = DigifactinCrypt.M_Encriptar.Encriptar(sentence, Key, IV)
+        Dim encripted As String = M_Encriptar.Encriptar(sentence, Key, IV)
         Return encripted
     End Function
 
@@ -34,7 +34,7 @@ Friend Class CommFileReader
 
         Dim encrypted As String = sr.ReadLine()
         sr.Close()
-        Dim decrypted As String = DigifactinCrypt.M_Encriptar.Decriptar(encrypted, Key, IV)
+        Dim decrypted As String = M_Encriptar.Decriptar(encrypted, Key, IV)
 
         ' The marker text must match the text built in GetData exactly, including its spelling, or
         ' the date parse below fails.
@@ -53,7 +53,7 @@ Friend Class CommFileReader
 
         Dim encrypted As String = sr.ReadLine()
         sr.Close()
-        Dim decrypted As String = DigifactinCrypt.M_Encriptar.Decriptar(encrypted, Key, IV)
+        Dim decrypted As String = M_Encriptar.Decriptar(encrypted, Key, IV)
         ' The comparison is exact. A file holding a contact date returns False here and in
         ' IsRestoreFile.
         Return decrypted = "DEFAULT FILE"
@@ -64,7 +64,7 @@ Friend Class CommFileReader
 
         Dim encrypted As String = sr.ReadLine()
         sr.Close()
-        Dim decrypted As String = DigifactinCrypt.M_Encriptar.Decriptar(encrypted, Key, IV)
+        Dim decrypted As String = M_Encriptar.Decriptar(encrypted, Key, IV)
         Return decrypted = "RESTORE FILE"
     End Function
 

@@ -215,6 +215,29 @@ Partial Module M_Global
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Loads the shared control file (the database one), the counterpart of
+    ''' cargaXmlDeArchivoControlLocal. False when it cannot be read or decoded.
+    ''' </summary>
+    Friend Function cargaXmlDeArchivoControlBD(ByRef xmlControlBD As System.Xml.XmlDocument, ByVal ficControlBD As String, ByRef textoCodifBD As String, _
+                                               ByRef textoDecodifBD As String, _
+                                               ByRef xmlControlLocal As System.Xml.XmlDocument, ByVal ficControlLocal As String) As Boolean
+        Log("cargar XML Archivo Control BD")
+        Try
+            Using stream As New IO.FileStream(ficControlBD, FileMode.Open, FileAccess.Read, FileShare.Read)
+                textoCodifBD = New StreamReader(stream).ReadToEnd()
+            End Using
+            textoDecodifBD = Decriptar(textoCodifBD, Key, IV)
+            xmlControlBD = New System.Xml.XmlDocument
+            xmlControlBD.LoadXml(textoDecodifBD)
+            xmlControlLiteBD = JsonConvert.DeserializeObject(Of PriviTix.DLLCOM.XmlControlLite)(JsonConvert.SerializeXmlNode(xmlControlBD))
+            Return True
+        Catch ex As Exception
+            Log(ex)
+            Return False
+        End Try
+    End Function
+
     Friend Function cargaXmlDeArchivoControlLocal(ByRef xmlControlLocal As System.Xml.XmlDocument, ByVal ficControlLocal As String, ByRef textoCodifLocal As String, _
                                                   ByRef textoDecodifLocal As String, _
                                                   ByRef xmlControlBD As System.Xml.XmlDocument, ByVal ficControlBD As String) As Boolean

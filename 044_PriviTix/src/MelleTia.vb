@@ -142,7 +142,7 @@ Friend Class usezalvaLin
     Public Function HacerOCR(ByVal img As System.Drawing.Bitmap) As Boolean
         Dim vok As Boolean = False
         Try
-            Dim Key As String = DigifactinCrypt.M_Encriptar.Decriptar(Me._SubcriptionKey, "")
+            Dim Key As String = M_Encriptar.Decriptar(Me._SubcriptionKey, "")
             _ProcesarOCr = New obmezaProcessOCR(Key, Me._SubcriptionExtremo)
             If Key.Equals(Demo.Key) Then
                 PriviTix.DLLCOM.CUserFact.MensajesError = "Está usando una clave de Demo. NO puede usarla en producción y está limitada a 500 transacciones al mes."

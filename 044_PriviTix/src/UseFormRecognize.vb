@@ -15,7 +15,7 @@ Module UseFormRecognize
             End If
             ' The stored key is decrypted before it is given to the client. The endpoint is passed
             ' as stored.
-            Dim oOCRAi = New CymeRix.Communications(DLLCOM.CUserFact.m_Configuracion.OCRFormRecognizerExtremo, DigifactinCrypt.M_Encriptar.Decriptar(DLLCOM.CUserFact.m_Configuracion.OCRFormRecognizerKey, ""))
+            Dim oOCRAi = New CymeRix.Communications(DLLCOM.CUserFact.m_Configuracion.OCRFormRecognizerExtremo, M_Encriptar.Decriptar(DLLCOM.CUserFact.m_Configuracion.OCRFormRecognizerKey, ""))
             If String.IsNullOrEmpty(DLLCOM.CUserFact.m_Configuracion.OCRFormRecognizerExtremo) OrElse String.IsNullOrEmpty(DLLCOM.CUserFact.m_Configuracion.OCRFormRecognizerKey) Then
                 MessageBox.Show("Error OCR IA Form Recognition, sin configurar")
                 Return Nothing

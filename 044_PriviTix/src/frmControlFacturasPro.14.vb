@@ -23,6 +23,7 @@ Partial Friend Class FrmControlFacturasPro
     Inherits System.Windows.Forms.Form
 
     Private Delegate Sub _generico()
+    Private Delegate Sub _BackgroundStart(ByVal CarpetaProcesar As String, ByVal TiposFacturas As ColTiposDocumentos, ByVal Proveedores As ColProveedores)
     Private Delegate Sub _ponerCuentaEx(ByVal cuenta As CCuentaExplotacion)
     Private Delegate Sub _ponerProveedor(ByVal proveedor As CProveedor)
 

@@ -335,7 +335,7 @@ Namespace DLLCOM
                     Try
                         Dim archivo As String
                         archivo = ObtenerArchivoConfiguraciontMantenimiento()
-                        Dim xml As New Xml.XmlDocument
+                        Dim xml As New System.Xml.XmlDocument
                         xml.Load(archivo)
                         xml.DocumentElement.Item(C_OPCIONES).Attributes("nivelaregistrar").Value = CStr(m_NivelLogMantenimiento + 1)
                         xml.Save(archivo)

@@ -1995,7 +1995,7 @@ Namespace DLLCOM
                         nodoF.Item(dato.Tipo.enXML).Attributes.Append(nodoInstroduccion)
                         ' The introduction type is stored as its integer so
                         ' AsignarTipoIntroduccion can read it back on load.
-                        nodoF.Item(dato.Tipo.enXML).Attributes.Item("tipointroduccion").Value = CType(dato.TipoIntroduccion, [Integer])
+                        nodoF.Item(dato.Tipo.enXML).Attributes.Item("tipointroduccion").Value = CType(dato.TipoIntroduccion, Integer)
                     End If
 
 
@@ -2196,12 +2196,12 @@ Namespace DLLCOM
                     End If
                     ' The date is written as dd/MM/yyyy with the invariant culture, so the output
                     ' does not depend on the machine's settings.
-                    strCSV.Append(CDate(m_Datos.Item(CDatoFactura.ETipoDato.Fecha).Valor).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & ";")
+                    strCSV.Append(CDate(m_Datos.Item(CDatoFactura.ETipoDato.Fecha).Valor).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & ";")
                     strCSV.Append(";;;" & vbNewLine)
 
                     Dim vRutaFicheroCSV As String
                     If String.IsNullOrEmpty(rutaAGuardar) OrElse Not IO.Directory.Exists(Path.GetDirectoryName(rutaAGuardar)) Then
-                        vRutaFicheroCSV = Path.Combine(M_Arrays.CreaRuta(CUserFact.m_Configuracion.RutaExportacionCSV), M_Arrays.adaptStrANombreFichero(NumeroFactura & "_" & Me.Fecha.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & ".csv"))
+                        vRutaFicheroCSV = Path.Combine(M_Arrays.CreaRuta(CUserFact.m_Configuracion.RutaExportacionCSV), M_Arrays.adaptStrANombreFichero(NumeroFactura & "_" & Me.Fecha.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & ".csv"))
                     Else
                         vRutaFicheroCSV = rutaAGuardar
                     End If
@@ -2753,7 +2753,7 @@ Namespace DLLCOM
                             nodoFact.Item(dato.Tipo.enXML).InnerText = nodoFact.Item(dato.Tipo.enXML).InnerText.Replace(Chr(0), "")
 
                             nodoFact.Item(dato.Tipo.enXML).Attributes.Append(xmlFactura.CreateAttribute("tipointroduccion"))
-                            nodoFact.Item(dato.Tipo.enXML).Attributes.Item("tipointroduccion").Value = CType(dato.TipoIntroduccion, [Integer])
+                            nodoFact.Item(dato.Tipo.enXML).Attributes.Item("tipointroduccion").Value = CType(dato.TipoIntroduccion, Integer)
                         End If
                     Next
 

@@ -3512,7 +3512,7 @@ Friend Class CPlantillaOCR
                             c.ZonasPuntoCorte.Add(currentZona)
                         End If
                     End If
-                    resultaCampo = TorneTra.FactoriaOcr.ProcesarOcrConResultadoAlPortapapeles(eBMP, currentZona)
+                    resultaCampo = FactoriaOcr.ProcesarOcrConResultadoAlPortapapeles(eBMP, currentZona)
 
                     If Not c.ZonasPuntoCorte Is Nothing Then
                         If currentZona <> c.ZonasPuntoCorte(ordIndex) AndAlso currentZona <> TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar.ImagenPequeña Then ' Aqui es cuando se detecta el cambio.

@@ -68,7 +68,7 @@ Namespace DLLCOM
             }
 
             Try
-                Global.QuararelLog.LogServidor("ENTRO LEER")
+                QuararelLog.LogServidor("ENTRO LEER")
                 Dim tDoc As New CTipoDocumento(C_FacturaCertificada)
                 Dim plantilla As CPlantillaOCRSinInterfaz
                 plantilla = New CPlantillaOCRSinInterfaz(rutaPlantilla, tDoc, prov)
@@ -86,15 +86,15 @@ Namespace DLLCOM
                 If Not File.Exists(rutaPlantilla) Then Return resultado
                 Dim p As New TemplateForm
                 p.DeserializarDesdeXML(rutaPlantilla)
-                Global.QuararelLog.LogServidor("--Fin deserializar--")
+                QuararelLog.LogServidor("--Fin deserializar--")
 
                 Dim antRuta As String = p.RutaTIF
-                Global.QuararelLog.LogServidor("--existe ruta tif--")
+                QuararelLog.LogServidor("--existe ruta tif--")
 
             Catch ex As Exception
                 ' Exceptions are logged and not rethrown, so execution reaches the final Return.
                 log(ex)
-                Global.QuararelLog.LogServidor(ex.ToString + " ------------------- " + If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, ""))
+                QuararelLog.LogServidor(ex.ToString + " ------------------- " + If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, ""))
             End Try
 
             Return True

@@ -183,7 +183,7 @@ Class PanelFirmaManualDeCalidad
                 clientSMTP.Timeout = 10000
                 clientSMTP.DeliveryMethod = SmtpDeliveryMethod.Network
                 clientSMTP.UseDefaultCredentials = False
-                clientSMTP.Credentials = New System.Net.NetworkCredential("info@vendor.example", Text.Encoding.ASCII.GetString(mbytes))
+                clientSMTP.Credentials = New System.Net.NetworkCredential("info@vendor.example", System.Text.Encoding.ASCII.GetString(mbytes))
 
                 Dim cuerpoBody As New StringBuilder
                 cuerpoBody.AppendLine($"Empresa: {cliente.Empresa}")

@@ -86,7 +86,7 @@ Namespace DLLCOM
                 Else
                     doc.Load(ArchivoXML)
                 End If
-                Dim ColCuentasExplotacionModificadas As New Collection()
+                Dim ColCuentasExplotacionModificadas As New Microsoft.VisualBasic.Collection()
                 Dim cuentaErrores As Integer = 0
                 Dim DocModificados As New List(Of String)
                 Dim DocErrores As New List(Of String)
