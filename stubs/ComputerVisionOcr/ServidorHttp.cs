@@ -63,9 +63,9 @@ namespace ComputerVisionOcr
             return null;
         }
 
-        protected static void Responder(HttpListenerContext ctx, int estado, string json, string contentType = "application/json")
+        protected static void Responder(HttpListenerContext ctx, int estado, string json, string contentType = "application/json", byte[] binario = null)
         {
-            byte[] bytes = Encoding.UTF8.GetBytes(json ?? "");
+            byte[] bytes = binario ?? Encoding.UTF8.GetBytes(json ?? "");
             ctx.Response.StatusCode = estado;
             ctx.Response.ContentType = contentType;
             ctx.Response.ContentLength64 = bytes.Length;

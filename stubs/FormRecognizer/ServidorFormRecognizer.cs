@@ -1,16 +1,14 @@
 // Stand-in for the cloud Form Recognizer service ("prebuilt-invoice" analysis, API 2023-07-31) that 036_CymeRix
 // calls through Azure.AI.FormRecognizer: the posted image or PDF is read (ComputerVisionOcr.LectorOcr), the
 // analysis is kept under an id (202 + Operation-Location) and its result built from the text: pages, words, lines,
-// paragraphs, and the invoice fields found by plain patterns (vendor, tax id, number, date, total); the rest empty.
+// paragraphs, and the invoice fields that DatosFactura finds (vendor, tax ids, number, date, amounts); the rest empty.
 // Start: mono FormRecognizer.exe [port], default 5102; the program's Form Recognizer endpoint setting then names
 // http://127.0.0.1:5102/.
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
-using System.Globalization;
 using System.Linq;
 using System.Net;
-using System.Text.RegularExpressions;
 using ComputerVisionOcr;
 using Newtonsoft.Json;
 
@@ -90,9 +88,9 @@ namespace FormRecognizer
                     }
                     var caja = linea.Select(p => p.Caja).Aggregate(System.Drawing.RectangleF.Union);
                     var spans = new[] { new { offset = inicioLinea, length = contenido.Length - inicioLinea } };
-                    string texto = contenido.ToString(inicioLinea, contenido.Length - inicioLinea);
-                    lineas.Add(new { content = texto, polygon = Poligono(caja), spans });
-                    parrafos.Add(new { content = texto, boundingRegions = new[] { new { pageNumber = pagina.Numero, polygon = Poligono(caja) } }, spans });
+                    string textoLinea = contenido.ToString(inicioLinea, contenido.Length - inicioLinea);
+                    lineas.Add(new { content = textoLinea, polygon = Poligono(caja), spans });
+                    parrafos.Add(new { content = textoLinea, boundingRegions = new[] { new { pageNumber = pagina.Numero, polygon = Poligono(caja) } }, spans });
                 }
                 paginasJson.Add(new
                 {
@@ -101,23 +99,23 @@ namespace FormRecognizer
                     words = palabras, selectionMarks = new object[0], lines = lineas
                 });
             }
-            string texto2 = contenido.ToString();
+            string texto = contenido.ToString();
+            var factura = DatosFactura.Extraer(texto);
             var campos = new Dictionary<string, object>();
-            var lineasTexto = texto2.Split('\n');
-            if (lineasTexto.Length > 0 && lineasTexto[0].Trim() != "") campos["VendorName"] = Cadena(lineasTexto[0].Trim());
-            Match m;
-            if ((m = Regex.Match(texto2, @"\b([A-HJNP-SUVW]\d{7}[0-9A-J]|\d{8}[A-Z])\b")).Success) campos["VendorTaxId"] = Cadena(m.Value);
-            if ((m = Regex.Match(texto2, @"(?i)factura\s*(n[º°o.]*\s*)?:?\s*(\S*\d\S*)")).Success) campos["InvoiceId"] = Cadena(m.Groups[2].Value);
-            if ((m = Regex.Match(texto2, @"\b(\d{1,2})[/\-.](\d{1,2})[/\-.](\d{4})\b")).Success)
-                campos["InvoiceDate"] = new { type = "date", valueDate = $"{m.Groups[3].Value}-{int.Parse(m.Groups[2].Value):00}-{int.Parse(m.Groups[1].Value):00}", content = m.Value, confidence = 0.9 };
-            if ((m = Regex.Match(texto2, @"(?i)total[^\d\n]*([\d.]+,\d{2})")).Success)
-                campos["InvoiceTotal"] = new { type = "currency", valueCurrency = new { amount = double.Parse(m.Groups[1].Value, new CultureInfo("es-ES")), currencyCode = "EUR", currencySymbol = "€" }, content = m.Groups[1].Value, confidence = 0.9 };
+            if (factura.Proveedor != null) campos["VendorName"] = Cadena(factura.Proveedor);
+            if (factura.NifProveedor != null) campos["VendorTaxId"] = Cadena(factura.NifProveedor);
+            if (factura.NifCliente != null) campos["CustomerTaxId"] = Cadena(factura.NifCliente);
+            if (factura.Numero != null) campos["InvoiceId"] = Cadena(factura.Numero);
+            if (factura.Fecha != null) campos["InvoiceDate"] = new { type = "date", valueDate = factura.Fecha.Value.ToString("yyyy-MM-dd"), confidence = 0.9 };
+            if (factura.Base != null) campos["SubTotal"] = Moneda(factura.Base.Value);
+            if (factura.Iva != null) campos["TotalTax"] = Moneda(factura.Iva.Value);
+            if (factura.Total != null) campos["InvoiceTotal"] = Moneda(factura.Total.Value);
             var resultado = new
             {
-                apiVersion = Api, modelId = modelo, stringIndexType = "utf16CodeUnit", content = texto2,
+                apiVersion = Api, modelId = modelo, stringIndexType = "utf16CodeUnit", content = texto,
                 pages = paginasJson, paragraphs = parrafos, tables = new object[0], keyValuePairs = new object[0], styles = new object[0],
                 documents = modelo == "prebuilt-invoice"
-                    ? new object[] { new { docType = "invoice", boundingRegions = new object[0], fields = campos, confidence = 0.9, spans = new[] { new { offset = 0, length = texto2.Length } } } }
+                    ? new object[] { new { docType = "invoice", boundingRegions = new object[0], fields = campos, confidence = 0.9, spans = new[] { new { offset = 0, length = texto.Length } } } }
                     : new object[0]
             };
             string ahora = DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ssZ");
@@ -125,5 +123,7 @@ namespace FormRecognizer
         }
 
         private static object Cadena(string valor) => new { type = "string", valueString = valor, content = valor, confidence = 0.9 };
+
+        private static object Moneda(double valor) => new { type = "currency", valueCurrency = new { amount = valor, currencyCode = "EUR", currencySymbol = "€" }, confidence = 0.9 };
     }
 }

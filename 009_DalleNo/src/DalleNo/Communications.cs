@@ -3,7 +3,7 @@ using RestSharp;
 using System;
 using System.Threading.Tasks;
 using System.Text.Json;
-using CalteNix.TaskResponse;
+using static CalteNix.TaskResponse;
 using System.Net;
 using System.Text.Json.Serialization;
 using CalteNix.DigifactinModels;
