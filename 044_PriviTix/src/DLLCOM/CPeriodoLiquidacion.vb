@@ -1379,7 +1379,7 @@ Public Class CPeriodoLiquidacion
                     If Not cancelar Then
                         If Not docsTransaccionales Is Nothing Then
                             Dim strmw As StreamWriter
-                            For Each docTrans As DLLCOM.CDocTransaccional In docsTransaccionales
+                            For Each docTrans As CDocTransaccional In docsTransaccionales
                                 Try
                                     strmw = New StreamWriter(docTrans.IndxDoc, False)
                                     ' After a successful closing, each pointer file is rewritten

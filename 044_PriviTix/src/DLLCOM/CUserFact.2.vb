@@ -238,7 +238,7 @@ Namespace DLLCOM
                     ' With no certificate configured, the user must choose one. A configured one
                     ' must still be found, or 13 is returned.
                     If m_Configuracion.certificado.Length = 0 Then
-                        Dim formulario As New Mostrarinfo.FrmCertificado()
+                        Dim formulario As New FrmCertificado()
                         If (Not formulario.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then
                             m_UltimaExcepcion = Excepciones(1)
                             Return 1
