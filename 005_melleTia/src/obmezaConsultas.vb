@@ -119,7 +119,7 @@ Public Class obmezaConsultas
                 _IsResultOK = False
                 Return ResultadoLista
             End If
-            Dim Resultado = reslt2.OrderBy(Function(x) createBoundingFromString(x.boundingBox).X).ThenBy(Function(y) createBoundingFromString(y.boundingBox).Y)
+            Dim Resultado = reslt2.OrderBy(Function(x) createBoundingFromString(x.boundingBox).Y).ThenBy(Function(y) createBoundingFromString(y.boundingBox).X)
             'ahora agrupamos por renglon
             _IsResultOK = False
             ResultadoLista = New List(Of String)
