@@ -1,0 +1,62 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
+Imports System.IO
+Imports prideRix
+Imports Xunit
+
+Public Class prideRixTests
+    Implements IDisposable
+    Private ReadOnly servidor As New FormRecognizer.ServidorFormRecognizer(5113)
+
+    Public Sub New()
+        servidor.Iniciar()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        servidor.Dispose()
+    End Sub
+
+    ''' <summary>The analysis of a scanned-looking invoice, as 044 gets it through 036 from the service.</summary>
+    Private Function Analizar() As ObmezaFormRecognizerModel
+        Using bmp As New Bitmap(900, 340, PixelFormat.Format24bppRgb), g = Graphics.FromImage(bmp), font As New Font("DejaVu Sans", 26), ms As New MemoryStream()
+            g.Clear(Color.White)
+            Dim lineas = {"FACTURA 2024/0153", "NIF B12345678", "TOTAL 1.210,00"}
+            For i = 0 To lineas.Length - 1
+                g.DrawString(lineas(i), font, Brushes.Black, 60, 40 + i * 85)
+            Next
+            bmp.Save(ms, ImageFormat.Jpeg)
+            Return New CymeRix.Communications(servidor.Url, "clave").SendInvoice(ms.ToArray())
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ParagraphsAndTabReport()
+        Dim q As New obmezaQuery(Analizar())
+        Assert.Equal({"FACTURA 2024/0153", "NIF B12345678", "TOTAL 1.210,00"}, q.TodasLosParrafos())
+        Dim informe = q.ConvertirDatosFacturaToStringEstructurado()
+        Assert.True(q.IsResultOK)
+        Assert.Contains("NIF B12345678 -> ", informe)
+        Assert.Contains("PAGINA Nª: 1- Ancho: 900 - Alto: 340 -Lineas:  3 -Palabras:  6", informe)
+    End Sub
+
+    <Fact>
+    Public Sub RectangleQueriesAndHtml()
+        Dim q As New obmezaQuery(Analizar())
+        Dim nif As Rectangle = q.FindFirstWordRectangle("B12345678", False)
+        Assert.True(q.IsResultOK)
+        Dim zona = Rectangle.Inflate(nif, 4, 4)
+        Assert.Equal("B12345678", q.GetPalabraTextIncludedInRectangle(zona))
+        Assert.Equal("NIF B12345678 TOTAL 1.210,00", q.GetParrafoTextIncludedInRectangle(New Rectangle(0, nif.Top - 10, 900, 340)))
+        Assert.Contains(String.Format("top:{0} ;left:{1};font-size:{2}px"">B12345678</div>", nif.Top, nif.Left, nif.Height), q.PalabrasToHtml())
+        Assert.Contains(">NIF B12345678</div>", q.ParrafosToHtml())
+    End Sub
+
+    <Fact>
+    Public Sub EmptyModel_FailsWithMessage()
+        Dim q As New obmezaQuery(New ObmezaFormRecognizerModel())
+        Assert.Null(q.TodasLosParrafos())
+        Assert.False(q.IsResultOK)
+        Assert.False(String.IsNullOrEmpty(q.MensajeError))
+        Assert.Equal(Rectangle.Empty, q.FindFirstWordRectangle("B12345678", True))
+    End Sub
+End Class
