@@ -87,11 +87,12 @@ Public Class ControlCopiasSeguridad
         TryCopy(Copias(Copias.Length - 1).FullName, Destino)
     End Sub
 
-    Public Sub RealizarCopiaAsync(TipoCopia As TipoCopiaSeguridad, source As String, Optional Purgar As Boolean = True)
+    Public Function RealizarCopiaAsync(TipoCopia As TipoCopiaSeguridad, source As String, Optional Purgar As Boolean = True) As Threading.Thread
         ' The call returns before the copy finishes, and any error is only logged on that thread.
         Dim t As New Threading.Thread(Sub(f) RealizarCopia(TipoCopia, source, Purgar))
         t.Start()
-    End Sub
+        Return t
+    End Function
 
     Public Sub PurgarAsync(TipoCopia As TipoCopiaSeguridad)
         Dim t As New Threading.Thread(Sub(f) Purgar(TipoCopia))

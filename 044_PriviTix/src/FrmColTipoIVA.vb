@@ -2,7 +2,7 @@ Imports System.IO
 Imports PriviTix.DLLCOM
 
 Friend Class FrmColTipoIVA
-    Private TiposIVACreado As DLLCOM.ColTiposIVA
+    Friend TiposIVACreado As DLLCOM.ColTiposIVA
 
     ''' <summary>
     ''' Both fields must be non-empty before appending and saving.

@@ -240,13 +240,13 @@ Partial Friend Class FrmControlFacturasPro
     Private Sub btnAdquirir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAdquirir.Click
 
         Try
-            If Not EstadoLicencia Is Nothing AndAlso EstadoLicencia.MaxDocumentos > 0 Then
+            If EstadoLicencia.MaxDocumentos > 0 Then
                 If M_Global.LiteBloqueada = True Then ' supera la licencia lite
                     Call M_Global.Advertencia("No se ha podido digitalizar la imagen, DigiFactIn está bloqueado")
                     Return
                 End If
             End If
-            If Not EstadoLicencia Is Nothing AndAlso EstadoLicencia.DeboInformarEstadoPrograma = True Then
+            If EstadoLicencia.DeboInformarEstadoPrograma = True Then
                 If M_Global.ControlPorPuestoBloqueado = True Then
                     Call M_Global.Advertencia("No se ha podido digitalizar la imagen, DigiFactIn está bloqueado")
                     Return
@@ -530,7 +530,7 @@ Partial Friend Class FrmControlFacturasPro
 
             ' Lite and per-station counters grow by the number of acquired entries in
             ' ImagenesTIFF, not by pages.
-            If (Not EstadoLicencia Is Nothing AndAlso EstadoLicencia.MaxDocumentos > 0) And Not ImagenesTIFF Is Nothing Then
+            If (EstadoLicencia.MaxDocumentos > 0) And Not ImagenesTIFF Is Nothing Then
                 M_Global.incrementarDigitalizacionesLite(ImagenesTIFF.Length, M_Global.xmlFicControlLiteLocal, M_Global.xmlFicControlLiteBD, M_Global.pathFicheroControlLiteLocal, M_Global.pathFicheroControlLiteBD)
                 Dim nodo As Int32 = 0
                 ' Each child node from index 3 on must carry the num, docdigitalizados and
@@ -543,7 +543,7 @@ Partial Friend Class FrmControlFacturasPro
                 Next
             End If
 
-            If (Not EstadoLicencia Is Nothing AndAlso EstadoLicencia.DeboInformarEstadoPrograma) And Not ImagenesTIFF Is Nothing Then
+            If (EstadoLicencia.DeboInformarEstadoPrograma) And Not ImagenesTIFF Is Nothing Then
                 M_Global.IncrementarDigitalizacionesPorPuesto(ImagenesTIFF.Length, M_Global.xmlFicControlPorPuesto, M_Global.pathFicheroControlPorPuesto)
 
             End If

@@ -76,11 +76,11 @@ Partial Class FrmControlFacturasPro
             'Asignamos la cuenta de explotacion seleccionada
             If TypeOf NuevaCuenta Is String AndAlso Not String.IsNullOrEmpty(NuevaCuenta) Then
                 bSeleccionExistente = True
-                frmEdCuentasExpl = New FrmEdCuentasExplotacion(NuevaCuenta, True)
+                frmEdCuentasExpl = New FrmEdCuentasExplotacion(CStr(NuevaCuenta), True)
             ElseIf TypeOf NuevaCuenta Is Array AndAlso NuevaCuenta.length = 3 AndAlso TypeOf NuevaCuenta(0) Is String Then
                 frmEdCuentasExpl = New FrmEdCuentasExplotacion(NuevaCuenta(0), NuevaCuenta(1), NuevaCuenta(2))
             ElseIf TypeOf NuevaCuenta Is Array Then
-                frmEdCuentasExpl = New FrmEdCuentasExplotacion(NuevaCuenta(0), NuevaCuenta(1))
+                frmEdCuentasExpl = New FrmEdCuentasExplotacion(CStr(NuevaCuenta(0)), CBool(NuevaCuenta(1)))
             Else
                 'Si no hay cuenta de explotación, creamos una por defecto
                 frmEdCuentasExpl = New FrmEdCuentasExplotacion(True)

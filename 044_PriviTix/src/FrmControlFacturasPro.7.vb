@@ -464,7 +464,7 @@ Partial Friend Class FrmControlFacturasPro
                 If frmBuscar.ShowDialog = Windows.Forms.DialogResult.OK Then
                     For Each it As ItemEmpresa In cmbProveedor.Items
                         ' The chosen supplier is matched by reference against the combo items.
-                        If it.Empresa() Is frmBuscar.ProvSelec Then
+                        If it.Empresa Is frmBuscar.ProvSelec Then
                             cmbProveedor.SelectedItem = it
                             Exit For
                         End If
@@ -493,7 +493,7 @@ Partial Friend Class FrmControlFacturasPro
                     ' item is reselected by reference and nothing is registered.
                     If cmbProveedor.Text.ToUpper = Proveedor.Nombre.ToUpper Then
                         For Each prov As ItemEmpresa In cmbProveedor.Items
-                            If prov.Empresa() Is Proveedor Then
+                            If prov.Empresa Is Proveedor Then
                                 cmbProveedor.SelectedItem = prov
                                 Exit Sub
                             End If
@@ -641,7 +641,7 @@ Partial Friend Class FrmControlFacturasPro
                         ' All items are scanned without stopping; if several refer to the same
                         ' supplier, the last one stays selected.
                         For Each it As ItemEmpresa In cmbProveedor.Items
-                            If it.Empresa() Is Proveedor Then
+                            If it.Empresa Is Proveedor Then
                                 cmbProveedor.SelectedItem = it
                             End If
                         Next

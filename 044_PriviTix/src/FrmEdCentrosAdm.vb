@@ -274,7 +274,7 @@ Friend Class FrmEdCentrosAdm
 
                     ' A centre added and then deleted in the same session is dropped from
                     ' centrosannadidos, so neither save path writes it.
-                    If centrosannadidos.Contains(cmbCentros.SelectedItem) Then
+                    If centrosannadidos.Contains(CType(cmbCentros.SelectedItem, CCuentaExplotacion.CCentro)) Then
                         centrosannadidos.Remove(cmbCentros.SelectedItem)
                     End If
 

@@ -699,7 +699,7 @@ Friend Class FrmEdCuentasExplotacion
                     ' never saved.
                     cexeliminadas.Add(cmbCuentasExplotacion.SelectedItem)
                     bCambiosCuentaSelec = False 'ante un borrado de una cuenta no puede haber guardar los datos de la cuenta de explotación
-                    If cexannadidas.Contains(cmbCuentasExplotacion.SelectedItem) Then
+                    If cexannadidas.Contains(CType(cmbCuentasExplotacion.SelectedItem, DLLCOM.CCuentaExplotacion)) Then
                         cexannadidas.Remove(cmbCuentasExplotacion.SelectedItem)
                     End If
                     ' In database mode the account is flagged Eliminado and stays in both lists.

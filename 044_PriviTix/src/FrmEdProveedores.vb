@@ -1060,7 +1060,7 @@ FinDeMismoNombre:
                     bCambiosProvSelec = False
 
                     'Miramos si el proveedor añadido en esta sesión contiene el proveedor
-                    If provannadidos.Contains(cmbProveedores.SelectedItem) Then
+                    If provannadidos.Contains(CType(cmbProveedores.SelectedItem, CProveedor)) Then
                         ' A supplier added and deleted in the same session drops out of
                         ' provannadidos, so saving does not add it.
                         provannadidos.Remove(cmbProveedores.SelectedItem)

@@ -134,7 +134,7 @@ Partial Friend Class FrmVerificacionPeriodos
 
             ' Marshalled to the UI thread because it reads the combo's selection; Periodos is set
             ' before the loop reads it.
-            Periodos = DLLCOM.CUserFact.ObtenerPeriodosCerrados(CType(cmbCuentasExplotacion.SelectedItem, ItemEmpresa).Empresa)
+            Periodos = DLLCOM.CUserFact.ObtenerPeriodosCerrados(CType(CType(cmbCuentasExplotacion.SelectedItem, ItemEmpresa).Empresa, DLLCOM.CCuentaExplotacion))
 
         End If
     End Sub

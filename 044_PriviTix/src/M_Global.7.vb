@@ -468,7 +468,7 @@ Partial Module M_Global
                             ByVal Nivel As Integer, _
                             ByVal Descripcion As String, _
                             ByVal TipoEvento As Integer, _
-                            ByVal Linea As Integer) As DalteRix.CRegFuncion
+                            Optional ByVal Linea As Integer = 0) As DalteRix.CRegFuncion
 
         Dim RegFuncion As DalteRix.CRegFuncion
 
@@ -483,7 +483,7 @@ Partial Module M_Global
                 Dim sFichero As String = ObtenerArchivoConfiguraciontMantenimiento()
                 QuararelLog.LogServidor($"ConfiguracionMantenimiento => {sFichero}")
 
-                Dim mConfiguracion As New CConfiguracion(sFichero)
+                Dim mConfiguracion As New DalteRix.CConfiguracion(sFichero)
 
 
                 QuararelLog.LogServidor("Crear configuracion")

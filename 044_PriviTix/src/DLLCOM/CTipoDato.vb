@@ -250,7 +250,7 @@ Namespace DLLCOM
         ''' False. Passing Nothing keeps the previous reference and percentage rather than clearing
         ''' them. idTipoDato never changes.
         ''' </summary>
-        Public Function Modificar(ByVal Nombre As String, ByVal Abreviatura As String, ByVal tipoValor As ETipoValor, ByVal tipoComprobacion As ETipoComprobacion, ByVal tipoDatoRef As Object, ByVal tipoDatoPorcentaje As Object) As Boolean
+        Public Function Modificar(ByVal Nombre As String, ByVal Abreviatura As String, ByVal tipoValor As ETipoValor, ByVal tipoComprobacion As ETipoComprobacion, Optional ByVal tipoDatoRef As Object = Nothing, Optional ByVal tipoDatoPorcentaje As Object = Nothing) As Boolean
             Try
                 m_Texto = Abreviatura
                 m_TextoExtendido = Nombre
