@@ -301,7 +301,7 @@ Friend Class CPlantillaOCR
     Private DatoFecha As CDatoFactura
     Friend UnionConceptos As String = String.Empty
     Friend NumPaginaZonaNumero As Integer = 1
-    Friend ResultOCRCompleto As melleTia.usemelleTia
+    Friend ResultOCRCompleto As usemelleTia
 #Enable Warning IDE1006 ' Estilos de nombres
     ''' <summary>
     ''' Minimal template. Numero and Fecha are always present; NumeroRegistroIVA and
