@@ -80,7 +80,7 @@ Partial Class FrmControlFacturasPro
             ElseIf TypeOf NuevaCuenta Is Array AndAlso NuevaCuenta.length = 3 AndAlso TypeOf NuevaCuenta(0) Is String Then
                 frmEdCuentasExpl = New FrmEdCuentasExplotacion(NuevaCuenta(0), NuevaCuenta(1), NuevaCuenta(2))
             ElseIf TypeOf NuevaCuenta Is Array Then
-                frmEdCuentasExpl = New FrmEdCuentasExplotacion(CStr(NuevaCuenta(0)), CBool(NuevaCuenta(1)))
+                frmEdCuentasExpl = New FrmEdCuentasExplotacion(CType(NuevaCuenta(0), DLLCOM.CCuentaExplotacion), CBool(NuevaCuenta(1)))
             Else
                 'Si no hay cuenta de explotación, creamos una por defecto
                 frmEdCuentasExpl = New FrmEdCuentasExplotacion(True)

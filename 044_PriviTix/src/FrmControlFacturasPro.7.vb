@@ -605,7 +605,7 @@ Partial Friend Class FrmControlFacturasPro
                     Exit Sub
                 Else
                     ' Registration starts from the typed NIF.
-                    EditarProoveedores(cmbProveedorNIF.Text, True, True)
+                    EditarProoveedores(New Object() {cmbProveedorNIF.Text, True, True})
                 End If
 
 
