@@ -149,7 +149,7 @@ Friend Class CCajaControlesDato
                 Else
                     CajaTexto = New TextBox()
                     CajaTexto.Size = New System.Drawing.Size(141, 22)
-                    If DatoRef.Tipo.tipoValor = CTipoDato.ETipoValor.Iva OrElse DatoRef.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda OrElse
+                    If DatoRef.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda OrElse DatoRef.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda OrElse
                     DatoRef.Tipo.tipoValor = CTipoDato.ETipoValor.Porcentaje Then
                         CajaTexto.TextAlign = HorizontalAlignment.Right
                     End If
@@ -268,7 +268,7 @@ Friend Class CCajaControlesDato
                 Else
                     CajaTexto = New TextBox()
                     CajaTexto.Size = New System.Drawing.Size(141, 22)
-                    If Me.ZonaRef.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Iva OrElse Me.ZonaRef.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda OrElse
+                    If Me.ZonaRef.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda OrElse Me.ZonaRef.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda OrElse
                         Me.ZonaRef.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Porcentaje Then
                         CajaTexto.TextAlign = HorizontalAlignment.Right
                     End If
@@ -772,7 +772,7 @@ Friend Class CCajaControlesDato
                         Me.ZonaRef.Dato.Tipo.idTipoDato = 43 Then
                         Me.tsmnBorrar.Visible = False
                         Me.tsmnCambiarZona.Visible = False
-                    ElseIf Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobaciones.Ninguno OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 15 Then
+                    ElseIf Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 15 Then
                         Me.tsmnCalcular.Visible = True
                     End If
                 Case CZona.ETipoZona.ZonaOCR
@@ -782,7 +782,7 @@ Friend Class CCajaControlesDato
                 Case CZona.ETipoZona.ZonaAutomatica
                     Me.tsmnBorrar.Visible = True
             End Select
-            If (Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobaciones.Ninguno AndAlso Not Me.ZonaRef.Tipo = CZona.ETipoZona.ZonaAutomatica) OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 15 Then
+            If (Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere AndAlso Not Me.ZonaRef.Tipo = CZona.ETipoZona.ZonaAutomatica) OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 15 Then
                 Me.tsmnCalcular.Visible = True
             End If
             If Me.ZonaRef.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Cadena AndAlso Not Me.ZonaRef.Dato.Tipo.idTipoDato = 24 Then
@@ -801,7 +801,7 @@ Friend Class CCajaControlesDato
                 Me.DatoRef.Tipo.idTipoDato = 43 Then
                 Me.tsmnBorrar.Visible = False
                 Me.tsmnCambiarZona.Visible = False
-            ElseIf Me.DatoRef.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobaciones.Ninguno OrElse Me.DatoRef.Tipo.idTipoDato = 15 Then
+            ElseIf Me.DatoRef.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse Me.DatoRef.Tipo.idTipoDato = 15 Then
                 If Me.DatoRef.ColDatos.Factura Is Nothing OrElse Not Me.DatoRef.ColDatos.Factura.bFacturaFirmada Then
                     Me.tsmnCalcular.Visible = True
                 End If
@@ -912,7 +912,7 @@ Friend Class CCajaControlesDato
                     End If
                     Me.ZonaRef.Plantilla.CtrlEdImg.IrA(Numpagina, True)
                     If Not Me.ZonaRef.Dato.Tipo Is Nothing Then
-                        If Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobaciones.Ninguno OrElse
+                        If Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse
                             Me.ZonaRef.Dato.Tipo.idTipoDato = 15 Then
                             Me.ZonaRef.Plantilla.CtrlEdImg.ScrollMitadImagen()
                         Else

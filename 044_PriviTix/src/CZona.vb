@@ -313,7 +313,7 @@ Friend Class CZona
         ' If any dato needs a check, that is, tipoComprobacion is not Nada, the template also
         ' needs a calculated Total.
         For Each Dato As CDatoFactura In Plantilla.ColDatos
-            If Not Dato.Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.Nada Then
+            If Not Dato.Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                 bABase = True
                 Exit For
             End If

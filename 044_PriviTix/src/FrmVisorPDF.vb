@@ -252,7 +252,7 @@ Partial Friend Class FrmVisorPDF
 
             ' Detail data get their lines matched against the OCR detail lines.
             For Each dFact In Factura.Datos
-                If dFact.IdDato = DLLCOM.CDatoFactura.ETipoDato.Detalle Then
+                If dFact.IdDato = DLLCOM.CDatoFactura.ETipoDato.LineasDetalle Then
                     dFact.CntrlDato.LineasDetalleCajaControles = UseQueryFormRecognizer.MatchLineasDetalleFacturaToLineasDetalleOCR(Factura.ColLineasDetalle)
                 End If
             Next
@@ -504,7 +504,7 @@ Partial Friend Class FrmVisorPDF
                 End If
 
                 For Each dFact In Factura.Datos
-                    If dFact.IdDato = DLLCOM.CDatoFactura.ETipoDato.Detalle Then
+                    If dFact.IdDato = DLLCOM.CDatoFactura.ETipoDato.LineasDetalle Then
                         dFact.CntrlDato.LineasDetalleCajaControles = UseQueryFormRecognizer.MatchLineasDetalleFacturaToLineasDetalleOCR(Factura.ColLineasDetalle)
                     End If
                 Next
@@ -651,7 +651,7 @@ Partial Friend Class FrmVisorPDF
 
 
                 For Each dFact In Factura.Datos
-                    If dFact.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Detalle Then
+                    If dFact.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.LineasDetalle Then
                         dFact.CntrlDato.LineasDetalleCajaControles = UseQueryFormRecognizer.MatchLineasDetalleFacturaToLineasDetalleOCR(Factura.ColLineasDetalle)
                     End If
                 Next
@@ -1538,7 +1538,7 @@ Partial Friend Class FrmVisorPDF
             ' constructor or by a combo handler.
             Dim a = pnZonas.Controls(0).Controls
             For Each CaCo As Windows.Forms.Control In pnZonas.Controls(0).Controls
-                If TypeOf (CaCo) Is CCajaControlesDato AndAlso CType(CaCo, CCajaControlesDato).DatoRef.Tipo.idTipoDato = PriviTix.DLLCOM.CDatoFactura.ETipoDato.BaseImponible Then
+                If TypeOf (CaCo) Is CCajaControlesDato AndAlso CType(CaCo, CCajaControlesDato).DatoRef.Tipo.idTipoDato = PriviTix.DLLCOM.CDatoFactura.ETipoDato.Base_Imponible Then
                     ' Empty bases and VAT amounts are set to 0 before the counts are compared, so
                     ' they count as present. This change stays even when the save is refused
                     ' below.
@@ -1548,7 +1548,7 @@ Partial Friend Class FrmVisorPDF
                     End If
 
                     i += 1
-                ElseIf TypeOf (CaCo) Is CCajaControlesDato AndAlso CType(CaCo, CCajaControlesDato).DatoRef.Tipo.idTipoDato = PriviTix.DLLCOM.CDatoFactura.ETipoDato.TotalIvaBaseImp Then
+                ElseIf TypeOf (CaCo) Is CCajaControlesDato AndAlso CType(CaCo, CCajaControlesDato).DatoRef.Tipo.idTipoDato = PriviTix.DLLCOM.CDatoFactura.ETipoDato.Impuesto Then
                     If CType(CaCo, CCajaControlesDato).DatoRef.Valor = Nothing Then
                         CType(CaCo, CCajaControlesDato).DatoRef.cambiarValor(0)
 

@@ -1001,7 +1001,7 @@ Namespace DLLCOM
                                     m_Fecha = CType(DatoFact.Valor, Date)
                                 Case CDatoFactura.ETipoDato.Base_Exenta
                                     m_BaseExenta = CType(DatoFact.Valor, Double)
-                                Case CDatoFactura.ETipoDato.CodigoCuentaProveedor
+                                Case CDatoFactura.ETipoDato.CCC
                                     Dim CCC As String
                                     If TypeOf DatoFact.Valor Is CProveedor.CCodigoCuentaCliente Then
                                         CCC = DatoFact.Valor.cuenta
@@ -1011,7 +1011,7 @@ Namespace DLLCOM
 
                                     m_CCC = CCC
 
-                                Case CDatoFactura.ETipoDato.CentroAdm
+                                Case CDatoFactura.ETipoDato.Centro_Administrativo
                                     If TypeOf DatoFact.Valor Is Item Then
                                         m_CentroAdministrativo = CType(DirectCast(DatoFact.Valor, Item).Valor, CCuentaExplotacion.CCentro).NombreCentro
                                     Else
@@ -1019,13 +1019,13 @@ Namespace DLLCOM
                                     End If
                                 Case CDatoFactura.ETipoDato.Conceptos
                                     m_Conceptos = CStr(DatoFact.Valor)
-                                Case CDatoFactura.ETipoDato.FormaPago
+                                Case CDatoFactura.ETipoDato.Forma_Pago
                                     m_FormaPago = CStr(DatoFact.Valor)
-                                Case CDatoFactura.ETipoDato.NumeroAlbaran
+                                Case CDatoFactura.ETipoDato.Numero_Albaran
                                     m_NumeroAlbaran = CStr(DatoFact.Valor)
-                                Case CDatoFactura.ETipoDato.NumeroPedido
+                                Case CDatoFactura.ETipoDato.Numero_Pedido
                                     m_NumeroPedido = CStr(DatoFact.Valor)
-                                Case CDatoFactura.ETipoDato.NumeroPresupuesto
+                                Case CDatoFactura.ETipoDato.Numero_Presupuesto
                                     m_NumeroPresupuesto = CStr(DatoFact.Valor)
                                 Case CDatoFactura.ETipoDato.NumeroRegistroIVA
                                     m_NumeroRegistroIVA = CStr(DatoFact.Valor)
@@ -1101,7 +1101,7 @@ Namespace DLLCOM
                                         m_PeriodoLiquidacion = m_PeriodoLiquidacionRec
                                     End If
 
-                                Case CDatoFactura.ETipoDato.PorcRetencion
+                                Case CDatoFactura.ETipoDato.PrcRetencion
                                     m_PorcentajeRetencion = CType(DatoFact.Valor, Double)
                                 Case CDatoFactura.ETipoDato.Retencion
                                     m_Retencion = CDbl(DatoFact.Valor)

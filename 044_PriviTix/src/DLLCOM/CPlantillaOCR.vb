@@ -270,7 +270,7 @@ Friend Class CPlantillaOCR
                                 encontrado = True
                             End If
                         End If
-                        If zona.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.CentroAdministrativo Then
+                        If zona.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Centro_Administrativo Then
                             zona.CntrlZona.recargarCentrosAdm()
                             If encontrado = True Then
                                 Exit For

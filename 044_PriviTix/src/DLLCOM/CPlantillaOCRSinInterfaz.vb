@@ -302,7 +302,7 @@ Namespace DLLCOM
                                     If tema Then Exit For
                                     tema = True
                                 End If
-                                If Zona.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.CentroAdministrativo Then
+                                If Zona.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Centro_Administrativo Then
                                     Zona.CntrlZona.recargarCentrosAdm()
                                     If tema Then Exit For
                                     tema = True

@@ -914,7 +914,7 @@ Partial Public Class CDatoFactura
                 bNoCambiar = True
                 ' A manual change to a summed or subtracted field, or to the total (15), lets
                 ' dependants overwrite their OCR values for the duration of this event only.
-                If (Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.Ninguna OrElse Tipo.idTipoDato = 15) AndAlso _
+                If (Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse Tipo.idTipoDato = 15) AndAlso _
                     oTipoIntroduccion = ETipoIntroduccion.Manual Then
                     bForzandoCambios = True
                     ColDatos.bCambiarSiOCRo = True
@@ -1355,7 +1355,7 @@ Partial Public Class CDatoFactura
                     Dim suma As Double
                     ' COMPROBAR SUMAS Y RESTAS
                     For Each dato As CDatoFactura In ColDatos
-                        If Not dato.Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.Ninguna Then
+                        If Not dato.Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                             If dato.Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.Suma Then
                                 Dim valorsuma As Double
                                 If Double.TryParse(dato.Valor, valorsuma) Then
@@ -1380,7 +1380,7 @@ Partial Public Class CDatoFactura
                     End Try
 
                 ElseIf Tipo.tipoValor = CTipoDato.ETipoValor.Moneda Then
-                    If Not Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.Ninguna Then
+                    If Not Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                         Dim ValorCalculadoComprobacion As Double
                         If Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.Suma Then
                             ValorCalculadoComprobacion = Total - Sumatorio

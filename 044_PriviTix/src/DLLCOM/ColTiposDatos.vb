@@ -262,7 +262,7 @@ Partial Public Class ColTiposDatos
             Case CDatoFactura.ETipoDato.Base_Imponible_General, CDatoFactura.ETipoDato.Base_Imponible_Reducido, CDatoFactura.ETipoDato.Base_Imponible_SuperReducido
                 IdBuscado = CDatoFactura.ETipoDato.Base_Imponible
             Case CDatoFactura.ETipoDato.IVA_General, CDatoFactura.ETipoDato.IVA_Reducido, CDatoFactura.ETipoDato.IVA_SuperReducido
-                IdBuscado = CDatoFactura.ETipoDato.IVA
+                IdBuscado = CDatoFactura.ETipoDato.Impuesto
             Case Else
                 IdBuscado = tipoDato
         End Select
