@@ -137,3 +137,15 @@ Friend Module M_Constantes
     Public Const e_Ninguna As Integer = 0
     Public Const e_Todos As Integer = 1
 End Module
+
+Namespace DLLCOM
+    Public Module Enumerados
+        ''' <summary>
+        ''' Values of CConfiguracion.TipoGestion: one company (the signing user's) or several.
+        ''' </summary>
+        Public Enum ETipoGestion
+            UsuarioFirmante = 0
+            MultiEmpresa = 1
+        End Enum
+    End Module
+End Namespace

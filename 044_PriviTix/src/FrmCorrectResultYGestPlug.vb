@@ -41,7 +41,7 @@ Friend Class FrmCorrectResultYGestPlug
 
         ' With the options group hidden the layout closes the gap: Aceptar rises 30 px and the
         ' border shrinks 80 px and moves down 15, so 350x252 at (6,4) becomes 350x172 at (6,19).
-        If ntnagent.ntngestlicencias.EstadoLicencia.VersionNotasDeDespacho Then
+        If EstadoLicencia.VersionNotasDeDespacho Then
             gpOpciones.Visible = False
             btnAceptar.Location = New Point(btnAceptar.Location.X, btnAceptar.Location.Y - 30)
             Dim sizeshp As New Size(bordeInfo.Size.Width, bordeInfo.Size.Height - 80)

@@ -27,8 +27,8 @@ Public Class OpcionesFirmaEniForm
         Next
 
         For Each x In DLLCOM.CUserFact.ENI_TiposDocumentales
-            Me.cbTiposDoc.Items.Add(x.fm)
-            If (x.fm.Equals(_currentConfigurationClass.ENI_TipoDocumental)) Then
+            Me.cbTiposDoc.Items.Add(x.Descripcion)
+            If (x.Descripcion.Equals(_currentConfigurationClass.ENI_TipoDocumental)) Then
                 Me.cbTiposDoc.SelectedIndex = Me.cbTiposDoc.Items.Count - 1
             End If
         Next

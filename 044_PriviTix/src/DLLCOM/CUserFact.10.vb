@@ -423,7 +423,7 @@ Partial Public Class CUserFact
         Dim listaTipos = ReadXMLTiposDocumental(RutaFicheroTiposDoc)
         Dim dicReemplazos As TipoDocumental = listaTipos.Find(Function(f) f.Codigo = CodigoTipo)
 
-        Return dicReemplazos.TipoDoc
+        Return dicReemplazos.Descripcion
     End Function
     Private Function AsignarEniTipoDocumental(Eni_TipoDocumental As String) As Boolean
         Dim ok As Boolean = False

@@ -280,7 +280,7 @@ Namespace DLLCOM
             For Each nodo As XmlNode In xmlnList
                 Dim td As New TipoDocumental
                 td.Codigo = nodo.Attributes("Codigo").InnerText
-                td.TipoDocumental = nodo.Attributes("TipoDocumental").InnerText
+                td.Descripcion = nodo.Attributes("TipoDocumental").InnerText
                 TiposDoc.Add(td)
             Next
             Return TiposDoc
