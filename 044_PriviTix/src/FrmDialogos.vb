@@ -251,7 +251,7 @@ Friend Class FrmSelladoTiempo
 End Class
 
 ''' <summary>
-''' Elige el escáner TWAIN con el que digitalizar.
+''' Elige, de los que lista el escáner TWAIN, el dispositivo con el que digitalizar.
 ''' </summary>
 Friend Class FrmSelecDspUtilizar
     Inherits FrmDialogo
@@ -261,7 +261,20 @@ Friend Class FrmSelecDspUtilizar
     Public Sub New()
         Me.Text = "Seleccione el dispositivo a utilizar"
         Me.ClientSize = New Size(360, 80)
-        If Not String.IsNullOrEmpty(CUserFact.m_Configuracion.EscanerAsociado) Then cmbDispositivos.Items.Add(CUserFact.m_Configuracion.EscanerAsociado)
+        Try
+            Dim scan As New Quabetra.ScanDoc()
+            scan.ValidarLicencia(ControlLicencia._VersionId, ControlLicencia._MayorVersion, ControlLicencia._ModeId, ControlLicencia._ProductName)
+            scan.UsarTwain32 = (CUserFact.m_Configuracion.USarTwain32 <> 0)
+            Dim dispositivos() As TWAINWorkingGroup.TWAIN.TW_IDENTITY = Nothing
+            scan.ObtenerDispositivos(dispositivos)
+            If dispositivos IsNot Nothing Then
+                For Each d As TWAINWorkingGroup.TWAIN.TW_IDENTITY In dispositivos
+                    cmbDispositivos.Items.Add(d.ProductName.Get())
+                Next
+            End If
+        Catch ex As Exception
+            Log(ex)
+        End Try
         cmbDispositivos.Text = CUserFact.m_Configuracion.EscanerAsociado
         Contenido(cmbDispositivos)
     End Sub
