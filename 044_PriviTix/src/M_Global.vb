@@ -246,8 +246,22 @@ Partial Module M_Global
     ''' Builds an identifier for a file or folder from its volume serial number and file index, not
     ''' from its path.
     ''' </summary>
+    ''' <summary>
+    ''' stat(2) of the C library, for systems without kernel32: the buffer starts with st_dev and
+    ''' st_ino, two 64-bit fields on x86-64 and Arm64.
+    ''' </summary>
+    <DllImport("libc", EntryPoint:="stat", SetLastError:=True, CharSet:=CharSet.Ansi)>
+    Private Function StatLibc(ByVal path As String, ByVal buffer As Byte()) As Integer
+    End Function
+
     Public Function ObtenerIDFicheroOCarpeta(ByVal fileName As String) As String
         Log("Obtener ID Fichero o Carpeta")
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            ' Device and inode play the part of the volume serial and the file index.
+            Dim buffer(255) As Byte
+            If StatLibc(fileName, buffer) <> 0 Then Return String.Empty
+            Return String.Format("{0}-{1}-0", BitConverter.ToUInt64(buffer, 0), BitConverter.ToUInt64(buffer, 8))
+        End If
         Dim lFileInfo As New lpFileInformation
         Dim i As Long = 0
         Dim intFileIndexLow As System.Int64 = 0
