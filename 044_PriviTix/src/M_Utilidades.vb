@@ -680,12 +680,13 @@ Friend Module M_Utilidades
     End Function
 
     ''' <summary>
-    ''' Valida el documento ya cargado del archivo contra el esquema dado como texto.
+    ''' Valida el texto del archivo, leído con la página de códigos del sistema y con cada '&amp;'
+    ''' cambiado por '_' (como lo lee después la importación), contra el esquema dado como texto.
     ''' </summary>
     Public Function ValidarContraEsquema_String(archivoXML As String, esquema As String) As Boolean
         Try
             Dim doc As New XmlDocument
-            doc.Load(archivoXML)
+            doc.LoadXml(File.ReadAllText(archivoXML, System.Text.Encoding.Default).Replace("&", "_"))
             doc.Schemas.Add(Nothing, XmlReader.Create(New StringReader(esquema)))
             doc.Validate(Nothing)
             Return True
