@@ -308,8 +308,15 @@ Public Class CertificarDoc
             Dim SobreSeguro As New EnvelopedCms()
             ' Cargar el contenido cifrado
             SobreSeguro.Decode(flujoEntrada)
-            ' Descifrar los datos. Primer destinatario
-            SobreSeguro.Decrypt(SobreSeguro.RecipientInfos(0))
+            ' Descifrar los datos. Primer destinatario, buscado en el almacén personal, que se pasa
+            ' explícito: Mono vacía la colección del almacén al cerrarlo y Decrypt no lo encontraría.
+            Dim store As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+            store.Open(OpenFlags.ReadOnly)
+            Try
+                SobreSeguro.Decrypt(SobreSeguro.RecipientInfos(0), store.Certificates)
+            Finally
+                store.Close()
+            End Try
             flujoSalida = SobreSeguro.ContentInfo.Content
         Catch ex As Exception
             szEx = ex.Message

@@ -18,11 +18,11 @@ Public Class PrisaRoTests
     End Function
 
     ' Writes the local and database copies and the workstation record, then configures the validator.
-    Private Function Validador(local As XMLRegistros.CONTROLLITE, bd As XMLRegistros.CONTROLLITE, maxDocs As Integer, dias As Integer, Optional puesto As Integer = 0) As Digifactin
-        Digifactin.Guardar(local, Path.Combine(_dir, "local"))
-        Digifactin.Guardar(bd, Path.Combine(_dir, "bd"))
-        Digifactin.Guardar(New XMLRegistros.CONTROLPORPUESTO With {.BLOQUEADO = New XMLRegistros.BLOQUEADO With {.Valor = puesto}}, Path.Combine(_dir, "puesto"))
-        Dim v As New Digifactin
+    Private Function Validador(local As XMLRegistros.CONTROLLITE, bd As XMLRegistros.CONTROLLITE, maxDocs As Integer, dias As Integer, Optional puesto As Integer = 0) As PrisaRo.Digifactin
+        PrisaRo.Digifactin.Guardar(local, Path.Combine(_dir, "local"))
+        PrisaRo.Digifactin.Guardar(bd, Path.Combine(_dir, "bd"))
+        PrisaRo.Digifactin.Guardar(New XMLRegistros.CONTROLPORPUESTO With {.BLOQUEADO = New XMLRegistros.BLOQUEADO With {.Valor = puesto}}, Path.Combine(_dir, "puesto"))
+        Dim v As New PrisaRo.Digifactin
         Assert.Equal(0, v.ConfigServerLicense(Path.Combine(_dir, "bd"), Path.Combine(_dir, "local"), Path.Combine(_dir, "puesto"), _dir, maxDocs, New List(Of Integer) From {dias}, Today.AddDays(-10)))
         Return v
     End Function
@@ -30,10 +30,10 @@ Public Class PrisaRoTests
     <Fact>
     Public Sub ControlRecords_WriteEncryptedAndReadBack()
         Dim ruta As String = Path.Combine(_dir, "registrarConf.exe")
-        Digifactin.Guardar(Control(1, Anno("2025", 7, 3), Anno("2026", 4, 9)), ruta)
+        PrisaRo.Digifactin.Guardar(Control(1, Anno("2025", 7, 3), Anno("2026", 4, 9)), ruta)
 
         Assert.DoesNotContain("CONTROLLITE", File.ReadAllText(ruta))
-        Dim leido = Digifactin.Leer(Of XMLRegistros.CONTROLLITE)(ruta)
+        Dim leido = PrisaRo.Digifactin.Leer(Of XMLRegistros.CONTROLLITE)(ruta)
         Assert.Equal(1, leido.BLOQUEADO.Valor)
         Assert.Equal("1-2-3", leido.BASEDATOS.Ruta)
         Assert.Equal({"2025", "2026"}, leido.ANNO.Select(Function(a) a.Num))
@@ -52,9 +52,9 @@ Public Class PrisaRoTests
 
     <Fact>
     Public Sub LicenceDays_AreAddedUpAndExpire()
-        Assert.False(New Digifactin().ValidateLicense())
+        Assert.False(New PrisaRo.Digifactin().ValidateLicense())
         Assert.False(Validador(Control(0), Control(0), 0, 10).ValidateLicense())
-        Dim v As New Digifactin
+        Dim v As New PrisaRo.Digifactin
         v.ConfigServerLicense("", "", "", _dir, 0, New List(Of Integer) From {6, 5}, Today.AddDays(-10))
         Assert.True(v.ValidateLicense())
     End Sub
@@ -82,7 +82,7 @@ Public Class PrisaRoTests
         Assert.True(v.ValidateDB())
         Assert.Equal(2, v.ValidateRegData())
 
-        Dim bd = Digifactin.Leer(Of XMLRegistros.CONTROLLITE)(Path.Combine(_dir, "bd"))
+        Dim bd = PrisaRo.Digifactin.Leer(Of XMLRegistros.CONTROLLITE)(Path.Combine(_dir, "bd"))
         Assert.Equal({"2025:5:1", "2026:3:2"}, bd.ANNO.Select(Function(a) a.Num & ":" & a.Docdigitalizados & ":" & a.Docregistrados))
         v.ConfigServerLicense(Path.Combine(_dir, "bd"), Path.Combine(_dir, "local"), Path.Combine(_dir, "puesto"), _dir, 100, New List(Of Integer) From {30}, Today)
         Assert.Equal(0, v.ValidateRegData())
