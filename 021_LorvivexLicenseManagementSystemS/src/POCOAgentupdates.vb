@@ -8,7 +8,7 @@ Imports System.ComponentModel
 ''' annotations, matched to these properties by name.
 ''' </summary>
 <DataContract()>
-<MetadataType(GetType(POCOAgentupdatesMetaData))>
+<MetadataType(GetType(POCOAgentupdates.POCOAgentupdatesMetaData))>
 Public Class POCOAgentupdates
     'Datos Simples
     <DataMember>

@@ -9,7 +9,7 @@ Imports System.ComponentModel
 ''' always receives their defaults: Nothing, 0 and Nothing.
 ''' </summary>
 <DataContract()>
-<MetadataType(GetType(POCOAlgorithmsMetaData))>
+<MetadataType(GetType(POCOAlgorithms.POCOAlgorithmsMetaData))>
 Public Class POCOAlgorithms
     'Datos Simples
     <DataMember>

@@ -10,7 +10,7 @@ Imports System.ComponentModel
 ''' </summary>
 <DataContract()>
 <Serializable>
-<MetadataType(GetType(POCOAuthorizedkeysMetaData))>
+<MetadataType(GetType(POCOAuthorizedkeys.POCOAuthorizedkeysMetaData))>
 Public Class POCOAuthorizedkeys
     'Datos Simples
     <DataMember()>

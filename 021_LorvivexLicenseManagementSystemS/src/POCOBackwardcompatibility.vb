@@ -5,7 +5,7 @@ Imports System.Runtime.Serialization
 Imports System.ComponentModel
 
 <DataContract()>
-<MetadataType(GetType(POCOBackwardcompatibilityMetaData))>
+<MetadataType(GetType(POCOBackwardcompatibility.POCOBackwardcompatibilityMetaData))>
 Public Class POCOBackwardcompatibility
     'Datos Simples
     <DataMember>

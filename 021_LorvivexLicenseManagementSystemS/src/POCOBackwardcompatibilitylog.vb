@@ -5,7 +5,7 @@ Imports System.Runtime.Serialization
 Imports System.ComponentModel
 
 <DataContract()>
-<MetadataType(GetType(POCOBackwardcompatibilitylogMetaData))>
+<MetadataType(GetType(POCOBackwardcompatibilitylog.POCOBackwardcompatibilitylogMetaData))>
 Public Class POCOBackwardcompatibilitylog
     'Datos Simples
     <DataMember()>

@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 
 <DataContract> _
-<MetadataType(GetType(POCOClientdatavaluesMetaData))> _
+<MetadataType(GetType(POCOClientdatavalues.POCOClientdatavaluesMetaData))> _
 Public Class POCOClientdatavalues
 
     <DataMember, DisplayName("Id")> _

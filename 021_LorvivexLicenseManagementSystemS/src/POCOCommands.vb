@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 
 <DataContract> _
-<MetadataType(GetType(POCOCommandsMetaData))> _
+<MetadataType(GetType(POCOCommands.POCOCommandsMetaData))> _
 Public Class POCOCommands
 
     <DataMember, DisplayName("Id")> _

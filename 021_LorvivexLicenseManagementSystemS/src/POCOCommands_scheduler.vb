@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 
 <DataContract> _
-<MetadataType(GetType(POCOCommands_schedulerMetaData))> _
+<MetadataType(GetType(POCOCommands_scheduler.POCOCommands_schedulerMetaData))> _
 Public Class POCOCommands_scheduler
 
     <DataMember, DisplayName("Id")> _

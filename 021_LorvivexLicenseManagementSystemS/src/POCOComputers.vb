@@ -8,7 +8,7 @@ Imports N= Lorvivex.LicenseManagementSystem.ServiceLayerContract.Main
 ''' are never sent.
 ''' </summary>
 <DataContract> _
-<MetadataType(GetType(POCOComputersMetaData))> _
+<MetadataType(GetType(POCOComputers.POCOComputersMetaData))> _
 Public Class POCOComputers
 
     <DataMember, DisplayName("Id")> _

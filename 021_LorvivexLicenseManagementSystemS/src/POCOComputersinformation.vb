@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 
 <DataContract> _
-<MetadataType(GetType(POCOComputersinformationMetaData))> _
+<MetadataType(GetType(POCOComputersinformation.POCOComputersinformationMetaData))> _
 Public Class POCOComputersinformation
 
     <DataMember, DisplayName("Id")> _

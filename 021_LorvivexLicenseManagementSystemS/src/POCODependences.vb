@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 
 <DataContract> _
-<MetadataType(GetType(POCODependencesMetaData))> _
+<MetadataType(GetType(POCODependences.POCODependencesMetaData))> _
 Public Class POCODependences
 
     <DataMember, DisplayName("Id")> _

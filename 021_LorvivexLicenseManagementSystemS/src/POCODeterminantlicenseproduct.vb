@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 
 <DataContract> _
-<MetadataType(GetType(POCODeterminantlicenseproductMetaData))> _
+<MetadataType(GetType(POCODeterminantlicenseproduct.POCODeterminantlicenseproductMetaData))> _
 Public Class POCODeterminantlicenseproduct
 
     <DataMember, DisplayName("Id")> _

@@ -11,7 +11,7 @@ Imports Lorvivex.LicenseManagementSystem.ServiceLayerContract.Main
 ''' </summary>
 <Serializable()> _
 <DataContract()> _
-<MetadataType(GetType(POCOHiredproductsMetaData))> _
+<MetadataType(GetType(POCOHiredproducts.POCOHiredproductsMetaData))> _
 Public Class POCOHiredproducts
 
 #Region "Private fields"

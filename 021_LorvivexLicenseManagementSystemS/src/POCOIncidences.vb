@@ -8,7 +8,7 @@ Imports System.ComponentModel.DataAnnotations
 ''' stay local to whichever side built them.
 ''' </summary>
 <DataContract()>
-<MetadataType(GetType(POCOIncidencesMetaData))>
+<MetadataType(GetType(POCOIncidences.POCOIncidencesMetaData))>
 Public Class POCOIncidences
 
     <DataMember()> <DisplayName("Id")> Public Property Id As Integer

@@ -7,7 +7,7 @@ Imports System.ComponentModel.DataAnnotations
 ''' MVC at the nested class below for their attributes.
 ''' </summary>
 <DataContract()> _
-<MetadataType(GetType(POCOIncidencestatusMetaData))> _
+<MetadataType(GetType(POCOIncidencestatus.POCOIncidencestatusMetaData))> _
 Public Class POCOIncidencestatus
 
 #Region "Private fields"

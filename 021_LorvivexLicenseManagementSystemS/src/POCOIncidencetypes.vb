@@ -8,7 +8,7 @@ Imports System.ComponentModel.DataAnnotations
 ''' is matched to the properties by name.
 ''' </summary>
 <DataContract()> _
-<MetadataType(GetType(POCOIncidencetypesMetaData))> _
+<MetadataType(GetType(POCOIncidencetypes.POCOIncidencetypesMetaData))> _
 Public  Class POCOIncidencetypes
 
 #Region "Private fields"

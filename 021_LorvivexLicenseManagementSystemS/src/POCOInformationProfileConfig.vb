@@ -7,7 +7,7 @@ Imports System.ComponentModel.DataAnnotations
 ''' holds a list of these. All three properties are DataMembers.
 ''' </summary>
 <DataContract()> _
-<MetadataType(GetType(POCOInformationProfileConfigMetaData))> _
+<MetadataType(GetType(POCOInformationProfileConfig.POCOInformationProfileConfigMetaData))> _
 Public Class POCOInformationProfileConfig
 
 #Region "Private fields"

@@ -7,7 +7,7 @@ Imports System.ComponentModel.DataAnnotations
 ''' fields are.
 ''' </summary>
 <DataContract()> _
-<MetadataType(GetType(InformationprofileMetaData))> _
+<MetadataType(GetType(POCOInformationprofile.InformationprofileMetaData))> _
 Public Class POCOInformationprofile
 
 #Region "Private fields"

@@ -7,7 +7,7 @@ Imports System.ComponentModel.DataAnnotations
 ''' receiving side.
 ''' </summary>
 <DataContract()> _
-<MetadataType(GetType(POCOInformationtypesMetaData))> _
+<MetadataType(GetType(POCOInformationtypes.POCOInformationtypesMetaData))> _
 Public Class POCOInformationtypes
 
 #Region "Private fields"

@@ -4,7 +4,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 
 <DataContract()>
-<MetadataType(GetType(POCOLicenseclientconfigsMetaData))>
+<MetadataType(GetType(POCOLicenseclientconfigs.POCOLicenseclientconfigsMetaData))>
 Public Class POCOLicenseclientconfigs
 
     <DataMember()> <DisplayName("Id")> Public Property Id As Integer

@@ -8,7 +8,7 @@ Imports System.ComponentModel.DataAnnotations
 ''' the other side.
 ''' </summary>
 <DataContract()>
-<MetadataType(GetType(POCOLicensesMetaData))>
+<MetadataType(GetType(POCOLicenses.POCOLicensesMetaData))>
 Public Class POCOLicenses
 
     <DataMember()> <DisplayName("Id")> Public Property Id As Integer

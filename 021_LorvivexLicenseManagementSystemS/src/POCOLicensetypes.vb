@@ -4,7 +4,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 
 <DataContract()>
-<MetadataType(GetType(POCOLicensetypesMetaData))>
+<MetadataType(GetType(POCOLicensetypes.POCOLicensetypesMetaData))>
 Public Class POCOLicensetypes
 
     <DataMember()> <DisplayName("Id")> Public Property Id As Integer

@@ -10,7 +10,7 @@ Imports System.ComponentModel
 ''' contract, so renaming one breaks existing clients.
 ''' </summary>
 <DataContract()> _
-<MetadataType(GetType(POCOProductdatavaluesMetaData))> _
+<MetadataType(GetType(POCOProductdatavalues.POCOProductdatavaluesMetaData))> _
 Public Class POCOProductdatavalues
 
 #Region " Metadata "

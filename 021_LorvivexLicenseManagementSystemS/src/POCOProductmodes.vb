@@ -6,7 +6,7 @@ Imports System.ComponentModel.DataAnnotations
 Imports System.ComponentModel
 
 <DataContract()> _
-<MetadataType(GetType(POCOProductmodesMetaData))> _
+<MetadataType(GetType(POCOProductmodes.POCOProductmodesMetaData))> _
 Public Class POCOProductmodes
 
 #Region " Metadata "

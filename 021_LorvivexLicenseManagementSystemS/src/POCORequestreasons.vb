@@ -9,7 +9,7 @@ Imports System.ComponentModel
 ''' Reason has no validation attribute, so an empty or Nothing reason passes model validation.
 ''' </summary>
 <DataContract()> _
-<MetadataType(GetType(POCORequestreasonsMetaData))> _
+<MetadataType(GetType(POCORequestreasons.POCORequestreasonsMetaData))> _
 Public Class POCORequestreasons
 #Region " Metadata "
 

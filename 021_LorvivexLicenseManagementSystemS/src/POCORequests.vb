@@ -6,7 +6,7 @@ Imports System.ComponentModel.DataAnnotations
 Imports System.ComponentModel
 
 <DataContract()> _
-<MetadataType(GetType(POCORequestsMetaData))> _
+<MetadataType(GetType(POCORequests.POCORequestsMetaData))> _
 Public Class POCORequests
 
 #Region " Metadata "

@@ -10,7 +10,7 @@ Imports System.ComponentModel
 ''' attribute.
 ''' </summary>
 <DataContract()> _
-<MetadataType(GetType(POCOUntrustedclientsMetaData))> _
+<MetadataType(GetType(POCOUntrustedclients.POCOUntrustedclientsMetaData))> _
 Public Class POCOUntrustedclients
 
 #Region " Metadata "
