@@ -8,6 +8,14 @@ Public Enum LocalizacionCodigoDeBarras
     CuadranteArribaIzquierda
     CuadranteAbajoDerecha
     CuadranteAbajoIzquierda
+    ' Names the callers (PriviTix, Quabetra, MeltaVel) use for the same places.
+    General = EnTodaLaPagina
+    TodoElDocumento = EnTodaLaPagina
+    toda_la_pagina = EnTodaLaPagina
+    arriba_derecha = CuadranteArribaDerecha
+    arriba_izquierda = CuadranteArribaIzquierda
+    abajo_derecha = CuadranteAbajoDerecha
+    abajo_izquierda = CuadranteAbajoIzquierda
 End Enum
 
 Public Enum PaginaContenedoraCodigoDeBarras
@@ -19,6 +27,7 @@ End Enum
 ''' Members are powers of two so they can be combined with Or.
 ''' </summary>
 Public Enum FormatosCodigoBarras As Integer
+    None = 0
     AZTEC = 1
     CODABAR = 2
     CODE_39 = 4

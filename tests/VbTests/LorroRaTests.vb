@@ -16,6 +16,10 @@ Public Class CertificadoDePrueba
     Private ReadOnly _datos As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "LorroRa")
 
     Public Sub New()
+        ' Mono opens New X509Store() as "MY" and creates that folder empty; under MONO_IOMAP=all its
+        ' twin "My" would then be found or not at random.
+        Dim twin As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "certs", "MY")
+        If Directory.Exists(twin) AndAlso Not Directory.EnumerateFileSystemEntries(twin).Any() Then Directory.Delete(twin)
         Dim pfx As String = Path.Combine(_datos, "prueba.pfx")
         _cert = New X509Certificate2(pfx, "prueba")
         Serie = _cert.SerialNumber
