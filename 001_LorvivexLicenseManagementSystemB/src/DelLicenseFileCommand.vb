@@ -1,5 +1,5 @@
 Imports System.IO
-Imports Lorvivex.LicenseManagementSystem.ObmezaAgent.Main
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Main
 
 Public Class DelLicenseFileCommand
     Inherits BaseCommand

@@ -7,20 +7,11 @@ Imports Xunit
 
 ' The licence agent (056) against the licence service stand-in, which refuses every call. No licence
 ' file exists: the jobs run up to the refusal, and the dialogs are tried from behind the check.
+<Collection("Licence agent")>
 Public Class LorvivexLicenseManagementSystemZTests
 
     Shared Sub New()
-        ' The agent's folders (licence files, IoC config) under a folder of the tests'.
-        Dim root = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "agent_" & Guid.NewGuid().ToString("N"))).FullName
-        Environment.SetEnvironmentVariable("ALLUSERSPROFILE", root)
-        Environment.SetEnvironmentVariable("APPDATA", root)
-        Dim ioc = Directory.CreateDirectory(Path.Combine(root, "Lorvivex", "licenses", "IoC")).FullName
-        File.Copy(Path.Combine(AppContext.BaseDirectory, "IoC", "AgentUnity.Config"), Path.Combine(ioc, "AgentUnity.Config"))
-        Try
-            LicenseServer.RefusingLicenseService.Start(LicenseServer.RefusingLicenseService.DefaultAddress)
-        Catch ex As Exception
-            ' Already listening (started by the CI or another run).
-        End Try
+        LicenceAgentEnvironment.Prepare()
     End Sub
 
     Private Shared Function Invoke(name As String, ParamArray args() As String) As IResponse
@@ -193,3 +184,24 @@ Public Class LorvivexLicenseManagementSystemZTests
     End Sub
 
 End Class
+
+' The agent's folders (licence files, IoC config) under a folder of the tests', and the licence
+' service stand-in on this machine; shared by the tests of the agent and of its console (001).
+Friend Module LicenceAgentEnvironment
+    Private _Ready As Boolean
+
+    Sub Prepare()
+        If _Ready Then Exit Sub
+        _Ready = True
+        Dim root = Path.Combine(Path.GetTempPath(), "agent_" & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("ALLUSERSPROFILE", root)
+        Environment.SetEnvironmentVariable("APPDATA", root)
+        Dim ioc = Directory.CreateDirectory(Path.Combine(root, "Lorvivex", "licenses", "IoC")).FullName
+        File.Copy(Path.Combine(AppContext.BaseDirectory, "IoC", "AgentUnity.Config"), Path.Combine(ioc, "AgentUnity.Config"))
+        Try
+            LicenseServer.RefusingLicenseService.Start(LicenseServer.RefusingLicenseService.DefaultAddress)
+        Catch ex As Exception
+            ' Already listening (started by the CI or another run).
+        End Try
+    End Sub
+End Module
