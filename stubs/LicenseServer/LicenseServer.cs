@@ -10,7 +10,7 @@ using Lorvivex.LicenseManagementSystem.ServiceLayerContract.Main;
 
 namespace LicenseServer
 {
-    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single)]
+    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, UseSynchronizationContext = false)]
     public class RefusingLicenseService : IMasterLicensesWebservice
     {
         public const string DefaultAddress = "http://127.0.0.1:47811/MasterLicensesWebservice.svc";

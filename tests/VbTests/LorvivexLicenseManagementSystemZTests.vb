@@ -67,6 +67,38 @@ Public Class LorvivexLicenseManagementSystemZTests
     End Sub
 
     <Fact>
+    Public Sub CanIRun_PreactivatedKey_RejectedByServer()
+        Dim r As IResponse = Nothing
+        RunDialog(Sub() r = Invoke("CanIRun", "DigiFactIn", "83", "1", "4"),
+                  Sub(f)
+                      Dim c = DirectCast(f, frmClient)
+                      c.ChkAuthKey.Checked = True
+                      c.txtProductKey.Text = "AAAA-BBBB"
+                      c.CmdOk.PerformClick()
+                  End Sub,
+                  Sub(f)
+                      Dim u = DirectCast(f, frmUntrustedClientData)
+                      u.TxtCif.Text = "B12345678"
+                      u.TxtName.Text = "Empresa"
+                      u.TxtCity.Text = "Madrid"
+                      u.TxtAddress.Text = "Calle 1"
+                      u.TxtPhone.Text = "912345678"
+                      u.TxtMail.Text = "correo@empresa.es"
+                      u.CmdAccept.PerformClick()
+                  End Sub)
+        Assert.False(r.Response)
+        Assert.Equal(12, CInt(r.Code))
+        Assert.Equal(LicenseServer.RefusingLicenseService.Refusal, r.Reason)
+    End Sub
+
+    <Fact>
+    Public Sub CanIRunBackwardCompatibility_AsksTheServerThenTheClient()
+        Dim r As IResponse = Nothing
+        RunDialog(Sub() r = Invoke("CanIRunBackwardCompatibility", "DigiFactIn", "83", "1", "4", "912345678"), Sub(f) f.Close())
+        Assert.Equal(EnumResponseCode.OperationCanceled, r.Code)
+    End Sub
+
+    <Fact>
     Public Sub CanIRunWithoutUI_ServerRefusesLogin()
         Dim r = Invoke("CanIRunWithoutUI", "DigiFactIn", "83", "1", "4", "cliente", "clave")
         Assert.False(r.Response)
