@@ -122,6 +122,14 @@ Public Class LorvivexLicenseManagementSystemZTests
     End Sub
 
     <Fact>
+    Public Sub ShowIDUnique_ShowsNameAndId()
+        Using f As New ShowIDUnique("https://licenses.example/ayuda")
+            Assert.Equal(Environment.MachineName, f.txtComputerName.Text)
+            Assert.Equal(Invoke("GiveMeMyIdComputer").Message, f.txtIdUnique.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GetServerInformation_ListsTheHostFlags()
         Dim r = Invoke("GetServerInformation")
         Assert.Equal(EnumResponseCode.OK, r.Code)
