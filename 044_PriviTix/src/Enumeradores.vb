@@ -149,3 +149,53 @@ Namespace DLLCOM
         End Enum
     End Module
 End Namespace
+
+''' <summary>
+''' Data-type ids the zone selector groups. FormaPago_Factura is the ETipoDato id of the same datum;
+''' the others belong to the dispatch-notes version, have no built-in type here, and so have
+''' negative ids that no zone carries.
+''' </summary>
+Public Class CEnum
+    Public Enum Dato
+        FormaPago_Factura = DLLCOM.CDatoFactura.ETipoDato.Forma_Pago
+        TipoFactura = DLLCOM.CDatoFactura.ETipoDato.TipoFactura
+        Lote = -8
+        IVA_Identificativo_General = -9
+        IVA_Identificativo_Art_Independiente = -10
+        IVA_Identificativo_Individual_XML = -11
+        DatoPersonalizado_1 = -12
+        DatoPersonalizado_2 = -13
+        Vendedor_Factura = -14
+    End Enum
+End Class
+
+Namespace DLLCOM
+    ''' <summary>
+    ''' Result codes of ColDatosFactura.ComprobarFactura the document viewer reports: 2 when the
+    ''' bases and taxes do not add up to the total, 6 when the accounting data do not agree.
+    ''' </summary>
+    Public Module ComprobarDatos
+        Public Enum TipoError
+            SumaNoCoincide = 2
+            TotalIncorrecto = 2
+            BaseIvaIncorrecto = 6
+        End Enum
+    End Module
+End Namespace
+
+Namespace Global.DigiFactIn.DatosAInterpretar
+    ''' <summary>
+    ''' ColDatosFactura.ComprobarFactura's result codes under the names of the dispatch-notes
+    ''' version, whose document number is the frame number (Bastidor): 1 no data, 2 totals not
+    ''' matching, 3 no document number, 4 no date, 5 data corrected automatically, 6 data not
+    ''' confirmed.
+    ''' </summary>
+    Public Enum ECaso
+        Num_Factura_Documento_Existente = 1
+        Importes_No_CuadradosBI_IVA_RE_RT_TOT = 2
+        Num_Bastidor_Inexistente = 3
+        Num_Factura_Inexistente = 4
+        Alerta_Contador_DC = 5
+        Num_Factura_Documento_Existente_Factura_Traspasada = 6
+    End Enum
+End Namespace

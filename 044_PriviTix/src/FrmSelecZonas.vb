@@ -234,7 +234,7 @@ Friend Class FrmSelecZonas
                                 End If
                                 ' Only default zones count as assigned. Manual zones count only
                                 ' when bZonaManual is True. Empty zone slots are skipped.
-                                If Zona.Tipo = CZona.ETipoZona.PoR_Defecto OrElse _
+                                If Zona.Tipo = CZona.ETipoZona.ZonaOCR OrElse _
                                    (bZonaManual AndAlso Zona.Tipo = CZona.ETipoZona.ZonaManual) Then
                                     If TipoDato.enXML = Zona.Dato.Tipo.enXML Then
                                         Result = False
@@ -258,7 +258,7 @@ Friend Class FrmSelecZonas
                             If Zona Is Nothing Then
                                 Continue For
                             End If
-                            If Zona.Tipo = CZona.ETipoZona.PoR_Defecto OrElse _
+                            If Zona.Tipo = CZona.ETipoZona.ZonaOCR OrElse _
                                 (bZonaManual AndAlso Zona.Tipo = CZona.ETipoZona.ZonaManual) Then
                                 If Zona.Dato.TipoIva IsNot Nothing Then
                                     If Zona.Dato.Tipo.idTipoDato = CEnum.Dato.IVA_Identificativo_General Then

@@ -205,6 +205,26 @@ Namespace DLLCOM
             NoInterfiere = 0
             Suma = 1
             Resta = 2
+            ''' <summary>
+            ''' A field outside the accounting totals; the zone panel lists these zones first.
+            ''' </summary>
+            ZonaNoContable = 3
+        End Enum
+
+        ''' <summary>
+        ''' Ids of the data types the zone panel places apart. The first five are the ETipoDato ids of
+        ''' the same data; FechaClave, Bastidor and Nombre have no built-in type, so their negative ids
+        ''' are carried by no zone.
+        ''' </summary>
+        Public Enum Tipos
+            NFactura = CDatoFactura.ETipoDato.Numero
+            Fecha = CDatoFactura.ETipoDato.Fecha
+            Vencimiento = CDatoFactura.ETipoDato.Vencimiento
+            CCC = CDatoFactura.ETipoDato.CCC
+            LineaDetalle = CDatoFactura.ETipoDato.LineasDetalle
+            FechaClave = -2
+            Bastidor = -3
+            Nombre = -4
         End Enum
 
         ''' <summary>

@@ -56,6 +56,11 @@ Partial Public Class CDatoFactura
         Base_Imponible = 35
         Impuesto = 36
         LineasDetalle = 43
+        ' Types of the dispatch-notes version; no built-in type has them, so no datum carries these
+        ' negative ids.
+        TipoFactura = -5
+        TipoCliente = -6
+        Entidad_Emisora = -7
     End Enum
 
     ''' <summary>
