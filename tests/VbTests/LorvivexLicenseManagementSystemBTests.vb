@@ -26,7 +26,12 @@ Public Class LorvivexLicenseManagementSystemBTests
     <Fact>
     Public Sub Help_ListsTheCommands()
         Dim output As String = Nothing
+        Assert.Equal(0, Run(output, "/Help"))
+        Assert.Contains("╔═", output)
+        Assert.Contains("Lorvivex Commander 1.0", output)
+        Assert.Contains("Utilice esta herramienta con precaución", output)
         Assert.Equal(0, Run(output, "/h", "-clean"))
+        Assert.StartsWith("Herramienta para ejecutar comandos de administración", output)
         Assert.Contains("Sintaxis: ObmezaCommander /Comando -opcion", output)
         Assert.Contains("/CheckIdPC [/ID]", output)
     End Sub
