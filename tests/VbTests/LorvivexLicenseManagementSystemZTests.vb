@@ -107,6 +107,12 @@ Public Class LorvivexLicenseManagementSystemZTests
     End Sub
 
     <Fact>
+    Public Sub CanIUpdate_NoLicenceFileFromTheServer_Throws()
+        Dim ex = Assert.ThrowsAny(Of Exception)(Function() Invoke("CanIUpdate", "DigiFactIn", "1", "4"))
+        Assert.Equal("No se pudo cargar ningún archivo de licencias", ex.Message)
+    End Sub
+
+    <Fact>
     Public Sub HaveIRight_NoLicenceFile_LicenceFileNotFound()
         Dim r = Invoke("HaveIRight", "DigiFactIn", "1")
         Assert.False(r.Response)
