@@ -399,7 +399,7 @@ Namespace DLLCOM
                 ' The index is the number of segments in RutaPlantillas plus 2. For example,
                 ' "C:\A\Plantillas" has 3 segments, so the sixth "\" segment of archivo is kept as
                 ' the single relative part.
-                Dim longitudRutaAntigua As Integer = CUserFact.m_Configuracion.RutaPlantillas.Split(Path.DirectorySeparatorChar).Length
+                Dim longitudRutaAntigua As Integer = CUserFact.m_Configuracion.RutasPlantillas.Split(Path.DirectorySeparatorChar).Length
                 longitudRutaAntigua += 2
                 If archivo.Contains("\Plantillas") Then
                     Rutahasta4 = archivo.Split("\")(longitudRutaAntigua)
@@ -415,7 +415,7 @@ Namespace DLLCOM
             End If
         Else
             Dim rutaHasta4 As String
-            Dim longitudRutaAntigua As Integer = CUserFact.m_Configuracion.RutaPlantillas.Split(Path.DirectorySeparatorChar).Length
+            Dim longitudRutaAntigua As Integer = CUserFact.m_Configuracion.RutasPlantillas.Split(Path.DirectorySeparatorChar).Length
             longitudRutaAntigua += 2
             If archivo.Contains("\Plantillas") Then
                 rutaHasta4 = archivo.Split("\")(longitudRutaAntigua)

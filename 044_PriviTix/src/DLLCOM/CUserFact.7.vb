@@ -79,7 +79,7 @@ Namespace DLLCOM
                 Dim perio As CCuentaExplotacion.EPeriodoTributario
                 ' Any value other than "Mensual" selects the quarterly period.
                 If periodo = "Mensual" Then perio = CCuentaExplotacion.EPeriodoTributario.Mensual Else perio = CCuentaExplotacion.EPeriodoTributario.Trismestral
-                Dim ce As New CCuentaExplotacion(per, perio)
+                Dim ce As New CCuentaExplotacion(per, perio, Nothing, Nothing)
                 ' A missing invoice or template returns False, the value resultado still holds
                 ' here.
                 If Not File.Exists(rutaFactura) Then Return resultado
