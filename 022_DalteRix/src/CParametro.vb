@@ -4,7 +4,7 @@
 Public Class CParametro
     Public ReadOnly Property Nombre As String
     Public ReadOnly Property Tipo As String
-    Public ReadOnly Property Valor As String
+    Public Property Valor As String
 
     Public Sub New(pNombre As String, pTipo As String, pValor As String)
         Nombre = pNombre

@@ -65,10 +65,15 @@ Public Module M_Arrays
     ''' Replaces characters not allowed in file names with underscore codes. Existing underscores
     ''' are doubled so convNombreFicheroAStr can tell them apart: "a/b_c" gives "a_b_b__c".
     ''' </summary>
-    Public Function adaptStrANombreFichero(str As String) As String
+    ''' <param name="EscaparComodines">False keeps "*" and "?" as they are, for a search pattern.</param>
+    Public Function adaptStrANombreFichero(str As String, Optional EscaparComodines As Boolean = True) As String
         Dim newStr As String = ""
         If Not str Is Nothing Then
             For Each car As Char In str
+                If Not EscaparComodines AndAlso (car = "*"c OrElse car = "?"c) Then
+                    newStr &= car
+                    Continue For
+                End If
                 Select Case car
                     Case "/"
                         newStr &= "_b_"
@@ -165,11 +170,45 @@ Public Module M_Arrays
         Return newStr
     End Function
 
+    ''' <summary>
+    ''' Moves non-empty entries to the front, keeping their order, and returns the upper bound of
+    ''' those kept (-1 when none), for ReDim Preserve.
+    ''' </summary>
+    Public Function EliminarCadenasVacias(ByRef Array As String()) As Integer
+        Dim n As Integer = 0
+        If Array Is Nothing Then Return -1
+        For i As Integer = 0 To Array.Length - 1
+            If Not String.IsNullOrEmpty(Array(i)) Then
+                Array(n) = Array(i)
+                n += 1
+            End If
+        Next
+        Return n - 1
+    End Function
+
     Public Function CreaRuta(ruta As String) As String
         If Not IO.Directory.Exists(ruta) Then
             IO.Directory.CreateDirectory(ruta)
         End If
         Return ruta
+    End Function
+
+    ''' <summary>
+    ''' Copies the files that match Patron; existing files are overwritten only with Sobrescribir, and
+    ''' subfolders are copied only with Recursivo.
+    ''' </summary>
+    Public Function CopiarDirectorio(rutaRaiz As String, rutaDestino As String, Sobrescribir As Boolean, Patron As String, Recursivo As Boolean) As Boolean
+        CreaRuta(rutaDestino)
+        For Each archivo In IO.Directory.GetFiles(rutaRaiz, Patron)
+            Dim destino As String = IO.Path.Combine(rutaDestino, IO.Path.GetFileName(archivo))
+            If Sobrescribir OrElse Not IO.File.Exists(destino) Then IO.File.Copy(archivo, destino, True)
+        Next
+        If Recursivo Then
+            For Each DirectorioHijo As String In IO.Directory.GetDirectories(rutaRaiz)
+                CopiarDirectorio(DirectorioHijo, IO.Path.Combine(rutaDestino, IO.Path.GetFileName(DirectorioHijo)), Sobrescribir, Patron, Recursivo)
+            Next
+        End If
+        Return True
     End Function
 
     ''' <summary>

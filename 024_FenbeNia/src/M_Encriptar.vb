@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Text
 Imports System.Security.Cryptography
 
-Module M_Encriptar
+Public Module M_Encriptar
 
     Public Function Encriptar(ByVal clearData() As Byte, ByVal Key() As Byte, ByVal IV() As Byte) As Byte()
 

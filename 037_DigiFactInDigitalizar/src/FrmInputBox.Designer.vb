@@ -78,5 +78,5 @@ Partial Class FrmInputBox
     Friend WithEvents lblMensaje As System.Windows.Forms.Label
     Friend WithEvents btnCancelar As System.Windows.Forms.Button
     Friend WithEvents btnAceptar As System.Windows.Forms.Button
-    Friend WithEvents txtEntrada As System.Windows.Forms.TextBox
+    Public WithEvents txtEntrada As System.Windows.Forms.TextBox
 End Class

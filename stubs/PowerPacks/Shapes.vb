@@ -20,6 +20,22 @@ Namespace Microsoft.VisualBasic.PowerPacks
             BackColor = Color.Transparent
         End Sub
 
+        Private Function ShapeEn(p As Point) As Shape
+            Return Shapes.Reverse().FirstOrDefault(Function(s) s.Visible AndAlso s.Contiene(p))
+        End Function
+
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            MyBase.OnMouseDown(e)
+            Dim s As Shape = ShapeEn(e.Location)
+            If s IsNot Nothing Then s.LanzarMouseDown(e)
+        End Sub
+
+        Protected Overrides Sub OnMouseClick(e As MouseEventArgs)
+            MyBase.OnMouseClick(e)
+            Dim s As Shape = ShapeEn(e.Location)
+            If s IsNot Nothing Then s.LanzarClick(e)
+        End Sub
+
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
             e.Graphics.SmoothingMode = SmoothingMode.AntiAlias
@@ -105,6 +121,22 @@ Namespace Microsoft.VisualBasic.PowerPacks
                 m_Visible = value : Redibujar()
             End Set
         End Property
+
+        Public Event Click As EventHandler
+        Public Event MouseDown As MouseEventHandler
+
+        Friend Sub LanzarClick(e As EventArgs)
+            RaiseEvent Click(Me, e)
+        End Sub
+
+        Friend Sub LanzarMouseDown(e As MouseEventArgs)
+            RaiseEvent MouseDown(Me, e)
+        End Sub
+
+        ''' <summary>Whether a point of the container falls on the shape (for its mouse events).</summary>
+        Friend Overridable Function Contiene(p As Point) As Boolean
+            Return False
+        End Function
 
         Protected Sub Redibujar()
             If Parent IsNot Nothing Then Parent.Invalidate()
@@ -194,6 +226,10 @@ Namespace Microsoft.VisualBasic.PowerPacks
                 Size = New Size(m_Bounds.Width, value)
             End Set
         End Property
+
+        Friend Overrides Function Contiene(p As Point) As Boolean
+            Return m_Bounds.Contains(p)
+        End Function
 
         Friend Overrides Sub Dibujar(g As Graphics)
             If m_Bounds.Width <= 0 OrElse m_Bounds.Height <= 0 Then Return

@@ -83,8 +83,21 @@ Public Class GartaRiaTests
         Dim nombre As String = "a/b_c:d*e?f<g>h|i""j\k" & vbTab
         Assert.Equal("a_b_b__c_d_d", M_Arrays.adaptStrANombreFichero(nombre).Substring(0, 12))
         Assert.Equal(nombre, M_Arrays.convNombreFicheroAStr(M_Arrays.adaptStrANombreFichero(nombre)))
+        Assert.Equal("F_b_1*", M_Arrays.adaptStrANombreFichero("F/1*", False))
+        Dim cadenas As String() = {"", "a", "", "b"}
+        Assert.Equal(1, M_Arrays.EliminarCadenasVacias(cadenas))
+        Assert.Equal({"a", "b"}, cadenas.Take(2))
         Dim ruta As String = IO.Path.Combine(CarpetaTemporal(), "x", "y")
         Assert.Equal(ruta, M_Arrays.CreaRuta(ruta))
         Assert.True(IO.Directory.Exists(ruta))
+        IO.File.WriteAllText(IO.Path.Combine(ruta, "1.tif"), "nuevo")
+        IO.File.WriteAllText(IO.Path.Combine(ruta, "2.pdf"), "")
+        IO.Directory.CreateDirectory(IO.Path.Combine(ruta, "sub"))
+        Dim destino As String = IO.Path.Combine(CarpetaTemporal(), "d")
+        IO.Directory.CreateDirectory(destino)
+        IO.File.WriteAllText(IO.Path.Combine(destino, "1.tif"), "viejo")
+        M_Arrays.CopiarDirectorio(ruta, destino, False, "*.tif", False)
+        Assert.Equal({"1.tif"}, IO.Directory.GetFileSystemEntries(destino).Select(Function(f) IO.Path.GetFileName(f)))
+        Assert.Equal("viejo", IO.File.ReadAllText(IO.Path.Combine(destino, "1.tif")))
     End Sub
 End Class
