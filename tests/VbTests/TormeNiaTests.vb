@@ -5,14 +5,15 @@ Imports PririLia
 Public Class TormeNiaTests
     ''' <summary>
     ''' Runs accion (which opens modal dialogs) and hands each dialog that appears to alAbrir once;
-    ''' a dialog is closed when alAbrir returns True, or on the next tick.
+    ''' a dialog is closed when alAbrir returns True, or on the next tick. Forms open before are left.
     ''' </summary>
     Private Shared Sub AlAbrirDialogos(accion As Action, alAbrir As Func(Of Form, Boolean))
         Dim fallo As Exception = Nothing
         Dim vistos As New List(Of Form)
+        Dim previos As List(Of Form) = Application.OpenForms.Cast(Of Form).ToList()
         Dim t As New System.Windows.Forms.Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible).ToList()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso Not previos.Contains(x)).ToList()
                                    Dim cerrar As Boolean = True
                                    If Not vistos.Contains(f) Then
                                        vistos.Add(f)
@@ -97,5 +98,89 @@ Public Class TormeNiaTests
         Dim ultimo As Xml.XmlNode = gestor.ResultadoUltimoDocEnviado()
         Assert.Equal(IO.Path.GetFileNameWithoutExtension(doc), ultimo.Attributes("IdDocumento").Value)
         Assert.Equal("1", ultimo.SelectSingleNode("CONECTORES/CONECTOR/@exito").Value)
+    End Sub
+    <Fact>
+    Public Sub CAxGestPlug_ConGestorSinCargarAvisaYCierra()
+        Dim textos As New List(Of String)
+        AlAbrirDialogos(Sub() Call New TormeNia.CAxGestPlug().MostrarFormOpcionesGestPlug(New CGestPlug),
+                        Function(f)
+                            textos.Add(f.Text)
+                            Return True
+                        End Function)
+        Assert.Contains("Excepción en Gestión de Plugin", textos)
+    End Sub
+
+    <Fact>
+    Public Sub FrmGestUsuarios_AnadeCodigosDeUsuarioYRechazaUsuarios()
+        Dim gestor As CGestPlug = GestorConUsuario()
+        Using f As New TormeNia.FrmGestUsuarios(gestor)
+            f.Show()
+            For Each codigo As String In {"NUEVO", "usuarios"}
+                AlAbrirDialogos(Sub() Control(Of Button)(f, "btnAddUsuario").PerformClick(),
+                                Function(d)
+                                    If d.Name <> "FrmInputBox" Then Return True
+                                    Control(Of TextBox)(d, "txtEntrada").Text = codigo
+                                    d.BeginInvoke(New Action(AddressOf Control(Of Button)(d, "btnAceptar").PerformClick))
+                                    Return False
+                                End Function)
+            Next
+        End Using
+        Dim usuarios As ColItem = Nothing
+        gestor.UsuariosAsociados(usuarios)
+        Assert.Equal({"COD1", "NUEVO"}, usuarios.Cast(Of CItem).Select(Function(i) i.Texto).OrderBy(Function(t) t))
+    End Sub
+
+    <Fact>
+    Public Sub FrmEnviarDocumentos_EnviaLosArchivosDeLaCarpeta()
+        Dim gestor As CGestPlug = GestorConUsuario()
+        Dim carpeta As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(carpeta)
+        Dim id As String = Guid.NewGuid.ToString("N")
+        IO.File.WriteAllText(IO.Path.Combine(carpeta, id & ".txt"), "uno")
+        Using f As New TormeNia.FrmEnviarDocumentos(gestor)
+            f.Show()
+            Control(Of TextBox)(f, "txtCarpeta").Text = carpeta
+            Control(Of TextBox)(f, "txtPatron").Text = "*.txt"
+            Control(Of ListBox)(f, "lstUsuarios").SetSelected(0, True)
+            Control(Of ListBox)(f, "lstPlugins").SetSelected(0, True)
+            Control(Of Button)(f, "btnEnviar").PerformClick()
+            Assert.Equal(DialogResult.OK, f.DialogResult)
+        End Using
+        gestor.LoginUsuario("COD1")
+        Dim encontrados As New ColItem
+        Assert.Equal(0, gestor.BuscarDocumento(id, encontrados))
+        Assert.Equal(1, CType(encontrados(0).Valor, ColItem).Count)
+    End Sub
+
+    <Fact>
+    Public Sub FrmBuscarDocumento_MuestraLosDocumentosEncontrados()
+        Dim gestor As CGestPlug = GestorConUsuario()
+        Dim doc As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".pdf")
+        IO.File.WriteAllText(doc, "factura")
+        gestor.LoginUsuario("COD1")
+        gestor.CargarDocumento(doc)
+        gestor.LogOut()
+        Dim resultados As New List(Of String)
+        Using f As New TormeNia.FrmBuscarDocumento(gestor)
+            f.Show()
+            Control(Of RadioButton)(f, "rbBuscarID").Checked = True
+            Control(Of TextBox)(f, "txtIDDoc").Text = IO.Path.GetFileNameWithoutExtension(doc)
+            Control(Of ListBox)(f, "lstUsuarios").SetSelected(0, True)
+            Control(Of ListBox)(f, "lstPlugins").SetSelected(0, True)
+            Control(Of Button)(f, "btnBusqueda").PerformClick()
+            Dim limite As Date = Now.AddSeconds(20)
+            Do While resultados.Count = 0 AndAlso Now < limite
+                Application.DoEvents()
+                Dim r As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Name = "FrmResultados" AndAlso x.Visible)
+                If r IsNot Nothing Then
+                    r.Invoke(Sub()
+                                 resultados.AddRange(r.Controls.Find("txtResultado", True).Select(Function(c) c.Text))
+                                 r.Close()
+                             End Sub)
+                End If
+                Threading.Thread.Sleep(50)
+            Loop
+        End Using
+        Assert.EndsWith(IO.Path.GetFileName(doc), Assert.Single(resultados))
     End Sub
 End Class
