@@ -157,6 +157,24 @@ Namespace Microsoft.VisualBasic.PowerPacks
         Public Property X2 As Integer
         Public Property Y2 As Integer
 
+        Public Property StartPoint As Point
+            Get
+                Return New Point(X1, Y1)
+            End Get
+            Set(value As Point)
+                X1 = value.X : Y1 = value.Y : Redibujar()
+            End Set
+        End Property
+
+        Public Property EndPoint As Point
+            Get
+                Return New Point(X2, Y2)
+            End Get
+            Set(value As Point)
+                X2 = value.X : Y2 = value.Y : Redibujar()
+            End Set
+        End Property
+
         Friend Overrides Sub Dibujar(g As Graphics)
             Using p As Pen = Lapiz()
                 g.DrawLine(p, X1, Y1, X2, Y2)
@@ -169,6 +187,8 @@ Namespace Microsoft.VisualBasic.PowerPacks
 
         Private m_Bounds As Rectangle
 
+        ''' <summary>A disabled shape raises no mouse events.</summary>
+        Public Property Enabled As Boolean = True
         Public Property FillColor As Color = Color.White
         Public Property FillGradientColor As Color = Color.Navy
         Public Property FillGradientStyle As FillGradientStyle
@@ -228,7 +248,7 @@ Namespace Microsoft.VisualBasic.PowerPacks
         End Property
 
         Friend Overrides Function Contiene(p As Point) As Boolean
-            Return m_Bounds.Contains(p)
+            Return Enabled AndAlso m_Bounds.Contains(p)
         End Function
 
         Friend Overrides Sub Dibujar(g As Graphics)
