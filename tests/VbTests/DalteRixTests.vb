@@ -1,7 +1,7 @@
 Imports Xunit
 Imports DalteRix
 
-<Collection("DalteRix")>
+<Collection("SmtpServer 2525")>
 Public Class DalteRixTests
     Private Shared Function ConfiguracionTemporal(nivel As Integer) As CConfiguracion
         Dim carpeta As String = IO.Path.Combine(IO.Path.GetTempPath(), "DalteRixTests_" & Guid.NewGuid.ToString("N"))
