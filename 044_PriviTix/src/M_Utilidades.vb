@@ -57,12 +57,22 @@ Friend Module M_Utilidades
         Return DirectorioConfiguracionUsuario()
     End Function
 
+    ''' <summary>
+    ''' Configuracion.xml del usuario; si falta se escribe la inicial de los recursos.
+    ''' </summary>
     Public Function ObtenerArchivoConfiguracion() As String
-        Return Path.Combine(DirectorioConfiguracionUsuario(), "Configuracion.xml")
+        Dim archivo As String = Path.Combine(DirectorioConfiguracionUsuario(), "Configuracion.xml")
+        If Not File.Exists(archivo) Then File.WriteAllText(archivo, My.Resources.Configuracion)
+        Return archivo
     End Function
 
+    ''' <summary>
+    ''' Updater.xml del usuario; si falta se escribe el de los recursos.
+    ''' </summary>
     Public Function ObtenerArchivoActualizacion() As String
-        Return Path.Combine(DirectorioConfiguracionUsuario(), "Updater.xml")
+        Dim archivo As String = Path.Combine(DirectorioConfiguracionUsuario(), "Updater.xml")
+        If Not File.Exists(archivo) Then File.WriteAllText(archivo, My.Resources.updater)
+        Return archivo
     End Function
 
     ''' <summary>
