@@ -5,12 +5,12 @@ Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Interfaces
 Namespace Agente
 
     ''' <summary>
-    ''' The licence agent, loaded at run time from the Lorvivex.LicenseManagementSystem.ZaldaRen.dll
+    ''' The licence agent (056), loaded at run time from the LorvivexLicenseManagementSystemZ.dll
     ''' beside the program. State tells how far the loading got; the calls need State OK.
     ''' </summary>
     Public Class ClsAgente
 
-        Public Const AgentFileName As String = "Lorvivex.LicenseManagementSystem.ZaldaRen.dll"
+        Public Const AgentFileName As String = "LorvivexLicenseManagementSystemZ.dll"
         Public Const AgentTypeName As String = "Lorvivex.LicenseManagementSystem.ZaldaRen.Main.Agent"
 
         Private _agent As IAgent
