@@ -10,7 +10,11 @@ Public Enum EnumControlEditImage
 
     Scroll
     ZoomRectangulo
-
+    ' Names PriviTix's image editor uses for the same actions.
+    selectOCR = CrearZona
+    selectionMode = Seleccion
+    TextPaint = CopiarRectangulo
+    ZoomSeleccion = ZoomRectangulo
 End Enum
 
 Public Enum EnumAjusteImagen
@@ -18,7 +22,11 @@ Public Enum EnumAjusteImagen
     Vertical
     Tamanno
     ZoomInicial
-
+    ' Names PriviTix's image editor uses for the same fits.
+    AjustarImagen = Tamanno
+    AjustarPagina = Tamanno
+    Toajustealto = Vertical
+    ToamañoOriginal = ZoomInicial
 End Enum
 Public Enum EnumMouseWheelAction
     Zoom
@@ -33,6 +41,10 @@ Public Enum EnumZonasVisibilidad
     Visible
     Ocultas
     VisibleVerde
+    ' Names PriviTix's image editor uses for the same states.
+    MostrarTodas = Visible
+    MostrarSoloZonasTotales = Visible
+    OcultarZonasTotales = Ocultas
 End Enum
 ''' <summary>
 ''' An unset field defaults to Encontrada, the zero member.
