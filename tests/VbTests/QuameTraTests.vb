@@ -14,7 +14,8 @@ Public Class QuameTraTests
         Dim srv = Servidor(dir)
         Dim proxy = WebRequest.DefaultWebProxy
         Try
-            WebRequest.DefaultWebProxy = New WebProxy($"http://127.0.0.1:{srv.Port}")
+            ' Requests to this machine (other tests' servers) go on without the proxy.
+            WebRequest.DefaultWebProxy = New WebProxy($"http://127.0.0.1:{srv.Port}", True)
             QuameTra.Main.MainObject = New MainClass()
 
             Assert.True(QuameTra.Main.MainObject.CheckConnectivity())
