@@ -225,9 +225,17 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
         /// <summary>
         /// Ignores updInfo: every update is looked up under the same "DigiIdentidad" subfolder.
         /// </summary>
-        public override string get_PathDirectorioServidor(UpdateInfo updInfo)
+        public override string this[UpdateInfo updInfo]
         {
+            get
+            {
             return Path.Combine(this._confUtl.CarpetaArchivosAdicionales, "DigiIdentidad");
+            }
+        }
+
+        string _IntegracionMain.get_PathDirectorioServidor(UpdateInfo updInfo)
+        {
+            return this[updInfo];
         }
 
         public bool IntegracionActivada

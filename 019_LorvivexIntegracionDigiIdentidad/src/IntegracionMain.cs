@@ -139,9 +139,17 @@ namespace Lorvivex.Integracion.DigiIdentidad.EnlaceLorvivex
         /// The folder is always the additional-files folder plus "DigiIdentidad", whatever updInfo
         /// holds.
         /// </summary>
-        public override string get_PathDirectorioServidor(UpdateInfo updInfo)
+        public override string this[UpdateInfo updInfo]
         {
+            get
+            {
             return Path.Combine(this._confUtl.CarpetaArchivosAdicionales,"DigiIdentidad");
+            }
+        }
+
+        string _IntegracionMain.get_PathDirectorioServidor(UpdateInfo updInfo)
+        {
+            return this[updInfo];
         }
         public bool IntegracionActivada
         {

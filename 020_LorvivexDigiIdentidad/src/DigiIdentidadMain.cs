@@ -43,8 +43,8 @@ namespace Lorvivex.DigiIdentidad
 
 			// The licence agent is consulted only when a different branch exists, and any state
 			// other than the healthy one keeps the installed branch.
-			var agente = new Actualizar.LibreriaBase.Agente.ClsAgente();
-			if (agente.State != Actualizar.LibreriaBase.Agente.AgentStateEnum.Todo_chill_en_el_agente)
+			var agente = new Lorvivex.Actualizar.LibreriaBase.Agente.ClsAgente();
+			if (agente.State != Lorvivex.Actualizar.LibreriaBase.Agente.AgentStateEnum.Todo_chill_en_el_agente)
 			{
 				SimpleLog.Log("El agente de licencias presenta problemas: " + (int)agente.State);
 				return mibranchInstalado;
@@ -52,7 +52,7 @@ namespace Lorvivex.DigiIdentidad
 
 			// Convert.ToInt16 throws when the installed branch is not numeric, for example when
 			// the version string is empty.
-			var respuesta = agente.CanIUpdate(ProductFriendlyName, Convert.ToInt16(mibranchInstalado), Actualizar.LibreriaBase.Agente.EnumProductMode.Standard);
+			var respuesta = agente.CanIUpdate(ProductFriendlyName, Convert.ToInt16(mibranchInstalado), Lorvivex.Actualizar.LibreriaBase.Agente.EnumProductMode.Standard);
 
 			if (respuesta.Response)
 				return branchDisponibleMenor.Branch;

@@ -215,13 +215,13 @@ namespace Lorvivex.Enlace.Actualizar
 		{
 			try
 			{
-				string pathDirectorioServidor = this.get_PathDirectorioServidor(updInfo);
+				string pathDirectorioServidor = this[updInfo];
 				string str = Path.Combine(pathDirectorioServidor, Path.GetFileName(updInfo.SetupUrl));
 				string str1 = Path.Combine(pathDirectorioServidor, updInfo.Version);
 				string str2 = Path.Combine(str1, Path.GetFileName(Path.GetFileName(updInfo.SetupUrl)));
 				DateTime date = DateAndTime.Today;
 				DateTime? installOnDate = updInfo.InstallOnDate;
-				// On or after the install date get_PathDirectorioServidor returns the plain
+				// On or after the install date PathDirectorioServidor returns the plain
 				// download folder, so str is the final location and str1 the staging subfolder.
 				if (installOnDate.HasValue && !(date < installOnDate.GetValueOrDefault()))
 				{
@@ -429,31 +429,33 @@ namespace Lorvivex.Enlace.Actualizar
 		/// are staged apart from the live setup; with no date or no updInfo the plain download
 		/// folder is used.
 		/// </summary>
-		[SpecialName]
-		public override string get_PathDirectorioServidor(UpdateInfo updInfo)
+		public override string this[UpdateInfo updInfo]
 		{
-			string carpetaDescargaFTP = this._confUtl.CarpetaDescargaFTP;
-			if (updInfo != null)
+			get
 			{
-				DateTime? installOnDate = updInfo.InstallOnDate;
-				if (installOnDate.HasValue)
+				string carpetaDescargaFTP = this._confUtl.CarpetaDescargaFTP;
+				if (updInfo != null)
 				{
-					DateTime today = DateAndTime.Today;
-					installOnDate = updInfo.InstallOnDate;
-					if (today < installOnDate.GetValueOrDefault() & installOnDate.HasValue)
+					DateTime? installOnDate = updInfo.InstallOnDate;
+					if (installOnDate.HasValue)
 					{
-						carpetaDescargaFTP = Path.Combine(carpetaDescargaFTP, updInfo.Version);
+						DateTime today = DateAndTime.Today;
+						installOnDate = updInfo.InstallOnDate;
+						if (today < installOnDate.GetValueOrDefault() & installOnDate.HasValue)
+						{
+							carpetaDescargaFTP = Path.Combine(carpetaDescargaFTP, updInfo.Version);
+						}
 					}
 				}
+				return carpetaDescargaFTP;
 			}
-			return carpetaDescargaFTP;
 		}
 
 		string EnlaceMain._EnlaceMain.this[UpdateInfo updInfo]
 		{
 			get
 			{
-				return this.get_PathDirectorioServidor(updInfo);
+				return this[updInfo];
 			}
 		}
 

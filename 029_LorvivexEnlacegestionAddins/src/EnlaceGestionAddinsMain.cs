@@ -392,12 +392,19 @@ namespace Lorvivex.Enlace.gestion.Addins
 			return base.Actualizar(restartCheckUpdates, verySilent, ref strMensajeError);
 		}
 
-		[SpecialName]
-		public override string get_PathDirectorioServidor(UpdateInfo updInfo)
+		public override string this[UpdateInfo updInfo]
 		{
+		    get
+		    {
 			// Updates are looked up in a fixed subfolder of the configured additional-files
 			// folder; updInfo is not used.
 			return Path.Combine(this._confUtl.CarpetaArchivosAdicionales, "LorvivexGestionAddins");
+		    }
+		}
+
+		string _EnlaceGestionAddinsMain.get_PathDirectorioServidor(UpdateInfo updInfo)
+		{
+		    return this[updInfo];
 		}
 
 		/// <summary>

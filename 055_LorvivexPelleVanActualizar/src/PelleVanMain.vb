@@ -2,9 +2,7 @@ Imports Lorvivex.Actualizar.libreriaBase
 Imports Lorvivex.Enlace.Actualizar
 
 
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None),
-    System.Runtime.InteropServices.Guid(PelleVanMain.ClassId),
-    Microsoft.VisualBasic.ComClass(PelleVanMain.ClassId,
+<Microsoft.VisualBasic.ComClass(PelleVanMain.ClassId,
                                    PelleVanMain.InterfaceId,
                                    PelleVanMain.EventsId)>
 Public Class PelleVanMain
@@ -19,7 +17,7 @@ Public Class PelleVanMain
     End Sub
 #Region "Implementación para COM interop"
     ''' <summary>
-    ''' ClassId feeds both the Guid and ComClass attributes. Changing any of these three ids changes
+    ''' These three ids feed the ComClass attribute. Changing any of them changes
     ''' the identity that COM clients register against.
     ''' </summary>
     Public Const ClassId As String = "1b86f302-1247-49b8-91f9-e3fc3946d44c"
