@@ -483,7 +483,8 @@ Public Class Separador
             Dim frames = img.GetFrameCount(FrameDimension.Page)
             For page As Integer = 0 To frames - 1
                 img.SelectActiveFrame(FrameDimension.Page, page)
-                Dim ximg As XImage = XImage.FromGdiPlusImage(img)
+                Dim frame As New MemoryStream : img.Save(frame, ImageFormat.Png)
+                Dim ximg As XImage = XImage.FromStream(frame)
                 Dim pagprueba As New PdfPage
                 If ximg.Width > ximg.Height Then
                     pagprueba.Orientation = PageOrientation.Landscape
