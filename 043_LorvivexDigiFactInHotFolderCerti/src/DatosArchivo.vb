@@ -89,6 +89,8 @@ Public Class DatosArchivo
         If Not File.Exists(fileName) Then
             Throw New FileNotFoundException()
         End If
+        ' Unix keeps the owner in the file's status, not in an ACL.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Return New Mono.Unix.UnixFileInfo(fileName).OwnerUser.UserName
         Dim dir As New DirectoryInfo(fileName)
         Dim security As FileSystemSecurity = dir.GetAccessControl()
         Dim account As NTAccount = DirectCast(security.GetOwner(GetType(NTAccount)), NTAccount)
