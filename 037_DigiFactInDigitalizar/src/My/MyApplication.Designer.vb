@@ -17,7 +17,7 @@ Namespace My
         
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>  _
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.TorneRo.Digitalizar.FrmEscanManager
+            Me.MainForm = Global.DigiFactIn.Digitalizar.FrmEscanManager
         End Sub
     End Class
 End Namespace
