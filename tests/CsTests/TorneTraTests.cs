@@ -75,10 +75,12 @@ namespace CsTests
         [Fact]
         public void Enderezamiento_DeskewsATiltedPage()
         {
-            using (var bmp = TorneTraFixture.Factura(-4))
+            // Tilted 8 degrees, the page is misread unless it is straightened first.
+            using (var bmp = TorneTraFixture.Factura(-8))
             {
                 ResultadoOcr r = ocr.RealizarOcrEstandarFiltroSeleccionado(bmp, Conjunto.Enderezamiento);
-                Assert.Contains("B12345678", r.Texto);
+                Assert.Contains("NIF B12345678", r.Texto);
+                Assert.Contains("FECHA 15/03/2024", r.Texto);
             }
         }
 
