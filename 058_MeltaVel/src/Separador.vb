@@ -599,7 +599,7 @@ Public Class Separador
         Else
             ruta = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\LorviVex\DigiFactIn 4", "PATH", "").ToString
         End If
-        Dim imagenSeparadora As Bitmap = New Bitmap(ruta + "\PaginaSeparadora.tif")
+        Dim imagenSeparadora As Bitmap = New Bitmap(Path.Combine(ruta, "PaginaSeparadora.tif"))
 
         Dim rect_w As Int32 = sourceBitmap.Width
         ' Only the bottom seventh of each image is compared, stretched to 600x600 so page and
