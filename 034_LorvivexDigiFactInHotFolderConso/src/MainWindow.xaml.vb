@@ -116,9 +116,9 @@ Public Class MainWindow
 
     Private Sub GetDatosPdf_Click(sender As Object, e As RoutedEventArgs)
         ' Assigned before the helper is built and used.
-        DigiFactIn.Digitalizar.UseLibrerias.UsePdfSing = New obmezaUsePdfSing
+        UseLibrerias.UsePdfSing = New ntnUsePdfSing
         ' Reads from the path in the folder box, using the password currently typed.
-        Dim objAuxiliarPdfSign As New HotFolder.CargarDatosDesdePDFHelper(SinProcesarTextbox.Text, Contrasenna.Password)
+        Dim objAuxiliarPdfSign As New CargarDatosDesdePDFHelper(SinProcesarTextbox.Text, Contrasenna.Password)
         objAuxiliarPdfSign.ObtenerDatosPDF()
         ' Values from the PDF replace a field only when they are not empty.
         If Not String.IsNullOrEmpty(objAuxiliarPdfSign.DispositivoPDF.MetadatoProductorPdf) Then
