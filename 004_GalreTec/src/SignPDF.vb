@@ -113,7 +113,7 @@ Public Class SignPdf
     End Property
     Private Function Comprobar(ByVal versionId As Integer, ByVal MayorVersion As Integer, ByVal ModeId As Integer, ByVal ProgramName As String) As Boolean
 
-        Dim objAgent As New Lorvivex.LicenseManagementSystem.ObmezaAgent.Main.Agent
+        Dim objAgent As New Lorvivex.LicenseManagementSystem.ZaldaRen.Main.Agent
         If versionId < 0 OrElse MayorVersion < 0 OrElse ModeId < 0 OrElse String.IsNullOrEmpty(ProgramName) Then
             Return False
         End If
@@ -865,7 +865,7 @@ Public Class SignPdf
             If (String.Compare(facturaId, numeroFactura) = 0) Then
                 Folder = node("PDF_FIRMADO").InnerText
                 If Not File.Exists(Folder) Then
-                    Folder = IO.Path.ChangeExtension(Path.Combine(C_RUTAFACTURAS, Folder), "tif")
+                    Folder = System.IO.Path.ChangeExtension(Path.Combine(C_RUTAFACTURAS, Folder), "tif")
                     Exit For
                 Else
                     Exit For
@@ -1042,7 +1042,7 @@ Public Class SignPdf
     ''' <returns></returns>
     Public Function GetSignatures(ByVal inputFile As String) As XmlNodeList
         Try
-            If Not File.Exists(inputFile) Then Throw New IO.FileNotFoundException()
+            If Not File.Exists(inputFile) Then Throw New System.IO.FileNotFoundException()
             Dim xmlDoc As New XmlDocument()
             xmlDoc.PreserveWhitespace = False
             xmlDoc.Load(inputFile)
@@ -1173,7 +1173,7 @@ Public Class SignPdf
     End Function
 
     <ComVisible(True)>
-    Public Function getTextLayerFromPDF(ByVal sourcePDF As IO.Stream, outputPath As String) As String
+    Public Function getTextLayerFromPDF(ByVal sourcePDF As System.IO.Stream, outputPath As String) As String
         Dim Text = ""
         Dim extractor As New PdfExtract.Extractor()
         Text = extractor.ExtractToString(sourcePDF, System.Text.Encoding.[Default])
@@ -1608,13 +1608,13 @@ Public Class SignPdf
                                                                          passSelladoTiempo:=passSelladoTiempo)
 
                 Else
-                    obmezaUsePdfNet.sRutaFijaMetadatos = Me.sRutaFijaMetadatos
+                    ntnUsePdfNet.sRutaFijaMetadatos = Me.sRutaFijaMetadatos
                     If agnadirMetadatos = True Then
-                        obmezaUsePdfNet.rutaConfiguracion = Me.rutaConfiguracion
-                        obmezaUsePdfNet.nombreArchivoIniMetadatos = Me.nombreArchivoIniMetadatos
-                        obmezaUsePdfNet.nombreSeccionMetadatos = Me.nombreSeccionMetadatos
+                        ntnUsePdfNet.rutaConfiguracion = Me.rutaConfiguracion
+                        ntnUsePdfNet.nombreArchivoIniMetadatos = Me.nombreArchivoIniMetadatos
+                        ntnUsePdfNet.nombreSeccionMetadatos = Me.nombreSeccionMetadatos
 
-                        Dim datosconf As String() = obmezaUsePdfNet.ObtenerClavesValoresSeccionIni(obmezaUsePdfNet.rutaIniMetadatos(), "Firma").ToArray()
+                        Dim datosconf As String() = ntnUsePdfNet.ObtenerClavesValoresSeccionIni(ntnUsePdfNet.rutaIniMetadatos(), "Firma").ToArray()
 
                         For s As Integer = 0 To datosconf.Count - 1 Step 2
 
@@ -1684,7 +1684,7 @@ Public Class SignPdf
                     End If
                     ps.SaveAsPdfA = saveAsPDFA
                     Dim windir As String = Environment.GetFolderPath(Environment.SpecialFolder.Fonts)
-                    ps.FontFile = IO.Path.Combine(windir, "arial.ttf")    'Soporta símbolos UTF8 que de otro modo salen como cuadrados.
+                    ps.FontFile = System.IO.Path.Combine(windir, "arial.ttf")    'Soporta símbolos UTF8 que de otro modo salen como cuadrados.
                     ps.VisibleSignature = firmavisible
                     ps.SignatureAppearsOnAllPages = incluirInformacionVisibleFirmaTodasPaginas
                     ps.SignaturePage = 1
@@ -1881,18 +1881,18 @@ Public Class SignPdf
                 Dim nameType As String = ""
                 Try
                     Dim stream As Stream = New MemoryStream(opt.Archivo)
-                    If IsNothing(obmezaUsePdfNet.propRalraNix) Then
+                    If IsNothing(ntnUsePdfNet.propRalraNix) Then
                         Return New RespuestaArchivoFirmado With {.Id = 501, .Error = "No esta configurada RALRANIX. ", .IdError = 101}
                     End If
-                    obmezaUsePdfNet.propRalraNix.ValidarLicencia(Me.IdProduct, Me.MajorVersion, Me.ModeId, Me.ProgramName)
-                    pdfstream = obmezaUsePdfNet.propRalraNix.ConvertirImagenAPDF(stream, nameType, "", False)
+                    ntnUsePdfNet.propRalraNix.ValidarLicencia(Me.IdProduct, Me.MajorVersion, Me.ModeId, Me.ProgramName)
+                    pdfstream = ntnUsePdfNet.propRalraNix.ConvertirImagenAPDF(stream, nameType, "", False)
 
                 Catch ex As Exception
                     Return New RespuestaArchivoFirmado With {.Id = 501, .Error = String.Format("No esta configurada RALRANIX. {0}", ex.Message), .IdError = 103}
                 End Try
 
                 If IsNothing(pdfstream) Then
-                    Return New RespuestaArchivoFirmado With {.Id = 501, .Error = String.Format("{0} {1} {2} {3}. No esta configurada RALRANIX. {4}", Me.IdProduct, Me.MajorVersion, Me.ModeId, Me.ProgramName, obmezaUsePdfNet.propRalraNix.UltimoError()), .IdError = 3}
+                    Return New RespuestaArchivoFirmado With {.Id = 501, .Error = String.Format("{0} {1} {2} {3}. No esta configurada RALRANIX. {4}", Me.IdProduct, Me.MajorVersion, Me.ModeId, Me.ProgramName, ntnUsePdfNet.propRalraNix.UltimoError()), .IdError = 3}
                 End If
             End If
 
@@ -1906,11 +1906,11 @@ Public Class SignPdf
             End If
 
             If (opt.Metadatos) Then
-                obmezaUsePdfNet.rutaConfiguracion = Me.rutaConfiguracion
-                obmezaUsePdfNet.nombreArchivoIniMetadatos = Me.nombreArchivoIniMetadatos
-                obmezaUsePdfNet.nombreSeccionMetadatos = Me.nombreSeccionMetadatos
+                ntnUsePdfNet.rutaConfiguracion = Me.rutaConfiguracion
+                ntnUsePdfNet.nombreArchivoIniMetadatos = Me.nombreArchivoIniMetadatos
+                ntnUsePdfNet.nombreSeccionMetadatos = Me.nombreSeccionMetadatos
 
-                Dim datosconf As String() = obmezaUsePdfNet.ObtenerClavesValoresSeccionIni(obmezaUsePdfNet.rutaIniMetadatos(), "Firma").ToArray()
+                Dim datosconf As String() = ntnUsePdfNet.ObtenerClavesValoresSeccionIni(ntnUsePdfNet.rutaIniMetadatos(), "Firma").ToArray()
 
                 For s As Integer = 0 To datosconf.Count - 1 Step 2
 
@@ -1930,7 +1930,7 @@ Public Class SignPdf
                 Try
 
                     obmezaUseSignLibForPDF.metadatosObligatorios = Me.metadatosObligatoriosHomologacionDigiFactIn
-                    obmezaUsePdfNet.sRutaFijaMetadatos = Me.sRutaFijaMetadatos
+                    ntnUsePdfNet.sRutaFijaMetadatos = Me.sRutaFijaMetadatos
                     If obmezaUseSignLibForPDF.SetMetadata(pdfstream, opt.Password, opt.Metadatos, opt.MetadatosENI, "", Me.sRutaFijaMetadatos, arrayMetadatos, Nothing) Is Nothing Then
                         Return New RespuestaArchivoFirmado With {.Id = 501, .Error = "Error al introducir los metadatatos", .IdError = 4}
                     End If
@@ -1943,7 +1943,7 @@ Public Class SignPdf
 
 
             Dim windir As String = Environment.GetFolderPath(Environment.SpecialFolder.Fonts)
-            ps.FontFile = IO.Path.Combine(windir, "arial.ttf")
+            ps.FontFile = System.IO.Path.Combine(windir, "arial.ttf")
             ps.VisibleSignature = opt.FirmaVisible
             ps.SignatureAppearsOnAllPages = opt.IncluirInformacionTodasPaginas
             ps.SignaturePage = 1
@@ -2073,7 +2073,7 @@ Public Class SignPdf
     ''' <returns></returns>
     <ComVisible(True)>
     Public Function getCertificate(ByVal serial As String, Optional pass As String = "") As X509Certificate2
-        If Not IO.File.Exists(serial) Then
+        If Not System.IO.File.Exists(serial) Then
             Try
                 Dim store As New System.Security.Cryptography.X509Certificates.X509Store(System.Security.Cryptography.X509Certificates.StoreName.My, System.Security.Cryptography.X509Certificates.StoreLocation.LocalMachine)
                 Dim dc2Collection As X509Certificate2Collection
@@ -2371,8 +2371,8 @@ Public Class SignPdf
         Try
             'Usamos RalraNix, método "ConvertirImagenToPDF"
             'Creamos el archivo pdf.
-            obmezaUsePdfNet.propRalraNix.ValidarLicencia(Me.IdProduct, Me.MajorVersion, Me.ModeId, Me.ProgramName)
-            retorno = obmezaUsePdfNet.ConvertirImagenToPDF(sourceTIF, False, False, False)
+            ntnUsePdfNet.propRalraNix.ValidarLicencia(Me.IdProduct, Me.MajorVersion, Me.ModeId, Me.ProgramName)
+            retorno = ntnUsePdfNet.ConvertirImagenToPDF(sourceTIF, False, False, False)
         Catch ex As Exception
             LogearApp.AñadirLog(ex.Message, "")
         End Try
@@ -2397,7 +2397,7 @@ Public Class SignPdf
             Case "$FechaHora$"
                 variable = Format(Now, "yyyy-MM-ddThh:mm:ss")
             Case "$Identificador$"
-                variable = obmezaUsePdfNet.CalcularIdentificador(organo)
+                variable = ntnUsePdfNet.CalcularIdentificador(organo)
             Case "$Firmante$"
                 variable = ps.DigitalSignatureCertificate.Subject.Replace("CN=", String.Empty)
             Case "$FechaFirma$"

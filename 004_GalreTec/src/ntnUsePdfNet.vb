@@ -5,7 +5,7 @@ Imports GemBox.Pdf
 Imports System.IO.File
 
 ' 2021.11.25 Se elimina parámetro Firma para convertirPdf_A_PdfA, pero se deja aún en la convertirPdfaConCsvYMetadatos
-Module ntnUsePdfNet
+Public Module ntnUsePdfNet
 
     Public propRalraNix As New RalraNix.PdfNet
     
@@ -35,9 +35,9 @@ Module ntnUsePdfNet
     Private NumSerieCertificado As Object = True
 
     'Dependen de Ente y de Aplicación:
-    Friend rutaConfiguracion As String = "Lorvivex\" & My.Resources.C_APPLICATION_NAME_CONFIG
-    Friend nombreArchivoIniMetadatos As String = "Metadatos.ini"
-    Friend nombreSeccionMetadatos As String = "Metadatos"
+    Public rutaConfiguracion As String = "Lorvivex\" & My.Resources.C_APPLICATION_NAME_CONFIG
+    Public nombreArchivoIniMetadatos As String = "Metadatos.ini"
+    Public nombreSeccionMetadatos As String = "Metadatos"
 
     ''' <summary>
     ''' Obtiene las claves-valor de la sección de metadatos que se vayan a añadir al PDF, distingue las líneas en blanco.
@@ -158,7 +158,7 @@ Module ntnUsePdfNet
         If sHashCertificado Is Nothing Then Return Nothing
         ' CSV = SHA-512 of the file's SHA-512 string followed by the certificate hash string.
         ' Changing the order or the algorithm changes every code already issued.
-        Return RalraNix.CalcularValoresHash.HashString_Str(RalraNix.CalcularValoresHash.HashArchivo_Str(rutaFichero, RalraNix.CalcularValoresHash.Algorithm.SHA512) & sHashCertificado, RalraNix.CalcularValoresHash.Algorithm.SHA512)
+        Return GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashArchivo_Str(rutaFichero, GartaRia.CalcularValoresHash.Algorithm.SHA512) & sHashCertificado, GartaRia.CalcularValoresHash.Algorithm.SHA512)
     End Function
     ''' <summary>
     ''' rutaCertificado is a file path, or, when no such file exists, a serial number searched in
@@ -191,7 +191,7 @@ Module ntnUsePdfNet
 
         If bandera Then
             Dim fout As New FileStream(rutaCertificado, FileMode.Open, FileAccess.Read)
-            cdr = New Org.BouncyCastle.Pkcs.Pkcs12Store(fout, Password.ToCharArray)
+            cdr = CrearPkcs12Store(fout, Password.ToCharArray)
         End If
 
         Try
@@ -210,7 +210,7 @@ Module ntnUsePdfNet
                 For i As Integer = 0 To chain.Length - 1
                     certs(i) = chain(i).Certificate
                 Next
-                Dim temppks As New Org.BouncyCastle.Pkcs.Pkcs12Store
+                Dim temppks As Org.BouncyCastle.Pkcs.Pkcs12Store = CrearPkcs12Store()
                 Dim newalias = certs(count).SubjectDN.ToString
                 Dim certent As New Org.BouncyCastle.Pkcs.X509CertificateEntry(certs(count))
                 temppks.SetCertificateEntry(newalias, certent)

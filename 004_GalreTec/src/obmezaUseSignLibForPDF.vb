@@ -80,6 +80,23 @@ Public Module obmezaUseSignLibForPDF
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Size of the first image of the PDF's first page, in megapixels of 1,048,576 pixels as ComprobarImagen counts
+    ''' them; 0 when the page holds no image.
+    ''' </summary>
+    Private Function ExtractImagesFromPDF(ByVal file As Stream) As Double
+        file.Position = 0
+        Dim reader As New PdfReader(file, Nothing, True)
+        Try
+            Dim obj As PdfObject = FindImageInPDFDictionary(reader.GetPageN(1))
+            If obj Is Nothing Then Return 0
+            Dim imagen As PdfDictionary = DirectCast(PdfReader.GetPdfObject(obj), PdfDictionary)
+            Return imagen.GetAsNumber(PdfName.WIDTH).DoubleValue * imagen.GetAsNumber(PdfName.HEIGHT).DoubleValue / (1024 * 1024)
+        Finally
+            reader.Close()
+        End Try
+    End Function
+
 #End Region
 
 #Region "Chequeo260 de firma"
@@ -252,7 +269,7 @@ Public Module obmezaUseSignLibForPDF
                         propRalraNix.oMetaDatos = New CMetaDatos
                         nombreSeccionMetadatos = "Integrador"
                         'primero del fichero integrador.ini de metadato van los obligatorios
-                        annadirMetadatosIni(rutaIniMetadatosIntegrador)
+                        ntnUsePdfNet.annadirMetadatosIni(rutaIniMetadatosIntegrador)
 
                         Dim valores As ICollection = propRalraNix.oMetaDatos.ObtenerInfo().Values
                         Dim claves As ICollection = propRalraNix.oMetaDatos.ObtenerInfo().Keys
@@ -290,7 +307,7 @@ Public Module obmezaUseSignLibForPDF
                     Dim rutaIniMetadatosPOtraSeccion As String = rutaIniMetadatos()
                     propRalraNix.oMetaDatos = New CMetaDatos
                     nombreSeccionMetadatos = otraSeccion
-                    annadirMetadatosIni(rutaIniMetadatosPOtraSeccion)
+                    ntnUsePdfNet.annadirMetadatosIni(rutaIniMetadatosPOtraSeccion)
 
                     Dim valores As ICollection = propRalraNix.oMetaDatos.ObtenerInfo().Values
                     Dim claves As ICollection = propRalraNix.oMetaDatos.ObtenerInfo().Keys
@@ -306,7 +323,7 @@ Public Module obmezaUseSignLibForPDF
                     Dim rutaIniMetadatosdos As String = rutaIniMetadatos()
                     propRalraNix.oMetaDatos = New CMetaDatos
                     nombreSeccionMetadatos = "Metadatos"
-                    annadirMetadatosIni(rutaIniMetadatosdos)
+                    ntnUsePdfNet.annadirMetadatosIni(rutaIniMetadatosdos)
 
                     Dim valores As ICollection = propRalraNix.oMetaDatos.ObtenerInfo().Values
                     Dim claves As ICollection = propRalraNix.oMetaDatos.ObtenerInfo().Keys
@@ -326,7 +343,7 @@ Public Module obmezaUseSignLibForPDF
                     Dim rutaIniMetadatosdos As String = rutaIniMetadatos()
                     propRalraNix.oMetaDatos = New CMetaDatos
                     nombreSeccionMetadatos = "ENI"
-                    annadirMetadatosIni(rutaIniMetadatosdos)
+                    ntnUsePdfNet.annadirMetadatosIni(rutaIniMetadatosdos)
 
                     Dim valores As ICollection = propRalraNix.oMetaDatos.ObtenerInfo().Values
                     Dim claves As ICollection = propRalraNix.oMetaDatos.ObtenerInfo().Keys
@@ -364,7 +381,7 @@ Public Module obmezaUseSignLibForPDF
                     Dim rutaIniMetadatosdos As String = rutaIniMetadatos()
                     propRalraNix.oMetaDatos = New CMetaDatos
                     nombreSeccionMetadatos = "Metadatos"
-                    annadirMetadatosIni(rutaIniMetadatosdos)
+                    ntnUsePdfNet.annadirMetadatosIni(rutaIniMetadatosdos)
 
                     Dim oMetaD As New CMetaDatos
                     For Each mStr As String In masMetadatos
@@ -485,7 +502,7 @@ Public Module obmezaUseSignLibForPDF
                 Case ".TIF", ".", ".JPG", ".JPEG", ".PNG"
 
                     'si es imagen la convertimos en PDF
-                    bytesDelPdf = obmezaUsePdfNet.propRalraNix.ConvertirImagenAPDF(pdfstream, strRutaPdf, ext, agnadirMetadatos)
+                    bytesDelPdf = ntnUsePdfNet.propRalraNix.ConvertirImagenAPDF(pdfstream, strRutaPdf, ext, agnadirMetadatos)
 
                 Case ".PDF"
 
@@ -495,15 +512,15 @@ Public Module obmezaUseSignLibForPDF
 
             If Not IsNothing(bytesDelPdf) Then
 
-                obmezaUsePdfNet.sRutaFijaMetadatos = obmezaUsePdfNet.sRutaFijaMetadatos
+                ntnUsePdfNet.sRutaFijaMetadatos = ntnUsePdfNet.sRutaFijaMetadatos
                 ' Metadata is rewritten before signing, since changing the file afterwards would
                 ' break the signature. Only the Metadatos and ENI sections apply on this path.
                 bytesDelPdf = SetMetadata(bytesDelPdf, pass, agnadirMetadatos, agnadirMetadatosENI)
 
-                obmezaUsePdfNet.annadirPropiedadesFirmaMetadatosIni(obmezaUsePdfNet.rutaIniMetadatos)
+                ntnUsePdfNet.annadirPropiedadesFirmaMetadatosIni(ntnUsePdfNet.rutaIniMetadatos)
 
-                propGalreTec.ps_location = obmezaUsePdfNet.propRalraNix.Localizacion
-                propGalreTec.ps_reason = obmezaUsePdfNet.propRalraNix.RazondeFirma
+                propGalreTec.ps_location = ntnUsePdfNet.propRalraNix.Localizacion
+                propGalreTec.ps_reason = ntnUsePdfNet.propRalraNix.RazondeFirma
                 propGalreTec.SignPDF(bytesDelPdf, pass, firmar, strnumseriecert, shaalgorithm, strRutaPdf, ext, textoPersonalizadoEnFirmaVisible, sTxtPersonalizadoVisible, saveAsPDFA, encriptar, passwordAdmin, passwordUser, firmavisible, agnadirMetadatos, agnadirMetadatosENI, paginaFirma, selladotiempo, urlSelladoTiempo, userSelladoTiempo, passwordUser, incluirInformacionVisibleFirmaTodasPaginas, posicionTamannoPersonalizadoFirmaVisible, coordHorizontalFirmaVisible, coordVerticalFirmaVisible, anchoFirmaVisible, altoFirmaVisible, rotarFirmaVisible, anguloRotacionFV, rutaImagen, crearTif, requisitos, CertifySignature, False, 0, Nothing)
             End If
 

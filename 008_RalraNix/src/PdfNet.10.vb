@@ -21,12 +21,7 @@ Partial Public Class PdfNet
     ''' <summary>
     ''' Excepciones is indexed by the return codes; validado gates every public routine.
     ''' </summary>
-    Private m_UltimaExcepcion As String,
-          Excepciones() As String,
-            m_PalabrasClave As String,
-            validado As Boolean,
-            m_RazondeFirma As String,
-            m_Localizacion As String
+    Private m_UltimaExcepcion As String
 #End Region
 
 #Region "Rutinas públicas"
@@ -73,7 +68,7 @@ Partial Public Class PdfNet
                     documento = New iTextSharp.text.Document(rectangulo)
 
                     Dim writer As PdfWriter = PdfWriter.GetInstance(documento, ms)
-                    writer.SetPdfVersion(PdfWriter.PDF_VERSION_1_6)
+                    writer.SetPdfVersion(PdfWriter.PdfVersion16)
                     If Not String.IsNullOrEmpty(m_PalabrasClave) Then
                         documento.AddKeywords(m_PalabrasClave)
                     End If
@@ -183,7 +178,7 @@ Partial Public Class PdfNet
                 Dim certificadoPKCS12 As Boolean = File.Exists(rutCertificado)
                 Dim pk12 As Pkcs12Store
                 If (certificadoPKCS12) Then
-                    pk12 = New Pkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
+                    pk12 = CrearPkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
                 End If
 
                 Try
@@ -213,7 +208,7 @@ Partial Public Class PdfNet
                             vectorCertificates(k) = ce(k).Certificate
 
                         Next
-                        signatureAppearance.SetCrypto(pk, vectorCertificates, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        signatureAppearance.SetCrypto(pk, vectorCertificates, Nothing, PdfSignatureAppearance.WincerSigned)
                         signatureAppearance.Reason = m_RazondeFirma
                         signatureAppearance.Location = m_Localizacion
                         If (FirmaVisible) Then
@@ -227,7 +222,7 @@ Partial Public Class PdfNet
                             ' For the timestamp path the key and a certificate are repackaged into
                             ' an in-memory PKCS#12 under the same password, so that
                             ' X509Certificate2 can load them for TSASign.
-                            Dim almacenSellado As Pkcs12Store = New Pkcs12Store()
+                            Dim almacenSellado As Pkcs12Store = CrearPkcs12Store()
                             Dim keyStore As String = vectorCertificates(limite).SubjectDN.ToString()
                             Dim chainEntry As X509CertificateEntry = New X509CertificateEntry(vectorCertificates(limite))
                             almacenSellado.SetCertificateEntry(keyStore, chainEntry)
@@ -264,7 +259,7 @@ Partial Public Class PdfNet
                         Dim CertPath As Org.BouncyCastle.X509.X509Certificate() = New Org.BouncyCastle.X509.X509Certificate() {cp.ReadCertificate(cert.RawData)}
                         ' No private key is given to iTextSharp here; on this path the hash is
                         ' signed outside it by SignMsg with the store certificate.
-                        signatureAppearance.SetCrypto(Nothing, CertPath, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        signatureAppearance.SetCrypto(Nothing, CertPath, Nothing, PdfSignatureAppearance.WincerSigned)
                         signatureAppearance.Reason = m_RazondeFirma
                         signatureAppearance.Location = m_Localizacion
                         If (FirmaVisible) Then
@@ -274,7 +269,7 @@ Partial Public Class PdfNet
                             End If
                         End If
                         If Not usarServicioSelladoTiempo Then
-                            Dim dic As New PdfSignature(PdfName.ADOBE_PPKLITE, PdfName.ADBE_PKCS7_DETACHED)
+                            Dim dic As New PdfSignature(PdfName.AdobePpklite, PdfName.AdbePkcs7Detached)
                             dic.Date = New PdfDate(signatureAppearance.SignDate)
                             dic.Name = PdfPKCS7.GetSubjectFields(CertPath(0)).GetField("CN")
                             Try
@@ -286,7 +281,7 @@ Partial Public Class PdfNet
                                 End If
                                 signatureAppearance.CryptoDictionary = dic
                                 Dim estimatedSize As Integer = 4000
-                                Dim exc As New Hashtable()
+                                Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
                                 ' Hex writing doubles each byte and the angle brackets add two, so
                                 ' 4000 reserved bytes become 8002 characters for /Contents.
                                 exc(PdfName.CONTENTS) = (estimatedSize * 2) + 2
@@ -412,7 +407,7 @@ Partial Public Class PdfNet
 
                 If (Me.oMetaDatos.bYaInicializado) Then
                     If (agnadirMetadatos) Then
-                        Dim metas As Hashtable = Me.oMetaDatos.ObtenerInfo()
+                        Dim metas As IDictionary = Me.oMetaDatos.ObtenerInfo()
                         If Not metas Is Nothing Then
                             Dim denumerator As IDictionaryEnumerator = metas.GetEnumerator()
                             While denumerator.MoveNext()
@@ -430,8 +425,8 @@ Partial Public Class PdfNet
                 Dim outputIntent As PdfDictionary = New PdfDictionary(PdfName.OUTPUTINTENT)
                 outputIntent.Put(PdfName.OUTPUTCONDITIONIDENTIFIER, New PdfString("sRGB IEC61966-2.1"))
                 outputIntent.Put(PdfName.INFO, New PdfString("sRGB IEC61966-2.1"))
-                outputIntent.Put(PdfName.S, PdfName.GTS_PDFA1)
-                Dim IccProfile As ICC_Profile = ICC_Profile.GetInstance(System.Environment.GetFolderPath(Environment.SpecialFolder.System) + "\spool\drivers\color\sRGB Color Space Profile.icm")
+                outputIntent.Put(PdfName.S, PdfName.GtsPdfa1)
+                Dim IccProfile As IccProfile = IccProfile.GetInstance(System.Environment.GetFolderPath(Environment.SpecialFolder.System) + "\spool\drivers\color\sRGB Color Space Profile.icm")
                 Dim PdfsRGB As PdfICCBased = New PdfICCBased(IccProfile)
                 PdfsRGB.Remove(PdfName.ALTERNATE)
                 outputIntent.Put(PdfName.DESTOUTPUTPROFILE, writer.AddToBody(PdfsRGB).IndirectReference)

@@ -29,12 +29,12 @@ Partial Public Class PdfNet
         Try
             ' An empty path falls back to rutaIniMetadatos.
             If String.IsNullOrEmpty(inimetadatos) Then
-                inimetadatos = ntnUsePDfMetadata.rutaIniMetadatos
+                inimetadatos = ntnUsePdfNet.rutaIniMetadatos
             End If
-            ntnUsePDfMetadata.propRalraNix.oMetaDatos = New PdfNet.CMetaDatos
-            ntnUsePDfMetadata.nombreSeccionMetadatos = metadata
-            ntnUsePDfMetadata.annadirMetadatosIni(inimetadatos)
-            Dim resultado As Hashtable = ntnUsePDfMetadata.propRalraNix.oMetaDatos.ObtenerInfo()
+            ntnUsePdfNet.propRalraNix.oMetaDatos = New PdfNet.CMetaDatos
+            ntnUsePdfNet.nombreSeccionMetadatos = metadata
+            ntnUsePdfNet.annadirMetadatosIni(inimetadatos)
+            Dim resultado As IDictionary = ntnUsePdfNet.propRalraNix.oMetaDatos.ObtenerInfo()
             ' The arrays are sized by upper bound, so each has one spare slot. Hashtable Keys and
             ' Values enumerate in the same order, so index i pairs a title with its value.
             Dim oArrValores(resultado.Count) As String
@@ -102,13 +102,13 @@ Partial Public Class PdfNet
                         rect = New iTextSharp.text.Rectangle(tWidth, tHeight)
                         pdfBuilder = New Document(rect)
                         escritorPdf = PdfWriter.GetInstance(pdfBuilder, msBytes)
-                        escritorPdf.SetPdfVersion(PdfWriter.PDF_VERSION_1_6)
+                        escritorPdf.SetPdfVersion(PdfWriter.PdfVersion16)
                         ' Keywords and info entries are set only for the first image, before Open,
                         ' so they apply once to the whole file.
                         If Not String.IsNullOrEmpty(m_PalabrasClave) Then pdfBuilder.AddKeywords(m_PalabrasClave)
                         If oMetaDatos.bYaInicializado Then
                             If agnadirMetadatos Then
-                                Dim info As Hashtable = oMetaDatos.ObtenerInfo
+                                Dim info As IDictionary = oMetaDatos.ObtenerInfo
                                 If info IsNot Nothing Then
                                     Dim values As IDictionaryEnumerator = info.GetEnumerator()
                                     While (values.MoveNext())
@@ -232,10 +232,10 @@ Partial Public Class PdfNet
                 Try
                     Dim escritorPdf As PdfWriter = PdfWriter.GetInstance(pdfBuilder, msBytes)
 
-                    escritorPdf.SetPdfVersion(PdfWriter.PDF_VERSION_1_6)
+                    escritorPdf.SetPdfVersion(PdfWriter.PdfVersion16)
                     If oMetaDatos.bYaInicializado Then
                         If addMetadata Then
-                            Dim info As Hashtable = oMetaDatos.ObtenerInfo
+                            Dim info As IDictionary = oMetaDatos.ObtenerInfo
                             If info IsNot Nothing Then
                                 Dim values As IDictionaryEnumerator = info.GetEnumerator()
                                 While (values.MoveNext())
@@ -340,7 +340,7 @@ Partial Public Class PdfNet
     <Microsoft.VisualBasic.ComClass("A891245E-6E28-4087-94F2-4B9733824FCB", "80F947E4-8144-4ccc-8298-C1E15FB46DCC", "3CE9AE9C-8A88-429a-8E53-BB5101F03C50")>
     Public Class CMetaDatos
         Friend bYaInicializado As Boolean = False
-        Friend metadatos As Hashtable
+        Friend metadatos As System.util.NullValueDictionary(Of String, String)
         ''' <summary>
         ''' A new instance already holds a Producer entry, so it starts initialised.
         ''' </summary>
@@ -348,10 +348,10 @@ Partial Public Class PdfNet
             AnnadirMetaDato("Producer", "Ejemplo Software S.L.")
         End Sub
         ''' <summary>
-        ''' The given table is kept by reference, not copied.
+        ''' The given table (a reader's Info) is copied.
         ''' </summary>
-        Friend Sub New(info As Hashtable)
-            metadatos = info
+        Friend Sub New(info As System.util.INullValueDictionary(Of String, String))
+            metadatos = New System.util.NullValueDictionary(Of String, String)(info)
             bYaInicializado = True
         End Sub
 
@@ -372,7 +372,7 @@ Partial Public Class PdfNet
                 ' empty table. Hashtable.Add throws on a duplicate or Nothing title; that returns
                 ' 1 and keeps the old value.
                 If Not bYaInicializado Then bYaInicializado = True
-                If metadatos Is Nothing Then metadatos = New Hashtable
+                If metadatos Is Nothing Then metadatos = New System.util.NullValueDictionary(Of String, String)
 
                 metadatos.Add(Titulo, Descripcion)
 
@@ -430,20 +430,17 @@ Partial Public Class PdfNet
         '</summary>
         '<returns> Objeto de tipo Collection que contiene todos los metadatos añadidos.</returns>
         <System.Runtime.InteropServices.ComVisible(False)>
-        Public Function ObtenerColeccionMetadatos() As Collection
+        Public Function ObtenerColeccionMetadatos() As Microsoft.VisualBasic.Collection
             ' Collection keys ignore case, so two titles differing only in case make Add throw,
             ' and the function then returns Nothing.
-            Dim colec As New Collection
+            Dim colec As New Microsoft.VisualBasic.Collection
             Try
 
                 If Me.bYaInicializado Then
 
-                    Dim DefaultValues As IDictionaryEnumerator = metadatos.GetEnumerator()
-
-                    While (DefaultValues.MoveNext())
-                        Dim i As DictionaryEntry = DefaultValues.Current
+                    For Each i In metadatos
                         colec.Add(i.Value, i.Key)
-                    End While
+                    Next
                     Return colec
                 End If
             Catch ex As Exception
@@ -453,7 +450,7 @@ Partial Public Class PdfNet
             Return Nothing
         End Function
 
-        Public Function ObtenerInfo() As Hashtable
+        Public Function ObtenerInfo() As System.util.NullValueDictionary(Of String, String)
             If bYaInicializado Then
                 ' The live table is returned, so changes the caller makes also change this object.
                 Return metadatos

@@ -28,7 +28,7 @@ Partial Public Class PdfNet
         ''Traspaso de metadatos a PDF
         If oMetaDatos.bYaInicializado = True Then
             If agnadirMetadatos = True Then
-                Dim hash As Hashtable = oMetaDatos.ObtenerInfo()
+                Dim hash As IDictionary = oMetaDatos.ObtenerInfo()
                 If hash IsNot Nothing Then
                     Dim e As IDictionaryEnumerator = hash.GetEnumerator()
                     While e.MoveNext()
@@ -42,8 +42,8 @@ Partial Public Class PdfNet
         Dim outputIntent As PdfDictionary = New PdfDictionary(PdfName.OUTPUTINTENT)
         outputIntent.Put(PdfName.OUTPUTCONDITIONIDENTIFIER, New PdfString("sRGB IEC61966-2.1"))
         outputIntent.Put(PdfName.INFO, New PdfString("sRGB IEC61966-2.1"))
-        outputIntent.Put(PdfName.S, PdfName.GTS_PDFA1)
-        Dim icc As ICC_Profile = ICC_Profile.GetInstance(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "spool\drivers\color\sRGB Color Space Profile.icm"))
+        outputIntent.Put(PdfName.S, PdfName.GtsPdfa1)
+        Dim icc As IccProfile = IccProfile.GetInstance(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "spool\drivers\color\sRGB Color Space Profile.icm"))
         Dim destProf As PdfICCBased = New PdfICCBased(icc)
         ' The Alternate entry is removed from the profile stream before it is embedded.
         destProf.Remove(PdfName.ALTERNATE)

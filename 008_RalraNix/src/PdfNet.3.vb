@@ -235,7 +235,7 @@ Partial Public Class PdfNet
                 Dim usaPfx As Boolean = File.Exists(rutCertificado)
                 Dim pfx As Org.BouncyCastle.Pkcs.Pkcs12Store
                 If usaPfx Then
-                    pfx = New Org.BouncyCastle.Pkcs.Pkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
+                    pfx = CrearPkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
                 End If
 
                 Try
@@ -258,7 +258,7 @@ Partial Public Class PdfNet
                         For k As Integer = 0 To ce.Length - 1
                             chain(k) = ce(k).Certificate
                         Next
-                        appearance.SetCrypto(pk, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        appearance.SetCrypto(pk, chain, Nothing, PdfSignatureAppearance.WincerSigned)
                         appearance.Reason = m_RazondeFirma
                         appearance.Location = m_Localizacion
                         If FirmaVisible Then
@@ -268,7 +268,7 @@ Partial Public Class PdfNet
                             End If
                         End If
                         If usarServicioSelladoTiempo Then
-                            Dim pfxTsp As New Org.BouncyCastle.Pkcs.Pkcs12Store()
+                            Dim pfxTsp As Org.BouncyCastle.Pkcs.Pkcs12Store = CrearPkcs12Store()
                             Dim nombreCertificado = chain(ultimoCertficado).SubjectDN.ToString()   ' la última entrada es el principal
                             Dim certEntry As New Org.BouncyCastle.Pkcs.X509CertificateEntry(chain(ultimoCertficado))
                             pfxTsp.SetCertificateEntry(nombreCertificado, certEntry)
@@ -301,7 +301,7 @@ Partial Public Class PdfNet
                         End Try
                         Dim certParser As New Org.BouncyCastle.X509.X509CertificateParser()
                         Dim chain As Org.BouncyCastle.X509.X509Certificate() = {certParser.ReadCertificate(CertificadoSeleccionado.RawData)}
-                        appearance.SetCrypto(Nothing, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        appearance.SetCrypto(Nothing, chain, Nothing, PdfSignatureAppearance.WincerSigned)
                         appearance.Reason = m_RazondeFirma
                         appearance.Location = m_Localizacion
                         If FirmaVisible Then
@@ -312,7 +312,7 @@ Partial Public Class PdfNet
                         End If
                         If Not usarServicioSelladoTiempo Then
                             '=== Otra forma !! === > Calcular el Hash de los bytes manualmente
-                            Dim sig As PdfSignature = New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+                            Dim sig As PdfSignature = New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
                             sig.Date = New PdfDate(appearance.SignDate)
                             sig.Name = PdfPKCS7.GetSubjectFields(chain(0)).GetField("CN")
                             If appearance.Reason <> Nothing Then
@@ -327,7 +327,7 @@ Partial Public Class PdfNet
                             ' your key estimate
                             Dim contentEstimated As Integer = 4000
                             ' Prepare the document for signing
-                            Dim exc As New Hashtable()
+                            Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
                             exc(PdfName.CONTENTS) = contentEstimated * 2 + 2
                             appearance.PreClose(exc)
                             ' Use the file-stream to get the hash

@@ -88,7 +88,7 @@ Partial Public Class PdfNet
                     oPDF = New Document(rsize)
 
                     Dim _PdfWriter As PdfWriter = PdfWriter.GetInstance(oPDF, msPDF)
-                    _PdfWriter.SetPdfVersion(PdfWriter.PDF_VERSION_1_6)
+                    _PdfWriter.SetPdfVersion(PdfWriter.PdfVersion16)
 
                     If Not String.IsNullOrEmpty(m_PalabrasClave) Then
                         oPDF.AddKeywords(m_PalabrasClave)
@@ -190,7 +190,7 @@ Partial Public Class PdfNet
 
                 If esP12 Then
 
-                    store = New Pkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
+                    store = CrearPkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
 
                 End If
 
@@ -230,7 +230,7 @@ Partial Public Class PdfNet
                         Next
 
                         'Poner un timestamp en caso de haberlo especificado en la propiedad
-                        appearance.SetCrypto(pk, chain2, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        appearance.SetCrypto(pk, chain2, Nothing, PdfSignatureAppearance.WincerSigned)
 
                         appearance.Reason = m_RazondeFirma
                         appearance.Location = m_Localizacion
@@ -240,7 +240,7 @@ Partial Public Class PdfNet
                             If FirmaVisible Then
 
                                 'IT33554
-                                Dim subfields As PdfPKCS7 = PdfPKCS7.GetSubjectFields(chain2(0))
+                                Dim subfields As PdfPKCS7.X509Name = PdfPKCS7.GetSubjectFields(chain2(0))
 
                                 Dim nombre As String = subfields.GetField("CN")
 
@@ -255,7 +255,7 @@ Partial Public Class PdfNet
                         If usarServicioSelladoTiempo Then
 
 
-                            Dim tsa_store As Pkcs12Store = New Pkcs12Store
+                            Dim tsa_store As Pkcs12Store = CrearPkcs12Store()
 
                             Dim friendlyName As String = chain2(chain2.Length - 1).SubjectDN.ToString()
 
@@ -272,7 +272,7 @@ Partial Public Class PdfNet
 
                             tsa_store.Save(msstore, password.ToCharArray(), random)
 
-                            ObmezaAgent.tsa.TSASign.SignHashed(New X509Certificate2(msstore.ToArray(), password, X509KeyStorageFlags.PersistKeySet Or X509KeyStorageFlags.Exportable), chain2, appearance, WebSelladoTiempo, UsuarioSelladoTiempo, PasswordSelladoTiempo)
+                            TSASign.SignHashed(New X509Certificate2(msstore.ToArray(), password, X509KeyStorageFlags.PersistKeySet Or X509KeyStorageFlags.Exportable), chain2, appearance, WebSelladoTiempo, UsuarioSelladoTiempo, PasswordSelladoTiempo)
 
                         End If
 
@@ -313,7 +313,7 @@ Partial Public Class PdfNet
                         Dim cp As X509CertificateParser = New X509CertificateParser()
                         Dim chain As Org.BouncyCastle.X509.X509Certificate() = New Org.BouncyCastle.X509.X509Certificate() {cp.ReadCertificate(cert.RawData)}
 
-                        appearance.SetCrypto(Nothing, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        appearance.SetCrypto(Nothing, chain, Nothing, PdfSignatureAppearance.WincerSigned)
 
                         appearance.Reason = m_RazondeFirma
                         appearance.Location = m_Localizacion
@@ -322,7 +322,7 @@ Partial Public Class PdfNet
 
                             If FirmaVisible Then
 
-                                Dim subfields As PdfPKCS7 = PdfPKCS7.GetSubjectFields(chain(0))
+                                Dim subfields As PdfPKCS7.X509Name = PdfPKCS7.GetSubjectFields(chain(0))
 
                                 Dim nombre As String = subfields.GetField("CN")
 
@@ -335,12 +335,12 @@ Partial Public Class PdfNet
                         'IT30777
                         If Not usarServicioSelladoTiempo Then
 
-                            Dim dic As PdfSignature = New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+                            Dim dic As PdfSignature = New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
 
                             dic.Date = New PdfDate(appearance.SignDate)
 
                             'IT33554
-                            Dim subfields As PdfPKCS7 = PdfPKCS7.GetSubjectFields(chain(0))
+                            Dim subfields As PdfPKCS7.X509Name = PdfPKCS7.GetSubjectFields(chain(0))
 
                             Dim nombre As String = subfields.GetField("CN")
 
@@ -363,7 +363,7 @@ Partial Public Class PdfNet
 
                             Dim contentEstimated As Integer = 4000
 
-                            Dim exc As New Hashtable
+                            Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
 
                             exc(PdfName.CONTENTS) = contentEstimated * 2 + 2
 
@@ -486,7 +486,7 @@ Partial Public Class PdfNet
     ''' <param name="FirmaVisible">Indica si se debe mostrar la firma visible o no</param>
     ''' <returns>Array de bytes del PDF resultante o nada en caso de error.</returns>
     <System.Runtime.InteropServices.ComVisible(True)>
-    Public Function ConvertirYFirmarFMultiImg(ByVal ArrFImg As List(Of IO.Stream), ByRef rutaPDF As String, ByVal rutCertificado As String, ByVal password As String, ByVal FirmaVisible As Boolean) As Byte()
+    Public Function ConvertirYFirmarFMultiImg(ByVal ArrFImg As List(Of System.IO.Stream), ByRef rutaPDF As String, ByVal rutCertificado As String, ByVal password As String, ByVal FirmaVisible As Boolean) As Byte()
 
         Dim fEntrada As FIBITMAP
         Dim datInicio As DateTime = DateTime.Now
@@ -529,7 +529,7 @@ Partial Public Class PdfNet
                     oPDF = New Document(rsize)
 
                     Dim _PdfWriter As PdfWriter = PdfWriter.GetInstance(oPDF, msPDF)
-                    _PdfWriter.SetPdfVersion(PdfWriter.PDF_VERSION_1_6)
+                    _PdfWriter.SetPdfVersion(PdfWriter.PdfVersion16)
 
                     If Not String.IsNullOrEmpty(m_PalabrasClave) Then
                         oPDF.AddKeywords(m_PalabrasClave)
@@ -631,7 +631,7 @@ Partial Public Class PdfNet
 
                 If esP12 Then
 
-                    store = New Pkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
+                    store = CrearPkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
 
                 End If
 
@@ -671,7 +671,7 @@ Partial Public Class PdfNet
                         Next
 
 
-                        appearance.SetCrypto(pk, chain2, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        appearance.SetCrypto(pk, chain2, Nothing, PdfSignatureAppearance.WincerSigned)
 
                         appearance.Reason = m_RazondeFirma
                         appearance.Location = m_Localizacion
@@ -681,7 +681,7 @@ Partial Public Class PdfNet
                             If FirmaVisible Then
 
                                 'IT33554
-                                Dim subfields As PdfPKCS7 = PdfPKCS7.GetSubjectFields(chain2(0))
+                                Dim subfields As PdfPKCS7.X509Name = PdfPKCS7.GetSubjectFields(chain2(0))
 
                                 Dim nombre As String = subfields.GetField("CN")
 
@@ -696,7 +696,7 @@ Partial Public Class PdfNet
                         If usarServicioSelladoTiempo Then
 
 
-                            Dim tsa_store As Pkcs12Store = New Pkcs12Store
+                            Dim tsa_store As Pkcs12Store = CrearPkcs12Store()
 
                             Dim friendlyName As String = chain2(chain2.Length - 1).SubjectDN.ToString()
 
@@ -713,7 +713,7 @@ Partial Public Class PdfNet
 
                             tsa_store.Save(msstore, password.ToCharArray(), random)
 
-                            ObmezaAgent.tsa.TSASign.SignHashed(New X509Certificate2(msstore.ToArray(), password, X509KeyStorageFlags.PersistKeySet Or X509KeyStorageFlags.Exportable), chain2, appearance, WebSelladoTiempo, UsuarioSelladoTiempo, PasswordSelladoTiempo)
+                            TSASign.SignHashed(New X509Certificate2(msstore.ToArray(), password, X509KeyStorageFlags.PersistKeySet Or X509KeyStorageFlags.Exportable), chain2, appearance, WebSelladoTiempo, UsuarioSelladoTiempo, PasswordSelladoTiempo)
 
                         End If
 
@@ -754,7 +754,7 @@ Partial Public Class PdfNet
                         Dim cp As X509CertificateParser = New X509CertificateParser()
                         Dim chain As Org.BouncyCastle.X509.X509Certificate() = New Org.BouncyCastle.X509.X509Certificate() {cp.ReadCertificate(cert.RawData)}
 
-                        appearance.SetCrypto(Nothing, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        appearance.SetCrypto(Nothing, chain, Nothing, PdfSignatureAppearance.WincerSigned)
 
                         appearance.Reason = m_RazondeFirma
                         appearance.Location = m_Localizacion
@@ -763,7 +763,7 @@ Partial Public Class PdfNet
 
                             If FirmaVisible Then
 
-                                Dim subfields As PdfPKCS7 = PdfPKCS7.GetSubjectFields(chain(0))
+                                Dim subfields As PdfPKCS7.X509Name = PdfPKCS7.GetSubjectFields(chain(0))
 
                                 Dim nombre As String = subfields.GetField("CN")
 
@@ -776,12 +776,12 @@ Partial Public Class PdfNet
                         'IT30777
                         If Not usarServicioSelladoTiempo Then
 
-                            Dim dic As PdfSignature = New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+                            Dim dic As PdfSignature = New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
 
                             dic.Date = New PdfDate(appearance.SignDate)
 
                             'IT33554
-                            Dim subfields As PdfPKCS7 = PdfPKCS7.GetSubjectFields(chain(0))
+                            Dim subfields As PdfPKCS7.X509Name = PdfPKCS7.GetSubjectFields(chain(0))
 
                             Dim nombre As String = subfields.GetField("CN")
 
@@ -804,7 +804,7 @@ Partial Public Class PdfNet
 
                             Dim contentEstimated As Integer = 4000
 
-                            Dim exc As New Hashtable
+                            Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
 
                             exc(PdfName.CONTENTS) = contentEstimated * 2 + 2
 

@@ -106,7 +106,7 @@ Partial Public Class PdfNet
                 End If
                 bExiste = File.Exists(rutCertificado)
                 If bExiste Then
-                    store = New Pkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), [password].ToCharArray())
+                    store = CrearPkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), [password].ToCharArray())
                 End If
 
 
@@ -126,7 +126,7 @@ Partial Public Class PdfNet
                         For k As Integer = 0 To ce.Length - 1
                             chain(k) = ce(k).Certificate
                         Next
-                        [appearance].SetCrypto(pk, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        [appearance].SetCrypto(pk, chain, Nothing, PdfSignatureAppearance.WincerSigned)
 
                         [appearance].Reason = m_RazondeFirma
                         [appearance].Location = m_Localizacion
@@ -139,7 +139,7 @@ Partial Public Class PdfNet
                             End If
                         End If
                         If usarServicioSelladoTiempo Then
-                            Dim store2 As New Pkcs12Store
+                            Dim store2 As Pkcs12Store = CrearPkcs12Store()
                             Dim primerValorDiccionario As String = chain(nCerts).SubjectDN.ToString
                             Dim primerValorEntrada As New X509CertificateEntry(chain(nCerts))
 
@@ -175,7 +175,7 @@ Partial Public Class PdfNet
 
                         cadenaCertificacones = {parser.ReadCertificate(cert.RawData)}
 
-                        [appearance].SetCrypto(Nothing, cadenaCertificacones, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        [appearance].SetCrypto(Nothing, cadenaCertificacones, Nothing, PdfSignatureAppearance.WincerSigned)
                         [appearance].Reason = m_RazondeFirma
                         [appearance].Location = m_Localizacion
 
@@ -187,7 +187,7 @@ Partial Public Class PdfNet
                             End If
                         End If
                         If Not usarServicioSelladoTiempo Then
-                            Dim dic As New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+                            Dim dic As New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
                             dic.Date = New PdfDate(appearance.SignDate)
                             dic.Name = PdfPKCS7.GetSubjectFields(cadenaCertificacones(0)).GetField("CN")
                             If appearance.Reason <> vbNullString Then
@@ -199,7 +199,7 @@ Partial Public Class PdfNet
                             appearance.CryptoDictionary = dic
 
                             Dim estimatedSize As Integer = 4000
-                            Dim exc As New Hashtable
+                            Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
                             exc(PdfName.CONTENTS) = CInt(estimatedSize * 2 + 2)
                             appearance.PreClose(exc)
 
@@ -332,7 +332,7 @@ Partial Public Class PdfNet
 
             If (AnguloRotacionRectanguloFirmaVisible <> EnumAnguloRotacion.Grados0) Then
                 matriz.Rotate(AnguloRotacionRectanguloFirmaVisible, System.Drawing.Drawing2D.MatrixOrder.Append)
-                n2.Transform(matriz)
+                n2.ConcatCtm(matriz.Elements(0), matriz.Elements(1), matriz.Elements(2), matriz.Elements(3), matriz.Elements(4), matriz.Elements(5))
             End If
             Dim ct2 As New iTextSharp.text.pdf.ColumnText(n2)
             ct2.RunDirection = 1

@@ -89,7 +89,7 @@ Partial Public Class PdfNet
             ' Buscamos el certificado que vamos a usar para firmar
             Dim pk12 As Pkcs12Store
             If soloCadenaPwd Then
-                pk12 = New Pkcs12Store(New FileStream(rutaCertificado, FileMode.Open, FileAccess.Read), Password.ToCharArray)
+                pk12 = CrearPkcs12Store(New FileStream(rutaCertificado, FileMode.Open, FileAccess.Read), Password.ToCharArray)
             End If
 
             ' La propiedad de firma y los parámetros de certificado y clave se pueden obtener a partir del objeto
@@ -123,7 +123,7 @@ Partial Public Class PdfNet
                     chain(k) = ne(k).Certificate
                 Next
 
-                sap.SetCrypto(pk, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                sap.SetCrypto(pk, chain, Nothing, PdfSignatureAppearance.WincerSigned)
                 sap.Reason = Me.m_RazondeFirma
                 sap.Location = Me.m_Localizacion
 #Region "Firma con Sellado de Tiempo"
@@ -146,7 +146,7 @@ Partial Public Class PdfNet
 
                 If usarServicioSelladoTiempo Then
                     'Pasamos a byte para guardarlo temporalmente
-                    Dim pkTemp As New Pkcs12Store
+                    Dim pkTemp As Pkcs12Store = CrearPkcs12Store()
 
                     Dim miX509Defincion As String = chain(iChain).SubjectDN.ToString
                     Dim miNustraOtraEntry As New X509CertificateEntry(chain(iChain))
@@ -190,7 +190,7 @@ Partial Public Class PdfNet
                             {certificateParser.ReadCertificate(certificado2.RawData)}
 
                         ' Creamos el proceso de firma
-                        sap.SetCrypto(Nothing, chain2, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        sap.SetCrypto(Nothing, chain2, Nothing, PdfSignatureAppearance.WincerSigned)
                         sap.Reason = Me.m_RazondeFirma
                         sap.Location = Me.m_Localizacion
 
@@ -213,8 +213,8 @@ Partial Public Class PdfNet
                         If Not usarServicioSelladoTiempo Then
 
                             ' Asignamos al diccionario
-                            Dim dic As PdfSignature = New PdfSignature(PdfName.ADOBE_PPKMS, _
-                                  PdfName.ADBE_PKCS7_SHA1)
+                            Dim dic As PdfSignature = New PdfSignature(PdfName.AdobePpkms, _
+                                  PdfName.AdbePkcs7Sha1)
 
                             dic.Date = New PdfDate(sap.SignDate)
                             dic.Name = PdfPKCS7.GetSubjectFields(chain2(0)).GetField("CN")
@@ -229,7 +229,7 @@ Partial Public Class PdfNet
                             sap.CryptoDictionary = dic
                             Dim contentEstimated As Integer = 4000
 
-                            Dim TimeStamp As New Hashtable
+                            Dim TimeStamp As New System.util.NullValueDictionary(Of PdfName, Integer)()
                             TimeStamp(PdfName.CONTENTS) = contentEstimated * 2 + 2
 
                             sap.PreClose(TimeStamp)
@@ -389,10 +389,10 @@ Partial Public Class PdfNet
                 Dim outputIntents As New PdfDictionary(PdfName.OUTPUTINTENT)
                 outputIntents.Put(PdfName.OUTPUTCONDITIONIDENTIFIER, New PdfString("sRGB IEC61966-2.1"))
                 outputIntents.Put(PdfName.INFO, New PdfString("sRGB IEC61966-2.1"))
-                outputIntents.Put(PdfName.S, PdfName.GTS_PDFA1)
+                outputIntents.Put(PdfName.S, PdfName.GtsPdfa1)
 
                 'Installation of the sRGB color profile
-                Dim icc As iTextSharp.text.pdf.ICC_Profile = ICC_Profile.GetInstance(System.Environment.GetFolderPath(System.Environment.SpecialFolder.System) & "\spool\drivers\color\sRGB Color Space Profile.icm")
+                Dim icc As iTextSharp.text.pdf.IccProfile = IccProfile.GetInstance(System.Environment.GetFolderPath(System.Environment.SpecialFolder.System) & "\spool\drivers\color\sRGB Color Space Profile.icm")
                 Dim pdfIcc As New PdfICCBased(icc)
                 pdfIcc.Remove(PdfName.ALTERNATE)
                 outputIntents.Put(PdfName.DESTOUTPUTPROFILE, writer.AddToBody(pdfIcc).IndirectReference())
@@ -420,7 +420,7 @@ Partial Public Class PdfNet
                 Dim bAgnadidoMetadato As Boolean = False
                 Dim cabeceraActual As String = String.Empty
 
-                For Each entrada As DictionaryEntry In reader.Info
+                For Each entrada In reader.Info
 
                     cabeceraActual = entrada.Key.ToString
 
@@ -438,7 +438,7 @@ Partial Public Class PdfNet
                 If Me.oMetaDatos.bYaInicializado Then
                     If agnadirMetadatosAdicionales Then
 
-                        For Each entrada As DictionaryEntry In oMetaDatos.ObtenerInfo
+                        For Each entrada In oMetaDatos.ObtenerInfo
 
                             cabeceraActual = entrada.Key.ToString
 
@@ -493,7 +493,7 @@ Partial Public Class PdfNet
             xmlDoc.XmlResolver = Nothing
             xmlDoc.LoadXml(stringXML)
 
-            Dim element As Xml.XmlNodeList = xmlDoc.GetElementsByTagName("pdfaid:conformance")
+            Dim element As System.Xml.XmlNodeList = xmlDoc.GetElementsByTagName("pdfaid:conformance")
             If element IsNot Nothing Then
                 If element.Count > 0 Then
                     If element.Item(0).FirstChild.Value.ToUpper() = "A" OrElse element.Item(0).FirstChild.Value.ToUpper() = "B" Then
@@ -529,10 +529,10 @@ Partial Public Class PdfNet
             Dim outputIntents As New PdfDictionary(PdfName.OUTPUTINTENT)
             outputIntents.Put(PdfName.OUTPUTCONDITION, New PdfString("sRGB IEC61966-2.1"))
             outputIntents.Put(PdfName.INFO, New PdfString("sRGB IEC61966-2.1"))
-            outputIntents.Put(PdfName.S, PdfName.GTS_PDFA1)
+            outputIntents.Put(PdfName.S, PdfName.GtsPdfa1)
 
             'Installation of the sRGB color profile
-            Dim icc As iTextSharp.text.pdf.ICC_Profile = ICC_Profile.GetInstance(System.Environment.GetFolderPath(System.Environment.SpecialFolder.System) & "\spool\drivers\color\sRGB Color Space Profile.icm")
+            Dim icc As iTextSharp.text.pdf.IccProfile = IccProfile.GetInstance(System.Environment.GetFolderPath(System.Environment.SpecialFolder.System) & "\spool\drivers\color\sRGB Color Space Profile.icm")
             Dim pdfIcc As New PdfICCBased(icc)
             pdfIcc.Remove(PdfName.ALTERNATE)
             outputIntents.Put(PdfName.DESTOUTPUTPROFILE, sap.Stamper.Writer.AddToBody(pdfIcc).IndirectReference())

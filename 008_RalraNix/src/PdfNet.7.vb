@@ -81,7 +81,7 @@ Partial Public Class PdfNet
 
                     Dim cp As New X509CertificateParser()
                     Dim bcchain As Org.BouncyCastle.X509.X509Certificate() = New Org.BouncyCastle.X509.X509Certificate() {cp.ReadCertificate(certificate.RawData)}
-                    appearance.SetCrypto(Nothing, bcchain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                    appearance.SetCrypto(Nothing, bcchain, Nothing, PdfSignatureAppearance.WincerSigned)
                     appearance.Reason = m_RazondeFirma
                     appearance.Location = m_Localizacion
                     If FirmaVisible Then
@@ -105,7 +105,7 @@ Partial Public Class PdfNet
 
                     If Not usarServicioSelladoTiempo Then
 
-                        Dim dic As New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+                        Dim dic As New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
                         dic.Date = New PdfDate(appearance.SignDate)
                         dic.Name = iTextSharp.text.pdf.PdfPKCS7.GetSubjectFields(bcchain(0)).GetField("CN")
                         If Not appearance.Reason = Nothing Then
@@ -117,7 +117,7 @@ Partial Public Class PdfNet
                         appearance.CryptoDictionary = dic
 
                         Dim estimatedSize As Integer = 4000
-                        Dim exc As New Hashtable
+                        Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
                         exc(PdfName.CONTENTS) = estimatedSize * 2 + 2
                         appearance.PreClose(exc)
                         Dim sha256 As HashAlgorithm = New SHA256Managed()
@@ -213,7 +213,7 @@ Partial Public Class PdfNet
                         End If
                         Dim stamper As New PdfStamper(reader, writerstream)
                         If oMetaDatos.bYaInicializado Then
-                            Dim meta As Hashtable = oMetaDatos.ObtenerInfo
+                            Dim meta As IDictionary = oMetaDatos.ObtenerInfo
                             stamper.MoreInfo = meta
                             stamper.XmpMetadata = oMetaDatos.ObtenerStream
                         End If
@@ -268,7 +268,7 @@ Partial Public Class PdfNet
                                               PdfWriter.AllowPrinting,
                                               PdfWriter.ENCRYPTION_AES_128)
                         If oMetaDatos.bYaInicializado Then
-                            Dim meta As Hashtable = oMetaDatos.ObtenerInfo
+                            Dim meta As IDictionary = oMetaDatos.ObtenerInfo
                             stamper.MoreInfo = meta
                             stamper.XmpMetadata = oMetaDatos.ObtenerStream
                         End If
@@ -370,7 +370,7 @@ Partial Public Class PdfNet
 
                     Dim cp As New X509CertificateParser()
                     Dim bcchain As Org.BouncyCastle.X509.X509Certificate() = New Org.BouncyCastle.X509.X509Certificate() {cp.ReadCertificate(certificate.RawData)}
-                    appearance.SetCrypto(Nothing, bcchain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                    appearance.SetCrypto(Nothing, bcchain, Nothing, PdfSignatureAppearance.WincerSigned)
                     appearance.Reason = m_RazondeFirma
                     appearance.Location = m_Localizacion
                     If FirmaVisible Then
@@ -395,7 +395,7 @@ Partial Public Class PdfNet
                     End If
 
                     If Not usarServicioSelladoTiempo Then
-                        Dim dic As New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+                        Dim dic As New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
                         dic.Date = New PdfDate(appearance.SignDate)
                         dic.Name = iTextSharp.text.pdf.PdfPKCS7.GetSubjectFields(bcchain(0)).GetField("CN")
                         If Not appearance.Reason = Nothing Then
@@ -407,7 +407,7 @@ Partial Public Class PdfNet
                         appearance.CryptoDictionary = dic
 
                         Dim estimatedSize As Integer = 4000
-                        Dim exc As New Hashtable
+                        Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
                         exc(PdfName.CONTENTS) = estimatedSize * 2 + 2
                         appearance.PreClose(exc)
                         Dim sha256 As HashAlgorithm = New System.Security.Cryptography.SHA1CryptoServiceProvider()
@@ -472,168 +472,6 @@ Partial Public Class PdfNet
     <System.Runtime.InteropServices.ComVisible(True)>
     Public Function firmarYEncriptarPDF(ByVal rutaPDF As String, ByVal rutaCertificado As String, ByVal Password As String, ByVal passwordEncriptacionPropietario As String, ByVal passwordEncriptacionUsuario As String) As Integer
         Return firmarYEncriptarPDF(rutaPDF, rutaCertificado, Password, False, passwordEncriptacionPropietario, passwordEncriptacionUsuario)
-    End Function
-
-    <System.Runtime.InteropServices.ComVisible(True)>
-    Public Function firmarYEncriptarPDF(ByVal rutaPDF As String, ByVal rutaCertificado As String, ByVal Password As String, ByVal FirmaVisible As Boolean, ByVal passwordEncriptacionPropietario As String, ByVal passwordEncriptacionUsuario As String) As Integer
-
-        If Not validado Then
-            m_UltimaExcepcion = Excepciones(10)
-            Return False
-        End If
-        Dim rutaFirmada As String = rutaPDF & "firmado"
-        Dim fos As New FileStream(rutaFirmada, FileMode.Create, FileAccess.Write)
-
-        Try
-            Dim firmaFallida As Boolean
-            Dim reader As New PdfReader(rutaPDF, System.Text.Encoding.ASCII.GetBytes(passwordEncriptacionPropietario))
-            Dim esDocumentoPDFA As Boolean = IsPDFADocument(reader)
-
-            Dim stamper As PdfStamper
-            If esDocumentoPDFA Then
-                stamper = iTextSharp.text.pdf.PdfStamper.CreateSignature(reader, fos, vbNullChar)
-            Else
-                stamper = iTextSharp.text.pdf.PdfStamper.CreateSignature(reader, fos, vbNullChar, Nothing, False)
-                stamper.SetEncryption(System.Text.Encoding.ASCII.GetBytes(passwordEncriptacionUsuario),
-                                      System.Text.Encoding.ASCII.GetBytes(passwordEncriptacionPropietario),
-                                      PdfWriter.AllowScreenReaders Or PdfWriter.AllowPrinting,
-                                      PdfWriter.ENCRYPTION_AES_128)
-            End If
-
-            If Not esDocumentoPDFA AndAlso oMetaDatos.bYaInicializado Then
-                stamper.MoreInfo = oMetaDatos.ObtenerInfo()
-                stamper.XmpMetadata = oMetaDatos.ObtenerStream
-            End If
-
-
-            Dim appearance As PdfSignatureAppearance = stamper.SignatureAppearance
-
-
-            Try
-                Dim store As X509Store = New X509Store()
-                store.Open(OpenFlags.ReadOnly)
-
-
-                Dim coleccion As New X509Certificate2Collection()
-                Dim dfbcertificadosNoValidos As New X509Certificate2Collection()
-
-                If SeleccionarCertificado(rutaCertificado, Password, coleccion, dfbcertificadosNoValidos) Then
-                    If Not esDocumentoPDFA AndAlso oMetaDatos.bYaInicializado Then
-                        stamper.MoreInfo = oMetaDatos.ObtenerInfo()
-                        stamper.XmpMetadata = oMetaDatos.ObtenerStream
-                    End If
-
-                    Dim certificate As X509Certificate2 = coleccion(0)
-
-                    Dim textoCSV As String = String.Empty
-                    If ponerMetadatoCSV OrElse (Me.MostrarTextoPersonalizadoFirmaVisible AndAlso Me.TextoPersonalizadoFirmaVisible.Contains("$CSV$")) Then
-                        textoCSV = obtenerHashDocumentoYCertificado(certificate, rutaPDF)
-                    End If
-
-                    If Not esDocumentoPDFA AndAlso ponerMetadatoCSV AndAlso Not String.IsNullOrEmpty(textoCSV) Then
-                        oMetaDatos.AnnadirMetaDato(C_TituloMetadatoCSV, textoCSV)
-                    End If
-                    If Not esDocumentoPDFA AndAlso oMetaDatos.bYaInicializado Then
-                        stamper.MoreInfo = oMetaDatos.ObtenerInfo
-                        stamper.XmpMetadata = oMetaDatos.ObtenerStream
-                    End If
-                    Dim certificateParser As X509CertificateParser = New X509CertificateParser()
-                    Dim chain As Org.BouncyCastle.X509.X509Certificate() = New Org.BouncyCastle.X509.X509Certificate() {certificateParser.ReadCertificate(certificate.RawData)}
-                    appearance.SetCrypto(Nothing, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
-                    appearance.Reason = m_RazondeFirma
-                    appearance.Location = m_Localizacion
-                    If FirmaVisible Then
-                        If FirmaVisible Then
-                            If esDocumentoPDFA Then
-                                'Preparar metadatos de firma visible en pdfa
-                                prepararFirmaVisiblePDFA(reader, appearance)
-                                Dim oUtilMetaDatos As New CMetaDatos(reader.Info)
-                                Dim valorCSVExistente As String = oUtilMetaDatos.ObtenerMetadato(C_TituloMetadatoCSV)
-                                If Not valorCSVExistente = "" Then textoCSV = valorCSVExistente
-
-                            End If
-
-                            'Obtener el nombre del firmante
-                            Dim sCN As String = iTextSharp.text.pdf.PdfPKCS7.GetSubjectFields(chain(0)).GetField("CN")
-
-
-                            realizarRectanguloFirmaVisible(appearance, sCN, textoCSV)
-
-
-                        End If
-                    End If
-
-                    If Not usarServicioSelladoTiempo Then
-                        Dim dic As PdfSignature = New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
-                        dic.Date = New PdfDate(appearance.SignDate)
-                        dic.Name = iTextSharp.text.pdf.PdfPKCS7.GetSubjectFields(chain(0)).GetField("CN")
-                        If appearance.Reason <> Nothing Then
-                            dic.Reason = appearance.Reason
-                        End If
-                        If appearance.Location <> Nothing Then
-                            dic.Location = appearance.Location
-                        End If
-                        appearance.CryptoDictionary = dic
-                        Dim exc As Integer = 4000
-                        Dim table As Hashtable = New Hashtable()
-                        table(PdfName.CONTENTS) = exc * 2 + 2
-                        appearance.PreClose(table)
-                        Dim algoritmoHash As HashAlgorithm = New SHA1CryptoServiceProvider()
-                        Dim rangeStream As Stream = appearance.RangeStream
-                        Dim num As Integer = 0
-                        Dim buffer(8191) As Byte
-                        num = rangeStream.Read(buffer, 0, 8192)
-                        While num > 0
-                            algoritmoHash.TransformBlock(buffer, 0, num, buffer, 0)
-                            num = rangeStream.Read(buffer, 0, 8192)
-                        End While
-
-                        algoritmoHash.TransformFinalBlock(buffer, 0, 0)
-                        Dim firmaPk As Byte() = SignMsg(algoritmoHash.Hash, certificate, False)
-                        Dim array2 As Byte() = New Byte(exc - 1) {}
-                        Dim diccionarioPdf As PdfDictionary = New PdfDictionary()
-                        Array.Copy(firmaPk, 0, array2, 0, firmaPk.Length)
-                        diccionarioPdf.Put(PdfName.CONTENTS, (New PdfString(array2)).SetHexWriting(True))
-                        appearance.Close(diccionarioPdf)
-                    Else
-                        TSASign.SignHashed(certificate, chain, appearance, WebSelladoTiempo, UsuarioSelladoTiempo, PasswordSelladoTiempo)
-                    End If
-                Else
-
-                    Return coleccion.Count * 100 + dfbcertificadosNoValidos.Count
-
-                End If
-            Catch ex As System.Net.WebException
-                m_UltimaExcepcion = Excepciones(11)
-                firmaFallida = True
-            Catch ex As Exception
-                m_UltimaExcepcion = ex.Message
-                firmaFallida = True
-            End Try
-            If Not firmaFallida Then
-                Try
-                    System.IO.File.Copy(rutaFirmada, rutaPDF, True)
-                Catch
-                End Try
-            Else
-                Return -2
-            End If
-            Return 1
-        Catch ex As Exception
-            m_UltimaExcepcion = ex.Message
-            Return -2
-        Finally
-            Try
-                System.IO.File.Delete(rutaFirmada)
-            Catch
-                Try
-                    fos.Close()
-                    System.IO.File.Delete(rutaFirmada)
-                Catch ex As Exception
-                End Try
-            End Try
-
-        End Try
     End Function
 #End Region
 

@@ -29,7 +29,7 @@ Partial Public Class PdfNet
     ''' <returns>
     ''' 0-Pdf firmado con la info del certificado. El pdf continene un hash SHA1 del documento excluyendo el hash del certificado, encriptado con el certificado instalado en 
     ''' </returns>
-    <ComVisible(True)> Public Function firmarYEncriptarPDF(ByVal rutaPDF As String, ByVal rutaCertificado As String, ByVal Password As String, ByVal FirmaVisible As Boolean, ByVal passwordEncriptacionPropietario As String, ByVal passwordEncriptacionUsuario As String) As Integer Implements _PdfNet.firmarYEncriptarPDF
+    <ComVisible(True)> Public Function firmarYEncriptarPDF(ByVal rutaPDF As String, ByVal rutaCertificado As String, ByVal Password As String, ByVal FirmaVisible As Boolean, ByVal passwordEncriptacionPropietario As String, ByVal passwordEncriptacionUsuario As String, Optional ByVal PDFstream As Stream = Nothing) As Integer Implements _PdfNet.firmarYEncriptarPDF
 
         ' Every operation that writes files returns 10 until validado is True.
         If Not validado Then
@@ -82,7 +82,7 @@ Partial Public Class PdfNet
         Dim archivoAuxiliar As New FileStream(rutaAuxiliar, FileMode.Create, FileAccess.Write)
         ' The owner password is sent as ASCII bytes. Characters outside ASCII do not survive the
         ' conversion.
-        Dim reader As New iTextSharp.text.pdf.PdfReader(rutaPDF, System.Text.Encoding.ASCII.GetBytes(passwordEncriptacionPropietario))
+        Dim reader As iTextSharp.text.pdf.PdfReader = If(PDFstream Is Nothing, New iTextSharp.text.pdf.PdfReader(rutaPDF, System.Text.Encoding.ASCII.GetBytes(passwordEncriptacionPropietario)), New iTextSharp.text.pdf.PdfReader(PDFstream, System.Text.Encoding.ASCII.GetBytes(passwordEncriptacionPropietario), True))
         Dim stamper As PdfStamper = Nothing
         Dim pdfaDocument As Boolean
         Try
@@ -108,7 +108,7 @@ Partial Public Class PdfNet
                 stamper.XmpMetadata = oMetaDatos.ObtenerStream
             End If
 
-            If haycertificado Then pfxStore = New Pkcs12Store(New FileStream(rutaCertificado, FileMode.Open, FileAccess.Read), Password.ToCharArray())
+            If haycertificado Then pfxStore = CrearPkcs12Store(New FileStream(rutaCertificado, FileMode.Open, FileAccess.Read), Password.ToCharArray())
 
             Dim sap As PdfSignatureAppearance = stamper.SignatureAppearance
             If haycertificado Then
@@ -126,7 +126,7 @@ Partial Public Class PdfNet
                 Next
                 ' WINCER_SIGNED makes iTextSharp sign with the key on close. The file-certificate
                 ' path relies on stamper.Close in Finally to finish the signature.
-                sap.SetCrypto(pk, cadenaCertificados, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                sap.SetCrypto(pk, cadenaCertificados, Nothing, PdfSignatureAppearance.WincerSigned)
                 sap.Reason = m_RazondeFirma
                 sap.Location = m_Localizacion
 
@@ -152,7 +152,7 @@ Partial Public Class PdfNet
 
 
                     '216de esta forma mantenemos la cadena de certificados
-                    Dim nuevoPKS As Pkcs12Store = New Pkcs12Store
+                    Dim nuevoPKS As Pkcs12Store = CrearPkcs12Store()
 
 
                     ' The key and the last certificate of the chain are packed into an in-memory
@@ -188,7 +188,7 @@ Partial Public Class PdfNet
 
                         ' No key is given here, because the signature is produced outside
                         ' iTextSharp by SignMsg on the Contents placeholder.
-                        sap.SetCrypto(Nothing, cadenaCertificados, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        sap.SetCrypto(Nothing, cadenaCertificados, Nothing, PdfSignatureAppearance.WincerSigned)
 
                         sap.Reason = m_RazondeFirma
                         sap.Location = m_Localizacion
@@ -212,7 +212,7 @@ Partial Public Class PdfNet
                             ' The Adobe.PPKMS filter with the adbe.pkcs7.sha1 subfilter must match
                             ' how Contents is built below: a SHA1 of the byte ranges, signed with
                             ' SignMsg.
-                            Dim dic As PdfSignature = New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+                            Dim dic As PdfSignature = New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
                             dic.Date = New PdfDate(sap.SignDate)
                             dic.Name = PdfPKCS7.GetSubjectFields(cadenaCertificados(0)).GetField("CN")
                             If sap.Reason <> Nothing Then
@@ -227,7 +227,7 @@ Partial Public Class PdfNet
                             ' as hex, two characters per byte plus the two angle brackets, so the
                             ' placeholder is 4000 * 2 + 2 = 8002 characters.
                             Dim tamanoEstimado As Integer = 4000
-                            Dim exc As New Hashtable
+                            Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
                             exc(PdfName.CONTENTS) = tamanoEstimado * 2 + 2
                             ' PreClose fixes the byte ranges of the file, leaving only the
                             ' Contents gap open. Nothing else in the document may change after
@@ -281,7 +281,7 @@ Partial Public Class PdfNet
                 Try
                     ' The store-certificate path copies its result here. The file-certificate path
                     ' copies it in Finally, after the stamper is closed.
-                    If Not haycertificado Then File.Copy(rutaAuxiliar, rutaPDF, True)
+                    If Not haycertificado Then archivoAuxiliar.Close() : File.Copy(rutaAuxiliar, rutaPDF, True)
                 Catch ex As Exception
                 End Try
             Else
@@ -306,6 +306,7 @@ Partial Public Class PdfNet
             If haycertificado Then
                 ' With the time-stamp service the stamper is not closed here.
                 If Not usarServicioSelladoTiempo AndAlso Not stamper Is Nothing Then stamper.Close()
+                archivoAuxiliar.Close()
                 If Not Huboerror Then File.Copy(rutaAuxiliar, rutaPDF, True)
             End If
             Try
@@ -392,7 +393,7 @@ Partial Public Class PdfNet
 
         Try
             ' The reader is closed in Finally, after the Info dictionary has been taken.
-            metadatos = iTextSharpReader.Info
+            metadatos = New Hashtable(DirectCast(iTextSharpReader.Info, IDictionary))
         Catch ex As Exception
             m_UltimaExcepcion = ex.Message
             Return 500

@@ -83,7 +83,7 @@ Partial Public Class PdfNet
                     doc = New iTextSharp.text.Document(pageSize)
                     writer = PdfWriter.GetInstance(doc, msOutputPDF)
 
-                    writer.SetPdfVersion(PdfWriter.PDF_VERSION_1_6)
+                    writer.SetPdfVersion(PdfWriter.PdfVersion16)
 
                     If Not String.IsNullOrEmpty(m_PalabrasClave) Then
                         doc.AddKeywords(m_PalabrasClave)
@@ -92,7 +92,7 @@ Partial Public Class PdfNet
 
                     If oMetaDatos.bYaInicializado Then
                         If agnadirMetadatos Then
-                            Dim iDict As Hashtable = oMetaDatos.ObtenerInfo()
+                            Dim iDict As IDictionary = oMetaDatos.ObtenerInfo()
 
                             If iDict IsNot Nothing Then
                                 Dim enumerator As System.Collections.IDictionaryEnumerator = iDict.GetEnumerator()
@@ -237,7 +237,7 @@ Partial Public Class PdfNet
                     doc = New iTextSharp.text.Document(pageSize)
                     Dim writer As PdfWriter = PdfWriter.GetInstance(doc, msOutputPDF)
 
-                    writer.SetPdfVersion(PdfWriter.PDF_VERSION_1_6)
+                    writer.SetPdfVersion(PdfWriter.PdfVersion16)
 
                     If Not String.IsNullOrEmpty(m_PalabrasClave) Then
                         doc.AddKeywords(m_PalabrasClave)
@@ -246,7 +246,7 @@ Partial Public Class PdfNet
 
                     If oMetaDatos.bYaInicializado Then
                         If agnadirMetadatos Then
-                            Dim iDict As Hashtable = oMetaDatos.ObtenerInfo()
+                            Dim iDict As IDictionary = oMetaDatos.ObtenerInfo()
 
                             If iDict IsNot Nothing Then
                                 Dim enumerator As System.Collections.IDictionaryEnumerator = iDict.GetEnumerator()
@@ -366,7 +366,7 @@ Partial Public Class PdfNet
 
             Dim m As New FreeImageAPI.FIMULTIBITMAP
             Dim k As New FreeImageAPI.FIBITMAP
-            If IO.Path.GetExtension(rutaTiff).ToLower.Contains("tif") Then
+            If System.IO.Path.GetExtension(rutaTiff).ToLower.Contains("tif") Then
                 m = FreeImageAPI.FreeImage.OpenMultiBitmap(FreeImageAPI.FreeImage.GetFIFFromFilename(rutaTiff), rutaTiff, False, True, True, FREE_IMAGE_LOAD_FLAGS.DEFAULT)
 
                 Dim paginas As Object = FreeImageAPI.FreeImage.GetPageCount(m)
@@ -380,7 +380,7 @@ Partial Public Class PdfNet
 
                 Dim msOutputPDF As New MemoryStream
                 Dim strCSV As String
-                Dim istr As IO.FileStream
+                Dim istr As System.IO.FileStream
                 Dim st As PdfStamper
                 Dim bExisteCertificado As Boolean
                 Dim doc As iTextSharp.text.Document
@@ -478,7 +478,7 @@ Partial Public Class PdfNet
 
 
                 ' FileMode.Create overwrites any existing file at rutaPDF.
-                istr = New IO.FileStream(rutaPDF, IO.FileMode.Create, IO.FileAccess.Write)
+                istr = New System.IO.FileStream(rutaPDF, System.IO.FileMode.Create, System.IO.FileAccess.Write)
 
                 ' Append mode keeps the generated PDF bytes unchanged and adds the signature as an
                 ' incremental revision. Passing Nothing for the version and the temp file keeps
@@ -503,7 +503,7 @@ Partial Public Class PdfNet
                 Dim store As Pkcs12Store
                 If bExisteCertificado Then
                     'Cargar Certificado de Fichero
-                    store = New Pkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
+                    store = CrearPkcs12Store(New FileStream(rutCertificado, FileMode.Open, FileAccess.Read), password.ToCharArray())
                 End If
 
                 Try
@@ -538,7 +538,7 @@ Partial Public Class PdfNet
                         Next
 
 
-                        sap.SetCrypto(pk, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        sap.SetCrypto(pk, chain, Nothing, PdfSignatureAppearance.WincerSigned)
 
                         sap.Reason = m_RazondeFirma
                         sap.Location = m_Localizacion
@@ -549,7 +549,7 @@ Partial Public Class PdfNet
                         End If
 
                         If usarServicioSelladoTiempo Then
-                            Dim storeTemp As New Org.BouncyCastle.Pkcs.Pkcs12Store()
+                            Dim storeTemp As Org.BouncyCastle.Pkcs.Pkcs12Store = CrearPkcs12Store()
                             ' Repackages the Bouncy Castle key with a chain certificate as PKCS#12
                             ' bytes, protected with the same password, so it can be loaded as the
                             ' X509Certificate2 that TSASign.SignHashed takes.
@@ -603,7 +603,7 @@ Partial Public Class PdfNet
 
                         ' Only the public certificate is handed to iTextSharp. The signature is
                         ' made afterwards from a hash of the prepared file.
-                        sap.SetCrypto(Nothing, certChain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+                        sap.SetCrypto(Nothing, certChain, Nothing, PdfSignatureAppearance.WincerSigned)
 
                         sap.Reason = m_RazondeFirma
                         sap.Location = m_Localizacion
@@ -614,7 +614,7 @@ Partial Public Class PdfNet
                         End If
 
                         If Not usarServicioSelladoTiempo Then
-                            Dim dic As PdfSignature = New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+                            Dim dic As PdfSignature = New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
 
                             dic.Date = New PdfDate(sap.SignDate)
 
@@ -633,7 +633,7 @@ Partial Public Class PdfNet
                             ' 4000 * 2 + 2 = 8002 characters. A signature from SignMsg longer than
                             ' 4000 bytes makes Array.Copy below throw, which ends as code 5.
                             Dim estimatedSize As Integer = 4000
-                            Dim exc As Hashtable = New Hashtable
+                            Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
                             exc(PdfName.CONTENTS) = estimatedSize * 2 + 2
                             ' PreClose writes the document with that placeholder and fixes the
                             ' byte ranges. RangeStream then yields every byte except the

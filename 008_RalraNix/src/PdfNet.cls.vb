@@ -16,6 +16,7 @@ Partial Public Class PdfNet
         Dim fracasado As Boolean = False
 
         Dim document As Document = Nothing
+        Dim salida As FileStream = Nothing
         Dim fic As FIMULTIBITMAP = Nothing
         Dim FIBmp As FIBITMAP
 
@@ -51,6 +52,7 @@ Partial Public Class PdfNet
                 Dim output As FileStream = New FileStream(NombreResultado, FileMode.Create, System.IO.FileAccess.Write)
 
                 Dim writer As PdfWriter = PdfWriter.GetInstance(document, output)
+                salida = output
                 ' Conformance has to be set before document.Open, because the writer applies the
                 ' PDF/A checks from the first page on.
                 writer.PDFXConformance = PdfWriter.PDFA1B
@@ -69,7 +71,7 @@ Partial Public Class PdfNet
                 If oMetaDatos.bYaInicializado Then
                     If agnadirMetadatos Then
 
-                        Dim metadatosHashTable As Hashtable = oMetaDatos.ObtenerInfo
+                        Dim metadatosHashTable As IDictionary = oMetaDatos.ObtenerInfo
                         If Not metadatosHashTable Is Nothing Then
 
                             Dim enumHash As IDictionaryEnumerator = metadatosHashTable.GetEnumerator()
@@ -90,10 +92,10 @@ Partial Public Class PdfNet
                 ' Create the dictionary, passing the colour profile.
                 pdfOutputIntent.Put(PdfName.OUTPUTCONDITIONIDENTIFIER, New PdfString("sRGB IEC61966-2.1"))
                 pdfOutputIntent.Put(PdfName.INFO, New PdfString("sRGB IEC61966-2.1"))
-                pdfOutputIntent.Put(PdfName.S, PdfName.GTS_PDFA1)
+                pdfOutputIntent.Put(PdfName.S, PdfName.GtsPdfa1)
                 ' The sRGB profile is read from the Windows colour folder. If that file is absent,
                 ' the exception ends the conversion with False.
-                Dim ICC As ICC_Profile = ICC_Profile.GetInstance(Environment.GetFolderPath(Environment.SpecialFolder.System) & "\spool\drivers\color\sRGB Color Space Profile.icm")
+                Dim ICC As IccProfile = IccProfile.GetInstance(Environment.GetFolderPath(Environment.SpecialFolder.System) & "\spool\drivers\color\sRGB Color Space Profile.icm")
                 Dim ICCProfile_ As PdfICCBased = New PdfICCBased(ICC)
                 ICCProfile_.Remove(PdfName.ALTERNATE)
                 pdfOutputIntent.Put(PdfName.DESTOUTPUTPROFILE, writer.AddToBody(ICCProfile_).IndirectReference)
@@ -200,6 +202,7 @@ Partial Public Class PdfNet
                     If document IsNot Nothing Then
                         document.Close()
                     End If
+                    If salida IsNot Nothing Then salida.Close()
 
                 Catch ex As Exception
                     ' A failure while closing is added to any earlier error message instead of
@@ -353,7 +356,7 @@ Partial Public Class PdfNet
                 If oMetaDatos.bYaInicializado Then
                     If agnadirMetadatos Then
 
-                        Dim metadatosHashTable As Hashtable = oMetaDatos.ObtenerInfo
+                        Dim metadatosHashTable As IDictionary = oMetaDatos.ObtenerInfo
                         If Not metadatosHashTable Is Nothing Then
 
                             Dim enumHash As IDictionaryEnumerator = metadatosHashTable.GetEnumerator()
@@ -372,8 +375,8 @@ Partial Public Class PdfNet
                 ' Create the dictionary, passing the colour profile.
                 pdfOutputIntent.Put(PdfName.OUTPUTCONDITIONIDENTIFIER, New PdfString("sRGB IEC61966-2.1"))
                 pdfOutputIntent.Put(PdfName.INFO, New PdfString("sRGB IEC61966-2.1"))
-                pdfOutputIntent.Put(PdfName.S, PdfName.GTS_PDFA1)
-                Dim ICC As ICC_Profile = ICC_Profile.GetInstance(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "spool\drivers\color\sRGB Color Space Profile.icm"))
+                pdfOutputIntent.Put(PdfName.S, PdfName.GtsPdfa1)
+                Dim ICC As IccProfile = IccProfile.GetInstance(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "spool\drivers\color\sRGB Color Space Profile.icm"))
 
                 Dim ICCProfile_ As PdfICCBased = New PdfICCBased(ICC)
                 ICCProfile_.Remove(PdfName.ALTERNATE)

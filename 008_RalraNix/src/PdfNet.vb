@@ -390,7 +390,7 @@ Partial Public Class PdfNet
     Private Function obtenerHashDocumentoYCertificado(ByVal certificado As System.Security.Cryptography.X509Certificates.X509Certificate2, ByVal rutaFichero As String) As String
         Dim hAshCert As String = certificado.GetCertHashString
 
-        Dim hasher As String = ObmezaAgent.CalcularValoresHash.HashString_Str(ObmezaAgent.CalcularValoresHash.HashArchivo_Str(rutaFichero, ObmezaAgent.CalcularValoresHash.Algorithm.SHA256) & hAshCert, ObmezaAgent.CalcularValoresHash.Algorithm.SHA256)
+        Dim hasher As String = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashArchivo_Str(rutaFichero, GartaRia.CalcularValoresHash.Algorithm.SHA256) & hAshCert, GartaRia.CalcularValoresHash.Algorithm.SHA256)
 
         Return hasher
 
@@ -444,7 +444,7 @@ Partial Public Class PdfNet
             ' Opening the file and parsing the PKCS#12 sit outside the Try below. An exception
             ' here, such as a wrong password, reaches the caller instead of returning Nothing.
             miFich = New System.IO.FileStream(rutaCertificado, System.IO.FileMode.Open, System.IO.FileAccess.Read)
-            stConstructor = New Org.BouncyCastle.Pkcs.Pkcs12Store(miFich, Password.ToCharArray)
+            stConstructor = CrearPkcs12Store(miFich, Password.ToCharArray)
         End If
         Try
             If esArchivo = True Then
@@ -481,7 +481,7 @@ Partial Public Class PdfNet
 
                 '''''''Obtengo el Nuevo certificado para anadirlo al KeyStore PKCS#7
 
-                nCerFicheroPfx = New Org.BouncyCastle.Pkcs.Pkcs12Store()
+                nCerFicheroPfx = CrearPkcs12Store()
                 ' Builds an in-memory PKCS#12 holding only that certificate and the key, under the
                 ' same password, so it can be loaded as an X509Certificate2.
                 certAlias = certicficadoBounCastle(nParentCertIndex).SubjectDN.ToString
@@ -513,7 +513,7 @@ Partial Public Class PdfNet
         Dim hasher As String
         HashCertificado = obtenerHashCertificado(rutaCertificado, Password)
         If HashCertificado Is Nothing = True Then Return Nothing
-        hasher = ObmezaAgent.CalcularValoresHash.HashString_Str(ObmezaAgent.CalcularValoresHash.HashArchivo_Str(rutaFichero, ObmezaAgent.CalcularValoresHash.Algorithm.SHA256) & HashCertificado, ObmezaAgent.CalcularValoresHash.Algorithm.SHA256)
+        hasher = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashArchivo_Str(rutaFichero, GartaRia.CalcularValoresHash.Algorithm.SHA256) & HashCertificado, GartaRia.CalcularValoresHash.Algorithm.SHA256)
 
         Return hasher
 
@@ -530,7 +530,7 @@ Partial Public Class PdfNet
         ahshCertificado = obtenerHashCertificado(rutaCertificado, Password)
         If ahshCertificado Is Nothing = True Then Return Nothing
 
-        hasher = ObmezaAgent.CalcularValoresHash.HashString_Str(ObmezaAgent.CalcularValoresHash.HashByteArray_Str(documento, ObmezaAgent.CalcularValoresHash.Algorithm.SHA256) & ahshCertificado, ObmezaAgent.CalcularValoresHash.Algorithm.SHA256)
+        hasher = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashByteArray_Str(documento, GartaRia.CalcularValoresHash.Algorithm.SHA256) & ahshCertificado, GartaRia.CalcularValoresHash.Algorithm.SHA256)
 
         Return hasher
 
@@ -638,7 +638,7 @@ Partial Public Class PdfNet
                 Dim fichero As System.IO.FileStream
                 fichero = New System.IO.FileStream(rutCertificado, System.IO.FileMode.Open,
                                                    System.IO.FileAccess.Read)
-                ConstructorCertificado = New Org.BouncyCastle.Pkcs.Pkcs12Store(fichero, password.ToCharArray)
+                ConstructorCertificado = CrearPkcs12Store(fichero, password.ToCharArray)
 
             End If
         Catch

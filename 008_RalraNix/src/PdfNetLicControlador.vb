@@ -1,4 +1,4 @@
-Imports Lorvivex.LicenseManagementSystem.ObmezaAgent.Main
+Imports Lorvivex.LicenseManagementSystem.ZaldaRen.Main
 
 Public Class PdfNetLicControlador
     Const NombreMetodo As String = "CanIRun"

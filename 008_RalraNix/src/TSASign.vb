@@ -33,7 +33,7 @@ Public Class TSASign
     Public Shared Sub SignHashed(ByVal card As X509Certificate2, ByVal chain As Org.BouncyCastle.X509.X509Certificate(), ByVal sap As PdfSignatureAppearance, TsaServerUrl As String, TsaServerUser As String, TsaServerPassword As String)
 
         ' The subfilter marks the signature as a detached CAdES container.
-        Dim dic As New PdfSignature(PdfName.ADOBE_PPKLITE, New PdfName("ETSI.CAdES.detached"))
+        Dim dic As New PdfSignature(PdfName.AdobePpklite, New PdfName("ETSI.CAdES.detached"))
         dic.Date = New PdfDate(sap.SignDate)
         dic.Name = PdfPKCS7.GetSubjectFields(chain(0)).GetField("CN")
 
@@ -49,7 +49,7 @@ Public Class TSASign
         Dim contentEstimated As Integer = 6000
 
         'Preserve space for the signature
-        Dim exc As New Hashtable()
+        Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
         ' Hex writing doubles the byte count, plus two for the angle brackets: 6000 bytes give
         ' 12002 characters.
         exc(PdfName.CONTENTS) = CInt(contentEstimated * 2 + 2)
@@ -61,18 +61,20 @@ Public Class TSASign
         Dim s As Stream = sap.RangeStream
         Dim n As Integer = 0
         Dim buff As Byte() = New Byte(8191) {}
+        Dim rangos As New MemoryStream()
         n = s.Read(buff, 0, 8192)
 
         While n > 0
             hasher.TransformBlock(buff, 0, n, buff, 0)
+            rangos.Write(buff, 0, n)
             n = s.Read(buff, 0, 8192)
         End While
 
         ' An empty final block completes the SHA-256 hash so that Hash can be read.
         hasher.TransformFinalBlock(buff, 0, 0)
 
-        ' The PDF digest itself is signed as detached content, not the raw byte ranges.
-        Dim signedData1 As Byte() = SignMsg(hasher.Hash, card, True, TsaServerUrl, TsaServerUser, TsaServerPassword)
+        ' The byte ranges are signed as detached content, as ETSI.CAdES.detached requires.
+        Dim signedData1 As Byte() = SignMsg(rangos.ToArray(), card, True, TsaServerUrl, TsaServerUser, TsaServerPassword)
 
         ' A signature longer than contentEstimated makes the copy below throw; any unused tail
         ' stays zero.
@@ -105,7 +107,7 @@ Public Class TSASign
         Dim signedData = New CmsSignedData(sPkcs7)
 
         'New Arraylist for added SignerInfo
-        Dim newSigners As New ArrayList()
+        Dim newSigners As New List(Of SignerInformation)()
 
         'Loop for each SIgnerInfo in cmsSignedData
         For Each signer As SignerInformation In signedData.GetSignerInfos().GetSigners()
@@ -121,7 +123,7 @@ Public Class TSASign
             Dim TSAResponse As Byte() = X509Utils.GetTimestampToken(TsaServerUrl, TsaServerUser, TsaServerPassword, OtherHash)
 
             'Create the unsigned attribute
-            Dim unsignedAttributes As New Hashtable()
+            Dim unsignedAttributes As New Dictionary(Of DerObjectIdentifier, Object)()
 
             Dim timestamp As Byte() = TSAResponse
 
@@ -131,7 +133,7 @@ Public Class TSASign
 
             Dim aa As New Org.BouncyCastle.Asn1.Cms.Attribute(New DerObjectIdentifier(ID_TIME_STAMP_TOKEN), unsignedAtt)
 
-            unsignedAttributes.Add(ID_TIME_STAMP_TOKEN, aa)
+            unsignedAttributes.Add(aa.AttrType, aa)
 
             Dim attributeSigner As New AttributeTable(unsignedAttributes)
 
@@ -196,7 +198,7 @@ Public Class TSASign
         Dim certParser As New X509CertificateParser()
         Dim chain As Org.BouncyCastle.X509.X509Certificate() = New Org.BouncyCastle.X509.X509Certificate() {certParser.ReadCertificate(card.RawData)}
         Dim sap As PdfSignatureAppearance = CreateSignatureAppearance(reader, signedFileName, True)
-        sap.SetCrypto(Nothing, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+        sap.SetCrypto(Nothing, chain, Nothing, PdfSignatureAppearance.WincerSigned)
         sap.Reason = reason
         sap.Location = location
 
@@ -204,4 +206,16 @@ Public Class TSASign
 
     End Sub
 
+End Class
+
+''' <summary>
+''' Time-stamp helpers used by TSASign.SignMsg.
+''' </summary>
+Public Class X509Utils
+    ''' <summary>
+    ''' Asks the time-stamp authority for a token over the hash and returns the token (DER), without the response status.
+    ''' </summary>
+    Public Shared Function GetTimestampToken(ByVal serverTimestampURL As String, ByVal user As String, ByVal password As String, ByVal hash As Byte()) As Byte()
+        Return New TimeStampResponse(TSASign.GetTimeStampResponse(hash, serverTimestampURL, user, password)).TimeStampToken.GetEncoded()
+    End Function
 End Class

@@ -1,5 +1,4 @@
 using iTextSharp.text.pdf;
-using iTextSharp.text.pdf.parser;
 using System;
 using System.Drawing.Imaging;
 
@@ -36,8 +35,8 @@ namespace ObdeMex
         {
             // Throws if the page has no Resources dictionary, because res is dereferenced without
             // a null check.
-            PdfDictionary res = (PdfDictionary)PdfReader.GetPdfObject(pg.Get(PdfName.RESOURCES));
-            PdfDictionary xobj = (PdfDictionary)PdfReader.GetPdfObject(res.Get(PdfName.XOBJECT));
+            PdfDictionary res = (PdfDictionary)PdfReader.GetPdfObject(pg.Get(PdfName.Resources));
+            PdfDictionary xobj = (PdfDictionary)PdfReader.GetPdfObject(res.Get(PdfName.Xobject));
             if (xobj != null)
             {
                 foreach (PdfName name in xobj.Keys)
@@ -49,14 +48,14 @@ namespace ObdeMex
                     {
                         PdfDictionary tg = (PdfDictionary)PdfReader.GetPdfObject(obj);
 
-                        PdfName type = (PdfName)PdfReader.GetPdfObject(tg.Get(PdfName.SUBTYPE));
-                        if (PdfName.IMAGE.Equals(type))
+                        PdfName type = (PdfName)PdfReader.GetPdfObject(tg.Get(PdfName.Subtype));
+                        if (PdfName.Image.Equals(type))
                         {
                             return obj;
                         }
-                        else if (PdfName.FORM.Equals(type))
+                        else if (PdfName.Form.Equals(type))
                             return FindImageInPDFDictionary(tg);
-                        else if (PdfName.GROUP.Equals(type))
+                        else if (PdfName.Group.Equals(type))
                             return FindImageInPDFDictionary(tg);
                     }
                 }

@@ -1,0 +1,120 @@
+Imports System.IO
+Imports GalreTec
+Imports iTextSharp.text.pdf
+Imports Xunit
+
+Public Class GalreTecTests
+    Private ReadOnly _dir As String = Carpeta()
+
+    ' SignPDF as 046 and 057 call it: PDF, its password, certificate (PFX path or store serial), SHA, output, and
+    ' the visible-signature, encryption and time-stamp options.
+    Private Function Firmar(sign As SignPdf, pdf As Object, pfx As String, salida As String, Optional encriptar As Boolean = False, Optional urlTsa As String = "") As Boolean
+        Return sign.SignPDF(pdf, "", True, pfx, "256", salida, "", False, "", False, False, encriptar, "admin", "usuario", False, False, False, 1,
+                            urlTsa <> "", urlTsa, "", "", False, False, 0, 0, 0, 0, False, 0, "", False, False, False, 0)
+    End Function
+
+    <Fact>
+    Public Sub SignPDF_ConPfx_FirmaQueVerificaOtroLector()
+        Dim sign = Validado(New SignPdf())
+        Dim salida = Path.Combine(_dir, "firmado.pdf")
+
+        Assert.True(Firmar(sign, CrearPdf(Path.Combine(_dir, "doc.pdf")), CrearPfx(Path.Combine(_dir, "c.pfx"), ""), salida), sign.lastError)
+
+        Assert.Equal(9900, sign.idError)
+        Assert.Equal(1, FirmasValidas(salida))
+        Assert.True(sign.VerifySignature(File.ReadAllBytes(salida)))
+        Assert.Equal(1, sign.estaFirmado(salida, ""))
+    End Sub
+
+    <Fact>
+    Public Sub SignPDF_Encriptado_PideLaContrasena()
+        Dim sign = Validado(New SignPdf())
+        Dim salida = Path.Combine(_dir, "cifrado.pdf")
+
+        Assert.True(Firmar(sign, CrearPdf(Path.Combine(_dir, "doc.pdf")), CrearPfx(Path.Combine(_dir, "c.pfx"), ""), salida, encriptar:=True), sign.lastError)
+
+        Assert.Throws(Of BadPasswordException)(Function() New PdfReader(salida))
+        Assert.Equal(1, FirmasValidas(salida, "admin"))
+    End Sub
+
+    <Fact>
+    Public Sub SignPDF_ConSelladoDeTiempo_PadesConTokenDeLaAutoridad()
+        Dim tsa As New TimeStampAuthority.Servidor(18792)
+        tsa.Iniciar()
+        Try
+            Dim sign = Validado(New SignPdf())
+            Dim salida = Path.Combine(_dir, "pades.pdf")
+
+            Assert.True(Firmar(sign, CrearPdf(Path.Combine(_dir, "doc.pdf")), CrearPfx(Path.Combine(_dir, "c.pfx"), ""), salida, urlTsa:=tsa.Url), sign.lastError)
+
+            Dim reader As New PdfReader(salida)
+            Dim pkcs7 = reader.AcroFields.VerifySignature(reader.AcroFields.GetSignatureNames()(0))
+            Assert.True(pkcs7.Verify())
+            pkcs7.TimeStampToken.Validate(tsa.Certificado)
+        Finally
+            tsa.Detener()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SignPDF_ErroresDeLicenciaCertificadoYDestino()
+        Dim sinLicencia As New SignPdf()
+        Assert.False(Firmar(sinLicencia, CrearPdf(Path.Combine(_dir, "a.pdf")), "x", Path.Combine(_dir, "o.pdf")))
+        Assert.Equal(9901, sinLicencia.idError)
+
+        Dim sign = Validado(New SignPdf())
+        Assert.False(Firmar(sign, Path.Combine(_dir, "a.pdf"), "0BADC0FFEE", Path.Combine(_dir, "o.pdf")))
+        Assert.Equal(9902, sign.idError)
+        Dim existente = CrearPdf(Path.Combine(_dir, "existe.pdf"))
+        Assert.False(Firmar(sign, Path.Combine(_dir, "a.pdf"), CrearPfx(Path.Combine(_dir, "c.pfx"), ""), existente))
+        Assert.Equal(9903, sign.idError)
+    End Sub
+
+    <Fact>
+    Public Sub ImagenAPdf_UnaPaginaConLaImagen()
+        Dim sign = Validado(New SignPdf())
+        Dim pdf = sign.ConvertirImagenAPdf(File.OpenRead(CrearImagen(Path.Combine(_dir, "i.png"), Imaging.ImageFormat.Png)))
+
+        Dim reader As New PdfReader(pdf)
+        Assert.Equal(1, reader.NumberOfPages)
+        Assert.Contains("/XObject", Text.Encoding.ASCII.GetString(pdf))
+    End Sub
+
+    <Fact>
+    Public Sub UnirPdfsYCapaDeTexto()
+        Dim sign = Validado(New SignPdf())
+        Dim unido = sign.Merge(New List(Of Byte()) From {File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "1.pdf"), "Primera")),
+                                                        File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "2.pdf"), "Segunda"))}, False)
+
+        Assert.Equal(2, New PdfReader(unido).NumberOfPages)
+        Dim texto = sign.getTextLayerFromPDF(New MemoryStream(unido), "")
+        Assert.Contains("Primera", texto)
+        Assert.Contains("Segunda", texto)
+    End Sub
+
+    <Fact>
+    Public Sub PdfAImagenes_UnBitmapPorPaginaALaResolucion()
+        Dim sign = Validado(New SignPdf())
+        Dim paginas = sign.GetListBMPDesdePDF_aByte(File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "p.pdf"))))
+
+        Assert.True(paginas.Count = 1, sign.lastError)
+        Assert.Equal(200, CInt(paginas(0).HorizontalResolution))
+        Assert.InRange(paginas(0).Width, 1600, 1700) ' A4: 595 pt at 200 dpi
+    End Sub
+
+    <Fact>
+    Public Sub NTPClient_LeeLaHoraDelServidor()
+        Dim servidor As New SntpServer.Servidor(0)
+        servidor.Iniciar()
+        Try
+            Dim cliente = Activator.CreateInstance(GetType(SignPdf).Assembly.GetType("GalreTec.NTPClient"), "127.0.0.1")
+            Dim tipo = cliente.GetType()
+            tipo.GetField("puerto", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(cliente, servidor.Puerto)
+            tipo.GetMethod("Connect").Invoke(cliente, {False})
+            Dim hora = CDate(tipo.GetProperty("ReceiveTimestamp").GetValue(cliente))
+            Assert.InRange(hora, Date.Now.AddSeconds(-5), Date.Now.AddSeconds(5))
+        Finally
+            servidor.Detener()
+        End Try
+    End Sub
+End Class

@@ -1,0 +1,180 @@
+Imports System.IO
+Imports System.Reflection
+Imports iTextSharp.text.pdf
+Imports Org.BouncyCastle.Tsp
+Imports RalraNix
+Imports Xunit
+
+''' <summary>
+''' Test material shared by the PDF tests: a PFX made at test time, a PDF, an image, and the licence state set as
+''' the licence check would set it (the check itself always refuses here).
+''' </summary>
+Friend Module PruebasPdf
+    Friend Function Carpeta() As String
+        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "pdf_" & Guid.NewGuid().ToString("N"))).FullName
+    End Function
+
+    Friend Function CrearPfx(ruta As String, password As String) As String
+        Dim claves As New Org.BouncyCastle.Crypto.Generators.RsaKeyPairGenerator()
+        claves.Init(New Org.BouncyCastle.Crypto.KeyGenerationParameters(New Org.BouncyCastle.Security.SecureRandom(), 2048))
+        Dim par = claves.GenerateKeyPair()
+        Dim nombre As New Org.BouncyCastle.Asn1.X509.X509Name("CN=Firmante de Pruebas,O=Lorvivex")
+        Dim gen As New Org.BouncyCastle.X509.X509V3CertificateGenerator()
+        gen.SetSerialNumber(Org.BouncyCastle.Math.BigInteger.ValueOf(Date.Now.Ticks))
+        gen.SetIssuerDN(nombre)
+        gen.SetSubjectDN(nombre)
+        gen.SetNotBefore(Date.UtcNow.AddDays(-1))
+        gen.SetNotAfter(Date.UtcNow.AddYears(1))
+        gen.SetPublicKey(par.Public)
+        Dim cert = gen.Generate(New Org.BouncyCastle.Crypto.Operators.Asn1SignatureFactory("SHA256WithRSA", par.Private))
+        Dim tresDes = Org.BouncyCastle.Asn1.Pkcs.PkcsObjectIdentifiers.PbeWithShaAnd3KeyTripleDesCbc
+        Dim almacen = New Org.BouncyCastle.Pkcs.Pkcs12StoreBuilder().SetCertAlgorithm(tresDes).SetKeyAlgorithm(tresDes).Build()
+        Dim entrada As New Org.BouncyCastle.Pkcs.X509CertificateEntry(cert)
+        almacen.SetKeyEntry("firmante", New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(par.Private), {entrada})
+        Using fs As New FileStream(ruta, FileMode.Create)
+            almacen.Save(fs, password.ToCharArray(), New Org.BouncyCastle.Security.SecureRandom())
+        End Using
+        Return ruta
+    End Function
+
+    Friend Function CrearPdf(ruta As String, Optional texto As String = "Factura de pruebas") As String
+        Using fs As New FileStream(ruta, FileMode.Create)
+            Dim doc As New iTextSharp.text.Document()
+            PdfWriter.GetInstance(doc, fs)
+            doc.Open()
+            doc.Add(New iTextSharp.text.Paragraph(texto))
+            doc.Close()
+        End Using
+        Return ruta
+    End Function
+
+    Friend Function CrearImagen(ruta As String, formato As Imaging.ImageFormat) As String
+        Using bmp As New Bitmap(300, 200)
+            bmp.SetResolution(150, 150)
+            Using g = Graphics.FromImage(bmp)
+                g.Clear(Color.White)
+                g.FillRectangle(Brushes.Black, 20, 20, 100, 60)
+            End Using
+            bmp.Save(ruta, formato)
+        End Using
+        Return ruta
+    End Function
+
+    ''' <summary>Sets the private licence flag as a granted licence check would.</summary>
+    Friend Function Validado(Of T)(objeto As T) As T
+        objeto.GetType().GetField("validado", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(objeto, True)
+        Return objeto
+    End Function
+
+    ''' <summary>Verifies every signature of the PDF with iText's own CMS check; returns the number verified.</summary>
+    Friend Function FirmasValidas(pdf As String, Optional password As String = Nothing) As Integer
+        Dim reader = If(password Is Nothing, New PdfReader(pdf), New PdfReader(pdf, Text.Encoding.ASCII.GetBytes(password)))
+        Dim n As Integer = 0
+        For Each nombre In reader.AcroFields.GetSignatureNames()
+            Assert.True(reader.AcroFields.VerifySignature(nombre).Verify())
+            n += 1
+        Next
+        Return n
+    End Function
+End Module
+
+Public Class RalraNixTests
+    Private ReadOnly _dir As String = Carpeta()
+
+    <Fact>
+    Public Sub ImagenAPdfA_EscribeUnPdfAJuntoALaImagen()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim imagen = CrearImagen(Path.Combine(_dir, "factura.png"), Imaging.ImageFormat.Png)
+
+        Assert.True(pdfNet.convertirPDFA(imagen))
+
+        Dim pdf = Path.Combine(_dir, "factura.pdf")
+        Assert.True(pdfNet.IsPDFADocument(pdf))
+        Assert.Equal(1, New PdfReader(pdf).NumberOfPages)
+    End Sub
+
+    <Fact>
+    Public Sub FirmarYEncriptar_ConPfx_FirmaVerificableYPideContrasena()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim pdf = CrearPdf(Path.Combine(_dir, "doc.pdf"))
+        Dim pfx = CrearPfx(Path.Combine(_dir, "cert.pfx"), "clave")
+
+        Assert.Equal(0, pdfNet.firmarYEncriptarPDF(pdf, pfx, "clave", False, "propietario", "usuario"))
+
+        Assert.Throws(Of BadPasswordException)(Function() New PdfReader(pdf))
+        Assert.Equal(1, FirmasValidas(pdf, "propietario"))
+        Assert.Contains("CN=Firmante de Pruebas", pdfNet.ObtenerFirmas(pdf, "propietario").Single().SubjectDN.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub Firmar_ConSelladoDeTiempo_LlevaElTokenDeLaAutoridad()
+        Dim tsa As New TimeStampAuthority.Servidor(18790)
+        tsa.Iniciar()
+        Try
+            Dim pdfNet = Validado(New PdfNet())
+            pdfNet.usarServicioSelladoTiempo = True
+            pdfNet.WebSelladoTiempo = tsa.Url
+            Dim pdf = CrearPdf(Path.Combine(_dir, "sellado.pdf"))
+
+            Assert.Equal(0, pdfNet.firmarYEncriptarPDF(pdf, CrearPfx(Path.Combine(_dir, "c.pfx"), "clave"), "clave", False, "", ""))
+
+            Dim reader As New PdfReader(pdf)
+            Dim nombre = reader.AcroFields.GetSignatureNames()(0)
+            Dim pkcs7 = reader.AcroFields.VerifySignature(nombre)
+            Assert.True(pkcs7.Verify())
+            ' The token is the authority's, over the SHA-256 of the signature value.
+            pkcs7.TimeStampToken.Validate(tsa.Certificado)
+            Dim contenido = reader.AcroFields.GetSignatureDictionary(nombre).GetAsString(PdfName.Contents).GetOriginalBytes()
+            Dim cms As New Org.BouncyCastle.Cms.CmsSignedData(Org.BouncyCastle.Asn1.Cms.ContentInfo.GetInstance(New Org.BouncyCastle.Asn1.Asn1InputStream(contenido).ReadObject()))
+            Dim valorFirma = cms.GetSignerInfos().GetSigners().Cast(Of Org.BouncyCastle.Cms.SignerInformation)().Single().GetSignature()
+            Assert.Equal(System.Security.Cryptography.SHA256.Create().ComputeHash(valorFirma), pkcs7.TimeStampToken.TimeStampInfo.GetMessageImprintDigest())
+        Finally
+            tsa.Detener()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetTimestampToken_DevuelveUnTokenQueValidaConLaAutoridad()
+        Dim tsa As New TimeStampAuthority.Servidor(18791)
+        tsa.Iniciar()
+        Try
+            Dim hash = System.Security.Cryptography.SHA256.Create().ComputeHash(Text.Encoding.UTF8.GetBytes("documento"))
+            Dim token As New TimeStampToken(New Org.BouncyCastle.Cms.CmsSignedData(X509Utils.GetTimestampToken(tsa.Url, "", "", hash)))
+            token.Validate(tsa.Certificado)
+            Assert.Equal(hash, token.TimeStampInfo.GetMessageImprintDigest())
+        Finally
+            tsa.Detener()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Metadatos_PalabrasClaveYLectura()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim pdf = CrearPdf(Path.Combine(_dir, "meta.pdf"))
+
+        Assert.Equal(0, pdfNet.AgnadirPalabrasClave(pdf, "factura;proveedor"))
+
+        Dim metadatos As Hashtable = Nothing
+        Assert.Equal(0, pdfNet.LeerMetadatos(pdf, metadatos))
+        Assert.Equal("factura;proveedor", metadatos("Keywords"))
+        Dim cMeta As PdfNet.CMetaDatos = Nothing
+        Assert.Equal(0, pdfNet.LeerMetadatos(pdf, cMeta))
+        Assert.Equal("factura;proveedor", cMeta.ObtenerMetadato("Keywords"))
+    End Sub
+
+    <Fact>
+    Public Sub CodigosDeError_LicenciaEntradaYCertificado()
+        Dim sinLicencia As New PdfNet()
+        Dim pdf = CrearPdf(Path.Combine(_dir, "e.pdf"))
+        Assert.Equal(10, sinLicencia.firmarYEncriptarPDF(pdf, "x", "", False, "", ""))
+        Assert.False(sinLicencia.convertirPDFA(pdf))
+        Assert.Equal(sinLicencia.CasoError(10), sinLicencia.UltimoError())
+
+        Dim pdfNet = Validado(New PdfNet())
+        Assert.Equal(3, pdfNet.LeerMetadatos(Path.Combine(_dir, "no.pdf"), New Hashtable()))
+        Assert.Equal(9, pdfNet.firmarYEncriptarPDF(pdf, "0BADC0FFEE", "", False, "", ""))
+        Dim pfx = CrearPfx(Path.Combine(_dir, "w.pfx"), "buena")
+        Assert.True(pdfNet.validoPassword(pfx, "buena"))
+        Assert.False(pdfNet.validoPassword(pfx, "mala"))
+    End Sub
+End Class
