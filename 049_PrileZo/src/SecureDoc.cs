@@ -59,7 +59,7 @@ namespace PrileZo
                 }
                 string PdfHash = GartaRia.CalcularValoresHash.HashByteArray_Str(Pdf, GartaRia.CalcularValoresHash.Algorithm.SHA256);
                 string SecondStamp = DateTime.Now.ToString("fffffff");
-                writer.Info.Put(new iTextSharp.text.pdf.PdfName("SecureToken"), new iTextSharp.text.pdf.PdfString(TorneroCrypt.M_Encriptar.Encriptar(SecondStamp + PdfHash + SecureToken, Key, IV)));
+                writer.Info.Put(new iTextSharp.text.pdf.PdfName("SecureToken"), new iTextSharp.text.pdf.PdfString(FenbeNia.M_Encriptar.Encriptar(SecondStamp + PdfHash + SecureToken, Key, IV)));
                 doc.Close();
 
                 Buf = mem.ToArray();
