@@ -1299,6 +1299,7 @@ Public Class SignPdf
         Dim imageToReturn = GetEncoderInfo("image/tiff")
 
         Dim ms As New MemoryStream
+        Try
         For Each ImgOfPDF As System.Drawing.Image In images
 
             If currentFrame = 0 Then
@@ -1323,6 +1324,19 @@ Public Class SignPdf
             currentFrame = currentFrame + 1
 
         Next
+        Catch ex As NotImplementedException
+            ' libgdiplus cannot add frames to a TIFF (SaveAdd): the pages are joined with FreeImage in a temporary file.
+            Dim temporal As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".tif")
+            Dim multipagina As FIMULTIBITMAP = FreeImage.OpenMultiBitmap(FREE_IMAGE_FORMAT.FIF_TIFF, temporal, True, False, False, FREE_IMAGE_LOAD_FLAGS.DEFAULT)
+            For Each ImgOfPDF As System.Drawing.Bitmap In images
+                Dim pagina As FIBITMAP = FreeImage.CreateFromBitmap(ImgOfPDF)
+                FreeImage.AppendPage(multipagina, pagina)
+                FreeImage.Unload(pagina)
+            Next
+            FreeImage.CloseMultiBitmap(multipagina, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+            ms = New MemoryStream(File.ReadAllBytes(temporal))
+            File.Delete(temporal)
+        End Try
 
         ms.Position = 0
 

@@ -103,6 +103,20 @@ Public Class GalreTecTests
     End Sub
 
     <Fact>
+    Public Sub PdfATiff_UnaPaginaPorPagina()
+        Dim sign = Validado(New SignPdf())
+        Dim unido = sign.Merge(New List(Of Byte()) From {File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "1.pdf"))), File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "2.pdf")))}, False)
+        File.WriteAllBytes(Path.Combine(_dir, "dos.pdf"), unido)
+        Dim tif = Path.Combine(_dir, "dos.tif")
+
+        Assert.True(sign.crearTifDesdePDF(Path.Combine(_dir, "dos.pdf"), tif))
+
+        Using imagen = Image.FromFile(tif)
+            Assert.Equal(2, imagen.GetFrameCount(Imaging.FrameDimension.Page))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NTPClient_LeeLaHoraDelServidor()
         Dim servidor As New SntpServer.Servidor(0)
         servidor.Iniciar()
