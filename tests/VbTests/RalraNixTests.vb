@@ -94,6 +94,17 @@ Public Class RalraNixTests
     End Sub
 
     <Fact>
+    Public Sub PdfAPdfA_ConvierteElMismoArchivo()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim pdf = CrearPdf(Path.Combine(_dir, "normal.pdf"))
+        Assert.False(pdfNet.IsPDFADocument(pdf))
+
+        Assert.True(pdfNet.convertirPDF_A_PDFA(pdf))
+
+        Assert.True(pdfNet.IsPDFADocument(pdf))
+    End Sub
+
+    <Fact>
     Public Sub FirmarYEncriptar_ConPfx_FirmaVerificableYPideContrasena()
         Dim pdfNet = Validado(New PdfNet())
         Dim pdf = CrearPdf(Path.Combine(_dir, "doc.pdf"))
