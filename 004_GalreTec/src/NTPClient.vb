@@ -5,7 +5,7 @@ Imports System.Net.Sockets
 ''' SNTP client (RFC 4330) that SignPdf uses to compare the system clock with the official time server. The
 ''' appSettings keys ServidorNTP and PuertoNTP, when set, replace the server given and port 123.
 ''' </summary>
-Friend Class NTPClient
+Public Class NTPClient
     Private ReadOnly servidor As String
     Private ReadOnly puerto As Integer = 123
     Private datos(47) As Byte

@@ -25,7 +25,7 @@ Partial Public Class PdfNet
     ''' <returns>un array de bytes con el PDF generado</returns>
     ''' <remarks>Se asume que el buffer de entrada está correcto. Es decir, en esta función no se va a gestionar el del error de que el fichero de entrada sea "imposible" de tratar por la causa que sea</remarks>
     <System.Runtime.InteropServices.ComVisible(True)>
-    Public Function ConvertirImagenAPDF(rutaTiff As Stream, ByRef rutaPDF As String, ExtTiff As String, agnadirMetadatos As Boolean) As Byte()
+    Public Function ConvertirImagenAPDF(rutaTiff As Stream, Optional ByRef rutaPDF As String = "", Optional ExtTiff As String = "", Optional agnadirMetadatos As Boolean = False) As Byte()
 
         Dim devolver As Byte()
 
@@ -210,7 +210,7 @@ Partial Public Class PdfNet
     ''' <returns>un array de bytes con el PDF generado</returns>
     ''' <remarks>Se asume que el buffer de entrada está correcto. Es decir, en esta función no se va a gestionar el del error de que el fichero de entrada sea "imposible" de tratar por la causa que sea</remarks>
     <System.Runtime.InteropServices.ComVisible(True)>
-    Public Function ConvertirImagenAPDF(fTiff As FreeImageAPI.FIBITMAP, ByRef rutaPDF As String, ExtTiff As String, agnadirMetadatos As Boolean) As Byte()
+    Public Function ConvertirImagenAPDF(fTiff As FreeImageAPI.FIBITMAP, Optional ByRef rutaPDF As String = "", Optional ExtTiff As String = "", Optional agnadirMetadatos As Boolean = False) As Byte()
 
         If Not validado Then
             m_UltimaExcepcion = Excepciones(10)

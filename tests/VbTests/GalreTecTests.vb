@@ -121,11 +121,10 @@ Public Class GalreTecTests
         Dim servidor As New SntpServer.Servidor(0)
         servidor.Iniciar()
         Try
-            Dim cliente = Activator.CreateInstance(GetType(SignPdf).Assembly.GetType("GalreTec.NTPClient"), "127.0.0.1")
-            Dim tipo = cliente.GetType()
-            tipo.GetField("puerto", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(cliente, servidor.Puerto)
-            tipo.GetMethod("Connect").Invoke(cliente, {False})
-            Dim hora = CDate(tipo.GetProperty("ReceiveTimestamp").GetValue(cliente))
+            Dim cliente As New NTPClient("127.0.0.1")
+            GetType(NTPClient).GetField("puerto", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(cliente, servidor.Puerto)
+            cliente.Connect(False)
+            Dim hora = cliente.ReceiveTimestamp
             Assert.InRange(hora, Date.Now.AddSeconds(-5), Date.Now.AddSeconds(5))
         Finally
             servidor.Detener()
