@@ -3,6 +3,7 @@ Imports GalreTec
 Imports iTextSharp.text.pdf
 Imports Xunit
 
+<Collection("PDF")>
 Public Class GalreTecTests
     Private ReadOnly _dir As String = Carpeta()
 

@@ -78,6 +78,7 @@ Friend Module PruebasPdf
     End Function
 End Module
 
+<Collection("PDF")>
 Public Class RalraNixTests
     Private ReadOnly _dir As String = Carpeta()
 
@@ -91,6 +92,16 @@ Public Class RalraNixTests
         Dim pdf = Path.Combine(_dir, "factura.pdf")
         Assert.True(pdfNet.IsPDFADocument(pdf))
         Assert.Equal(1, New PdfReader(pdf).NumberOfPages)
+    End Sub
+
+    <Fact>
+    Public Sub ImagenEnMemoriaAPdf_ComoLaLlaman044Y058()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim bytes = pdfNet.ConvertirImagenAPDF(File.OpenRead(CrearImagen(Path.Combine(_dir, "m.tif"), Imaging.ImageFormat.Tiff)), "", "tif")
+
+        Dim reader As New PdfReader(bytes)
+        Assert.Equal(1, reader.NumberOfPages)
+        Assert.InRange(reader.GetPageSize(1).Width, 1, 108) ' 300 px at no less than 200 dpi
     End Sub
 
     <Fact>
