@@ -271,6 +271,14 @@ Partial Public Class CConfiguracion
                                 _posicionTamanoRectanguloCoordenadasDimensiones_DimensionAlto = Convert.ToDecimal(Atributo.Value)
                             Case C_IMAGENFIRMAPATH
                                 _imagenFirmaPath = Atributo.Value
+                            Case C_DOCDIGITIZER
+                                m_DocDigitizer = Val(Atributo.Value)
+                            Case C_DOCDIGITIZER_URL
+                                m_DocDigitizerUrl = Atributo.Value
+                            Case C_DOCDIGITIZER_PASS
+                                m_DocDigitizerPass = Atributo.Value
+                            Case C_DOCDIGITIZER_CONCEPTOS
+                                m_DocDigitizerConceptos = Val(Atributo.Value)
                             Case C_PDFENCRIPTAR
                                 _pdfEncriptar = CBool(Atributo.Value)
                             Case C_PDFSHA

@@ -86,7 +86,7 @@ Partial Public Class CConfiguracion
     Private Const C_DOCDIGITIZER_PASS As String = "docdigitizerpass"
     Dim m_DocDigitizerPass As String
     Private Const C_DOCDIGITIZER_CONCEPTOS As String = "docdigitizerconceptos"
-    Dim m_DocDigitizerConceptos As String
+    Dim m_DocDigitizerConceptos As String = "0"
 
     Private Const C_MOSTRAR_DRIVER_TWAIN As String = "mostrardrivertwain"
     Private Const C_DUPLEX As String = "duplex"
