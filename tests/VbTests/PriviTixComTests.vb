@@ -1,0 +1,133 @@
+Imports System.IO
+Imports Xunit
+Imports PriviTix
+Imports PriviTix.DLLCOM
+
+''' <summary>
+''' The calls other programs make on 044's CUserFact: the web API calls against stubs/WebApi (HKCU\Software\LorviVex\WebService
+''' points at it) and the hot-folder path; run from behind the licence check (EstadoLicencia as the check leaves it).
+''' </summary>
+<Collection("PriviTix")>
+Public Class PriviTixComTests
+    Implements IDisposable
+
+    Private Const Clave As String = "HKEY_CURRENT_USER\Software\LorviVex\WebService"
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "PriviTixCom" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly _servidor As WebApi.Servidor
+
+    Public Sub New()
+        Directory.CreateDirectory(_dir)
+        Dim puerto = New Random().Next(20000, 40000)
+        _servidor = New WebApi.Servidor(puerto, Path.Combine(_dir, "servidor"), "ana", "secreto")
+        _servidor.Iniciar()
+        My.Computer.Registry.SetValue(Clave, "URLSERVICE", _servidor.Url)
+        My.Computer.Registry.SetValue(Clave, "USERSERVICE", "ana")
+        My.Computer.Registry.SetValue(Clave, "PASSSERVICE", "secreto")
+        EstadoLicencia.YaComprobado = True
+        EstadoLicencia.PermisoEjecutar = True
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _servidor.Detener()
+        My.Computer.Registry.CurrentUser.DeleteSubKeyTree("Software\LorviVex\WebService", False)
+        EstadoLicencia.YaComprobado = False
+        EstadoLicencia.PermisoEjecutar = False
+    End Sub
+
+    ''' <summary>Runs accion, closing each message box it opens; returns their texts.</summary>
+    Friend Shared Function CerrandoMensajes(accion As Action) As List(Of String)
+        Dim textos As New List(Of String)
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso Not x.GetType().Assembly.FullName.StartsWith("xunit")).ToList()
+                                   textos.Add(f.GetType().Name & ": " & String.Join("|", f.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f)))))
+                                   f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            accion()
+        Finally
+            t.Stop()
+        End Try
+        Return textos
+    End Function
+
+    Private Function CrearPdf(nombre As String, Optional paginas As Integer = 1) As String
+        Dim ruta = Path.Combine(_dir, nombre)
+        Dim doc As New iTextSharp.text.Document()
+        Using fs = File.Create(ruta)
+            iTextSharp.text.pdf.PdfWriter.GetInstance(doc, fs)
+            doc.Open()
+            For i = 1 To paginas
+                doc.Add(New iTextSharp.text.Paragraph("Factura, página " & i))
+                doc.NewPage()
+            Next
+            doc.Close()
+        End Using
+        Return ruta
+    End Function
+
+    <Fact>
+    Public Sub LoginYCertificados_DelServicio()
+        Dim token = CUserFact.LoginWebApi(_servidor.Url, "ana", "secreto")
+        Assert.NotEqual("", token)
+        Dim certificados = CUserFact.CertificatesWebApi(_servidor.Url, "ana", token)
+        Assert.Single(certificados)
+        Assert.Equal("", CUserFact.LoginWebApi(_servidor.Url, "ana", "otra"))
+        Assert.Empty(CUserFact.CertificatesWebApi(_servidor.Url, "ana", "falso"))
+    End Sub
+
+    Private Shared Function Crear(Optional nombre As String = "DigiFactIn") As CUserFact
+        M_Global.NivelLicencia = ENivelLicencia.Completa
+        M_Global.ControlLicencia = New ControlLicencias(New LectorDeModalidad().ObtenerModalidad())
+        Dim cuf As CUserFact = Nothing
+        CerrandoMensajes(Sub() cuf = New CUserFact(nombre))
+        Return cuf
+    End Function
+
+    <Fact>
+    Public Sub EnvioWebapiPDF_SubeElArchivoYLoFirmaElServicio()
+        Dim cuf = Crear()
+        Dim pdf = CrearPdf("FC_12.pdf")
+        Assert.Equal(200, cuf.EnvioWebapiPDF(pdf, "lote", "doc1"))
+        Assert.True(File.Exists(Path.Combine(_servidor.Carpeta, "lote", "doc1.pdf")))
+        ' The same name again: the service refuses it.
+        Assert.NotEqual(200, cuf.EnvioWebapiPDF(pdf, "lote", "doc1"))
+
+        My.Computer.Registry.SetValue(Clave, "SIGN", True)
+        Dim firmante = Crear()
+        Assert.Equal(200, firmante.EnvioWebapiPDF(pdf, "firmados"))
+        ' A name starting with FC_ gives the server name.
+        Dim reader As New iTextSharp.text.pdf.PdfReader(Path.Combine(_servidor.Carpeta, "firmados", "12.pdf"))
+        Assert.True(reader.AcroFields.VerifySignature(reader.AcroFields.GetSignatureNames()(0)).Verify())
+        Assert.Equal(1970, firmante.EnvioWebapiPDF(pdf, "firmados"))
+    End Sub
+
+    <Fact>
+    Public Sub HotFolder_ElServicioFirmaElPdfAsegurado()
+        My.Computer.Registry.SetValue(Clave, "SIGN", True)
+        Dim cuf = Crear("DigiFactIn.Digitalizar")
+        Dim salida = cuf.ProcesarArchivoHotFolder(File.ReadAllBytes(CrearPdf("lote.pdf", 4)), "<CLAVE_CANAL_SEGURO>", "FC", "", "", 200, "HF_" & Guid.NewGuid.ToString("N") & ".pdf")
+
+        Assert.True(salida.Count = 1, cuf.UltimaExcepcion)
+        Assert.Equal(200, cuf.EnvioWebapiPDF(salida(0), "hotfolder"))
+        Dim reader As New iTextSharp.text.pdf.PdfReader(Path.Combine(_servidor.Carpeta, "hotfolder", Path.GetFileName(salida(0))))
+        Assert.Equal(4, reader.NumberOfPages)
+        Assert.True(reader.AcroFields.VerifySignature(reader.AcroFields.GetSignatureNames()(0)).Verify())
+        Assert.Equal({"False", "0"}, cuf.GetDataLicenseHotFolder())
+    End Sub
+
+    <Fact>
+    Public Sub HotFolder_SepararYFirmarAquiPideLicencia()
+        Dim cuf = Crear("DigiFactIn.Digitalizar")
+        Dim salida As List(Of String) = Nothing
+        CerrandoMensajes(Sub() salida = cuf.ProcesarArchivoHotFolder(File.ReadAllBytes(CrearPdf("lote.pdf", 4)), "<CLAVE_CANAL_SEGURO>", "FC", "numeropaginas2", "", 200, "HF_lote.pdf"))
+
+        Assert.Empty(salida)
+        Assert.Contains("No tiene licencia", cuf.UltimaExcepcion)
+        Dim firmado As Boolean = True
+        CerrandoMensajes(Sub() firmado = cuf.FirmarPdf(CrearPdf("suelto.pdf"), "", Path.Combine(_dir, "suelto_firmado.pdf"), False))
+        Assert.False(firmado)
+    End Sub
+End Class
