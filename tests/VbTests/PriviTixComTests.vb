@@ -127,7 +127,48 @@ Public Class PriviTixComTests
         Assert.Empty(salida)
         Assert.Contains("No tiene licencia", cuf.UltimaExcepcion)
         Dim firmado As Boolean = True
-        CerrandoMensajes(Sub() firmado = cuf.FirmarPdf(CrearPdf("suelto.pdf"), "", Path.Combine(_dir, "suelto_firmado.pdf"), False))
+        Dim convertido As Byte() = {}
+        CerrandoMensajes(Sub()
+                             firmado = cuf.FirmarPdf(CrearPdf("suelto.pdf"), "", Path.Combine(_dir, "suelto_firmado.pdf"), False)
+                             convertido = cuf.ConvertirImagenAPdf(CrearImagen(), "png")
+                         End Sub)
         Assert.False(firmado)
+        Assert.Null(convertido)
+    End Sub
+
+    Private Function CrearImagen(Optional codigo As String = "FAC-2024-0001") As String
+        Dim ruta = Path.Combine(_dir, codigo & ".png")
+        Dim escritor As New ZXing.BarcodeWriter With {.Format = ZXing.BarcodeFormat.CODE_128, .Options = New ZXing.Common.EncodingOptions With {.Width = 600, .Height = 200}}
+        Using bmp = escritor.Write(codigo)
+            bmp.Save(ruta, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Return ruta
+    End Function
+
+    <Fact>
+    Public Sub CodigoDeBarras_LicenciaYOpciones_DesdeOtroPrograma()
+        Dim cuf = Crear()
+        Assert.Equal("FAC-2024-0001", cuf.SepararDocumentoPorCodigodeBarras(File.ReadAllBytes(CrearImagen())))
+
+        EstadoLicencia.MaxDocumentos = 500
+        Dim datos = Newtonsoft.Json.Linq.JObject.Parse(cuf.GetDatosLicencia())
+        Assert.Equal(500, CInt(datos("LimiteDocumentos")))
+        Assert.Equal(CInt(ENivelLicencia.Completa), CInt(datos("Tipo")))
+        EstadoLicencia.MaxDocumentos = 0
+
+        ' MostrarFormOpciones blocks until the options window, run on its own thread, is closed.
+        Dim visto As Form = Nothing
+        Dim cerrador As New Threading.Thread(Sub()
+                                                 Dim limite = Date.Now.AddSeconds(30)
+                                                 While visto Is Nothing AndAlso Date.Now < limite
+                                                     visto = Application.OpenForms.OfType(Of FrmOpciones).FirstOrDefault()
+                                                     Threading.Thread.Sleep(200)
+                                                 End While
+                                                 If visto IsNot Nothing Then visto.BeginInvoke(New Action(AddressOf visto.Close))
+                                             End Sub)
+        cerrador.Start()
+        Assert.True(cuf.MostrarFormOpciones(), cuf.UltimaExcepcion)
+        cerrador.Join()
+        Assert.NotNull(visto)
     End Sub
 End Class
