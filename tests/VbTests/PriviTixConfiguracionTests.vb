@@ -76,4 +76,35 @@ Public Class PriviTixConfiguracionTests
         Assert.Equal(proveedores, restaurada.XMLConfigProveedores)
         Assert.Equal("<PROVEEDORES />", Xml.Linq.XElement.Load(proveedores).ToString())
     End Sub
+
+    <Fact>
+    Public Sub Actualizacion_SeCompruebaYSeDescargaDelServidor()
+        Dim dir = Path.Combine(Path.GetTempPath(), "PriviTixAct" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Path.Combine(dir, "web"))
+        File.WriteAllBytes(Path.Combine(dir, "web", "setup.exe"), {1, 2, 3, 4})
+        Dim servidor = UpdateServer.UpdateServer.Start(Path.Combine(dir, "web"), 0)
+        Dim url = "http://127.0.0.1:" & servidor.Port & "/"
+        ' The version checked is the one of the PriviTix.dll installed beside the program (here, the tests').
+        Dim instalada = FileVersionInfo.GetVersionInfo(GetType(CUserFact).Assembly.Location)
+        File.WriteAllText(Path.Combine(dir, "web", "versiones.xml"), "<VERSIONES><VERSION id=""" & String.Join(".", instalada.FileMajorPart, instalada.FileMinorPart, instalada.FileBuildPart, instalada.FilePrivatePart) & """><ACTUALIZACION><VERSION>4.1</VERSION><FICHERO>" & url & "setup.exe</FICHERO>" &
+                          "<HASH></HASH><FECHA>20240101</FECHA><DESCRIPCION>Nueva</DESCRIPCION><ESPERARTERMINAR>False</ESPERARTERMINAR></ACTUALIZACION></VERSION></VERSIONES>")
+        Dim updater = M_Utilidades.ObtenerArchivoActualizacion()
+        Dim original = File.ReadAllText(updater)
+        Dim opciones = System.Xml.Linq.XElement.Parse(original)
+        opciones.Element("XMLCOMPROBACION").Value = url & "versiones.xml"
+        opciones.Element("DIRECTORIODESCARGA").Value = dir
+        opciones.Element("RUTAACTUALIZADOR").Value = "/bin/true"
+        opciones.Save(updater)
+        Try
+            Dim cfg As New CConfiguracion()
+            Assert.Equal(0, cfg.ComprobarVersion())
+            Dim resultado As Integer = -1
+            PriviTixComTests.CerrandoMensajes(Sub() resultado = cfg.ActualizarVersion())
+            Assert.Equal(0, resultado)
+            Assert.Equal({1, 2, 3, 4}, File.ReadAllBytes(Path.Combine(dir, "setup.exe")).Select(Function(b) CInt(b)))
+        Finally
+            File.WriteAllText(updater, original)
+            servidor.Stop()
+        End Try
+    End Sub
 End Class
