@@ -269,7 +269,7 @@ Partial Friend Class FrmControlFacturasPro
         End Try
     End Sub
 
-    Private Sub btnDocDigitizer_Click(sender As Object, e As EventArgs)
+    Private Sub btnDocDigitizer_Click(sender As Object, e As EventArgs) Handles btnDocDigitizer.Click
         ObtenerFacturasDocDigitizer()
     End Sub
 

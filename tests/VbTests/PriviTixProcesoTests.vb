@@ -1,0 +1,129 @@
+Imports System.Drawing
+Imports System.IO
+Imports PriviTix
+Imports PriviTix.DLLCOM
+Imports Xunit
+
+''' <summary>
+''' Jobs of the processing screen (scan, OCR, supplier detection, registration), run from behind
+''' the licence check: the licence stand-ins refuse, so each test sets the state the check sets.
+''' </summary>
+<Collection("PriviTix")>
+Public Class PriviTixProcesoTests
+
+    Friend Const NifProveedor As String = "B12345674"
+
+    ''' <summary>State LicenciaCorrecta and the CUserFact constructor leave after a granted licence.</summary>
+    Friend Shared Function PrepararSesion() As String
+        Dim raiz As String = Path.Combine(Path.GetTempPath(), "PriviTix10_" & Guid.NewGuid.ToString("N"))
+        EstadoLicencia.YaComprobado = True
+        EstadoLicencia.PermisoEjecutar = True
+        M_Global.NivelLicencia = ENivelLicencia.Completa
+        M_Global.nombreProducto = "DigiFactIn"
+        M_Global.SalirDeDigiFactIn = False
+        M_Global.ControlLicencia = New ControlLicencias(EnumModalidad.Completa)
+        CUserFact.MostrarMensajes = False
+        CUserFact.m_Configuracion = New CConfiguracion
+        CUserFact.m_Configuracion.CambiarNoProcesadas(GartaRia.M_Arrays.CreaRuta(Path.Combine(raiz, "NoProcesadas")))
+        CUserFact.m_Configuracion.CambiarProcesadas(GartaRia.M_Arrays.CreaRuta(Path.Combine(raiz, "Procesadas")))
+        CUserFact.MensajesError = ""
+        CUserFact.m_Proveedores = Nothing
+        CUserFact.m_CuentasExplotacion = Nothing
+        CUserFact.m_TiposDocumentos = Nothing
+        CUserFact.m_TiposDatos = New ColTiposDatos
+        Return raiz
+    End Function
+
+    ''' <summary>A scanned-looking invoice page that Tesseract reads.</summary>
+    Friend Shared Function FacturaEscaneada() As Bitmap
+        Dim b As New Bitmap(1240, 1754)
+        b.SetResolution(150, 150)
+        Using g = Graphics.FromImage(b), f As New Font("DejaVu Sans", 22)
+            g.Clear(Color.White)
+            Dim lineas() As String = {"SUMINISTROS NORTE SL", "CIF: " & NifProveedor, "C/ Mayor 1, 28001 Madrid", "", "FACTURA",
+                "Numero Factura: F-2024-0153", "Fecha: 15/03/2024", "", "Base Imponible: 100,00", "IVA 21%: 21,00", "Total Factura: 121,00"}
+            For i = 0 To lineas.Length - 1
+                g.DrawString(lineas(i), f, Brushes.Black, 120, 120 + i * 60)
+            Next
+        End Using
+        Return b
+    End Function
+
+    ''' <summary>Answers the first modal dialog of type T that opens, as a user would.</summary>
+    Friend Shared Sub Responder(Of T As Form)(respuesta As Action(Of T))
+        Dim reloj As New Timer With {.Interval = 100}
+        AddHandler reloj.Tick, Sub()
+                                   Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Modal)
+                                   If f Is Nothing Then Return
+                                   reloj.Stop()
+                                   respuesta(f)
+                               End Sub
+        reloj.Start()
+    End Sub
+
+    <Fact>
+    Public Sub DetectarDatosProveedorCompleto_LeeNumeroFechaYTotalDeLaFacturaEscaneada()
+        PrepararSesion()
+        CUserFact.InstanciarMotorOcr("/usr/share/tesseract-ocr/5/tessdata")
+        CUserFact.m_Configuracion.LeerImporte = 1
+        Dim provs As New ColProveedores
+        provs.Add(New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, NifProveedor, "SUMINISTROS NORTE SL"))
+        M_Utilidades.GuardarProveedores(provs)
+        Using b = FacturaEscaneada()
+            Dim datos = CUserFact.DetectarDatosProveedorCompleto(b, M_Utilidades.ProveedorPorNif(NifProveedor), 1)
+            Assert.Equal("F-2024-0153", CStr(datos(0).Valor))
+            Assert.Equal("15/03/2024", CStr(datos(1).Valor))
+            Assert.Equal(121D, CDec(datos(2).Valor))
+        End Using
+    End Sub
+
+    Friend Shared Function FacturaDe(numero As String, tif As String) As CFactura
+        Dim cuenta As New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "B11111119", "EMPRESA PRUEBA SL")
+        Dim cuentas As New ColCuentasExplotacion
+        cuentas.Add(cuenta)
+        M_Utilidades.GuardarCuentasExplotacion(cuentas)
+        CUserFact.m_CuentasExplotacion = cuentas
+        Dim prov As New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, NifProveedor, "SUMINISTROS NORTE SL")
+        Dim datos As New ColDatosFactura
+        datos.Add(CDatoFactura.ETipoDato.Numero, CDatoFactura.ETipoIntroduccion.OCR, numero)
+        datos.Add(CDatoFactura.ETipoDato.Fecha, CDatoFactura.ETipoIntroduccion.OCR, "15/03/2024")
+        datos.Add(CDatoFactura.ETipoDato.PeriodoLiquidacion, CDatoFactura.ETipoIntroduccion.Calculo, "3,2024")
+        datos.Add(CDatoFactura.ETipoDato.Total, CDatoFactura.ETipoIntroduccion.OCR, "121,00")
+        Using b = FacturaEscaneada()
+            b.Save(tif, Imaging.ImageFormat.Tiff)
+        End Using
+        Return New CFactura(cuenta, prov, New CTipoDocumento("Factura"), datos)
+    End Function
+
+    <Fact>
+    Public Sub Registrar_ArchivaLaFacturaEnLaCarpetaDeLaCuentaYElPeriodo()
+        Dim raiz = PrepararSesion()
+        Dim tif = Path.Combine(raiz, "doc.tif")
+        Dim factura = FacturaDe("F-2024-0153", tif)
+        Assert.True(factura.Registrar(tif, "", False), CUserFact.MensajesError)
+        Assert.False(File.Exists(tif))
+        Assert.True(File.Exists(factura.RutaDocumento), factura.RutaDocumento)
+        Assert.Contains(NifProveedor, factura.RutaDocumento)
+    End Sub
+
+    <Fact>
+    Public Sub Registrar_SinNumeroRespondeConElMensajeDelCampoVacio()
+        Dim raiz = PrepararSesion()
+        Dim tif = Path.Combine(raiz, "doc.tif")
+        Dim factura = FacturaDe("", tif)
+        Assert.False(factura.Registrar(tif, "", False))
+        Assert.StartsWith("No se puede registrar un documento sin asignarle un Número de documento", CUserFact.MensajesError)
+        Assert.True(File.Exists(tif))
+    End Sub
+
+    <Theory>
+    <InlineData("B12345674", True)>
+    <InlineData("b-1234567-4", True)>
+    <InlineData("ESB12345674", True)>
+    <InlineData("B12345675", False)>
+    <InlineData("I12345674", False)>
+    Public Sub Verificar_CIF_CompruebaElDigitoDeControl(cif As String, valido As Boolean)
+        Assert.Equal(valido, M_Utilidades.Verificar_CIF(cif))
+    End Sub
+
+End Class
