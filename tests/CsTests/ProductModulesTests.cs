@@ -87,8 +87,8 @@ namespace CsTests
             Instalar(modulo, "3.2");
             try
             {
-                // No agent beside the program: the check refuses and the installed branch is kept.
-                Assert.Equal("3", modulo.Branch);
+                // The agent beside the program finds no licence file (the licence server refuses): it throws.
+                Assert.Contains("licencias", Assert.ThrowsAny<Exception>(() => modulo.Branch).Message);
                 Instalar(modulo, "4.1");
                 Assert.Equal("4", modulo.Branch);
             }
