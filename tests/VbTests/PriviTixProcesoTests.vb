@@ -77,7 +77,7 @@ Public Class PriviTixProcesoTests
         End Using
     End Sub
 
-    Friend Shared Function FacturaDe(numero As String, tif As String) As CFactura
+    Friend Shared Function FacturaDe(numero As String, tif As String, Optional tipo As String = "Factura") As CFactura
         Dim cuenta As New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "B11111119", "EMPRESA PRUEBA SL")
         Dim cuentas As New ColCuentasExplotacion
         cuentas.Add(cuenta)
@@ -92,7 +92,7 @@ Public Class PriviTixProcesoTests
         Using b = FacturaEscaneada()
             b.Save(tif, Imaging.ImageFormat.Tiff)
         End Using
-        Return New CFactura(cuenta, prov, New CTipoDocumento("Factura"), datos)
+        Return New CFactura(cuenta, prov, New CTipoDocumento(tipo), datos)
     End Function
 
     <Fact>
@@ -104,6 +104,21 @@ Public Class PriviTixProcesoTests
         Assert.False(File.Exists(tif))
         Assert.True(File.Exists(factura.RutaDocumento), factura.RutaDocumento)
         Assert.Contains(NifProveedor, factura.RutaDocumento)
+    End Sub
+
+    <Fact>
+    Public Sub Registrar_FacturaCertificadaQuedaEnElIndiceDelPeriodo()
+        Dim raiz = PrepararSesion()
+        Dim pdf = Path.Combine(raiz, "doc.pdf")
+        File.WriteAllText(pdf, "%PDF-1.4 certificado")
+        Dim factura = FacturaDe("F-2024-0154", Path.Combine(raiz, "doc.tif"), "Factura Certificada")
+        Assert.True(factura.Registrar("", pdf, False), CUserFact.MensajesError)
+        Dim indice = Directory.GetFiles(CUserFact.m_Configuracion.Procesadas, "indFacturas.xml", SearchOption.AllDirectories).Single()
+        Dim doc As New Xml.XmlDocument
+        doc.Load(indice)
+        Dim entrada = doc.SelectSingleNode("//FACTURAS/FACTURA[@numfact='F-2024-0154']")
+        Assert.Equal(NifProveedor, entrada.Attributes("nifproveedor").Value)
+        Assert.Equal("1", doc.SelectSingleNode("//CABECERA/TOTALFACTURAS").InnerText)
     End Sub
 
     <Fact>

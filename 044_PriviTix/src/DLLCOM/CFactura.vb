@@ -589,10 +589,10 @@ Namespace DLLCOM
                         ' Stamped with tipointroduccion 3 so that AsignarTipoIntroduccion, which
                         ' accepts 1 to 5, returns that value for both items instead of NoAsignado.
                         nodoCabecera("FECHA").Attributes.Append(nodoXml.CreateAttribute("tipointroduccion"))
-                        nodoCabecera("FECHA").Attributes.Item("tipointroduccion").Value = "3"
+                        nodoCabecera("FECHA").Attributes("tipointroduccion").Value = "3"
 
                         nodoCabecera(C_NUMERO_FACTURA).Attributes.Append(nodoXml.CreateAttribute("tipointroduccion"))
-                        nodoCabecera(C_NUMERO_FACTURA).Attributes.Item("tipointroduccion").Value = "3"
+                        nodoCabecera(C_NUMERO_FACTURA).Attributes("tipointroduccion").Value = "3"
                     End If
 
                     ' Fecha is added before the VAT registers because the rate lookup below
@@ -651,14 +651,14 @@ Namespace DLLCOM
                     ' Part 1 of the "periodo" attribute goes first and part 0 second, so "A-M"
                     ' becomes "M,A", the same month,year form used elsewhere. Unlike the other
                     ' branches, there is no Integer conversion here, so leading zeros are kept.
-                    Dim periodoA As String = nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes.Item("periodo").Value.Split("-")(1)
-                    Dim periodoM As String = nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes.Item("periodo").Value.Split("-")(0)
+                    Dim periodoA As String = nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("periodo").Value.Split("-")(1)
+                    Dim periodoM As String = nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("periodo").Value.Split("-")(0)
                     m_Datos.Add(CDatoFactura.ETipoDato.PeriodoLiquidacion, CDatoFactura.ETipoIntroduccion.Manual, periodoA & "," & periodoM)
                     m_PeriodoLiquidacion = periodoA & "," & periodoM
                     m_PeriodoLiquidacionRec = periodoA & "," & periodoM
 
                     ' In this list form the numeroregistro attribute is the VAT register number.
-                    m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.NumeroRegistroIVA), CDatoFactura.ETipoIntroduccion.Automatico, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes.Item("numeroregistro").Value)
+                    m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.NumeroRegistroIVA), CDatoFactura.ETipoIntroduccion.Automatico, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("numeroregistro").Value)
 
                     Dim tipoBase = nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']/REGISTROSIVA/REGISTROIVA/@tipo").Value
                     Dim tipoIva = CUserFact.m_Configuracion.TiposIVA.Item("General")
@@ -675,8 +675,8 @@ Namespace DLLCOM
                         Next
                     Next
                     m_Datos.Add(CDatoFactura.ETipoDato.Numero, CDatoFactura.ETipoIntroduccion.Automatico, CType(numeroFactura, String))
-                    m_Datos.Add(CDatoFactura.ETipoDato.Fecha, CDatoFactura.ETipoIntroduccion.Automatico, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes.Item("fecha").Value)
-                    m_Datos.Add(CDatoFactura.ETipoDato.Total, CDatoFactura.ETipoIntroduccion.Automatico, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes.Item("total").Value)
+                    m_Datos.Add(CDatoFactura.ETipoDato.Fecha, CDatoFactura.ETipoIntroduccion.Automatico, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("fecha").Value)
+                    m_Datos.Add(CDatoFactura.ETipoDato.Total, CDatoFactura.ETipoIntroduccion.Automatico, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("total").Value)
                     m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Base_Imponible), CDatoFactura.ETipoIntroduccion.Automatico, tipoIva, Nothing, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']/REGISTROSIVA/REGISTROIVA/@baseimponible").Value)
                     m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Impuesto), CDatoFactura.ETipoIntroduccion.Automatico, tipoIva, Nothing, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']/REGISTROSIVA/REGISTROIVA/@iva").Value)
 
@@ -1847,7 +1847,7 @@ Namespace DLLCOM
 
                         Dim nodo_tipointroduccion As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_CodigoProducto).Attributes.Append(nodo_tipointroduccion)
-                        nodoLinDetallePadre.Item(C_CodigoProducto).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                        nodoLinDetallePadre.Item(C_CodigoProducto).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                         nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_FECHA))
@@ -1855,7 +1855,7 @@ Namespace DLLCOM
 
                         Dim nodoInstroduccion1 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_FECHA).Attributes.Append(nodoInstroduccion1)
-                        nodoLinDetallePadre.Item(C_FECHA).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                        nodoLinDetallePadre.Item(C_FECHA).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                         nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_Descripcion))
@@ -1863,7 +1863,7 @@ Namespace DLLCOM
 
                         Dim nodo_tipointroduccion2 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_Descripcion).Attributes.Append(nodo_tipointroduccion2)
-                        nodoLinDetallePadre.Item(C_Descripcion).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                        nodoLinDetallePadre.Item(C_Descripcion).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                         nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_Cantidad))
@@ -1871,7 +1871,7 @@ Namespace DLLCOM
 
                         Dim nodoInstroduccion2 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_Cantidad).Attributes.Append(nodoInstroduccion2)
-                        nodoLinDetallePadre.Item(C_Cantidad).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                        nodoLinDetallePadre.Item(C_Cantidad).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                         nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_Unidades))
@@ -1879,7 +1879,7 @@ Namespace DLLCOM
 
                         Dim nodoInstroduccion3 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_Unidades).Attributes.Append(nodoInstroduccion3)
-                        nodoLinDetallePadre.Item(C_Unidades).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                        nodoLinDetallePadre.Item(C_Unidades).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                         nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_ImporteUnitario))
@@ -1887,7 +1887,7 @@ Namespace DLLCOM
 
                         Dim nodoInstroduccion4 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_ImporteUnitario).Attributes.Append(nodoInstroduccion4)
-                        nodoLinDetallePadre.Item(C_ImporteUnitario).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                        nodoLinDetallePadre.Item(C_ImporteUnitario).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                         nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_ImporteIVA))
@@ -1895,14 +1895,14 @@ Namespace DLLCOM
 
                         Dim nodoInstroduccion5 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_ImporteIVA).Attributes.Append(nodoInstroduccion5)
-                        nodoLinDetallePadre.Item(C_ImporteIVA).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                        nodoLinDetallePadre.Item(C_ImporteIVA).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
                         nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(CImporteTotal))
                         nodoLinDetallePadre.Item(CImporteTotal).InnerText = LineaDetalle.Total.ToString.Replace(".", ",")
 
                         Dim nodoInstroduccion6 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(CImporteTotal).Attributes.Append(nodoInstroduccion6)
-                        nodoLinDetallePadre.Item(CImporteTotal).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                        nodoLinDetallePadre.Item(CImporteTotal).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
                     Next
 
@@ -1995,7 +1995,7 @@ Namespace DLLCOM
                         nodoF.Item(dato.Tipo.enXML).Attributes.Append(nodoInstroduccion)
                         ' The introduction type is stored as its integer so
                         ' AsignarTipoIntroduccion can read it back on load.
-                        nodoF.Item(dato.Tipo.enXML).Attributes.Item("tipointroduccion").Value = CType(dato.TipoIntroduccion, Integer)
+                        nodoF.Item(dato.Tipo.enXML).Attributes("tipointroduccion").Value = CType(dato.TipoIntroduccion, Integer)
                     End If
 
 
@@ -2010,13 +2010,13 @@ Namespace DLLCOM
                         regVat.Item(C_BASE_IMPONIBLE).InnerText = reg.m_BaseImponible.ToString.Replace(".", ",")
                         Dim nodoInstroduccionTIntroduccionBase As XmlAttribute = nodoxml.CreateAttribute("tipointroduccion")
                         regVat.Item(C_BASE_IMPONIBLE).Attributes.Append(nodoInstroduccionTIntroduccionBase)
-                        regVat.Item(C_BASE_IMPONIBLE).Attributes.Item("tipointroduccion").Value = CInt(reg.TipoIntroduccionBase)
+                        regVat.Item(C_BASE_IMPONIBLE).Attributes("tipointroduccion").Value = CInt(reg.TipoIntroduccionBase)
 
                         regVat.AppendChild(nodoxml.CreateElement(C_IMPORTE_IVA))
                         regVat.Item(C_IMPORTE_IVA).InnerText = reg.m_IVA.ToString.Replace(".", ",")
                         Dim nodoInstroduccionIVA As XmlAttribute = nodoxml.CreateAttribute("tipointroduccion")
                         regVat.Item(C_IMPORTE_IVA).Attributes.Append(nodoInstroduccionIVA)
-                        regVat.Item(C_IMPORTE_IVA).Attributes.Item("tipointroduccion").Value = CInt(reg.TipoIntroduccionIVA)
+                        regVat.Item(C_IMPORTE_IVA).Attributes("tipointroduccion").Value = CInt(reg.TipoIntroduccionIVA)
                     Next
                 End If
             Catch ex As Exception
@@ -2597,16 +2597,14 @@ Namespace DLLCOM
                         'Calculamos el hash del archvo para la comparación con los documentos ya registrados
                         sha1 = GartaRia.CalcularValoresHash.HashArchivo_Str(rutaAGuardarTemp, GartaRia.CalcularValoresHash.Algorithm.SHA1)
 
-                        ' For a PDF at D\NIF\Tipo\name.pdf, the three cuts at the last backslash
+                        ' For a PDF at D\NIF\Tipo\name.pdf, the three parent-folder steps
                         ' strip the file name, the type folder and the NIF folder, leaving the
                         ' period folder D. That folder holds indFacturas.xml. The duplicate check
                         ' below runs only when the invoice changes period or its PDF has to move.
                         If bCambiarPeriodo OrElse bTrasladoPDF Then
 
                             'Comprobamos que realmente se ha copiado el archvo doc
-                            Dim strRutaProcesada As String = rutaAGuardarTemp.Remove(rutaAGuardarTemp.LastIndexOf("\"))
-                            strRutaProcesada = strRutaProcesada.Remove(strRutaProcesada.LastIndexOf("\"))
-                            strRutaProcesada = strRutaProcesada.Remove(strRutaProcesada.LastIndexOf("\"))
+                            Dim strRutaProcesada As String = Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName(rutaAGuardarTemp)))
                             Dim docProcesadas As New System.Xml.XmlDocument
                             Dim rutaDocXML = IO.Path.Combine(CreaRuta(strRutaProcesada), "indFacturas.xml")
 
@@ -2725,13 +2723,13 @@ Namespace DLLCOM
                     nodoFact.Item(C_FECHA).InnerText = Format(Fecha, "yyyy-MM-dd")
 
                     nodoFact.Item(C_FECHA).Attributes.Append(xmlFactura.CreateAttribute("tipointroduccion"))
-                    nodoFact.Item(C_FECHA).Attributes.Item("tipointroduccion").Value = CInt(m_Datos.Item(CDatoFactura.ETipoDato.Fecha).TipoIntroduccion)
+                    nodoFact.Item(C_FECHA).Attributes("tipointroduccion").Value = CInt(m_Datos.Item(CDatoFactura.ETipoDato.Fecha).TipoIntroduccion)
 
                     nodoFact.AppendChild(xmlFactura.CreateElement(C_NUMERO_FACTURA))
                     nodoFact.Item(C_NUMERO_FACTURA).InnerText = NumeroFactura
 
                     nodoFact.Item(C_NUMERO_FACTURA).Attributes.Append(xmlFactura.CreateAttribute("tipointroduccion"))
-                    nodoFact.Item(C_NUMERO_FACTURA).Attributes.Item("tipointroduccion").Value = CInt(m_Datos.Item(CDatoFactura.ETipoDato.Numero).TipoIntroduccion)
+                    nodoFact.Item(C_NUMERO_FACTURA).Attributes("tipointroduccion").Value = CInt(m_Datos.Item(CDatoFactura.ETipoDato.Numero).TipoIntroduccion)
 
                     For Each dato As CDatoFactura In m_Datos
                         If Not dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.NumeroRegistroIVA AndAlso Not dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Numero AndAlso Not dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Fecha AndAlso Not dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion AndAlso Not dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Base_Imponible AndAlso Not dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Impuesto Then
@@ -2753,7 +2751,7 @@ Namespace DLLCOM
                             nodoFact.Item(dato.Tipo.enXML).InnerText = nodoFact.Item(dato.Tipo.enXML).InnerText.Replace(Chr(0), "")
 
                             nodoFact.Item(dato.Tipo.enXML).Attributes.Append(xmlFactura.CreateAttribute("tipointroduccion"))
-                            nodoFact.Item(dato.Tipo.enXML).Attributes.Item("tipointroduccion").Value = CType(dato.TipoIntroduccion, Integer)
+                            nodoFact.Item(dato.Tipo.enXML).Attributes("tipointroduccion").Value = CType(dato.TipoIntroduccion, Integer)
                         End If
                     Next
 
@@ -2768,11 +2766,11 @@ Namespace DLLCOM
                             regVat.AppendChild(xmlFactura.CreateElement(C_BASE_IMPONIBLE))
                             regVat.Item(C_BASE_IMPONIBLE).InnerText = reg.m_BaseImponible.ToString.Replace(".", ",")
                             regVat.Item(C_BASE_IMPONIBLE).Attributes.Append(xmlFactura.CreateAttribute("tipointroduccion"))
-                            regVat.Item(C_BASE_IMPONIBLE).Attributes.Item("tipointroduccion").Value = CInt(reg.TipoIntroduccionBase)
+                            regVat.Item(C_BASE_IMPONIBLE).Attributes("tipointroduccion").Value = CInt(reg.TipoIntroduccionBase)
                             regVat.AppendChild(xmlFactura.CreateElement(C_IMPORTE_IVA))
                             regVat.Item(C_IMPORTE_IVA).InnerText = reg.m_IVA.ToString.Replace(".", ",")
                             regVat.Item(C_IMPORTE_IVA).Attributes.Append(xmlFactura.CreateAttribute("tipointroduccion"))
-                            regVat.Item(C_IMPORTE_IVA).Attributes.Item("tipointroduccion").Value = CInt(reg.TipoIntroduccionIVA)
+                            regVat.Item(C_IMPORTE_IVA).Attributes("tipointroduccion").Value = CInt(reg.TipoIntroduccionIVA)
                         Next
                     End If
                     If m_ColLineasDetalle.Count > 0 Then
@@ -2784,7 +2782,7 @@ Namespace DLLCOM
 
                             Dim nodo_tipointroduccion As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                             nodoLinDetallePadre.Item(C_CodigoProducto).Attributes.Append(nodo_tipointroduccion)
-                            nodoLinDetallePadre.Item(C_CodigoProducto).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                            nodoLinDetallePadre.Item(C_CodigoProducto).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                             nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_FECHA))
@@ -2792,7 +2790,7 @@ Namespace DLLCOM
 
                             Dim nodoInstroduccion1 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                             nodoLinDetallePadre.Item(C_FECHA).Attributes.Append(nodoInstroduccion1)
-                            nodoLinDetallePadre.Item(C_FECHA).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                            nodoLinDetallePadre.Item(C_FECHA).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                             nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_Descripcion))
@@ -2800,7 +2798,7 @@ Namespace DLLCOM
 
                             Dim nodo_tipointroduccion2 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                             nodoLinDetallePadre.Item(C_Descripcion).Attributes.Append(nodo_tipointroduccion2)
-                            nodoLinDetallePadre.Item(C_Descripcion).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                            nodoLinDetallePadre.Item(C_Descripcion).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                             nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_Cantidad))
@@ -2808,7 +2806,7 @@ Namespace DLLCOM
 
                             Dim nodoInstroduccion2 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                             nodoLinDetallePadre.Item(C_Cantidad).Attributes.Append(nodoInstroduccion2)
-                            nodoLinDetallePadre.Item(C_Cantidad).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                            nodoLinDetallePadre.Item(C_Cantidad).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                             nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_Unidades))
@@ -2816,7 +2814,7 @@ Namespace DLLCOM
 
                             Dim nodoInstroduccion3 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                             nodoLinDetallePadre.Item(C_Unidades).Attributes.Append(nodoInstroduccion3)
-                            nodoLinDetallePadre.Item(C_Unidades).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                            nodoLinDetallePadre.Item(C_Unidades).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                             nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_ImporteUnitario))
@@ -2824,7 +2822,7 @@ Namespace DLLCOM
 
                             Dim nodoInstroduccion4 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                             nodoLinDetallePadre.Item(C_ImporteUnitario).Attributes.Append(nodoInstroduccion4)
-                            nodoLinDetallePadre.Item(C_ImporteUnitario).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                            nodoLinDetallePadre.Item(C_ImporteUnitario).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
                             nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_ImporteIVA))
@@ -2832,14 +2830,14 @@ Namespace DLLCOM
 
                             Dim nodoInstroduccion5 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                             nodoLinDetallePadre.Item(C_ImporteIVA).Attributes.Append(nodoInstroduccion5)
-                            nodoLinDetallePadre.Item(C_ImporteIVA).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                            nodoLinDetallePadre.Item(C_ImporteIVA).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
                             nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(CImporteTotal))
                             nodoLinDetallePadre.Item(CImporteTotal).InnerText = LineaDetalle.Total.ToString.Replace(".", ",")
 
                             Dim nodoInstroduccion6 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
                             nodoLinDetallePadre.Item(CImporteTotal).Attributes.Append(nodoInstroduccion6)
-                            nodoLinDetallePadre.Item(CImporteTotal).Attributes.Item("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
+                            nodoLinDetallePadre.Item(CImporteTotal).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
                         Next
 
