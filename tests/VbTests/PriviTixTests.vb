@@ -59,8 +59,12 @@ Public Class PriviTixTests
     <Fact>
     Public Sub NuevoCUserFact_CargaLaConfiguracionYTerminaEnLaNegativaDeLicencia()
         CarpetaUsuarioNueva()
-        ' The installation's key without a Modalidad value, so the licence agent is asked (and refuses).
+        ' The installation's key with no Modalidad value (none is made): the licence check refuses, as on an install
+        ' without a licence; without the key it would stop earlier, at reading the modality.
         Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\LORVIVEX\DigiFactIn 4").Dispose()
+        ' The licence state as at a fresh start (other tests of the collection go behind the check).
+        EstadoLicencia.YaComprobado = False
+        EstadoLicencia.PermisoEjecutar = False
         Dim usuario As CUserFact = Nothing
         ' The licence check refuses (no licence installed here); its message box is closed.
         CerrandoMensajes(Sub() usuario = New CUserFact())
