@@ -16,10 +16,17 @@ Public Class CertificadoDePrueba
     Private ReadOnly _datos As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "LorroRa")
 
     Public Sub New()
-        ' Mono opens New X509Store() as "MY" and creates that folder empty; under MONO_IOMAP=all its
-        ' twin "My" would then be found or not at random.
-        Dim twin As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "certs", "MY")
-        If Directory.Exists(twin) AndAlso Not Directory.EnumerateFileSystemEntries(twin).Any() Then Directory.Delete(twin)
+        ' Mono opens New X509Store() (other parts' code does) as "MY"; under MONO_IOMAP=all its twin
+        ' "My" would then be found or not at random: what stands in "MY" joins "My".
+        Dim certs As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "certs")
+        Dim twin As String = Path.Combine(certs, "MY")
+        Dim stores As String() = If(Directory.Exists(certs), Directory.GetDirectories(certs).Select(AddressOf Path.GetFileName).ToArray(), {})
+        If stores.Contains("MY") AndAlso stores.Contains("My") Then
+            For Each f In Directory.GetFiles(twin)
+                File.Copy(f, Path.Combine(certs, "My", Path.GetFileName(f)), True)
+            Next
+            Directory.Delete(twin, True)
+        End If
         Dim pfx As String = Path.Combine(_datos, "prueba.pfx")
         _cert = New X509Certificate2(pfx, "prueba")
         Serie = _cert.SerialNumber
