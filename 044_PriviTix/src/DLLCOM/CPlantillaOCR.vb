@@ -520,21 +520,21 @@ Friend Class CPlantillaOCR
             Me.ConfiguracionXML = New Xml.XmlDocument
             Me.ConfiguracionXML.Load(Me.m_DireccionEnDisco)
             If Me.ConfiguracionXML.DocumentElement.Attributes IsNot Nothing Then
-                If Me.ConfiguracionXML.DocumentElement.Attributes.Item("numdecimales") IsNot Nothing Then
-                    If Not Int32.TryParse(Me.ConfiguracionXML.DocumentElement.Attributes.Item("numdecimales").Value, Me.NumDecimales) Then
+                If Me.ConfiguracionXML.DocumentElement.Attributes("numdecimales") IsNot Nothing Then
+                    If Not Int32.TryParse(Me.ConfiguracionXML.DocumentElement.Attributes("numdecimales").Value, Me.NumDecimales) Then
                         Me.NumDecimales = 2
                     End If
                 Else
                     Me.NumDecimales = 2
                 End If
-                If Me.ConfiguracionXML.DocumentElement.Attributes.Item("ocrxportapapeles") IsNot Nothing Then
-                    Me.OCRXPortapapeles = Boolean.Parse(Me.ConfiguracionXML.DocumentElement.Attributes.Item("ocrxportapapeles").Value)
+                If Me.ConfiguracionXML.DocumentElement.Attributes("ocrxportapapeles") IsNot Nothing Then
+                    Me.OCRXPortapapeles = Boolean.Parse(Me.ConfiguracionXML.DocumentElement.Attributes("ocrxportapapeles").Value)
                 End If
-                If Me.ConfiguracionXML.DocumentElement.Attributes.Item("ocrmatricial") IsNot Nothing Then
-                    Me.OCRMatricial = Boolean.Parse(Me.ConfiguracionXML.DocumentElement.Attributes.Item("ocrmatricial").Value)
+                If Me.ConfiguracionXML.DocumentElement.Attributes("ocrmatricial") IsNot Nothing Then
+                    Me.OCRMatricial = Boolean.Parse(Me.ConfiguracionXML.DocumentElement.Attributes("ocrmatricial").Value)
                 End If
-                If Me.ConfiguracionXML.DocumentElement.Attributes.Item("sinocr") IsNot Nothing Then
-                    Me.SinOCR = Boolean.Parse(Me.ConfiguracionXML.DocumentElement.Attributes.Item("sinocr").Value)
+                If Me.ConfiguracionXML.DocumentElement.Attributes("sinocr") IsNot Nothing Then
+                    Me.SinOCR = Boolean.Parse(Me.ConfiguracionXML.DocumentElement.Attributes("sinocr").Value)
                 End If
             End If
             Dim nodes As Xml.XmlNodeList = Me.ConfiguracionXML.DocumentElement.ChildNodes
@@ -2227,7 +2227,7 @@ Friend Class CPlantillaOCR
         Dim ordenCalc As Integer
         Dim tipoIntro As CDatoFactura.ETipoIntroduccion
         If nod.Attributes.Count > 0 Then
-            If nod.Attributes.Item("titulo") IsNot Nothing Then
+            If nod.Attributes("titulo") IsNot Nothing Then
                 Dim titulo As CDatoFactura.ETipoDato
                 Select Case nod.LocalName
                     Case "ZONA"
@@ -2238,13 +2238,13 @@ Friend Class CPlantillaOCR
                         tipo = CZona.ETipoZona.ZonaManual
                         tipoIntro = CDatoFactura.ETipoIntroduccion.Manual
                 End Select
-                titulo = Integer.Parse(nod.Attributes.Item("titulo").Value)
+                titulo = Integer.Parse(nod.Attributes("titulo").Value)
                 If Not M_Utilidades.EsEnTipoDato(titulo) Then
                     ' An unknown titulo is accepted only as Otros, with the custom type named in
                     ' "otros". A new custom type is created as Numero for "Ejercicio" and Cadena
                     ' otherwise, and the type list is saved.
-                    If Integer.Parse(nod.Attributes.Item("titulo").Value) = CDatoFactura.ETipoDato.Otros Then
-                        Dim nombreDato As String = nod.Attributes.Item("otros").Value
+                    If Integer.Parse(nod.Attributes("titulo").Value) = CDatoFactura.ETipoDato.Otros Then
+                        Dim nombreDato As String = nod.Attributes("otros").Value
                         If CUserFact.m_TiposDatos Is Nothing Then
                             CUserFact.m_TiposDatos = New ColTiposDatos
                         End If
@@ -2287,11 +2287,11 @@ Friend Class CPlantillaOCR
                     End If
                 End If
 
-                If nod.Attributes.Item("pagina") IsNot Nothing Then
-                    page = Integer.Parse(nod.Attributes.Item("pagina").Value)
+                If nod.Attributes("pagina") IsNot Nothing Then
+                    page = Integer.Parse(nod.Attributes("pagina").Value)
                 End If
             End If
-            If nod.Attributes.Item("idzona") IsNot Nothing Then
+            If nod.Attributes("idzona") IsNot Nothing Then
                 For Each atrib As Xml.XmlAttribute In nod.Attributes
                     Select Case atrib.Name
                         Case "ordocr"

@@ -305,10 +305,10 @@ Partial Public Class CDatoFactura
                                     ' text, so a new CTipoDato is built from the child node.
                                     ' Lookup failures are ignored and fall through to the same
                                     ' creation.
-                                    If Integer.Parse(xml.FirstChild.Attributes.Item("idtipodato").Value) <> 35 AndAlso _
-                                        Not Integer.Parse(xml.FirstChild.Attributes.Item("idtipodato").Value) = 36 Then
-                                        m_Tipo = CUserFact.m_TiposDatos.Item(xml.FirstChild.Attributes.Item("textoex").Value, _
-                                                                                           xml.FirstChild.Attributes.Item("enxml").Value)
+                                    If Integer.Parse(xml.FirstChild.Attributes("idtipodato").Value) <> 35 AndAlso _
+                                        Not Integer.Parse(xml.FirstChild.Attributes("idtipodato").Value) = 36 Then
+                                        m_Tipo = CUserFact.m_TiposDatos.Item(xml.FirstChild.Attributes("textoex").Value, _
+                                                                                           xml.FirstChild.Attributes("enxml").Value)
                                     End If
                                 Catch
                                 End Try
