@@ -777,6 +777,7 @@ Module M_GestorTransaccional
                                 Dim sw As IO.StreamWriter
                                 Try
                                     sw = New IO.StreamWriter(doc.IndxDoc, False)
+                                    sw.NewLine = vbCrLf
                                     sw.WriteLine("RutaXML=" & doc.NewDoc)
                                     sw.WriteLine("Fecha=" & Format(Now, "yyyy-MM-dd H:m:ss.fff"))
                                 Catch

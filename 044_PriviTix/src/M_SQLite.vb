@@ -15,6 +15,19 @@ Module M_SQLite
         End If
 
     End Function
+    ''' <summary>
+    ''' Creates the two tables in a new database file. The columns follow the positional INSERTs
+    ''' of ExportarProveedoresABd and ExportarCExpABd; Id is the row id that the other INSERTs leave
+    ''' out.
+    ''' </summary>
+    Private Sub CrearTablas(dbConnection As SQLiteConnection)
+        Using dbCommand As SQLiteCommand = dbConnection.CreateCommand()
+            dbCommand.CommandText = "CREATE TABLE IF NOT EXISTS CuentasExplotacion (Id INTEGER PRIMARY KEY, TIPO INTEGER, NIF TEXT, NOMBRE TEXT, DIRECCION TEXT, CODPOSTAL TEXT, CIUDAD TEXT, PROVINCIA TEXT, PAIS TEXT, PERIODOTRIBUTARIO INTEGER);
+                                    CREATE TABLE IF NOT EXISTS Proveedores (Id INTEGER PRIMARY KEY, NOMBRE TEXT, NIF TEXT, TIPOPERSONA INTEGER, TIPORESIDENCIA INTEGER, DIRECCION TEXT, CODPOSTAL TEXT, CIUDAD TEXT, PROVINCIA TEXT, PAIS TEXT, TIENEFACTREG INTEGER,
+                                    FACTIVAGENERAL INTEGER, FACTIVAREDUCIDO INTEGER, FACTIVASUPERREDUCIDO INTEGER, FACTFORMATONUMERO TEXT, FACTFORMATOFECHA TEXT, FACTPAGTOTAL TEXT, FILTROOCR INTEGER, FACTBASEEXENTA INTEGER, FACTRETENCION INTEGER, FACTPORCENTAJERETENCION INTEGER)"
+            dbCommand.ExecuteNonQuery()
+        End Using
+    End Sub
 #Region "Facturas"
 
     ''' <summary>
@@ -37,6 +50,7 @@ Module M_SQLite
             ' The path is wrapped in double quotes here. The other methods use single quotes.
             dbConnection = New SQLiteConnection("data source=""" & rutadbConnection & """;Binary GUID=False;Version=3;")
             dbConnection.Open()
+            CrearTablas(dbConnection)
             Dim cont As Integer = 0
             For Each cuenta As DLLCOM.CCuentaExplotacion In cuentas
                 ' Each account has its own Try. A failing account is skipped without being logged,
@@ -133,6 +147,7 @@ Module M_SQLite
         ' of being logged.
         dbConnection = New SQLiteConnection("data source='" & rutadbConnection & "';Binary GUID=False;Version=3;")
         dbConnection.Open()
+        CrearTablas(dbConnection)
         Try
 
             ' The first failing supplier stops the loop. Earlier suppliers are already written and
@@ -250,6 +265,7 @@ Module M_SQLite
             End If
             dbConnection = New SQLiteConnection("data source='" & rutadbConnection & "';Binary GUID=False;Version=3;")
             dbConnection.Open()
+            CrearTablas(dbConnection)
             dbCommand = dbConnection.CreateCommand()
             dbCommand.CommandText = "SELECT * FROM Proveedores"
             sqlReader = dbCommand.ExecuteReader()
@@ -298,6 +314,7 @@ Module M_SQLite
             End If
             dbConnection = New SQLiteConnection("data source='" & rutadbConnection & "';Binary GUID=False;Version=3;")
             dbConnection.Open()
+            CrearTablas(dbConnection)
             dbCommand = dbConnection.CreateCommand()
             ' Every row with Id > 0 is deleted before any XML node is read. If a later step fails,
             ' the function returns False with the table already emptied and holding only the nodes
@@ -404,6 +421,7 @@ Module M_SQLite
             End If
             dbConnection = New SQLiteConnection("data source='" & rutadbConnection & "';Binary GUID=False;Version=3;")
             dbConnection.Open()
+            CrearTablas(dbConnection)
             dbCommand = dbConnection.CreateCommand()
             ' This delete also runs before the XML nodes are read. An error during the inserts
             ' returns False and leaves the table only partly rebuilt.
@@ -465,6 +483,7 @@ Module M_SQLite
             End If
             dbConnection = New SQLiteConnection("data source='" & rutadbConnection & "';Binary GUID=False;Version=3;")
             dbConnection.Open()
+            CrearTablas(dbConnection)
             dbCommand = dbConnection.CreateCommand()
             dbCommand.CommandText = "SELECT * FROM CuentasExplotacion"
             sqlReader = dbCommand.ExecuteReader()

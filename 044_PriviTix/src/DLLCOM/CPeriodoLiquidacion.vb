@@ -655,6 +655,7 @@ Public Class CPeriodoLiquidacion
                 ' relative to Procesadas plus the indexing time. It is written before the index
                 ' files, so a later save failure leaves it in place.
                 m_objFlujo = New StreamWriter(m_Archivo, False)
+                m_objFlujo.NewLine = vbCrLf
                 Dim strRutaXML As String = rutaXML.Replace(CUserFact.m_Configuracion.Procesadas & "\", "")
                 m_objFlujo.WriteLine("RutaXML=" & strRutaXML)
                 m_objFlujo.WriteLine("Fecha=" & Format(Now, "yyyy-MM-dd H:m:ss.fff"))
@@ -1382,6 +1383,7 @@ Public Class CPeriodoLiquidacion
                             For Each docTrans As CDocTransaccional In docsTransaccionales
                                 Try
                                     strmw = New StreamWriter(docTrans.IndxDoc, False)
+                                    strmw.NewLine = vbCrLf
                                     ' After a successful closing, each pointer file is rewritten
                                     ' as "RutaXML=<closure file>?<XPath>". The closure path is
                                     ' made relative to Procesadas by removing that prefix. With

@@ -130,7 +130,7 @@ Namespace DLLCOM
                 Return 9
             End If
 
-            If String.IsNullOrEmpty(ArchivoXML.Length) Then
+            If String.IsNullOrEmpty(ArchivoXML) Then
                 m_UltimaExcepcion = Excepciones(11)
                 Return 11
             End If
@@ -413,7 +413,7 @@ Namespace DLLCOM
                 Return 9
             End If
 
-            If String.IsNullOrEmpty(ArchivoXML.Length) Then
+            If String.IsNullOrEmpty(ArchivoXML) Then
                 m_UltimaExcepcion = Excepciones(11)
                 Return 11
             End If

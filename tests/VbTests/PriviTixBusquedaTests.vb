@@ -1,0 +1,36 @@
+Imports System.IO
+Imports PriviTix
+Imports PriviTix.DLLCOM
+Imports Xunit
+
+''' <summary>
+''' Search of 044 (CBuscador, as FrmBusquedaAvanzada runs it) over the indexed store of two accounts and periods.
+''' </summary>
+<Collection("PriviTix")>
+Public Class PriviTixBusquedaTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Restablecer()
+    End Sub
+
+    <Fact>
+    Public Sub Buscar_FiltraPorCuentaProveedorYPeriodo()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
+        Registrar(dir, Cuenta1, 3, "B11111111", "F-3", #4/2/2024#, 80)
+        Registrar(dir, Cuenta2, 4, "B11111111", "F-4", #5/9/2024#, 40)
+
+        Assert.Equal({"F-1", "F-2", "F-3"}, Buscar(Cuenta1.NIF, "", "", ""))
+        Assert.Equal({"F-1", "F-3"}, Buscar(Cuenta1.NIF, "", "B11111111", ""))
+        Assert.Equal({"F-3"}, Buscar(Cuenta1.NIF, "", "", "2024-04"))
+        Assert.Equal({"F-4"}, Buscar(Cuenta2.NIF, "F-4", "", ""))
+    End Sub
+
+    Private Function Buscar(cuenta As String, numero As String, proveedor As String, periodo As String) As String()
+        Dim resultados As ColResultados = Nothing
+        Call New CBuscador().Buscar(cuenta, numero, proveedor, "Factura Certificada", periodo, resultados)
+        Return resultados.Cast(Of CResultado).Select(Function(r) r.NumeroDocumento).OrderBy(Function(n) n).ToArray()
+    End Function
+End Class

@@ -1,0 +1,69 @@
+Imports System.IO
+Imports PriviTix
+Imports PriviTix.DLLCOM
+Imports Xunit
+
+''' <summary>
+''' Exports of 044: suppliers and accounts from their XML files into the SQLite database that M_SQLite opens.
+''' </summary>
+<Collection("PriviTix")>
+Public Class PriviTixExportTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Restablecer()
+    End Sub
+
+    <Fact>
+    Public Sub ExportarABd_CreaLasTablasYLasLeeComoLasDelXml()
+        Dim dir = Preparar()
+        Dim c = CUserFact.m_Configuracion
+        c.BBDDConfig = Path.Combine(dir, "bbddDigifactin.db")
+
+        Assert.True(M_SQLite.ExportarProveedoresABd())
+        Assert.True(M_SQLite.ExportarCExpABd())
+
+        Dim proveedores = M_SQLite.ObtenerProveedoresBBDD()
+        Assert.Equal(2, proveedores.Count)
+        Assert.Equal("Papeleria Sur", proveedores.Item("B11111111").Nombre)
+        Assert.Equal(15, proveedores.Item("B22222222").FactPorcentajeRetencion)
+        Assert.Equal("dd/MM/yyyy", proveedores.Item("B22222222").FactFormatoFecha)
+        Dim cuentas = M_SQLite.ObtenerCuentasExplotacionBBDD()
+        Assert.Equal({"A00000000", "99999999R"}, cuentas.Select(Function(x) x.NIF & "").ToArray())
+        Assert.Equal("Madrid", cuentas.Item("A00000000").Ciudad)
+    End Sub
+End Class
+
+<Collection("PriviTix")>
+Public Class PriviTixExportFacturaTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Restablecer()
+    End Sub
+
+    <Fact>
+    Public Sub ExportarCSVYFacturaE_LlevanLosValoresDeLaFactura()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
+        Dim factura As New CFactura(RutaFactura(Cuenta1, #3/20/2024#, "B22222222", "F-2"))
+
+        Assert.True(factura.ExportarCSV(Path.Combine(dir, "f.csv")), CUserFact.MensajesError)
+        Dim csv = File.ReadAllText(Path.Combine(dir, "f.csv"))
+        Assert.Contains("Cuenta Explotación NIF;A00000000", csv)
+        Assert.Contains("Proveedor Nombre;Juan Perez", csv)
+        Assert.Matches("Base Imponible 21;250[,.]00", csv)
+        Assert.Matches("Valor IVA 21;52[,.]50", csv)
+
+        Assert.True(factura.ExportarXMLFacturaE(Path.Combine(dir, "f.xml")))
+        Dim fe As New Xml.XmlDocument
+        fe.Load(Path.Combine(dir, "f.xml"))
+        Assert.Equal("F-2", fe.SelectSingleNode("//Invoice/InvoiceHeader/InvoiceNumber").InnerText)
+        Assert.Equal("2024-03-20", fe.SelectSingleNode("//Invoice/InvoiceIssueData/IssueDate").InnerText)
+        Assert.Equal("A00000000", fe.SelectSingleNode("//BuyerParty/TaxIdentification/TaxIdentificationNumber").InnerText)
+        Assert.Equal("Empresa Uno", fe.SelectSingleNode("//BuyerParty/LegalEntity/CorporateName").InnerText)
+        Assert.Equal("Juan Perez", fe.SelectSingleNode("//SellerParty/Individual/Name").InnerText)
+        Assert.Equal("250.00", fe.SelectSingleNode("//Invoice/TaxesOutputs/Tax/TaxableBase/TotalAmount").InnerText)
+        Assert.Equal("302.50", fe.SelectSingleNode("//InvoiceTotals/InvoiceTotal").InnerText)
+    End Sub
+End Class

@@ -1,0 +1,172 @@
+Imports System.IO
+Imports System.Threading
+Imports System.Windows.Forms
+Imports PriviTix
+Imports PriviTix.DLLCOM
+Imports Xunit
+
+''' <summary>
+''' Store of 044 made for the period, search and export tests: the configuration with Procesadas in a temporary
+''' folder, two accounts, a signing certificate accepted as the options form accepts it, and invoices indexed into
+''' their periods as registration indexes them.
+''' </summary>
+Friend Module AlmacenPriviTix
+    Friend ReadOnly Property Cuenta1 As CCuentaExplotacion
+        Get
+            Return CUserFact.m_CuentasExplotacion.Item("A00000000")
+        End Get
+    End Property
+
+    Friend ReadOnly Property Cuenta2 As CCuentaExplotacion
+        Get
+            Return CUserFact.m_CuentasExplotacion.Item("99999999R")
+        End Get
+    End Property
+
+    ''' <summary>Runs accion answering OK, as the user would, to every dialog it opens (the certificate agreement, messages).</summary>
+    Friend Sub Aceptando(accion As Action)
+        Dim hecho As Boolean
+        Dim hilo As New Thread(Sub()
+                                   Do Until hecho
+                                       For Each f In Application.OpenForms.OfType(Of Form)().ToArray()
+                                           If f.Modal AndAlso f.IsHandleCreated Then f.BeginInvoke(Sub() f.DialogResult = DialogResult.OK)
+                                       Next
+                                       Thread.Sleep(100)
+                                   Loop
+                               End Sub) With {.IsBackground = True}
+        hilo.Start()
+        Try
+            accion()
+        Finally
+            hecho = True
+        End Try
+    End Sub
+
+    Private Cultura As Globalization.CultureInfo
+
+    ''' <summary>Puts back what Preparar set (licence state, culture, configuration and lists), so the other 044 tests meet a fresh start.</summary>
+    Friend Sub Restablecer()
+        EstadoLicencia.YaComprobado = False
+        EstadoLicencia.PermisoEjecutar = False
+        M_Global.NivelLicencia = Nothing
+        M_Global.nombreProducto = ""
+        CUserFact.m_Configuracion = Nothing
+        CUserFact.m_CuentasExplotacion = Nothing
+        CUserFact.m_Proveedores = Nothing
+        CUserFact.m_TiposDocumentos = Nothing
+        If Cultura IsNot Nothing Then Thread.CurrentThread.CurrentCulture = Cultura
+    End Sub
+
+    Friend Function Preparar() As String
+        ' The state the licence check sets when it grants the licence (the check itself refuses here).
+        EstadoLicencia.YaComprobado = True
+        EstadoLicencia.PermisoEjecutar = True
+        M_Global.NivelLicencia = ENivelLicencia.Completa
+        M_Global.nombreProducto = "DigiFactIn"
+        ' The culture CUserFact's constructor sets: the store's amounts are written and read with it.
+        Cultura = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Dim dir = Carpeta()
+        Dim c As New CConfiguracion()
+        CUserFact.m_Configuracion = c
+        Assert.Equal(0, c.CambiarProcesadas(Directory.CreateDirectory(Path.Combine(dir, "Procesadas")).FullName))
+        c.SelladoTiempo = 0
+        File.WriteAllText(Path.Combine(dir, "prov.xml"), "<PROVEEDORES>" &
+            "<PROVEEDOR tipo=""1"" tiporesidencia=""2"" nif=""B11111111"" nombre=""Papeleria Sur"" direccion=""C/ Mayor 1"" codpostal=""41001"" ciudad=""Sevilla"" provincia=""Sevilla"" pais=""ESP - España"" tienefactreg=""True"" factivageneral=""1"" factivareducido=""0"" factivasuperreducido=""0"" />" &
+            "<PROVEEDOR tipo=""0"" tiporesidencia=""2"" nif=""B22222222"" nombre=""Juan Perez"" direccion=""C/ Rio 4"" codpostal=""41002"" ciudad=""Sevilla"" provincia=""Sevilla"" pais="""" tienefactreg=""False"" factivageneral=""0"" factivareducido=""1"" factivasuperreducido=""0"" factformatonumero=""#.##0,00"" factformatofecha=""dd/MM/yyyy"" factpagtotal=""1"" filtroocr=""3"" factbaseexenta=""0"" factretencion=""1"" factporcentajeretencion=""15"" /></PROVEEDORES>")
+        File.WriteAllText(Path.Combine(dir, "cexp.xml"), "<CUENTASEXPLOTACION>" &
+            "<CUENTAEXPLOTACION tipo=""1"" nif=""A00000000"" nombre=""Empresa Uno"" direccion=""C/ Sol 2"" codpostal=""28001"" ciudad=""Madrid"" provincia=""Madrid"" pais=""ESP - España"" periodotributario=""0"" />" &
+            "<CUENTAEXPLOTACION tipo=""0"" nif=""99999999R"" nombre=""Ana Lopez"" direccion=""C/ Luna 3"" codpostal=""8001"" ciudad=""Barcelona"" provincia=""Barcelona"" pais="""" periodotributario=""1"" /></CUENTASEXPLOTACION>")
+        Assert.Equal(0, c.CambiarXMLConfigProveedores(Path.Combine(dir, "prov.xml")))
+        Assert.Equal(0, c.CambiarXMLConfigCuentasExplotacion(Path.Combine(dir, "cexp.xml")))
+        Dim pfx = CrearPfx(Path.Combine(dir, "firma.pfx"), "")
+        Aceptando(Sub() Assert.True(c.AsignarCertificado(pfx) = 0, CUserFact.MensajesError))
+        Return dir
+    End Function
+
+    ''' <summary>Writes the invoice XML that registration leaves beside the document and indexes it in its period.</summary>
+    Friend Function Registrar(dir As String, cuenta As CCuentaExplotacion, orden As Integer, nifProveedor As String, numero As String, fecha As Date, base As Double, Optional verificada As Boolean = True) As CPeriodoLiquidacion
+        Dim periodo As New CPeriodoLiquidacion(cuenta, fecha.Month, fecha.Year)
+        Dim ruta = Path.Combine(Directory.CreateDirectory(Path.Combine(periodo.Directorio, nifProveedor, "Factura Certificada")).FullName, numero & ".xml")
+        Dim iva = Math.Round(base * 0.21, 2)
+        CrearPdf(Path.Combine(Path.GetDirectoryName(ruta), numero & ".pdf"), numero)
+        File.WriteAllText(ruta, $"<DOCUMENTO><CABECERA><RECEPTOR>{cuenta.NIF}</RECEPTOR><PERIODO>{periodo.Fecha}</PERIODO><VERIFICADA>{verificada}</VERIFICADA></CABECERA>" &
+                                $"<FACTURA><PDF_FIRMADO>{numero}.pdf</PDF_FIRMADO><ORDEN_RECEPCION>{orden}</ORDEN_RECEPCION><NUMERO_REGISTRO_IVA>R{orden}</NUMERO_REGISTRO_IVA><EMISOR><NIF>{nifProveedor}</NIF></EMISOR>" &
+                                $"<FECHA>{fecha:dd/MM/yyyy}</FECHA><NUMEROFACTURA>{numero}</NUMEROFACTURA><TOTAL>{base + iva}</TOTAL><REGISTROIVA><TIPOIVA>21</TIPOIVA><BASEIMPONIBLE>{base}</BASEIMPONIBLE><IMPORTEIVA>{iva}</IMPORTEIVA></REGISTROIVA></FACTURA></DOCUMENTO>")
+        Dim doc As New Xml.XmlDocument
+        doc.Load(ruta)
+        Assert.Equal(0, periodo.indexarFact(doc.DocumentElement, ruta, "Factura Certificada"))
+        Return periodo
+    End Function
+
+    Friend Function RutaFactura(cuenta As CCuentaExplotacion, fecha As Date, nifProveedor As String, numero As String) As String
+        Return Path.Combine(New CPeriodoLiquidacion(cuenta, fecha.Month, fecha.Year).Directorio, nifProveedor, "Factura Certificada", numero & ".xml")
+    End Function
+End Module
+
+<Collection("PriviTix")>
+Public Class PriviTixPeriodosTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Restablecer()
+    End Sub
+
+    <Fact>
+    Public Sub Firmar_CierraElPeriodoQueVerificaYDejaDeVerificarSiCambiaUnByte()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
+        Registrar(dir, Cuenta1, 3, "B11111111", "F-3", #4/2/2024#, 80)
+        Registrar(dir, Cuenta2, 4, "B11111111", "F-4", #5/9/2024#, 40)
+
+        Dim marzo As New CPeriodoLiquidacion(Cuenta1, 3, 2024)
+        Assert.Equal(0, marzo.Firmar())
+        Assert.Equal(EstadoPeriodo.Verificado.ToString("D"), marzo.Estado)
+        Dim cerrado As String = Nothing
+        Assert.Equal(0, marzo.RutaDocumentoFirmado(cerrado))
+        Assert.True(New CPeriodoLiquidacion(Cuenta1, "3,2024").VerificarFirma())
+        Assert.Equal(2, marzo.ObtenerFacturasCerradas().Count)
+        Assert.Equal(1, New CPeriodoLiquidacion(Cuenta1, 4, 2024).ObtenerFacturasAbiertas().Count)
+
+        File.WriteAllText(cerrado, File.ReadAllText(cerrado).Replace("<BASEIMPONIBLE>250<", "<BASEIMPONIBLE>251<"))
+        Assert.False(New CPeriodoLiquidacion(Cuenta1, 3, 2024).VerificarFirma())
+    End Sub
+
+    <Fact>
+    Public Sub FrmPeriodosLiquidacion_ListaPeriodosAbiertosYCerradosConSuFirma()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Registrar(dir, Cuenta1, 3, "B11111111", "F-3", #4/2/2024#, 80)
+        Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 3, 2024).Firmar())
+
+        Using f As New FrmPeriodosLiquidacion()
+            f.Show()
+            f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
+            Application.DoEvents()
+            Assert.Equal({"2024-04"}, f.dgvPeriodos.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
+            Assert.Equal("2024-03", f.dgvPeriodosCerrados.Rows(0).Cells(0).Value)
+            Assert.Equal("Firma Correcta", f.dgvPeriodosCerrados.Rows(0).Cells(2).Value)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Firmar_ReglasDeEstado()
+        Dim dir = Preparar()
+        Dim abril = Registrar(dir, Cuenta1, 7, "B11111111", "F-7", #4/2/2024#, 80, verificada:=False)
+        Assert.False(abril.VerificarFirma())
+        Assert.Equal("El período no ha sido firmado", abril.UltimaExcepcion)
+        Assert.Equal(3, abril.Firmar())
+        Assert.Equal(0, abril.Firmar(True))
+        Assert.Equal(9, New CPeriodoLiquidacion(Cuenta1, 4, 2024).Firmar(True))
+    End Sub
+
+    <Fact>
+    Public Sub PeriodoACarpeta_MesOTrimestreSegunLaCuenta()
+        Dim mensual As New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "A00000000", "Empresa Uno")
+        Dim trimestral As New CCuentaExplotacion(CEmpresa.Persona.Fisica, CCuentaExplotacion.EPeriodoTributario.Trismestral, "99999999R", "Ana Lopez")
+        Assert.Equal("2024-05", M_Utilidades.PeriodoACarpeta(mensual, 5, 2024))
+        Assert.Equal("2024-04", M_Utilidades.PeriodoACarpeta(trimestral, 6, 2024))
+        Assert.Equal("2024-10", M_Utilidades.PeriodoACarpeta(trimestral, "12,2024"))
+    End Sub
+End Class
