@@ -182,7 +182,7 @@ Public Class FrmConfigSubidaWebApiLorvivex
     End Function
 
     Private Async Sub LoginWebApi_Click(ByVal sender As Object, ByVal e As EventArgs) Handles loginWebApi.Click
-        Dim login = Await PriviTix.DLLCOM.CUserFact.LoginWebApi(txtUrlServicio.Text, txtUsuarioServicio.Text, txtPassServicio.Text)
+        Dim login = PriviTix.DLLCOM.CUserFact.LoginWebApi(txtUrlServicio.Text, txtUsuarioServicio.Text, txtPassServicio.Text)
         ' Clearing first keeps repeated checks from duplicating entries.
         cbCertificado.Items.Clear()
         cbCertificado.ValueMember = "serial"
@@ -199,7 +199,7 @@ Public Class FrmConfigSubidaWebApiLorvivex
 
             End If
             'comprobamos los certificados disponibles
-            Dim ceritficados = Await PriviTix.DLLCOM.CUserFact.CertificatesWebApi(txtUrlServicio.Text, txtUsuarioServicio.Text, login)
+            Dim ceritficados = PriviTix.DLLCOM.CUserFact.CertificatesWebApi(txtUrlServicio.Text, txtUsuarioServicio.Text, login)
 
             ' The empty serial of this entry equals the String.Empty default below, so it is
             ' preselected when no certificate was ever saved.

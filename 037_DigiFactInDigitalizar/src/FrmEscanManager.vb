@@ -44,7 +44,7 @@ Public Class FrmEscanManager
                 Me.Text = Me.Text & " x64"
             End If
 
-            For Each key In System.Configuration.ConfigurationManager.AppSettings.Keys
+            For Each key As String In System.Configuration.ConfigurationManager.AppSettings.Keys
                 Select Case key
                     Case "ModeTypeEnabled"
                         ' The value is converted at run time: "True" or "False" works, and other
