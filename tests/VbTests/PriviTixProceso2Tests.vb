@@ -1,0 +1,69 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports PriviTix
+Imports PriviTix.DLLCOM
+Imports Xunit
+
+''' <summary>
+''' More jobs of the processing screen (DocDigitizer download, masters, VAT types, amounts, supplier
+''' detection), run from behind the licence check with the state PriviTixProcesoTests.PrepararSesion sets.
+''' </summary>
+<Collection("PriviTix")>
+Public Class PriviTixProceso2Tests
+
+    ''' <summary>Runs the UI thread's messages until the task ends, as the program's message loop would.</summary>
+    Private Shared Function Esperar(Of T)(tarea As Task(Of T)) As T
+        Dim limite = Date.Now.AddSeconds(30)
+        Do Until tarea.IsCompleted OrElse Date.Now > limite
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Assert.True(tarea.IsCompleted, "sin respuesta en 30 s")
+        Return tarea.Result
+    End Function
+
+    Private Shared Function PuertoLibre() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim p = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Return p
+    End Function
+
+    <Fact>
+    Public Sub DocDigitizer_DescargaLaFacturaEnviadaYLaCargaDesdeSuXml()
+        Dim raiz = PriviTixProcesoTests.PrepararSesion()
+        Using servidor = New DocDigitizer.ServidorDocDigitizer(PuertoLibre()).Iniciar()
+            CUserFact.m_Configuracion.DocDigitizerUrl = servidor.Url.TrimEnd("/"c)
+            CUserFact.m_Configuracion.DocDigitizerPass = "clave"
+            CUserFact.m_Configuracion.BBDDConfig = Path.Combine(raiz, "docdigitizer.db")
+            Dim provs As New ColProveedores
+            provs.Add(New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, PriviTixProcesoTests.NifProveedor, "SUMINISTROS NORTE SL"))
+            M_Utilidades.GuardarProveedores(provs)
+            Dim tif = Path.Combine(raiz, "enviada.tif")
+            Dim cuentas As New ColCuentasExplotacion
+            cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "B11111119", "EMPRESA PRUEBA SL"))
+            M_Utilidades.GuardarCuentasExplotacion(cuentas)
+            Using b = PriviTixProcesoTests.FacturaEscaneada(), g = Drawing.Graphics.FromImage(b), f As New Drawing.Font("DejaVu Sans", 22)
+                g.DrawString("Cliente: EMPRESA PRUEBA SL  CIF: B11111119", f, Drawing.Brushes.Black, 120, 900)
+                b.Save(tif, Drawing.Imaging.ImageFormat.Tiff)
+            End Using
+            Dim desde = Date.Now.AddMinutes(-1)
+            Assert.Equal(202, Esperar(ComDocDigitizer.EnvioDocDigitizer({tif}, CUserFact.m_Configuracion.DocDigitizerUrl, "clave", CUserFact.m_Configuracion.BBDDConfig).Estado)
+
+            Using frm As New FrmDocDigitizer
+                ' The test thread runs no message loop: the awaits go on in the pool.
+                Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+                Dim facturas = Esperar(frm.ObtenerDocumentosAsync(desde))
+                Assert.Equal(1, facturas.Count)
+                Dim fac As CFactura = facturas.ArrayFacturas(0)
+                Assert.Equal(tif, fac.RutaDocumento)
+                Assert.Equal("B11111119", fac.CuentaExplotacion.NIF)
+                Assert.Equal("F-2024-0153", fac.NumeroFactura)
+                Assert.Equal(PriviTixProcesoTests.NifProveedor, fac.Proveedor.NIF)
+            End Using
+        End Using
+    End Sub
+
+End Class
