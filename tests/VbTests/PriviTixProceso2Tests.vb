@@ -50,7 +50,7 @@ Public Class PriviTixProceso2Tests
                 b.Save(tif, Drawing.Imaging.ImageFormat.Tiff)
             End Using
             Dim desde = Date.Now.AddMinutes(-1)
-            Assert.Equal(202, Esperar(ComDocDigitizer.EnvioDocDigitizer({tif}, CUserFact.m_Configuracion.DocDigitizerUrl, "clave", CUserFact.m_Configuracion.BBDDConfig).Estado)
+            Assert.Equal(202, Esperar(ComDocDigitizer.EnvioDocDigitizer({tif}, CUserFact.m_Configuracion.DocDigitizerUrl, "clave", CUserFact.m_Configuracion.BBDDConfig)).Estado)
 
             Using frm As New FrmDocDigitizer
                 ' The test thread runs no message loop: the awaits go on in the pool.
@@ -64,6 +64,26 @@ Public Class PriviTixProceso2Tests
                 Assert.Equal(PriviTixProcesoTests.NifProveedor, fac.Proveedor.NIF)
             End Using
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub FrmEdCuentasExplotacion_CambiaElNifDeLaCuentaYMueveSuCarpeta()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim cuentas As New ColCuentasExplotacion
+        cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "B11111119", "EMPRESA PRUEBA SL"))
+        M_Utilidades.GuardarCuentasExplotacion(cuentas)
+        Directory.CreateDirectory(Path.Combine(CUserFact.m_Configuracion.Procesadas, "B11111119", "2024-03"))
+        Using f As New FrmEdCuentasExplotacion(True)
+            f.Show()
+            PriviTixProcesoTests.Responder(Of TormeNia.FrmInputBox)(Sub(d)
+                                                   d.txtEntrada.Text = "A87654323"
+                                                   d.DialogResult = DialogResult.OK
+                                               End Sub)
+            f.btnNif.PerformClick()
+            f.btnGuardar.PerformClick()
+        End Using
+        Assert.Equal("EMPRESA PRUEBA SL", M_Utilidades.CuentaExplotacionPorNif("A87654323", True).Nombre)
+        Assert.True(Directory.Exists(Path.Combine(CUserFact.m_Configuracion.Procesadas, "A87654323", "2024-03")))
     End Sub
 
 End Class
