@@ -6,6 +6,14 @@ Imports PriviTix.DLLCOM
 
 <Collection("PriviTix")>
 Public Class PriviTixTests
+    Implements IDisposable
+
+    Private ReadOnly _xdgConfigHome As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+
+    ''' <summary>The run's user folder comes back after each test (Mono keeps its certificate stores there).</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _xdgConfigHome)
+    End Sub
 
     ''' <summary>
     ''' A fresh user folder (XDG_CONFIG_HOME is where Mono puts %APPDATA%), so each test starts
