@@ -86,4 +86,27 @@ Public Class PriviTixProceso2Tests
         Assert.True(Directory.Exists(Path.Combine(CUserFact.m_Configuracion.Procesadas, "A87654323", "2024-03")))
     End Sub
 
+    <Fact>
+    Public Sub FrmTiposIVA_AnnadeUnaColeccionDeImpuestosYLaGuarda()
+        Dim raiz = PriviTixProcesoTests.PrepararSesion()
+        Dim archivo = Path.Combine(raiz, "tiposiva.xml")
+        File.WriteAllBytes(archivo, PriviTix.My.Resources.Resources.tiposiva)
+        Assert.Equal(0, CUserFact.m_Configuracion.CambiarXMLConfigImpuestos(archivo))
+        CUserFact.ColTiposIVA = M_Utilidades.ObtenerColTiposIVA()
+        Dim grupos = CUserFact.ColTiposIVA.Length
+        Using f As New FrmTiposIVA()
+            f.Show()
+            PriviTixProcesoTests.Responder(Of FrmColTipoIVA)(Sub(d)
+                                                   d.txtSiglas.Text = "IGIC"
+                                                   d.txtDescripcion.Text = "Impuesto General Indirecto Canario"
+                                                   d.Button1.PerformClick()
+                                               End Sub)
+            f.btnAnnadir.PerformClick()
+            f.btnGuardar.PerformClick()
+        End Using
+        Dim guardados = M_Utilidades.ObtenerColTiposIVA()
+        Assert.Equal(grupos + 1, guardados.Length)
+        Assert.Contains("IGIC", guardados.Select(Function(c) c.Seleccion))
+    End Sub
+
 End Class
