@@ -109,4 +109,17 @@ Public Class PriviTixProceso2Tests
         Assert.Contains("IGIC", guardados.Select(Function(c) c.Seleccion))
     End Sub
 
+    <Fact>
+    Public Sub ImportesFactura_BaseIvaYTotalCuadranDesdeCualquieraDeEllos()
+        Assert.Equal(21.0, CImportesFacturasHelper.CalculoImporteIvaSoloconBase(100, 21))
+        Assert.Equal(21.0, CImportesFacturasHelper.CalculoImporteIvaSoloConTotal(121, 21))
+        Assert.Equal(100.0, CImportesFacturasHelper.CalculoBaseImponibleSoloconTotal(121, 21))
+        Assert.Equal(100.0, CImportesFacturasHelper.CalculoBaseImponibleSoloconIva(21, 21))
+        Assert.Equal(121.0, CImportesFacturasHelper.CalculoTotalSoloconBase(100, 21))
+        Assert.Equal(121.0, CImportesFacturasHelper.CalculoTotalSoloconIva(21, 21))
+        ' With the read total equal to the computed one, a base under 1 counts as not read.
+        Assert.True(CImportesFacturasHelper.PareceMejorLeidoBaseImpoQueTotalBase(121, 121, 100, 21))
+        Assert.False(CImportesFacturasHelper.PareceMejorLeidoBaseImpoQueTotalBase(121, 121, 0.5, 21))
+    End Sub
+
 End Class
