@@ -29,7 +29,11 @@ Public Class PriviTixComTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _servidor.Detener()
-        My.Computer.Registry.CurrentUser.DeleteSubKeyTree("Software\LorviVex\WebService", False)
+        Using k = My.Computer.Registry.CurrentUser.OpenSubKey("Software\LorviVex\WebService", True)
+            For Each v In {"URLSERVICE", "USERSERVICE", "PASSSERVICE", "SIGN"}
+                k?.DeleteValue(v, False)
+            Next
+        End Using
         EstadoLicencia.YaComprobado = False
         EstadoLicencia.PermisoEjecutar = False
     End Sub

@@ -1,0 +1,35 @@
+Imports System.IO
+Imports PriviTix
+Imports PriviTix.DLLCOM
+Imports Xunit
+
+''' <summary>
+''' ERP import of 044 (CUserFact.RecuperarDatos*ERP as another program calls it): the checks before the merge.
+''' </summary>
+<Collection("PriviTix")>
+Public Class PriviTixERPTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Restablecer()
+    End Sub
+
+    <Fact>
+    Public Sub RecuperarDatosERP_CodigosDeRutaEsquemaYProducto()
+        Dim dir = Preparar()
+        Dim uf As CUserFact = Nothing
+        Aceptando(Sub() uf = New CUserFact())
+        Dim malo = Path.Combine(dir, "malo.xml")
+        File.WriteAllText(malo, "<OTRO><FACTURA /></OTRO>")
+
+        Assert.Equal(11, uf.RecuperarDatosDocumentosERP(""))
+        Assert.Equal(10, uf.RecuperarDatosDocumentosERP(Path.Combine(dir, "no.xml")))
+        Assert.Equal(12, uf.RecuperarDatosDocumentosERP(malo))
+        Assert.Equal(11, uf.RecuperarDatosProveedoresERP(""))
+        Assert.Equal(12, uf.RecuperarDatosProveedoresERP(malo))
+        Assert.Equal(12, uf.RecuperarDatosCuentasExplotacionERP(malo))
+        M_Global.nombreProducto = "DigiFactIn.Digitalizar"
+        Assert.Equal(0, uf.RecuperarDatosProveedoresERP(malo))
+        M_Global.nombreProducto = "DigiFactIn"
+    End Sub
+End Class
