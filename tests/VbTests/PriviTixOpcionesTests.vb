@@ -1,0 +1,60 @@
+Imports System.IO
+Imports PriviTix
+Imports PriviTix.DLLCOM
+Imports Xunit
+
+''' <summary>
+''' 044's COM calls beyond the web API and hot folder (PDF to TIFF, the about window), and the
+''' certificate choice and acceptance; run from behind the licence check (its state set as the check leaves it).
+''' </summary>
+<Collection("PriviTix")>
+Public Class PriviTixOpcionesTests
+    Private Shared Function Crear() As CUserFact
+        Dim cuf As CUserFact = Nothing
+        PriviTixComTests.CerrandoMensajes(Sub() cuf = New CUserFact("DigiFactIn"))
+        Return cuf
+    End Function
+
+    <Fact>
+    Public Sub CrearTifDesdePdf_YAcercaDe()
+        Dim raiz = PriviTixProcesoTests.PrepararSesion()
+        Dim pdf = Path.Combine(raiz, "doc.pdf")
+        Dim doc As New iTextSharp.text.Document()
+        Using fs = File.Create(pdf)
+            iTextSharp.text.pdf.PdfWriter.GetInstance(doc, fs)
+            doc.Open()
+            doc.Add(New iTextSharp.text.Paragraph("Factura"))
+            doc.Close()
+        End Using
+        Dim cuf = Crear()
+        Dim tif = Path.Combine(raiz, "doc.tif")
+        ' The conversion asks 004 for its licence, which the licence stand-in refuses (its window is closed).
+        Dim convertido As Boolean = True
+        PriviTixComTests.CerrandoMensajes(Sub() convertido = cuf.CrearTifDesdePdf(pdf, tif))
+        Assert.False(convertido)
+        Assert.False(File.Exists(tif))
+
+        Dim vistos = PriviTixComTests.CerrandoMensajes(Sub() cuf.MostrarFormAcercade())
+        Assert.Contains(vistos, Function(v) v.StartsWith("FrmAbout"))
+    End Sub
+
+    <Fact>
+    Public Sub AsignarCertificado_AcuerdoAceptadoQuedaEnCertAceptados()
+        Dim raiz = PriviTixProcesoTests.PrepararSesion()
+        Dim pfx = Path.Combine(raiz, "prueba.pfx")
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "LorroRa", "prueba.pfx"), pfx)
+        M_Global.CntCrr = "prueba" ' as typed in FrmIntroPassword, which asks only when it does not open the file
+        ' The time was checked against ROA in this session (hora.roa.es is named in the code: not reached here).
+        If M_Global.mtxComprobadaSincronizacion Is Nothing Then M_Global.mtxComprobadaSincronizacion = New Threading.Mutex(True, "ComprobadaSincronizacion")
+        PriviTixProcesoTests.Responder(Of FrmAcuerdo)(Sub(d) d.DialogResult = DialogResult.OK)
+        Dim resultado = CUserFact.m_Configuracion.AsignarCertificado(pfx)
+        Assert.True(resultado = 0, resultado & ": " & CUserFact.MensajesError)
+        Assert.Equal(pfx, CUserFact.m_Configuracion.Certificado)
+        Assert.True(M_Global.EsCertificadoAceptado(pfx))
+
+        ' Declining the agreement keeps the certificate assigned before.
+        PriviTixProcesoTests.Responder(Of FrmAcuerdo)(Sub(d) d.DialogResult = DialogResult.Cancel)
+        Assert.Equal(1, CUserFact.m_Configuracion.AsignarCertificado(Path.Combine(raiz, "otro.pfx")))
+        Assert.Equal(pfx, CUserFact.m_Configuracion.Certificado)
+    End Sub
+End Class
