@@ -5,7 +5,7 @@ Imports Xunit
 
 ''' <summary>
 ''' 044's COM calls beyond the web API and hot folder (PDF to TIFF, the about window), and the
-''' certificate choice and acceptance; run from behind the licence check (its state set as the check leaves it).
+''' certificate choice and acceptance, and the unreachable Procesadas folder at load; run from behind the licence check (its state set as the check leaves it).
 ''' </summary>
 <Collection("PriviTix")>
 Public Class PriviTixOpcionesTests
@@ -56,5 +56,36 @@ Public Class PriviTixOpcionesTests
         PriviTixProcesoTests.Responder(Of FrmAcuerdo)(Sub(d) d.DialogResult = DialogResult.Cancel)
         Assert.Equal(1, CUserFact.m_Configuracion.AsignarCertificado(Path.Combine(raiz, "otro.pfx")))
         Assert.Equal(pfx, CUserFact.m_Configuracion.Certificado)
+    End Sub
+    <Fact>
+    Public Sub ProcesadasNoLocalizadas_NuevaRutaOSalir()
+        Dim archivo = M_Utilidades.ObtenerArchivoConfiguracion()
+        Dim original = File.ReadAllText(archivo)
+        Try
+            Dim raiz = PriviTixProcesoTests.PrepararSesion()
+            CUserFact.m_Configuracion.GuardarCambios()
+            Directory.Delete(CUserFact.m_Configuracion.Procesadas)
+            Dim nueva = Directory.CreateDirectory(Path.Combine(raiz, "Nueva")).FullName
+            PriviTixProcesoTests.Responder(Of FrmProcesadasNoLocalizadas)(Sub(d)
+                                                                             d.rbContinuarConDigiFactIn.Checked = True
+                                                                             d.txtNuevaRuta.Text = nueva
+                                                                             d.btnAceptar.PerformClick()
+                                                                         End Sub)
+            Assert.Equal(nueva, New CConfiguracion().Procesadas)
+            Assert.False(M_Global.SalirDeDigiFactIn)
+
+            ' Unreachable again: closing the program is chosen.
+            Directory.Delete(nueva)
+            PriviTixProcesoTests.Responder(Of FrmProcesadasNoLocalizadas)(Sub(d)
+                                                                             d.rbCerrarDigiFactIn.Checked = True
+                                                                             d.btnAceptar.PerformClick()
+                                                                         End Sub)
+            Dim cerrada As New CConfiguracion()
+            Assert.True(M_Global.SalirDeDigiFactIn)
+        Finally
+            File.WriteAllText(archivo, original)
+            M_Global.SalirDeDigiFactIn = False
+            CUserFact.m_Configuracion = New CConfiguracion()
+        End Try
     End Sub
 End Class
