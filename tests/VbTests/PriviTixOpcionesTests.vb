@@ -88,4 +88,15 @@ Public Class PriviTixOpcionesTests
             CUserFact.m_Configuracion = New CConfiguracion()
         End Try
     End Sub
+    <Fact>
+    Public Sub CambiarDirConfigAutoProveedores_SoloCarpetaExistenteYSiembraLosDiccionarios()
+        Dim dicc = Path.Combine(PriviTixProcesoTests.PrepararSesion(), "AutoProveedores")
+        Assert.Equal(4, CUserFact.m_Configuracion.CambiarDirConfigAutoProveedores(dicc))
+        Assert.NotEqual(dicc, CUserFact.m_Configuracion.DirConfigAutoProveedores)
+        Directory.CreateDirectory(dicc)
+        Assert.Equal(0, CUserFact.m_Configuracion.CambiarDirConfigAutoProveedores(dicc))
+        Assert.Equal(dicc, CUserFact.m_Configuracion.DirConfigAutoProveedores)
+        Dim telefonos As New Xml.XmlDocument
+        Assert.True(M_Utilidades.CargarDicTelefonos(telefonos))
+    End Sub
 End Class
