@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Lorvivex.Actualizar.LibreriaBase.ClsConfigUtl
 
-Class SimpleLog
+Public Class SimpleLog
 
 	Private Shared _logFilePath As String = String.Empty
 
@@ -132,6 +132,14 @@ Class SimpleLog
 		Catch ex As Exception
 
 		End Try
+	End Sub
+
+	''' <summary>
+	''' For console programs: the message also goes to the console when mostrarEnConsola is True.
+	''' </summary>
+	Public Shared Sub Log(ByVal strMensaje As String, ByVal mostrarEnConsola As Boolean)
+		If mostrarEnConsola Then Console.WriteLine(strMensaje)
+		Log(strMensaje)
 	End Sub
 
 End Class
