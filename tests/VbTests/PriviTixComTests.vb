@@ -175,4 +175,26 @@ Public Class PriviTixComTests
         cerrador.Join()
         Assert.NotNull(visto)
     End Sub
+
+    <Fact>
+    Public Sub LocalizarProveedor_PorElTelefonoDeSuDiccionario()
+        Dim cuf = Crear()
+        Dim raiz = PriviTixProcesoTests.PrepararSesion()
+        Dim cuentas As New ColCuentasExplotacion
+        cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "A58818501", "Cuenta Norte"))
+        M_Utilidades.GuardarCuentasExplotacion(cuentas)
+        Dim proveedores As New ColProveedores
+        proveedores.Add(New CProveedor(CEmpresa.Persona.Juridica, CProveedor.Residencia.Residente, "B12345674", "Papelería Sur"))
+        M_Utilidades.GuardarProveedores(proveedores)
+        CUserFact.m_Proveedores = M_Utilidades.ObtenerProveedores()
+        Dim dicc = Directory.CreateDirectory(Path.Combine(raiz, "AutoProveedores")).FullName
+        Assert.Equal(0, CUserFact.m_Configuracion.CambiarDirConfigAutoProveedores(dicc))
+        M_Utilidades.AnnadirADiccionario(EDiccionario.Telefonos, "912345678", "B12345674")
+
+        Dim datos As New BelraFen.clsDatosFacturas
+        datos.colTelefonos.Add("600000000")
+        Assert.False(cuf.LocalizarProveedor(datos))
+        datos.colTelefonos.Add("912345678")
+        Assert.True(cuf.LocalizarProveedor(datos))
+    End Sub
 End Class

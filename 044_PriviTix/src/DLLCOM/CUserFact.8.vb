@@ -281,6 +281,7 @@ Partial Public Class CUserFact
 
                 ' Cleared so the closing vote counts only candidates from this invoice.
                 NifsCandidatos = Nothing
+                CuentaExplotacion = CuentasExplotacion.First
 
                 For Each propiedad As System.Reflection.PropertyInfo In datosFactura.GetType().GetProperties()
                     For Each nombreCol As String In colecciones
