@@ -98,7 +98,7 @@ Public Class FrmGestionPeriodosCerrados
         For Each xNode As XmlNode In MESES
             ' The attribute is a string compared with numbers, so a non-numeric estado throws an
             ' InvalidCastException.
-            If xNode.Attributes.Item("estado").Value = 1 Or xNode.Attributes.Item("estado").Value = 0 Then
+            If xNode.Attributes("estado").Value = 1 Or xNode.Attributes("estado").Value = 0 Then
                 xNode.Attributes("estado").Value = value.ToString
                 Try
                     ' A missing rutaxml attribute makes this throw, and the exception is
@@ -142,7 +142,7 @@ Public Class FrmGestionPeriodosCerrados
         ' fecha, Count is 0, Item(-1) yields Nothing and the next line throws before anything is
         ' saved.
         Dim MESES As XmlNodeList = xmlIndPeriodo.DocumentElement.SelectNodes($"//PERIODOS/PERIODO[@estado=99 and @fecha='{periodo}']")
-        MESES.Item(MESES.Count - 1).Attributes.Item("estado").Value = 0
+        MESES.Item(MESES.Count - 1).Attributes("estado").Value = 0
         If xmlIndPeriodo.DocumentElement.SelectNodes("PERIODOS/PERIODO[@estado=1]").Count > 0 Then
             xmlIndPeriodo.DocumentElement("CABECERA").Item("TOTALPERIODOS").InnerText = xmlIndPeriodo.DocumentElement.SelectNodes("PERIODOS/PERIODO[@estado=1]").Count
             Dim totalfacturas = 0
@@ -155,7 +155,7 @@ Public Class FrmGestionPeriodosCerrados
         End If
         xmlIndPeriodo.Save(indPeriodos)
 
-        Return MESES.Item(MESES.Count - 1).Attributes.Item("fecha").Value
+        Return MESES.Item(MESES.Count - 1).Attributes("fecha").Value
 
     End Function
     Private Sub btnRecuperarFacturasERP_Click(sender As Object, e As EventArgs) Handles btnRecuperarFacturasERP.Click

@@ -416,8 +416,8 @@ Partial Module M_Global
 
             If listaAnnos IsNot Nothing AndAlso listaAnnos.Count > 0 Then
                 For Each annoNodo As Xml.XmlNode In listaAnnos
-                    If annoNodo.Attributes.Item("num").Value > annoMostRecent Then
-                        annoMostRecent = annoNodo.Attributes.Item("num").Value
+                    If annoNodo.Attributes("num").Value > annoMostRecent Then
+                        annoMostRecent = annoNodo.Attributes("num").Value
                     End If
                 Next
             End If

@@ -28,6 +28,34 @@ Public Class PriviTixBusquedaTests
         Assert.Equal({"F-4"}, Buscar(Cuenta2.NIF, "F-4", "", ""))
     End Sub
 
+    <Fact>
+    Public Sub CResultado_CambiaRegistroIvaYProveedorYEliminaConCopia()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
+        Dim r = Resultado(Cuenta1.NIF, "F-1")
+
+        Assert.Equal(0, r.ModificarRegistroIva("R77"))
+        Assert.Contains("<NUMERO_REGISTRO_IVA>R77<", File.ReadAllText(RutaFactura(Cuenta1, #3/5/2024#, "B11111111", "F-1")))
+        Assert.True(0 = r.ModificarDatos(Nothing, M_Utilidades.ProveedorPorNif("B22222222"), Nothing, Nothing, ""), CUserFact.MensajesError)
+        Assert.Equal({"F-1", "F-2"}, Buscar(Cuenta1.NIF, "", "B22222222", ""))
+
+        r = Resultado(Cuenta1.NIF, "F-1")
+        r.HacerCopiaSeguridad = True
+        Assert.Equal(0, r.EliminarDocumento(False))
+        Assert.Equal({"F-2"}, Buscar(Cuenta1.NIF, "", "", ""))
+        Assert.True(File.Exists(Path.Combine(dir, "Procesadas", "backup", "indx", "1")))
+        Dim indice2 = Path.Combine(dir, "Procesadas", "indx", "2")
+        Assert.True(r.CopiaSeguridadDocumento(indice2, "copias"))
+        Assert.False(r.CopiaSeguridadDocumento(indice2, "copias"))
+    End Sub
+
+    Private Function Resultado(cuenta As String, numero As String) As CResultado
+        Dim resultados As ColResultados = Nothing
+        Call New CBuscador().Buscar(cuenta, numero, "", "Factura Certificada", "", resultados)
+        Return resultados.Cast(Of CResultado).Single()
+    End Function
+
     Private Function Buscar(cuenta As String, numero As String, proveedor As String, periodo As String) As String()
         Dim resultados As ColResultados = Nothing
         Call New CBuscador().Buscar(cuenta, numero, proveedor, "Factura Certificada", periodo, resultados)

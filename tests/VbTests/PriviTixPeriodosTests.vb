@@ -77,6 +77,8 @@ Friend Module AlmacenPriviTix
         File.WriteAllText(Path.Combine(dir, "cexp.xml"), "<CUENTASEXPLOTACION>" &
             "<CUENTAEXPLOTACION tipo=""1"" nif=""A00000000"" nombre=""Empresa Uno"" direccion=""C/ Sol 2"" codpostal=""28001"" ciudad=""Madrid"" provincia=""Madrid"" pais=""ESP - España"" periodotributario=""0"" />" &
             "<CUENTAEXPLOTACION tipo=""0"" nif=""99999999R"" nombre=""Ana Lopez"" direccion=""C/ Luna 3"" codpostal=""8001"" ciudad=""Barcelona"" provincia=""Barcelona"" pais="""" periodotributario=""1"" /></CUENTASEXPLOTACION>")
+        File.WriteAllText(Path.Combine(dir, "tipos.xml"), "<TIPOSDOCUMENTOS><TIPODOCUMENTO id=""Factura Certificada"" /></TIPOSDOCUMENTOS>")
+        Assert.Equal(0, c.CambiarXMLConfigTiposDocumentos(Path.Combine(dir, "tipos.xml")))
         Assert.Equal(0, c.CambiarXMLConfigProveedores(Path.Combine(dir, "prov.xml")))
         Assert.Equal(0, c.CambiarXMLConfigCuentasExplotacion(Path.Combine(dir, "cexp.xml")))
         Dim pfx = CrearPfx(Path.Combine(dir, "firma.pfx"), "")
