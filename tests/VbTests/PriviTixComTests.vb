@@ -57,6 +57,33 @@ Public Class PriviTixComTests
         Return textos
     End Function
 
+    ''' <summary>Runs accion while another thread closes each window that opens (also on the STA threads of the MostrarForm* calls); returns their type names.</summary>
+    Friend Shared Function CerrandoVentanas(accion As Action) As List(Of String)
+        Dim vistas As New List(Of String)
+        Dim hecho As Boolean = False
+        Dim cerrador As New Threading.Thread(Sub()
+                                                 While Not hecho
+                                                     Threading.Thread.Sleep(300)
+                                                     Try
+                                                         For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.IsHandleCreated).ToList()
+                                                             SyncLock vistas
+                                                                 If Not vistas.Contains(f.GetType().Name) Then vistas.Add(f.GetType().Name)
+                                                             End SyncLock
+                                                             f.BeginInvoke(New Action(AddressOf f.Close))
+                                                         Next
+                                                     Catch ex As InvalidOperationException ' the list changed meanwhile
+                                                     End Try
+                                                 End While
+                                             End Sub) With {.IsBackground = True}
+        cerrador.Start()
+        Try
+            accion()
+        Finally
+            hecho = True
+        End Try
+        Return vistas
+    End Function
+
     Private Function CrearPdf(nombre As String, Optional paginas As Integer = 1) As String
         Dim ruta = Path.Combine(_dir, nombre)
         Dim doc As New iTextSharp.text.Document()
@@ -196,5 +223,38 @@ Public Class PriviTixComTests
         Assert.False(cuf.LocalizarProveedor(datos))
         datos.colTelefonos.Add("912345678")
         Assert.True(cuf.LocalizarProveedor(datos))
+    End Sub
+
+    <Fact>
+    Public Sub MostrarForm_VentanasSegunNivelYEstado()
+        Dim cuf = Crear()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim cuentas As New ColCuentasExplotacion
+        cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "A58818501", "Cuenta Norte"))
+        M_Utilidades.GuardarCuentasExplotacion(cuentas)
+        ' Below the processing level the period windows are refused (14).
+        M_Global.NivelLicencia = ENivelLicencia.Buscador
+        Assert.True(cuf.MostrarFormVerificarPeriodos())
+        Assert.Equal(cuf.CasoExcepcion(14), cuf.UltimaExcepcion)
+
+        M_Global.NivelLicencia = ENivelLicencia.Completa
+        Dim abierta As Boolean
+        Dim vistas = CerrandoVentanas(Sub()
+                                          abierta = cuf.MostrarFormVerificarPeriodos()
+                                          cuf.MostrarFormEditarTiposDocumentos()
+                                      End Sub)
+        Assert.True(abierta, cuf.UltimaExcepcion)
+        Assert.Contains("FrmVerificacionPeriodos", vistas)
+        Assert.Contains("FrmEdTiposDocumentos", vistas)
+
+        ' Once the exit was chosen, no window opens (9).
+        M_Global.SalirDeDigiFactIn = True
+        cuf.MostrarFormEditarProveedores()
+        M_Global.SalirDeDigiFactIn = False
+        Assert.Equal(cuf.CasoExcepcion(9), cuf.UltimaExcepcion)
+
+        ' The per-seat scan count is kept in the encrypted control file, which cannot be read here (its key is not in the
+        ' sources): the count is refused.
+        Assert.ThrowsAny(Of Security.Cryptography.CryptographicException)(Function() cuf.incrementarDigitalizaciones(2))
     End Sub
 End Class

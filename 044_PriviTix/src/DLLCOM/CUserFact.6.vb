@@ -199,6 +199,7 @@ Partial Public Class CUserFact
             m_thread.SetApartmentState(System.Threading.ApartmentState.STA)
             m_thread.Start()
             m_thread.Join()
+            Return True
 
         Catch ex As Exception
             Log(ex)
