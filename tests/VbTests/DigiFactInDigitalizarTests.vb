@@ -1,0 +1,62 @@
+Imports System.Collections.ObjectModel
+Imports System.IO
+Imports System.Reflection
+Imports Microsoft.VisualBasic.ApplicationServices
+Imports PriviTix
+Imports PriviTix.DLLCOM
+Imports Xunit
+
+''' <summary>
+''' 037's token mode (a file and a token on the command line) run through its start routine, behind the licence
+''' check of its signer (the flag the check would set is set; the licence stand-in refuses).
+''' </summary>
+<Collection("PriviTix")>
+Public Class DigiFactInDigitalizarTests
+    Implements IDisposable
+
+    Private ReadOnly _archivo As String = M_Utilidades.ObtenerArchivoConfiguracion()
+    Private ReadOnly _original As String = File.ReadAllText(_archivo)
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.WriteAllText(_archivo, _original)
+        AlmacenPriviTix.Restablecer()
+    End Sub
+
+    ' The program's start event with its command line.
+    Private Shared Function Iniciar(ParamArray argumentos() As String) As StartupEventArgs
+        Dim e As New StartupEventArgs(New ReadOnlyCollection(Of String)(argumentos))
+        Dim tipo As Type = GetType(Global.DigiFactIn.Digitalizar.ntnUsePdfSing).Assembly.GetType("DigiFactIn.Digitalizar.My.MyApplication")
+        Dim app As Object = Activator.CreateInstance(tipo, True)
+        PriviTixComTests.CerrandoMensajes(Sub() tipo.GetMethod("MyApplication_Startup", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(app, {app, e}))
+        Return e
+    End Function
+
+    <Fact>
+    Public Sub ModoToken_FirmaElPdfEnSuCarpetaDeNoProcesadas()
+        Dim raiz As String = PriviTixProcesoTests.PrepararSesion()
+        ' The certificate chosen and accepted in the options, as PriviTixOpcionesTests does (the time was checked).
+        If M_Global.mtxComprobadaSincronizacion Is Nothing Then M_Global.mtxComprobadaSincronizacion = New Threading.Mutex(True, "ComprobadaSincronizacion")
+        PriviTixProcesoTests.Responder(Of FrmAcuerdo)(Sub(d) d.DialogResult = DialogResult.OK)
+        Assert.Equal(0, CUserFact.m_Configuracion.AsignarCertificado(PruebasPdf.CrearPfx(Path.Combine(raiz, "c.pfx"), "")))
+        CUserFact.m_Configuracion.SelladoTiempo = 0
+        CUserFact.m_Configuracion.GuardarCambios()
+        ' The signer asks the licence agent, whose window is closed (refused); General is touched only inside the
+        ' lambda, so that its signer is made there.
+        PriviTixComTests.CerrandoMensajes(Sub()
+                                              Global.DigiFactIn.Digitalizar.General.UsePdfSing = New Global.DigiFactIn.Digitalizar.ntnUsePdfSing
+                                              PruebasPdf.Validado(GetType(Global.DigiFactIn.Digitalizar.ntnUsePdfSing).GetField("_ntnPdfSing", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Global.DigiFactIn.Digitalizar.General.UsePdfSing))
+                                          End Sub)
+        Dim pdf As String = PruebasPdf.CrearPdf(Path.Combine(raiz, "factura.pdf"))
+
+        ' The code takes a path with backslashes (MONO_IOMAP=all maps them).
+        Assert.True(Iniciar(pdf.Replace("/", "\"), "/token-tornero.digitalizar.TokenPdf").Cancel)
+        Dim firmado As String = Path.Combine(raiz, "NoProcesadas", "Factura Certificada", "factura.pdf")
+        Assert.Equal(1, PruebasPdf.FirmasValidas(firmado))
+        Assert.False(File.Exists(pdf))
+
+        ' A token from another program is refused and the file is left as it was.
+        pdf = PruebasPdf.CrearPdf(Path.Combine(raiz, "otra.pdf"))
+        Assert.True(Iniciar(pdf.Replace("/", "\"), "/token-otro.digitalizar.TokenPdf").Cancel)
+        Assert.True(File.Exists(pdf))
+    End Sub
+End Class
