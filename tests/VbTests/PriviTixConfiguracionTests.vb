@@ -84,7 +84,9 @@ Public Class PriviTixConfiguracionTests
         File.WriteAllBytes(Path.Combine(dir, "web", "setup.exe"), {1, 2, 3, 4})
         Dim servidor = UpdateServer.UpdateServer.Start(Path.Combine(dir, "web"), 0)
         Dim url = "http://127.0.0.1:" & servidor.Port & "/"
-        ' The version checked is the one of the PriviTix.dll installed beside the program (here, the tests').
+        ' The version checked is the one of the PriviTix.dll installed beside the program, in the folder the installer
+        ' records (here, the tests').
+        Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\LorviVex\DigiFactIn 4", "PATH", AppContext.BaseDirectory)
         Dim instalada = FileVersionInfo.GetVersionInfo(GetType(CUserFact).Assembly.Location)
         File.WriteAllText(Path.Combine(dir, "web", "versiones.xml"), "<VERSIONES><VERSION id=""" & String.Join(".", instalada.FileMajorPart, instalada.FileMinorPart, instalada.FileBuildPart, instalada.FilePrivatePart) & """><ACTUALIZACION><VERSION>4.1</VERSION><FICHERO>" & url & "setup.exe</FICHERO>" &
                           "<HASH></HASH><FECHA>20240101</FECHA><DESCRIPCION>Nueva</DESCRIPCION><ESPERARTERMINAR>False</ESPERARTERMINAR></ACTUALIZACION></VERSION></VERSIONES>")
@@ -107,4 +109,154 @@ Public Class PriviTixConfiguracionTests
             servidor.Stop()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SeleccionarEscaner_ElDispositivoTwainElegidoQuedaAsociado()
+        PriviTixProcesoTests.PrepararSesion()
+        QuabetraTests.Alimentador() ' the TWAIN stand-in's feeder
+        ' ScanDoc asks the agent for its licence first (refused here; a window it opens is closed): the devices are listed
+        ' after it; the first one is chosen.
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+                                   Dim lista = If(TypeOf f Is FrmSelecDspUtilizar, CType(GetType(FrmSelecDspUtilizar).GetField("cmbDispositivos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), ComboBox), Nothing)
+                                   If lista IsNot Nothing AndAlso lista.Items.Count > 0 Then
+                                       lista.SelectedIndex = 0
+                                       f.DialogResult = DialogResult.OK
+                                   ElseIf f.GetType().Name <> "ProxyWnd" Then
+                                       f.Close()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Dim resultado = CUserFact.m_Configuracion.SeleccionarEscaner()
+        t.Stop()
+
+        Assert.Equal(1, resultado)
+        Assert.Equal("TWAIN Folder Feeder", CUserFact.m_Configuracion.EscanerAsociado)
+    End Sub
+
+    ''' <summary>The session as the program leaves it after its start behind the licence (the plug-in manager the options read).</summary>
+    Private Shared Sub Sesion()
+        If CUserFact.oGestorPlugins Is Nothing Then PriviTixComTests.CerrandoMensajes(Sub() CUserFact.m_Configuracion = New CUserFact("DigiFactIn").Configuracion)
+        PriviTixProcesoTests.PrepararSesion()
+    End Sub
+
+    ''' <summary>Runs accion with FrmOpciones shown; a timer answers each modal window with responder (True when answered), or closes it.</summary>
+    Private Shared Sub ConOpciones(accion As Action(Of FrmOpciones), responder As Func(Of Form, Boolean))
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+                                   If Not responder(f) Then f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Using frm As New FrmOpciones()
+            frm.Show()
+            Application.DoEvents() ' Shown: the form's handlers write to the configuration from then on
+            Try
+                accion(frm)
+                frm.cmbTipoDocumento.SelectedIndex = 0
+                frm.btnGuardarCambios.PerformClick()
+            Finally
+                t.Stop()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>Clicks a button of a tab not shown (PerformClick only clicks what can be selected).</summary>
+    Private Shared Sub Clic(boton As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(boton, {EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub Opciones_OcrCarpetaBaseYSalidaCSV_SeCarganEnElSiguienteInicio()
+        Sesion()
+        Dim carpeta = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "PriviTixOpc" & Guid.NewGuid.ToString("N"))).FullName
+        Dim csv = Directory.CreateDirectory(Path.Combine(carpeta, "csv")).FullName
+        Dim preguntas As New List(Of String)
+        ConOpciones(Sub(frm)
+                        frm.ocrCognitivoCheckBox.Checked = Not CUserFact.m_Configuracion.UtilizarOCRcognitivo
+                        frm.textBox_OcrExtremo.Text = "http://127.0.0.1:5000/ocr"
+                        frm.txtCarpetaBase.Text = carpeta
+                        frm.chkFormatoCSV.Checked = False
+                        frm.chkFormatoCSV.Checked = True
+                        frm.txtRutaCSV.Text = csv
+                    End Sub, Function(f)
+                                 preguntas.Add(f.Text) ' the copy of the store to the new folder is declined
+                                 Return False
+                             End Function)
+
+        Dim leida As New CConfiguracion()
+        Assert.Equal("http://127.0.0.1:5000/ocr", leida.OcrCognitivoExtremo)
+        Assert.Equal(carpeta, leida.Procesadas)
+        Assert.Equal(1, leida.ExportarCSV)
+        Assert.Equal(csv, leida.RutaExportacionCSV)
+        Assert.Contains("Cambio de Carpeta Base de DigiFactIn", preguntas)
+    End Sub
+
+    <Fact>
+    Public Sub Opciones_FuenteDeHora_SelladoDeTiempoYRoa()
+        ' ROA (hora.roa.es in the code) is asked through 004's NTPClient, which the tests' App.config (ServidorNTP,
+        ' PuertoNTP) points at the SNTP stand-in started here.
+        Dim sntp As New SntpServer.Servidor(CInt(Configuration.ConfigurationManager.AppSettings("PuertoNTP")))
+        sntp.Iniciar()
+        Try
+            Sesion()
+            CUserFact.m_Configuracion.SelladoTiempo = E_TipoSellado.HoraSistema
+            ConOpciones(Sub(frm) frm.rdBTimeStamping.Checked = True,
+                        Function(f)
+                            If Not TypeOf f Is FrmSelladoTiempo Then Return False
+                            CType(GetType(FrmSelladoTiempo).GetField("txtWeb", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), TextBox).Text = "http://127.0.0.1:8080/tsa"
+                            CType(f.AcceptButton, Button).PerformClick()
+                            Return True
+                        End Function)
+            Dim leida As New CConfiguracion()
+            Assert.Equal(CInt(E_TipoSellado.TimeStamping), leida.SelladoTiempo)
+            Assert.Equal("http://127.0.0.1:8080/tsa", leida.WebSelladoTiempo)
+
+            CUserFact.m_Configuracion = leida
+            ConOpciones(Sub(frm) frm.rdBSincronizacionROA.Checked = True, Function(f) False)
+            Assert.Equal(CInt(E_TipoSellado.SincronizacionROA), New CConfiguracion().SelladoTiempo)
+        Finally
+            sntp.Detener()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Opciones_ExportarEImportarTiposDeDocumento()
+        Sesion()
+        Dim archivo = CUserFact.m_Configuracion.XMLConfigTiposDocumentos
+        Dim original = File.ReadAllText(archivo)
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "PriviTixXml" & Guid.NewGuid.ToString("N"))).FullName
+        Dim exportado = Path.Combine(dir, "tipos.xml")
+        Dim importado = Path.Combine(dir, "nuevos.xml")
+        Dim nuevo = New Xml.Linq.XElement(Xml.Linq.XElement.Parse(original).Elements("TIPODOCUMENTO").First())
+        nuevo.SetAttributeValue("id", "99")
+        Call New Xml.Linq.XElement("TIPOSDOCUMENTOS", nuevo).Save(importado)
+        ' The file dialogs (Mono's own window): the path typed in its file name box, then Open/Save.
+        Dim ruta As String = exportado
+        Dim responder = Function(f As Form) As Boolean
+                            Dim nombre = Descendientes(f).OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                            If nombre Is Nothing OrElse f.AcceptButton Is Nothing Then Return False
+                            nombre.Text = ruta
+                            CType(f.AcceptButton, Button).PerformClick()
+                            Return True
+                        End Function
+        Try
+            ConOpciones(Sub(frm)
+                            Clic(frm.btnExportarTipoDocumentos)
+                            ruta = importado
+                            Clic(frm.btnImportarTipoDocumentos)
+                        End Sub, responder)
+            Assert.Equal(Xml.Linq.XElement.Parse(original).ToString(), Xml.Linq.XElement.Load(exportado).ToString())
+            Assert.Contains(Xml.Linq.XElement.Load(archivo).Elements("TIPODOCUMENTO"), Function(e) CStr(e.Attribute("id")) = "99")
+        Finally
+            File.WriteAllText(archivo, original)
+        End Try
+    End Sub
+
+    Private Shared Function Descendientes(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Descendientes(h)))
+    End Function
 End Class
