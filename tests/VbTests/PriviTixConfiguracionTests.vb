@@ -256,6 +256,37 @@ Public Class PriviTixConfiguracionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Opciones_CifradoDelPdfYNivelDeRegistro_SeGuardan()
+        Sesion()
+        Dim mantenimiento = M_Utilidades.ObtenerArchivoConfiguraciontMantenimiento()
+        Dim original = File.ReadAllText(mantenimiento)
+        Try
+            ConOpciones(Sub(frm)
+                            frm.numdNivelRegistro.Value = 1
+                            frm.numdNivelRegistro.Value = 2
+                            Clic(frm.btnEncriptacion)
+                        End Sub, Function(f)
+                                     Dim cifrado = TryCast(f, FrmConfEncriptacion)
+                                     If cifrado Is Nothing Then Return False
+                                     cifrado.txtPasswordPropietario.Text = "propietaria"
+                                     cifrado.txtConfirmacionPasswordPropietario.Text = "propietaria"
+                                     cifrado.txtPasswordUsuario.Text = "lectora"
+                                     cifrado.txtConfirmacionPasswordUsuario.Text = "lectora"
+                                     cifrado.btnGuardar.PerformClick()
+                                     Return True
+                                 End Function)
+            Dim leida As New CConfiguracion()
+            Assert.Equal("propietaria", FenbeNia.M_Encriptar.Decriptar(leida.PdfEncriptarContrasenaPropetario, M_Global.Key, M_Global.IV))
+            Assert.Equal("lectora", FenbeNia.M_Encriptar.Decriptar(leida.PdfEncriptarContrasenaUsuario, M_Global.Key, M_Global.IV))
+            Assert.Equal(2, leida.NivelLogMantenimiento)
+            ' The maintenance log (022) reads the level, plus one, from its own file.
+            Assert.Equal("3", Xml.Linq.XElement.Load(mantenimiento).Element("OPCIONES").Attribute("nivelaregistrar").Value)
+        Finally
+            File.WriteAllText(mantenimiento, original)
+        End Try
+    End Sub
+
     Private Shared Function Descendientes(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Descendientes(h)))
     End Function
