@@ -3,7 +3,7 @@ Imports System.Xml
 Imports PriviTix.DLLCOM
 
 Module CargaGeneralLic
-    Dim rutaWin As String = Directory.GetParent(Environment.GetFolderPath(Environment.SpecialFolder.System)).ToString
+    Dim rutaWin As String = Environment.GetFolderPath(Environment.SpecialFolder.Windows)
     Dim NotarINI As String = Path.Combine(rutaWin, "Lorvivex.ini")
 
     Private Const cteNumeroVersion = "V2.1"

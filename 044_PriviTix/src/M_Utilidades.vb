@@ -104,6 +104,7 @@ Friend Module M_Utilidades
     Public Function PeriodoACarpeta(cuenta As CCuentaExplotacion, mes As Integer, agno As Integer) As String
         If cuenta IsNot Nothing AndAlso cuenta.PeriodoTributario = CCuentaExplotacion.EPeriodoTributario.Trismestral Then
             mes = MesATrimestre(mes) * 3 + 1
+            Return agno.ToString("0000") & "-" & mes.ToString("00") & "--" & (mes + 2).ToString("00")
         End If
         Return agno.ToString("0000") & "-" & mes.ToString("00")
     End Function

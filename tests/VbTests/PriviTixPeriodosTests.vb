@@ -23,13 +23,20 @@ Friend Module AlmacenPriviTix
         End Get
     End Property
 
-    ''' <summary>Runs accion answering OK, as the user would, to every dialog it opens (the certificate agreement, messages).</summary>
-    Friend Sub Aceptando(accion As Action)
+    ''' <summary>
+    ''' Runs accion answering every dialog it opens as the user would: OK to 044's (the certificate agreement, messages),
+    ''' Cancel to the licence agent's sign-in window. Returns the error lists shown (FrmMensajesError).
+    ''' </summary>
+    Friend Function Aceptando(accion As Action) As List(Of String)
         Dim hecho As Boolean
+        Dim errores As New List(Of String)
         Dim hilo As New Thread(Sub()
                                    Do Until hecho
                                        For Each f In Application.OpenForms.OfType(Of Form)().ToArray()
-                                           If f.Modal AndAlso f.IsHandleCreated Then f.BeginInvoke(Sub() f.DialogResult = DialogResult.OK)
+                                           If f.Modal AndAlso f.IsHandleCreated Then f.BeginInvoke(Sub()
+                                                                                                   If TypeOf f Is FrmMensajesError AndAlso f.DialogResult = DialogResult.None Then errores.Add(CType(f, FrmMensajesError).TextBox1.Text)
+                                                                                                   f.DialogResult = If(f.GetType().FullName.StartsWith("Lorvivex.LicenseManagementSystem"), DialogResult.Cancel, DialogResult.OK)
+                                                                                               End Sub)
                                        Next
                                        Thread.Sleep(100)
                                    Loop
@@ -40,6 +47,12 @@ Friend Module AlmacenPriviTix
         Finally
             hecho = True
         End Try
+        Return errores
+    End Function
+
+    ''' <summary>Raises the control's Click, as a click on it does (also where the form keeps it out of sight).</summary>
+    Friend Sub Clic(control As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
     End Sub
 
     Private Cultura As Globalization.CultureInfo
@@ -49,6 +62,7 @@ Friend Module AlmacenPriviTix
         EstadoLicencia.YaComprobado = False
         EstadoLicencia.PermisoEjecutar = False
         M_Global.NivelLicencia = Nothing
+        M_Global.ControlLicencia = Nothing
         M_Global.nombreProducto = ""
         CUserFact.m_Configuracion = Nothing
         CUserFact.m_CuentasExplotacion = Nothing
@@ -62,6 +76,7 @@ Friend Module AlmacenPriviTix
         EstadoLicencia.YaComprobado = True
         EstadoLicencia.PermisoEjecutar = True
         M_Global.NivelLicencia = ENivelLicencia.Completa
+        M_Global.ControlLicencia = New ControlLicencias(EnumModalidad.Completa)
         M_Global.nombreProducto = "DigiFactIn"
         ' The culture CUserFact's constructor sets: the store's amounts are written and read with it.
         Cultura = Thread.CurrentThread.CurrentCulture
@@ -164,11 +179,64 @@ Public Class PriviTixPeriodosTests
     End Sub
 
     <Fact>
+    Public Sub FrmGestionPeriodosCerrados_ImportaDelErpExportaBorraYFirmaTrasLaLicencia()
+        Dim dir = Preparar()
+        Dim c = CUserFact.m_Configuracion
+        Dim noProcesadas = Directory.CreateDirectory(Path.Combine(dir, "NoProcesadas", "Factura Certificada")).FullName
+        Assert.Equal(0, c.CambiarNoProcesadas(Path.GetDirectoryName(noProcesadas)))
+        Assert.Equal(0, c.CambiarRutaExportacionCSV(Directory.CreateDirectory(Path.Combine(dir, "csv")).FullName))
+        c.GestionPeriodosCerrados = 1
+        CrearPdf(Path.Combine(noProcesadas, "E-1.pdf"), "E-1")
+        Dim erp = Path.Combine(dir, "erp.xml")
+        File.WriteAllText(erp, "<FACTURAS><FACTURA periodo=""2024-05"" numerofactura=""E-1"" fecha=""09/05/2024"" total=""121"" numeroregistro=""R1"" baseexenta=""0"" pdffirmado=""E-1.pdf"">" &
+                               "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B11111111"" /><REGISTROSIVA><REGISTROIVA tipo=""21"" iva=""21"" baseimponible=""100"" /></REGISTROSIVA></FACTURA></FACTURAS>")
+
+        Dim f As FrmGestionPeriodosCerrados = Nothing
+        ' The form's own CUserFact loads the saved configuration; the store's is put back.
+        Aceptando(Sub() f = New FrmGestionPeriodosCerrados())
+        CUserFact.m_Configuracion = c
+        Using f
+            Dim importado As Boolean
+            Aceptando(Sub() importado = f.ImportarFacturas(erp))
+            Assert.True(importado)
+            Dim indice = Path.Combine(c.Procesadas, "99999999R", "2024-04--06", "indFacturas.xml")
+            Assert.True(File.Exists(indice))
+            ' The period index is written by 004's signer, behind its licence check (refused here).
+            Dim rutaIndPeriodos = Path.Combine(c.Procesadas, "99999999R", "indPeriodos.xml")
+            Assert.False(File.Exists(rutaIndPeriodos))
+            Dim indPeriodos As New Xml.XmlDocument
+            indPeriodos.LoadXml(Global.PriviTix.My.Resources.ResourceManager.GetString("indPeriodos"))
+            Dim facturas As New Xml.XmlDocument
+            facturas.Load(indice)
+            PruebasPdf.Validado(New GalreTec.SignPdf()).CrearIndPeriodos(indPeriodos, New GalreTec.CCuentaExplotacionSignPDF With {.NIF = "99999999R"}, "2024-04--06", indice, rutaIndPeriodos, facturas, True)
+            Aceptando(Sub() f.cbSemi.Checked = Not f.cbSemi.Checked)
+            Assert.Equal({"2024-04--06"}, f.dgvPeriodos.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
+            Assert.Equal(1, CInt(f.dgvPeriodos.Rows(0).Cells(1).Value))
+
+            Dim marcar = Sub() f.dgvPeriodos.Rows(0).Cells(f.dgvPeriodos.Columns.Count - 1).Value = True
+            marcar()
+            Aceptando(Sub() Clic(f.btnExportarPeriodosAbiertosCSV))
+            Dim csv = File.ReadAllText(Path.Combine(dir, "csv", "ResultadosPeriodos.csv"))
+            Assert.Contains(vbNewLine & "Ana Lopez;09/05/2024;2024-04--06;Papeleria Sur;B11111111;E-1;", csv)
+
+            marcar()
+            Assert.Contains("No tiene licencia", String.Join("", Aceptando(Sub() Clic(f.firmarPeriodo))))
+            Assert.False(File.Exists(Path.Combine(c.Procesadas, "99999999R", "2024-04--06", "PeriodoCerrado.xml")))
+
+            marcar()
+            Aceptando(Sub() Clic(f.bEliminarPeriodo))
+            Assert.False(File.Exists(indice))
+            Assert.Equal("-99", CUserFact.ObtenerPeriodos(Cuenta2).Cast(Of CPeriodoLiquidacion).Single().Estado)
+            Assert.Empty(f.dgvPeriodos.Rows)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PeriodoACarpeta_MesOTrimestreSegunLaCuenta()
         Dim mensual As New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "A00000000", "Empresa Uno")
         Dim trimestral As New CCuentaExplotacion(CEmpresa.Persona.Fisica, CCuentaExplotacion.EPeriodoTributario.Trismestral, "99999999R", "Ana Lopez")
         Assert.Equal("2024-05", M_Utilidades.PeriodoACarpeta(mensual, 5, 2024))
-        Assert.Equal("2024-04", M_Utilidades.PeriodoACarpeta(trimestral, 6, 2024))
-        Assert.Equal("2024-10", M_Utilidades.PeriodoACarpeta(trimestral, "12,2024"))
+        Assert.Equal("2024-04--06", M_Utilidades.PeriodoACarpeta(trimestral, 6, 2024))
+        Assert.Equal("2024-10--12", M_Utilidades.PeriodoACarpeta(trimestral, "12,2024"))
     End Sub
 End Class
