@@ -124,9 +124,6 @@ Friend Class FrmCuentas
         Proveedor.AddCuenta(New DLLCOM.CProveedor.CCodigoCuentaCliente(NCuentaCliente, chkFactoring.Checked))
         bCambiosGuardados = True
 
-        Proveedor.AddCuenta(New DLLCOM.CProveedor.CCodigoCuentaCliente(NCuentaCliente, chkFactoring.Checked))
-        bCambiosGuardados = True
-
       End If
 
       CuentaSeleccionada = Proveedor.ObtenCuenta(NCuentaCliente)

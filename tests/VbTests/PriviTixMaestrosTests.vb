@@ -9,6 +9,11 @@ Imports Xunit
 ''' </summary>
 <Collection("PriviTix")>
 Public Class PriviTixMaestrosTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PriviTixProcesoTests.Restablecer()
+    End Sub
 
     <Fact>
     Public Sub FrmEdTiposDocumentos_AnnadeYGuardaUnTipo()
@@ -57,6 +62,73 @@ Public Class PriviTixMaestrosTests
                                 End Sub)
         Assert.True(M_Utilidades.ChequearSiTieneCuentaExplotacion())
         Assert.Equal("EMPRESA PRUEBA SL", M_Utilidades.CuentaExplotacionPorNif("B11111119", True).Nombre)
+    End Sub
+
+    <Fact>
+    Public Sub FrmEdCentrosAdm_AnnadeUnCentroALaCuentaYLoGuarda()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim cuentas As New ColCuentasExplotacion
+        cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "B11111119", "EMPRESA PRUEBA SL"))
+        M_Utilidades.GuardarCuentasExplotacion(cuentas)
+        Using f As New FrmEdCuentasExplotacion(True)
+            f.Show()
+            ' With no centres the editor opens in add mode.
+            PriviTixProcesoTests.Responder(Of FrmEdCentrosAdm)(Sub(d)
+                                                   d.txtCodigo.Text = "C01"
+                                                   d.txtNombre.Text = "CENTRAL MADRID"
+                                                   d.btnAnnadir.PerformClick()
+                                                   d.btnGuardar.PerformClick()
+                                               End Sub)
+            ' Mono raises FormClosing as soon as a modal form's DialogResult is set, before the centres editor's
+            ' btnGuardar clears its change flags: it then asks whether to save what it has just saved (answered No).
+            Dim reloj As New Timer With {.Interval = 100}
+            AddHandler reloj.Tick, Sub()
+                                       For Each m In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+                                           m.DialogResult = DialogResult.No
+                                       Next
+                                   End Sub
+            reloj.Start()
+            f.btnCentros.PerformClick()
+            reloj.Stop()
+            f.btnGuardar.PerformClick()
+        End Using
+        Dim centro = Assert.Single(M_Utilidades.ObtenerCuentasExplotacion().Item("B11111119").Centros)
+        Assert.Equal("C01", centro.Codigo)
+        Assert.Equal("CENTRAL MADRID", centro.NombreCentro)
+    End Sub
+
+    <Fact>
+    Public Sub FrmEdProveedores_CuentaBancariaYCambioDeNifConSuDiccionario()
+        Dim raiz = PriviTixProcesoTests.PrepararSesion()
+        CUserFact.m_Configuracion.CambiarDirConfigAutoProveedores(Directory.CreateDirectory(Path.Combine(raiz, "AutoProveedores")).FullName)
+        Dim provs As New ColProveedores
+        provs.Add(New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, PriviTixProcesoTests.NifProveedor, "SUMINISTROS NORTE SL"))
+        M_Utilidades.GuardarProveedores(provs)
+        M_Utilidades.AnnadirADiccionario(EDiccionario.Telefonos, "912345678", PriviTixProcesoTests.NifProveedor)
+        Dim ccc = "20800001" & M_Global.CalcularDigitosControl("2080", "0001", "0000123456") & "0000123456"
+        Using f As New FrmEdProveedores()
+            f.Show()
+            PriviTixProcesoTests.Responder(Of FrmCuentas)(Sub(d)
+                                              d.cmbCuentas.Text = ccc
+                                              d.btnAceptar.PerformClick()
+                                          End Sub)
+            f.btnCCC.PerformClick()
+            PriviTixProcesoTests.Responder(Of TormeNia.FrmInputBox)(Sub(d)
+                                                   d.txtEntrada.Text = "A87654323"
+                                                   d.DialogResult = DialogResult.OK
+                                               End Sub)
+            f.btnNif.PerformClick()
+            f.btnGuardar.PerformClick()
+        End Using
+        Dim guardados = M_Utilidades.ObtenerProveedores()
+        Assert.Null(guardados.Item(PriviTixProcesoTests.NifProveedor))
+        Dim prov = guardados.Item("A87654323")
+        Assert.Equal("SUMINISTROS NORTE SL", prov.Nombre)
+        Assert.Equal(ccc, Assert.Single(prov.Cuentas).Cuenta)
+        ' The phone learnt for auto-detection follows the supplier to its new NIF.
+        Dim telefonos As New Xml.XmlDocument
+        M_Utilidades.CargarDicTelefonos(telefonos)
+        Assert.Equal("A87654323", telefonos.SelectSingleNode("//TELEFONO[@telefono='912345678']").Attributes("nif").Value)
     End Sub
 
 End Class

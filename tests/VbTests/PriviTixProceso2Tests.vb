@@ -11,6 +11,11 @@ Imports Xunit
 ''' </summary>
 <Collection("PriviTix")>
 Public Class PriviTixProceso2Tests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PriviTixProcesoTests.Restablecer()
+    End Sub
 
     ''' <summary>Runs the UI thread's messages until the task ends, as the program's message loop would.</summary>
     Private Shared Function Esperar(Of T)(tarea As Task(Of T)) As T

@@ -10,8 +10,28 @@ Imports Xunit
 ''' </summary>
 <Collection("PriviTix")>
 Public Class PriviTixProcesoTests
+    Implements IDisposable
 
     Friend Const NifProveedor As String = "B12345674"
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Restablecer()
+    End Sub
+
+    ''' <summary>Puts back the shared 044 state PrepararSesion and the jobs set, for the next test class.</summary>
+    Friend Shared Sub Restablecer()
+        EstadoLicencia.YaComprobado = False
+        EstadoLicencia.PermisoEjecutar = False
+        M_Global.NivelLicencia = Nothing
+        M_Global.nombreProducto = ""
+        CUserFact.MostrarMensajes = True
+        CUserFact.m_Configuracion = Nothing
+        CUserFact.m_Proveedores = Nothing
+        CUserFact.m_CuentasExplotacion = Nothing
+        CUserFact.m_TiposDocumentos = Nothing
+        CUserFact.ProveedoresSesion = Nothing
+        CUserFact.oGestorPlugins = Nothing
+    End Sub
 
     ''' <summary>State LicenciaCorrecta and the CUserFact constructor leave after a granted licence.</summary>
     Friend Shared Function PrepararSesion() As String

@@ -59,7 +59,7 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Looks up a localized string similar to Alta de nuevo proveedor.
+        '''  Looks up a localized string similar to Añadir.
         '''</summary>
         Friend Shared ReadOnly Property AddProveedor() As String
             Get
