@@ -115,7 +115,7 @@ Public Class QuabetraTests
     End Sub
 
     <Fact>
-    Public Sub AdquirirLoteCertificar_CertificadoCaducadoYPrimeraPaginaSinSeparador()
+    Public Sub AdquirirLoteCertificar_CertificadoCaducadoSinSeparadorYConversionSinLicencia()
         Alimentador({Texto}, {Banda}, {Texto})
         Dim tiffs() As String = Nothing, pdfs() As String = Nothing
         Dim sd As ScanDoc = EscanerValidado()
@@ -124,5 +124,9 @@ Public Class QuabetraTests
         Assert.Equal(8, sd.AdquirirLoteCertificar(0, "no-existe.pfx", "", False, Nothing, tiffs, pdfs))
         Dim pfx As String = IO.Path.Combine(AppContext.BaseDirectory, "TestData", "LorroRa", "prueba.pfx")
         EnEspañol(Sub() Assert.Equal(10, sd.AdquirirLoteCertificar(0, pfx, "prueba", False, Nothing, tiffs, pdfs)))
+        ' A batch that starts with its separator reaches the pages-to-PDF step, whose converter asks the licence
+        ' again (refused here): code 9, no document.
+        Alimentador({Banda}, {Texto}, {Banda}, {Texto})
+        EnEspañol(Sub() Assert.Equal(9, sd.AdquirirLoteCertificar(0, pfx, "prueba", False, Nothing, tiffs, pdfs)))
     End Sub
 End Class
