@@ -89,7 +89,7 @@ End Enum
 Public Enum EstadoPeriodo
     Abierto = 0
     Verificado = 1
-    Recerrar = 2
+    Recerrar = -1
 End Enum
 
 Public Enum SiONo

@@ -168,6 +168,46 @@ Public Class PriviTixPeriodosTests
     End Sub
 
     <Fact>
+    Public Sub FrmPeriodosLiquidacion_ExportaLosTresCsvYGuardaCopiarOMover()
+        Dim archivo = M_Utilidades.ObtenerArchivoConfiguracion()
+        Dim original = File.ReadAllText(archivo)
+        Try
+            Dim dir = Preparar()
+            Dim c = CUserFact.m_Configuracion
+            Assert.Equal(0, c.CambiarRutaExportacionCSV(Directory.CreateDirectory(Path.Combine(dir, "csv")).FullName))
+            Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+            Registrar(dir, Cuenta1, 3, "B11111111", "F-3", #4/2/2024#, 80)
+            Registrar(dir, Cuenta1, 5, "B22222222", "F-5", #5/7/2024#, 60)
+            Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 3, 2024).Firmar())
+            Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 5, 2024).Firmar())
+            Registrar(dir, Cuenta1, 6, "B22222222", "F-6", #5/9/2024#, 70)
+
+            Using f As New FrmPeriodosLiquidacion()
+                f.Show()
+                f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
+                Application.DoEvents()
+                For Each caso In {(f.dgvPeriodos, f.btnExportarPeriodosAbiertosCSV, "F-3"), (f.dgvPeriodosCerrados, f.btnExportarPeriodosCerradosCSV, "F-1"),
+                                  (f.dgvPeriodosSemiCerrados, f.btnExportarPeriodosCerradosConFacturasAbiertasCSV, "F-6")}
+                    caso.Item1.Rows(0).Cells(caso.Item1.Columns.Count - 1).Value = True
+                    Aceptando(Sub() Clic(caso.Item2))
+                    Assert.Contains(";" & caso.Item3 & ";", File.ReadAllText(Path.Combine(dir, "csv", "ResultadosPeriodos.csv")))
+                Next
+                Dim csv = File.ReadAllText(Path.Combine(dir, "csv", "ResultadosPeriodos.csv"))
+                Assert.Contains("Empresa Uno;", csv)
+                Assert.Contains(";Juan Perez;B22222222;F-5;60.00(21%);12.60;", csv)
+
+                Dim copiar = c.CopiarOMover
+                f.tsmnCopiarArchivos.Checked = (copiar = 1)
+                f.tsmnCopiarArchivos.PerformClick()
+                Assert.Equal(1 - copiar, c.CopiarOMover)
+                Assert.Equal(1 - copiar, New CConfiguracion().CopiarOMover)
+            End Using
+        Finally
+            File.WriteAllText(archivo, original)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Firmar_ReglasDeEstado()
         Dim dir = Preparar()
         Dim abril = Registrar(dir, Cuenta1, 7, "B11111111", "F-7", #4/2/2024#, 80, verificada:=False)
