@@ -287,6 +287,31 @@ Public Class PriviTixConfiguracionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Opciones_FirmaVisible_LlegaALaFirmaTrasElSiguienteInicio()
+        Sesion()
+        ConOpciones(Sub(frm) Clic(frm.abrirOpcionesFirmaVisibleButton),
+                    Function(f)
+                        Dim fv = TryCast(f, OpcionesFirmaVisibleForm)
+                        If fv Is Nothing Then Return False
+                        fv.chkTextoPersonalizadoEnFirmaVisible.Checked = True
+                        fv.textoPersonalizadoTextBox.Text = "Recibido en almacén"
+                        fv.rbPosicionRectanguloPersonalizada.Checked = True
+                        fv.nudCoordHorizontal.Value = 3.5D
+                        fv.Button1.PerformClick()
+                        Return True
+                    End Function)
+
+        ' The signing options the hot-folder and signing calls hand to the signer, as a new start builds them.
+        Dim cuf As CUserFact = Nothing
+        PriviTixComTests.CerrandoMensajes(Sub() cuf = New CUserFact("DigiFactIn"))
+        Dim firma As Object = GetType(CUserFact).GetMethod("asignarParametrosFirma", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cuf, Nothing)
+        Assert.True(firma.textoPersonalizado)
+        Assert.Equal("Recibido en almacén", firma.txt_textoPersonalizado)
+        Assert.True(firma.posicionFirmaVisible)
+        Assert.Equal(3.5, firma.coordHFV)
+    End Sub
+
     Private Shared Function Descendientes(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Descendientes(h)))
     End Function

@@ -569,7 +569,7 @@ Namespace DLLCOM
 
             propiedadesFirmaPdf.sha = Configuracion.PdfSha
             propiedadesFirmaPdf.textoPersonalizado = Configuracion.TextoPersonalizadoFirmaVisible
-            propiedadesFirmaPdf.txt_textoPersonalizado = Configuracion.ConvertirPdftoPdfA
+            propiedadesFirmaPdf.txt_textoPersonalizado = Configuracion.TextoPersonalizado
 
             propiedadesFirmaPdf.convertirPDFA = Configuracion.ConvertirPdftoPdfA
 
