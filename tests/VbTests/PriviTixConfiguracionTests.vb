@@ -312,6 +312,35 @@ Public Class PriviTixConfiguracionTests
         Assert.Equal(3.5, firma.coordHFV)
     End Sub
 
+    <Fact>
+    Public Sub Opciones_MetadatosENI_OrganoYTipoElegidosSeGuardan()
+        Sesion()
+        Dim organos = Path.Combine(M_Utilidades.DirectorioConfiguracionUsuario(), "ENI_Organos.XML")
+        Dim tipos = Path.Combine(M_Utilidades.DirectorioConfiguracionUsuario(), "ENI_TipoDoc.XML")
+        Dim previos = {organos, tipos}.Select(Function(a) If(File.Exists(a), File.ReadAllText(a), Nothing)).ToArray()
+        File.WriteAllText(organos, "<Organos><Organo Codigo=""L01280796"" Unidad=""Ayuntamiento A""/><Organo Codigo=""L02000028"" Unidad=""Diputación B""/></Organos>")
+        File.WriteAllText(tipos, "<TiposDocumentales><TipoDocumental Codigo=""TD01"" TipoDocumental=""Resolución""/><TipoDocumental Codigo=""TD02"" TipoDocumental=""Factura""/></TiposDocumentales>")
+        Try
+            ConOpciones(Sub(frm) Clic(frm.bMetadatosENI),
+                        Function(f)
+                            Dim eni = TryCast(f, OpcionesFirmaEniForm)
+                            If eni Is Nothing Then Return False
+                            eni.cbOrganos.SelectedIndex = 1
+                            eni.cbTiposDoc.SelectedIndex = 1
+                            eni.Button1.PerformClick()
+                            Return True
+                        End Function)
+            Dim leida As New CConfiguracion()
+            Assert.Equal("Diputación B", leida.ENI_Organo)
+            Assert.Equal("Factura", leida.ENI_TipoDocumental)
+            Assert.Equal("L02000028", CUserFact.ENI_ObtenerCodigoOrgano(leida.ENI_Organo))
+        Finally
+            For i = 0 To 1
+                If previos(i) Is Nothing Then File.Delete({organos, tipos}(i)) Else File.WriteAllText({organos, tipos}(i), previos(i))
+            Next
+        End Try
+    End Sub
+
     Private Shared Function Descendientes(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Descendientes(h)))
     End Function
