@@ -341,6 +341,24 @@ Public Class PriviTixConfiguracionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub DigifactinUpdate_OfreceSoloUnaVersionPosterior()
+        Dim web = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "PriviTixUpd" & Guid.NewGuid.ToString("N"))).FullName
+        Dim servidor = UpdateServer.UpdateServer.Start(web, 0)
+        Try
+            Dim comprobador As New DigifactinUpdate With {.webUrl = "http://127.0.0.1:" & servidor.Port & "/digifactinupdates.xml"}
+            Dim actual = comprobador.GetAssemblyFileVersion()
+            File.WriteAllText(Path.Combine(web, "digifactinupdates.xml"), "<DigifactinUpdates><Update version=""" & actual & """ url=""http://127.0.0.1/igual.exe""/></DigifactinUpdates>")
+            Assert.Null(comprobador.CheckUpdateAvailable())
+            File.WriteAllText(Path.Combine(web, "digifactinupdates.xml"), "<DigifactinUpdates><Update version=""99.9.9.9"" url=""http://127.0.0.1/nueva.exe""/></DigifactinUpdates>")
+            Dim nueva = comprobador.CheckUpdateAvailable()
+            Assert.Equal("http://127.0.0.1/nueva.exe", nueva.Url)
+            Assert.Equal(actual, nueva.OldVersion)
+        Finally
+            servidor.Stop()
+        End Try
+    End Sub
+
     Private Shared Function Descendientes(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Descendientes(h)))
     End Function
