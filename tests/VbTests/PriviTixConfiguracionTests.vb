@@ -359,6 +359,29 @@ Public Class PriviTixConfiguracionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Opciones_Escaner_HojaSeparadoraOCodigoDeBarrasYCompresion()
+        Sesion()
+        ConOpciones(Sub(frm)
+                        frm.chkPaginaSeparadora.Checked = False
+                        frm.chkPaginaSeparadora.Checked = True
+                        frm.rbCITT.Checked = True
+                        frm.rbLZW.Checked = True
+                    End Sub, Function(f) False)
+        Dim leida As New CConfiguracion()
+        Assert.Equal(1, leida.PaginaSeparadora)
+        Assert.Equal(0, leida.SeparacionPorCodigoDeBarras)
+        Assert.Equal(1, leida.NoMostrarForm) ' the separator sheet splits the batch: no question after scanning
+        Assert.Equal(0, leida.TipoCompresionTif)
+
+        ' Barcode splitting switches the separator sheet off.
+        CUserFact.m_Configuracion = leida
+        ConOpciones(Sub(frm) frm.chkCodigodebarras.Checked = True, Function(f) False)
+        leida = New CConfiguracion()
+        Assert.Equal(1, leida.SeparacionPorCodigoDeBarras)
+        Assert.Equal(0, leida.PaginaSeparadora)
+    End Sub
+
     Private Shared Function Descendientes(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Descendientes(h)))
     End Function
