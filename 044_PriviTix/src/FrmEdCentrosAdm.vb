@@ -456,9 +456,10 @@ Friend Class FrmEdCentrosAdm
 
         ' The flags are cleared before Close because calling Close from code still raises
         ' FormClosing with UserClosing, which would otherwise prompt about unsaved changes again.
-        DialogResult = System.Windows.Forms.DialogResult.OK
+        ' Mono raises it as soon as DialogResult is set, so they are cleared before that too.
         bHayCambios = False
         bCambiosCentroSelec = False
+        DialogResult = System.Windows.Forms.DialogResult.OK
 
         Me.Close()
 

@@ -79,17 +79,7 @@ Public Class PriviTixMaestrosTests
                                                    d.btnAnnadir.PerformClick()
                                                    d.btnGuardar.PerformClick()
                                                End Sub)
-            ' Mono raises FormClosing as soon as a modal form's DialogResult is set, before the centres editor's
-            ' btnGuardar clears its change flags: it then asks whether to save what it has just saved (answered No).
-            Dim reloj As New Timer With {.Interval = 100}
-            AddHandler reloj.Tick, Sub()
-                                       For Each m In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
-                                           m.DialogResult = DialogResult.No
-                                       Next
-                                   End Sub
-            reloj.Start()
             f.btnCentros.PerformClick()
-            reloj.Stop()
             f.btnGuardar.PerformClick()
         End Using
         Dim centro = Assert.Single(M_Utilidades.ObtenerCuentasExplotacion().Item("B11111119").Centros)
