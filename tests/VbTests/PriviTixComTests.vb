@@ -201,6 +201,13 @@ Public Class PriviTixComTests
         Assert.True(cuf.MostrarFormOpciones(), cuf.UltimaExcepcion)
         cerrador.Join()
         Assert.NotNull(visto)
+
+        ' New conditions asked of the licence service (options, support tab): refused here, nothing to tell.
+        Dim mensaje = ""
+        Dim obtenida As Boolean = True
+        CerrandoMensajes(Sub() obtenida = CUserFact.ObtenerLicencia(mensaje))
+        Assert.False(obtenida)
+        Assert.Equal("", mensaje)
     End Sub
 
     <Fact>
