@@ -24,4 +24,15 @@ Friend Class ItemEmpresa
    Public Overrides Function ToString() As String
       Return Empresa.Nombre
    End Function
+
+   ''' <summary>
+   ''' Items of the same company are equal, so a combo finds a company's item from a new ItemEmpresa.
+   ''' </summary>
+   Public Overrides Function Equals(obj As Object) As Boolean
+      Return TypeOf obj Is ItemEmpresa AndAlso DirectCast(obj, ItemEmpresa).Empresa Is Empresa
+   End Function
+
+   Public Overrides Function GetHashCode() As Integer
+      Return If(Empresa Is Nothing, 0, Empresa.GetHashCode())
+   End Function
 End Class

@@ -24,18 +24,24 @@ Friend Module AlmacenPriviTix
     End Property
 
     ''' <summary>
-    ''' Runs accion answering every dialog it opens as the user would: OK to 044's (the certificate agreement, messages),
-    ''' Cancel to the licence agent's sign-in window. Returns the error lists shown (FrmMensajesError).
+    ''' Runs accion answering every dialog it opens as the user would: 044's own with their accept button, message boxes
+    ''' with respuesta, the licence agent's sign-in window with Cancel. Returns the dialogs answered (type name, and the
+    ''' text of an error list FrmMensajesError).
     ''' </summary>
-    Friend Function Aceptando(accion As Action) As List(Of String)
+    Friend Function Aceptando(accion As Action, Optional respuesta As DialogResult = DialogResult.OK) As List(Of String)
         Dim hecho As Boolean
         Dim errores As New List(Of String)
         Dim hilo As New Thread(Sub()
                                    Do Until hecho
                                        For Each f In Application.OpenForms.OfType(Of Form)().ToArray()
                                            If f.Modal AndAlso f.IsHandleCreated Then f.BeginInvoke(Sub()
-                                                                                                   If TypeOf f Is FrmMensajesError AndAlso f.DialogResult = DialogResult.None Then errores.Add(CType(f, FrmMensajesError).TextBox1.Text)
-                                                                                                   f.DialogResult = If(f.GetType().FullName.StartsWith("Lorvivex.LicenseManagementSystem"), DialogResult.Cancel, DialogResult.OK)
+                                                                                                   If f.IsDisposed OrElse f.DialogResult <> DialogResult.None Then Return
+                                                                                                   errores.Add(f.GetType().Name & ": " & If(TypeOf f Is FrmMensajesError, CType(f, FrmMensajesError).TextBox1.Text, ""))
+                                                                                                   If f.AcceptButton IsNot Nothing AndAlso f.GetType().Assembly Is GetType(CUserFact).Assembly Then
+                                                                                                       f.AcceptButton.PerformClick()
+                                                                                                   Else
+                                                                                                       f.DialogResult = If(f.GetType().FullName.StartsWith("Lorvivex.LicenseManagementSystem"), DialogResult.Cancel, respuesta)
+                                                                                                   End If
                                                                                                End Sub)
                                        Next
                                        Thread.Sleep(100)
@@ -68,6 +74,7 @@ Friend Module AlmacenPriviTix
         CUserFact.m_CuentasExplotacion = Nothing
         CUserFact.m_Proveedores = Nothing
         CUserFact.m_TiposDocumentos = Nothing
+        CUserFact.oGestorPlugins = Nothing
         If Cultura IsNot Nothing Then Thread.CurrentThread.CurrentCulture = Cultura
     End Sub
 

@@ -1,0 +1,71 @@
+Imports System.IO
+Imports System.Threading
+Imports System.Windows.Forms
+Imports PriviTix
+Imports PriviTix.DLLCOM
+Imports Xunit
+
+''' <summary>
+''' A search result opened as the search form opens it (CResultado.VisorDocumento), in the certified-invoice viewer
+''' FrmVisorPDF on its own window thread, over the indexed store of AlmacenPriviTix.
+''' </summary>
+<Collection("PriviTix")>
+Public Class PriviTixVisorTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Restablecer()
+    End Sub
+
+    ''' <summary>Runs en on the window thread of the first T that is shown; its failure is kept for the test.</summary>
+    Private Shared Sub AlMostrarse(Of T As Form)(en As Action(Of T), fallo As Action(Of Exception))
+        Dim hilo As New Thread(Sub()
+                                   Dim f As T = Nothing
+                                   Do Until f IsNot Nothing AndAlso f.IsHandleCreated AndAlso f.Visible
+                                       Thread.Sleep(100)
+                                       f = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                   Loop
+                                   f.BeginInvoke(Sub()
+                                                     Try
+                                                         en(f)
+                                                     Catch ex As Exception
+                                                         fallo(ex)
+                                                         Clic(CType(f.Controls.Find("btnCancelar", True).First(), Button))
+                                                     End Try
+                                                 End Sub)
+                               End Sub) With {.IsBackground = True}
+        hilo.Start()
+    End Sub
+
+    <Fact>
+    Public Sub VisorDocumento_MetadatosEnviosYCambioDeProveedorGuardado()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Dim resultados As ColResultados = Nothing
+        Call New CBuscador().Buscar(Cuenta1.NIF, "F-1", "", "Factura Certificada", "", resultados)
+        Dim r = resultados.Cast(Of CResultado).Single()
+        Dim falloVisor As Exception = Nothing
+
+        ' Sent once through the plug-in manager to the folder connector, as registration sends it.
+        Dim conector = FenbeNiaTests.CopiaConector()
+        CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(conector))
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddUsuarioConector(Cuenta1.NIF, "ana", "dom", "secreto", ""))
+        Assert.True(M_Global.EnviarDocumentoPorPlugins(New CFactura(RutaFactura(Cuenta1, #3/5/2024#, "B11111111", "F-1")), Nothing))
+        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(conector), "Documentos", Now.ToString("yyyy-MM-dd"), "F-1.pdf")))
+
+        AlMostrarse(Of FrmVisorPDF)(Sub(v)
+                                        Clic(v.btnMetadatos)
+                                        Clic(v.btnRegistroPlugins)
+                                        v.ponerProveedor(M_Utilidades.ProveedorPorNif("B22222222"))
+                                        Clic(v.btnAceptar)
+                                    End Sub, Sub(ex) falloVisor = ex)
+        Dim dialogos = Aceptando(Sub() Assert.Equal(0, r.VisorDocumento()), DialogResult.Yes)
+
+        Assert.Null(falloVisor)
+        Assert.Equal({"FrmMetadatos: ", "FrmDocEnviado: ", "MessageBoxForm: "}, dialogos.Where(Function(d) Not d.StartsWith("FrmEspera") AndAlso Not d.StartsWith("frmClient")).ToArray())
+        resultados = Nothing
+        Call New CBuscador().Buscar(Cuenta1.NIF, "F-1", "B22222222", "Factura Certificada", "", resultados)
+        Assert.Single(resultados.Cast(Of CResultado))
+    End Sub
+End Class
