@@ -215,6 +215,38 @@ Public Class PriviTixPeriodosTests
     End Sub
 
     <Fact>
+    Public Sub FrmPeriodosLiquidacion_EnviaElPeriodoCerradoALosConectores()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 3, 2024).Firmar())
+        Dim conector = FenbeNiaTests.CopiaConector()
+        CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(conector))
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddUsuarioConector(Cuenta1.NIF, "ana", "dom", "secreto", ""))
+        ' The invoice was sent when it was registered (the manager keeps its sent list from the first sending on).
+        Assert.True(M_Global.EnviarDocumentoPorPlugins(New CFactura(RutaFactura(Cuenta1, #3/5/2024#, "B11111111", "F-1")), Nothing))
+
+        Using f As New FrmPeriodosLiquidacion()
+            f.Show()
+            f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
+            Application.DoEvents()
+            Assert.Contains("FrmOpcEnviaraPlug: ", Aceptando(Sub() Clic(f.btnEnviarPlug)))
+            ' The folder connector keeps what it receives in Documentos\<day> beside its DLL.
+            Dim recibidos = Path.Combine(Path.GetDirectoryName(conector), "Documentos", Now.ToString("yyyy-MM-dd"))
+            Dim recibido = Function() Directory.Exists(recibidos) AndAlso Directory.GetFiles(recibidos, "PeriodoCerrado*.xml").Any()
+            Dim espera = Stopwatch.StartNew()
+            Do Until recibido() OrElse espera.Elapsed.TotalSeconds > 30
+                Application.DoEvents()
+                Thread.Sleep(100)
+            Loop
+            Assert.True(recibido())
+            Assert.Single(Directory.GetFiles(recibidos, "PeriodoCerrado.Periodo-2024-03A00000000.xml"))
+            Dim envio = Application.OpenForms.OfType(Of FrmEnviaraPlugins)().Single()
+            envio.Invoke(Sub() envio.Close())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Firmar_ReglasDeEstado()
         Dim dir = Preparar()
         Dim abril = Registrar(dir, Cuenta1, 7, "B11111111", "F-7", #4/2/2024#, 80, verificada:=False)
