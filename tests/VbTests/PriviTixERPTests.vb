@@ -32,4 +32,23 @@ Public Class PriviTixERPTests
         Assert.Equal(0, uf.RecuperarDatosProveedoresERP(malo))
         M_Global.nombreProducto = "DigiFactIn"
     End Sub
+
+    <Fact>
+    Public Sub FirmarPeriodoXML_CuentaDesconocidaOtroProductoYLicenciaDelFirmante()
+        Dim dir = Preparar()
+        Dim c = CUserFact.m_Configuracion
+        Dim uf As CUserFact = Nothing
+        Aceptando(Sub() uf = New CUserFact())
+        CUserFact.m_Configuracion = c
+        Dim erp = Text.Encoding.UTF8.GetBytes("<FACTURAS><FACTURA numerofactura=""E-1"" pdffirmado=""E-1.pdf"" /></FACTURAS>")
+
+        Assert.False(uf.FirmarPeriodoXML(erp, "X0000000X", #3/1/2024#))
+        M_Global.nombreProducto = "DigiFactIn.Digitalizar"
+        Assert.False(uf.FirmarPeriodoXML(erp, Cuenta1.NIF, #3/1/2024#))
+        M_Global.nombreProducto = "DigiFactIn"
+        Dim firmado As Boolean
+        Assert.Contains("No tiene licencia", String.Join("", Aceptando(Sub() firmado = uf.FirmarPeriodoXML(erp, Cuenta1.NIF, #3/1/2024#))))
+        Assert.True(firmado)
+        Assert.False(File.Exists(Path.Combine(New CPeriodoLiquidacion(Cuenta1, 3, 2024).Directorio, "PeriodoCerrado.xml")))
+    End Sub
 End Class
