@@ -57,4 +57,37 @@ Public Class PriviTixPanelTests
             Assert.True(panel.Visible)
         End Using
     End Sub
+
+    ''' <summary>Pumps the test thread's messages (the module threads call into the panel) until hecho or 30 s.</summary>
+    Private Shared Function Esperar(hecho As Func(Of Boolean)) As Boolean
+        Dim limite = Date.Now.AddSeconds(30)
+        While Not hecho() AndAlso Date.Now < limite
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        End While
+        Return hecho()
+    End Function
+
+    <Fact>
+    Public Sub Panel_OpcionesEnSuHiloConElPanelEnLaBandeja()
+        If CUserFact.oGestorPlugins Is Nothing Then PriviTixComTests.CerrandoMensajes(Sub() CUserFact.m_Configuracion = New CUserFact("DigiFactIn").Configuracion)
+        M_Global.NivelLicencia = ENivelLicencia.Completa
+        Using panel As New FrmPanel()
+            panel.Show()
+            Application.DoEvents()
+            ' A click on the Opciones module (OnClick: the panel shows its pictures, the buttons are out of sight).
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(panel.CmdAbrirConfigurador, {EventArgs.Empty})
+            Dim opciones As FrmOpciones = Nothing
+            Assert.True(Esperar(Function()
+                                    opciones = Application.OpenForms.OfType(Of FrmOpciones).FirstOrDefault()
+                                    Return opciones IsNot Nothing AndAlso Not panel.CmdAbrirConfigurador.Enabled
+                                End Function))
+            Assert.False(panel.Visible) ' in the tray meanwhile
+            opciones.BeginInvoke(New Action(AddressOf opciones.Close))
+            Assert.True(Esperar(Function() panel.CmdAbrirConfigurador.Enabled))
+            ' Back from the tray icon's menu.
+            panel.tsmnMostrar.PerformClick()
+            Assert.True(panel.Visible)
+        End Using
+    End Sub
 End Class
