@@ -119,6 +119,14 @@ Public Class PriviTixProceso3Tests
         M_Global.NivelLicencia = ENivelLicencia.Buscador
         Assert.Equal(14, uf.DigitalizarFacturas("Factura"))
         M_Global.NivelLicencia = ENivelLicencia.Completa
+        ' A limited (Lite) licence past its documents is blocked before anything else.
+        EstadoLicencia.MaxDocumentos = 10
+        M_Global.LiteBloqueada = True
+        r = uf.DigitalizarFacturas("Factura")
+        EstadoLicencia.MaxDocumentos = 0
+        M_Global.LiteBloqueada = False
+        Assert.Equal(8, r)
+        Assert.Equal("No se ha podido digitalizar la imagen, DigiFactIn está bloqueado", uf.UltimaExcepcion)
         ' The stand-in scanner has a feeder: its options (FrmUtilADF) come first, and leaving them cancels.
         ' 057's licence window, opened before, is closed too.
         Dim vistos = PriviTixComTests.CerrandoMensajes(Sub() r = uf.DigitalizarFacturas("Factura Electrónica"))
