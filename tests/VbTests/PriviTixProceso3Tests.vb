@@ -28,7 +28,7 @@ Public Class PriviTixProceso3Tests
         Return uf
     End Function
 
-    Private Shared Function Campo(uf As CUserFact, nombre As String) As FieldInfo
+    Private Shared Function Campo(nombre As String) As FieldInfo
         Return GetType(CUserFact).GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance)
     End Function
 
@@ -49,7 +49,7 @@ Public Class PriviTixProceso3Tests
         Dim datos As New BelraFen.clsDatosFacturas
         datos.ProcesarResultadoDatosOCR("PAPELERIA SUR SA" & vbCrLf & "Tel: 912 345 678" & vbCrLf & "FACTURA" & vbCrLf & "Numero Factura: F-77" & vbCrLf & "Total Factura: 121,00")
         ' DeteccionCompletaDocumento takes the first account before it calls LocalizarProveedor.
-        Campo(uf, "CuentaExplotacion").SetValue(uf, cuenta)
+        Campo("CuentaExplotacion").SetValue(uf, cuenta)
         Assert.False(uf.LocalizarProveedor(datos))
 
         ' AutoDetectar found nobody, so the form shows FrmConfigAutoProveedores: the phone read is kept for the supplier.
@@ -60,12 +60,12 @@ Public Class PriviTixProceso3Tests
             f.btnAddTelefonos.PerformClick()
         End Using
         Assert.True(uf.LocalizarProveedor(datos))
-        Dim encontrado As CProveedor = Campo(uf, "Proveedor").GetValue(uf)
+        Dim encontrado As CProveedor = Campo("Proveedor").GetValue(uf)
         Assert.Equal("A87654323", encontrado.NIF)
 
         ' "Corregir / seguir buscando" puts the supplier on the blacklist: the same clue no longer finds it.
-        Campo(uf, "ListaNegraProveedores").SetValue(uf, New CProveedor() {encontrado})
-        Campo(uf, "Proveedor").SetValue(uf, Nothing)
+        Campo("ListaNegraProveedores").SetValue(uf, New CProveedor() {encontrado})
+        Campo("Proveedor").SetValue(uf, Nothing)
         Assert.False(uf.LocalizarProveedor(datos))
     End Sub
 
