@@ -104,6 +104,9 @@ Public Class PriviTixProceso3Tests
 
         Using info As New FrmCorrectResultYGestPlug(factura.CuentaExplotacion.NIF, factura.NumeroFactura, factura.Proveedor.NIF, factura.TipoDocumento.Tipo, factura.PeriodoLiquidacion, factura, resultado)
             Assert.Equal(resultado.SelectNodes("CONECTORES/CONECTOR").Count, info.pnDocEnviados.Controls.Count)
+            ' Its open and save-copy buttons act on the registered document, which the search finds in the store.
+            Dim encontrado As CResultado = GetType(FrmCorrectResultYGestPlug).GetField("resultado", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(info)
+            Assert.Equal(factura.RutaDocumento, encontrado.RutaArchivo)
         End Using
         CUserFact.oGestorPlugins.EliminarConector(New PririLia.CItem("ConectorCarpeta", conector))
     End Sub
