@@ -29,6 +29,19 @@ Public Class PriviTixBusquedaTests
     End Sub
 
     <Fact>
+    Public Sub Buscar_DocumentoSinCertificarPorSuTipo()
+        Dim dir = Preparar()
+        Dim carpeta = Directory.CreateDirectory(Path.Combine(New CPeriodoLiquidacion(Cuenta1, 3, 2024).Directorio, "B11111111", "Albaran")).FullName
+        Using imagen As New Drawing.Bitmap(200, 100)
+            imagen.Save(Path.Combine(carpeta, "A-1.tif"), Drawing.Imaging.ImageFormat.Tiff)
+        End Using
+        Dim resultados As ColResultados = Nothing
+        Call New CBuscador().Buscar(Cuenta1.NIF, "", "", "Albaran", "", resultados)
+        Dim r = resultados.Cast(Of CResultado).Single()
+        Assert.Equal({"A-1", "B11111111", "2024-03", "Albaran"}, {r.NumeroDocumento, r.Proveedor, r.Periodo, r.TipoDocumento})
+    End Sub
+
+    <Fact>
     Public Sub CResultado_CambiaRegistroIvaYProveedorYEliminaConCopia()
         Dim dir = Preparar()
         Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)

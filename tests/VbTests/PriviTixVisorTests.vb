@@ -30,7 +30,8 @@ Public Class PriviTixVisorTests
                                                          en(f)
                                                      Catch ex As Exception
                                                          fallo(ex)
-                                                         Clic(CType(f.Controls.Find("btnCancelar", True).First(), Button))
+                                                         Dim cancelar = f.Controls.Find("btnCancelar", True)
+                                                         If cancelar.Length > 0 Then Clic(cancelar(0)) Else f.Close()
                                                      End Try
                                                  End Sub)
                                End Sub) With {.IsBackground = True}

@@ -224,8 +224,8 @@ Namespace DLLCOM
                 ' At the fifth segment, a remaining separator means one more folder level. Without
                 ' one, the rest is the file name and parsing stops.
                 If k = 4 Then
-                    If direFisica.Substring(nCont).IndexOf("\") > -1 Then
-                        partidas(k) = direFisica.Substring(nCont, direFisica.Substring(nCont).IndexOf("\"))
+                    If direFisica.Substring(nCont).IndexOf(Path.DirectorySeparatorChar) > -1 Then
+                        partidas(k) = direFisica.Substring(nCont, direFisica.Substring(nCont).IndexOf(Path.DirectorySeparatorChar))
                         m_Error = True
                     Else
                         partidas(k) = direFisica.Substring(nCont)
@@ -234,7 +234,7 @@ Namespace DLLCOM
                 ElseIf k = 5 Then
                     partidas(k) = direFisica.Substring(nCont)
                 Else
-                    partidas(k) = direFisica.Substring(nCont, direFisica.Substring(nCont).IndexOf("\"))
+                    partidas(k) = direFisica.Substring(nCont, direFisica.Substring(nCont).IndexOf(Path.DirectorySeparatorChar))
 
                 End If
                 ' Advances past the segment and the separator after it.
@@ -652,8 +652,8 @@ Namespace DLLCOM
                     nCont = CUserFact.m_Configuracion.Procesadas.Length + 1
                     For k = 0 To 5
                         If k = 4 Then
-                            If dirFisicaDoc.Substring(nCont).IndexOf("\") > -1 Then
-                                vPartidas(k) = dirFisicaDoc.Substring(nCont, dirFisicaDoc.Substring(nCont).IndexOf("\"))
+                            If dirFisicaDoc.Substring(nCont).IndexOf(Path.DirectorySeparatorChar) > -1 Then
+                                vPartidas(k) = dirFisicaDoc.Substring(nCont, dirFisicaDoc.Substring(nCont).IndexOf(Path.DirectorySeparatorChar))
                                 bPDF = True
                             Else
                                 vPartidas(k) = dirFisicaDoc.Substring(nCont)
@@ -662,7 +662,7 @@ Namespace DLLCOM
                         ElseIf k = 5 Then
                             vPartidas(k) = dirFisicaDoc.Substring(nCont)
                         Else
-                            vPartidas(k) = dirFisicaDoc.Substring(nCont, dirFisicaDoc.Substring(nCont).IndexOf("\"))
+                            vPartidas(k) = dirFisicaDoc.Substring(nCont, dirFisicaDoc.Substring(nCont).IndexOf(Path.DirectorySeparatorChar))
 
                         End If
                         nCont += vPartidas(k).Length + 1
