@@ -306,7 +306,7 @@ Public Class PriviTixConfiguracionTests
         Dim cuf As CUserFact = Nothing
         PriviTixComTests.CerrandoMensajes(Sub() cuf = New CUserFact("DigiFactIn"))
         Dim firma As Object = GetType(CUserFact).GetMethod("asignarParametrosFirma", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cuf, Nothing)
-        Assert.True(firma.textoPersonalizado)
+        Assert.True(firma.textoPersonalizado, cuf.UltimaExcepcion)
         Assert.Equal("Recibido en almacén", firma.txt_textoPersonalizado)
         Assert.True(firma.posicionFirmaVisible)
         Assert.Equal(3.5, firma.coordHFV)
