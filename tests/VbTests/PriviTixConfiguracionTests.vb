@@ -60,11 +60,12 @@ Public Class PriviTixConfiguracionTests
         File.Delete(proveedores)
 
         Dim vistos As New List(Of String)
+        Dim eleccion As Func(Of FrmNoConfiguracion, RadioButton) = Function(f) f.rbContinuarRecuperar
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
                                For Each f In Application.OpenForms.OfType(Of FrmNoConfiguracion).Where(Function(x) x.Visible).ToList()
                                    vistos.Add(f.Name)
-                                   f.rbContinuarRecuperar.Checked = True
+                                   eleccion(f).Checked = True
                                    f.btnAceptar.PerformClick()
                                Next
                            End Sub
@@ -75,6 +76,18 @@ Public Class PriviTixConfiguracionTests
         Assert.Single(vistos)
         Assert.Equal(proveedores, restaurada.XMLConfigProveedores)
         Assert.Equal("<PROVEEDORES />", Xml.Linq.XElement.Load(proveedores).ToString())
+
+        ' Unreachable again, and going on without saving: this session works on the backup copy, and the next start
+        ' asks again for the configured file.
+        File.Delete(proveedores)
+        eleccion = Function(f) f.rbContinuarNoGuardar
+        t.Start()
+        Dim sinGuardar As New CConfiguracion()
+        Dim siguiente As New CConfiguracion()
+        t.Stop()
+        Assert.Equal(3, vistos.Count)
+        Assert.Equal(copias.RutaUltimaCopiaSeguridad(ControlCopiasSeguridad.TipoCopiaSeguridad.PROVEEDORES), sinGuardar.XMLConfigProveedores)
+        Assert.False(File.Exists(proveedores))
     End Sub
 
     <Fact>
