@@ -61,6 +61,15 @@ Friend Module AlmacenPriviTix
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>
+    ''' Where the folder connector keeps what it receives today: Documentos\<day> beside the DLL the process loaded (the
+    ''' first copy of the connector that a test loaded).
+    ''' </summary>
+    Friend Function CarpetaRecibidos() As String
+        Dim conector = AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "ConectorCarpeta")
+        Return Path.Combine(Path.GetDirectoryName(conector.Location), "Documentos", Now.ToString("yyyy-MM-dd"))
+    End Function
+
     Private Cultura As Globalization.CultureInfo
 
     ''' <summary>Puts back what Preparar set (licence state, culture, configuration and lists), so the other 044 tests meet a fresh start.</summary>
@@ -231,8 +240,7 @@ Public Class PriviTixPeriodosTests
             f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
             Application.DoEvents()
             Assert.Contains("FrmOpcEnviaraPlug: ", Aceptando(Sub() Clic(f.btnEnviarPlug)))
-            ' The folder connector keeps what it receives in Documentos\<day> beside its DLL.
-            Dim recibidos = Path.Combine(Path.GetDirectoryName(conector), "Documentos", Now.ToString("yyyy-MM-dd"))
+            Dim recibidos = CarpetaRecibidos()
             Dim recibido = Function() Directory.Exists(recibidos) AndAlso Directory.GetFiles(recibidos, "PeriodoCerrado*.xml").Any()
             Dim espera = Stopwatch.StartNew()
             Do Until recibido() OrElse espera.Elapsed.TotalSeconds > 30

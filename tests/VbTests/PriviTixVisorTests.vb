@@ -53,7 +53,7 @@ Public Class PriviTixVisorTests
         Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(conector))
         Assert.Equal(0, CUserFact.oGestorPlugins.AddUsuarioConector(Cuenta1.NIF, "ana", "dom", "secreto", ""))
         Assert.True(M_Global.EnviarDocumentoPorPlugins(New CFactura(RutaFactura(Cuenta1, #3/5/2024#, "B11111111", "F-1")), Nothing))
-        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(conector), "Documentos", Now.ToString("yyyy-MM-dd"), "F-1.pdf")))
+        Assert.True(File.Exists(Path.Combine(CarpetaRecibidos(), "F-1.pdf")))
 
         AlMostrarse(Of FrmVisorPDF)(Sub(v)
                                         Clic(v.btnMetadatos)
