@@ -395,6 +395,26 @@ Public Class PriviTixConfiguracionTests
         Assert.Equal(0, leida.PaginaSeparadora)
     End Sub
 
+    <Fact>
+    Public Sub Opciones_Plugins_CuandoEnviarYExtension()
+        Sesion()
+        Dim alRegistrar = CUserFact.m_Configuracion.EjecutarPluginsAlRegistrar <> 1
+        ConOpciones(Sub(frm)
+                        frm.chkExtenPlugins.Checked = False
+                        frm.chkExtenPlugins.Checked = True
+                        Clic(frm.btnOpcionePlugin)
+                    End Sub, Function(f)
+                                 Dim plugins = TryCast(f, FrmOpcPlugin)
+                                 If plugins Is Nothing Then Return False
+                                 If alRegistrar Then plugins.rbAlRegistrar.Checked = True Else plugins.rbAlCerrar.Checked = True
+                                 plugins.btnAceptar.PerformClick()
+                                 Return True
+                             End Function)
+        Dim leida As New CConfiguracion()
+        Assert.Equal(If(alRegistrar, 1, 0), leida.EjecutarPluginsAlRegistrar)
+        Assert.Equal(1, leida.ExtenderPlugins)
+    End Sub
+
     Private Shared Function Descendientes(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Descendientes(h)))
     End Function
