@@ -191,6 +191,7 @@ Public Class PriviTixConfiguracionTests
         ConOpciones(Sub(frm)
                         frm.ocrCognitivoCheckBox.Checked = Not CUserFact.m_Configuracion.UtilizarOCRcognitivo
                         frm.textBox_OcrExtremo.Text = "http://127.0.0.1:5000/ocr"
+                        frm.textBox_OcrKey.Text = "clave-ocr"
                         frm.txtCarpetaBase.Text = carpeta
                         frm.chkFormatoCSV.Checked = False
                         frm.chkFormatoCSV.Checked = True
@@ -202,6 +203,7 @@ Public Class PriviTixConfiguracionTests
 
         Dim leida As New CConfiguracion()
         Assert.Equal("http://127.0.0.1:5000/ocr", leida.OcrCognitivoExtremo)
+        Assert.Equal("clave-ocr", FenbeNia.M_Encriptar.Decriptar(leida.OcrCognitivoKey, "")) ' kept encrypted
         Assert.Equal(carpeta, leida.Procesadas)
         Assert.Equal(1, leida.ExportarCSV)
         Assert.Equal(csv, leida.RutaExportacionCSV)
