@@ -35,6 +35,7 @@ Public Class DigiFactInDigitalizarTests
     Public Sub ModoToken_FirmaElPdfEnSuCarpetaDeNoProcesadas()
         Dim raiz As String = PriviTixProcesoTests.PrepararSesion()
         ' The certificate chosen and accepted in the options, as PriviTixOpcionesTests does (the time was checked).
+        M_Global.CntCrr = "" ' the certificate's password (none), as typed in FrmIntroPassword
         If M_Global.mtxComprobadaSincronizacion Is Nothing Then M_Global.mtxComprobadaSincronizacion = New Threading.Mutex(True, "ComprobadaSincronizacion")
         PriviTixProcesoTests.Responder(Of FrmAcuerdo)(Sub(d) d.DialogResult = DialogResult.OK)
         Assert.Equal(0, CUserFact.m_Configuracion.AsignarCertificado(PruebasPdf.CrearPfx(Path.Combine(raiz, "c.pfx"), "")))
