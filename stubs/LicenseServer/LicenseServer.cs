@@ -20,7 +20,7 @@ namespace LicenseServer
         public static ServiceHost Start(string address)
         {
             ServiceHost host = new ServiceHost(new RefusingLicenseService(), new Uri(address));
-            host.AddServiceEndpoint(typeof(IMasterLicensesWebservice), new BasicHttpBinding(), "");
+            host.AddServiceEndpoint(typeof(IMasterLicensesWebservice), new BasicHttpBinding { HostNameComparisonMode = HostNameComparisonMode.Exact }, "");
             host.Open();
             return host;
         }

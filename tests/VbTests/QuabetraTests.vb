@@ -59,13 +59,22 @@ Public Class QuabetraTests
         Return carpeta
     End Function
 
-    ' The default conftwain.ini writes PORCENTAJE=0,65, read in the culture of the Spanish program.
+    ' The default conftwain.ini writes PORCENTAJE=0,65, read in the culture of the Spanish program. The agent's
+    ' sign-in window, which a licence check may open, is cancelled (the agent refuses here).
     Friend Shared Sub EnEspañol(prueba As Action)
         Dim cultura As CultureInfo = CultureInfo.CurrentCulture
         CultureInfo.CurrentCulture = New CultureInfo("es-ES")
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "frmClient").ToList()
+                                   f.Close()
+                               Next
+                           End Sub
+        t.Start()
         Try
             prueba()
         Finally
+            t.Stop()
             CultureInfo.CurrentCulture = cultura
         End Try
     End Sub
@@ -89,7 +98,7 @@ Public Class QuabetraTests
         ' No licence has been validated (the agent refuses here): every acquisition answers 7.
         Dim sd As New ScanDoc
         Dim tiffs() As String = Nothing
-        Assert.Equal(7, sd.AdquirirLote(0, tiffs, IO.Path.GetTempPath()))
+        EnEspañol(Sub() Assert.Equal(7, sd.AdquirirLote(0, tiffs, IO.Path.GetTempPath())))
         Assert.Equal("No se tiene licencia correcta", sd.UltimoError)
     End Sub
 
@@ -108,7 +117,7 @@ Public Class QuabetraTests
         Dim tiffs() As String = Nothing, pdfs() As String = Nothing
         Dim sd As ScanDoc = EscanerValidado()
         sd.PaginaSeparacionCodigoDeBarras = True
-        Assert.Equal(0, sd.AdquirirLoteCodigoDeBarras(0, tiffs, pdfs, "", Nothing, IO.Path.Combine(carpeta, "salida"), False))
+        EnEspañol(Sub() Assert.Equal(0, sd.AdquirirLoteCodigoDeBarras(0, tiffs, pdfs, "", Nothing, IO.Path.Combine(carpeta, "salida"), False)))
         ' The code names the document, with the characters a file name cannot hold as "-".
         Assert.Equal({"FACTURA-1", "FACTURA-2"}, tiffs.Select(Function(t) IO.Path.GetFileName(t).Split("."c)(0)).ToArray())
         Assert.Equal({2, 2}, tiffs.Select(AddressOf Paginas).ToArray())
