@@ -26,7 +26,7 @@ Friend Module AlmacenPriviTix
     ''' <summary>
     ''' Runs accion answering every dialog it opens as the user would: 044's own with their accept button, message boxes
     ''' with respuesta, the licence agent's sign-in window with Cancel. Returns the dialogs answered (type name, and the
-    ''' text of an error list FrmMensajesError).
+    ''' text of an error list FrmMensajesError or of a message box).
     ''' </summary>
     Friend Function Aceptando(accion As Action, Optional respuesta As DialogResult = DialogResult.OK) As List(Of String)
         Dim hecho As Boolean
@@ -36,7 +36,7 @@ Friend Module AlmacenPriviTix
                                        For Each f In Application.OpenForms.OfType(Of Form)().ToArray()
                                            If f.Modal AndAlso f.IsHandleCreated Then f.BeginInvoke(Sub()
                                                                                                    If f.IsDisposed OrElse f.DialogResult <> DialogResult.None Then Return
-                                                                                                   errores.Add(f.GetType().Name & ": " & If(TypeOf f Is FrmMensajesError, CType(f, FrmMensajesError).TextBox1.Text, ""))
+                                                                                                   errores.Add(f.GetType().Name & ": " & If(TypeOf f Is FrmMensajesError, CType(f, FrmMensajesError).TextBox1.Text, CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f))))
                                                                                                    If f.AcceptButton IsNot Nothing AndAlso f.GetType().Assembly Is GetType(CUserFact).Assembly Then
                                                                                                        f.AcceptButton.PerformClick()
                                                                                                    Else
@@ -315,6 +315,41 @@ Public Class PriviTixPeriodosTests
             Assert.False(File.Exists(indice))
             Assert.Equal("-99", CUserFact.ObtenerPeriodos(Cuenta2).Cast(Of CPeriodoLiquidacion).Single().Estado)
             Assert.Empty(f.dgvPeriodos.Rows)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FrmGestionPeriodosCerrados_AvisaDeUnNumeroDeFacturaRepetidoAlImportar()
+        Dim dir = Preparar()
+        Dim c = CUserFact.m_Configuracion
+        Dim noProcesadas = Directory.CreateDirectory(Path.Combine(dir, "NoProcesadas", "Factura Certificada")).FullName
+        Assert.Equal(0, c.CambiarNoProcesadas(Path.GetDirectoryName(noProcesadas)))
+        Dim erp = Function(numero As String, total As Integer)
+                      CrearPdf(Path.Combine(noProcesadas, numero & ".pdf"), numero)
+                      Dim ruta = Path.Combine(dir, numero & ".xml")
+                      File.WriteAllText(ruta, $"<FACTURAS><FACTURA periodo=""2024-05"" numerofactura=""{numero}"" fecha=""09/05/2024"" total=""{total}"" numeroregistro=""R1"" baseexenta=""0"" pdffirmado=""{numero}.pdf"">" &
+                                              "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B11111111"" /><REGISTROSIVA><REGISTROIVA tipo=""21"" iva=""21"" baseimponible=""100"" /></REGISTROSIVA></FACTURA></FACTURAS>")
+                      Return ruta
+                  End Function
+        Dim f As FrmGestionPeriodosCerrados = Nothing
+        Aceptando(Sub() f = New FrmGestionPeriodosCerrados())
+        CUserFact.m_Configuracion = c
+        Using f
+            Aceptando(Sub() Assert.True(f.ImportarFacturas(erp("E-1", 121))))
+            Dim carpeta = Path.Combine(c.Procesadas, "99999999R", "2024-04--06")
+            ' The period index is written by 004's signer, behind its licence check (refused here).
+            Dim indPeriodos As New Xml.XmlDocument
+            indPeriodos.LoadXml(Global.PriviTix.My.Resources.ResourceManager.GetString("indPeriodos"))
+            Dim facturas As New Xml.XmlDocument
+            facturas.Load(Path.Combine(carpeta, "indFacturas.xml"))
+            PruebasPdf.Validado(New GalreTec.SignPdf()).CrearIndPeriodos(indPeriodos, New GalreTec.CCuentaExplotacionSignPDF With {.NIF = "99999999R"}, "2024-04--06", Path.Combine(carpeta, "indFacturas.xml"), Path.Combine(c.Procesadas, "99999999R", "indPeriodos.xml"), facturas, True)
+
+            ' The second file repeats the number: the user is asked, and Yes keeps the incoming copy only.
+            Assert.Contains("MessageBoxForm: El número de la factura E-1 ya existe en la base de datos. ¿Reemplazar este y todos los datos existentes en esta importación?",
+                            Aceptando(Sub() Assert.True(f.ImportarFacturas(erp("E-1", 242)))))
+            facturas.Load(Directory.GetFiles(carpeta, "indFacturas.xml2*").Single())
+            Assert.Equal("242", facturas.SelectSingleNode("FACTURAS/FACTURA[@numerofactura='E-1']").Attributes("total").Value)
+            Assert.Single(facturas.SelectNodes("FACTURAS/FACTURA[@numerofactura='E-1']").Cast(Of Xml.XmlNode))
         End Using
     End Sub
 

@@ -64,7 +64,7 @@ Public Class PriviTixVisorTests
         Dim dialogos = Aceptando(Sub() Assert.Equal(0, r.VisorDocumento()), DialogResult.Yes)
 
         Assert.Null(falloVisor)
-        Assert.Equal({"FrmMetadatos: ", "FrmDocEnviado: ", "MessageBoxForm: "}, dialogos.Where(Function(d) Not d.StartsWith("FrmEspera") AndAlso Not d.StartsWith("frmClient")).ToArray())
+        Assert.Equal({"FrmMetadatos: ", "FrmDocEnviado: ", "MessageBoxForm: Se"}, dialogos.Where(Function(d) Not d.StartsWith("FrmEspera") AndAlso Not d.StartsWith("frmClient")).Select(Function(d) Left(d, 18)).ToArray())
         resultados = Nothing
         Call New CBuscador().Buscar(Cuenta1.NIF, "F-1", "B22222222", "Factura Certificada", "", resultados)
         Assert.Single(resultados.Cast(Of CResultado))
