@@ -63,6 +63,35 @@ Public Class PriviTixBusquedaTests
         Assert.False(r.CopiaSeguridadDocumento(indice2, "copias"))
     End Sub
 
+    <Fact>
+    Public Sub FrmBusquedaAvanzada_EnviaLasFacturasMarcadasAlEnvioEnSegundoPlano()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
+        CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(FenbeNiaTests.CopiaConector()))
+        Dim temporales = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp")
+
+        Using f As New FrmBusquedaAvanzada()
+            f.Show()
+            f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
+            Clic(f.btnBuscar)
+            Dim espera = Diagnostics.Stopwatch.StartNew()
+            Do Until (f.dgvResultados.Rows.Count = 2 AndAlso f.btnBuscar.Text = "&Buscar") OrElse espera.Elapsed.TotalSeconds > 30
+                Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(50)
+            Loop
+            Dim fila = f.dgvResultados.Rows.Cast(Of Windows.Forms.DataGridViewRow).Single(Function(r) r.Cells.Cast(Of Windows.Forms.DataGridViewCell).Any(Function(c) "F-2".Equals(c.Value)))
+            fila.Cells(fila.Cells.Count - 1).Value = True
+            Assert.Contains("FrmOpcEnviaraPlug: ", Aceptando(Sub() Clic(f.btnEnviarPlug)))
+        End Using
+        ' The order numbers of the ticked invoices go in a temporary file to the background sender NtnSendToPugBG.exe
+        ' (a program of the suite that this checkout does not hold, so it does not start here).
+        Dim ordenes = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Where(Function(t) File.ReadAllText(t) = "2 ").ToArray()
+        Assert.Single(ordenes)
+        File.Delete(ordenes(0))
+    End Sub
+
     Private Function Resultado(cuenta As String, numero As String) As CResultado
         Dim resultados As ColResultados = Nothing
         Call New CBuscador().Buscar(cuenta, numero, "", "Factura Certificada", "", resultados)
