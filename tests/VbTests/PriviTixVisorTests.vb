@@ -69,4 +69,25 @@ Public Class PriviTixVisorTests
         Call New CBuscador().Buscar(Cuenta1.NIF, "F-1", "B22222222", "Factura Certificada", "", resultados)
         Assert.Single(resultados.Cast(Of CResultado))
     End Sub
+
+    <Fact>
+    Public Sub UCEnviadosPlugin_VuelveAEnviarAlConectorQueFallo()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Dim factura As New CFactura(RutaFactura(Cuenta1, #3/5/2024#, "B11111111", "F-1"))
+        CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(FenbeNiaTests.CopiaConector()))
+        ' Sent before the account had a user on the connector: the history keeps the failure.
+        M_Global.EnviarDocumentoPorPlugins(factura, Nothing)
+        Dim nodo = CUserFact.oGestorPlugins.ResultadoUltimoDocEnviado().SelectSingleNode("CONECTORES/CONECTOR")
+        Assert.Equal("0", nodo.Attributes("exito").Value)
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddUsuarioConector(Cuenta1.NIF, "ana", "dom", "secreto", ""))
+        File.Delete(Path.Combine(CarpetaRecibidos(), "F-1.pdf"))
+        Using u As New UCEnviadosPlugin(nodo, factura, True)
+            Assert.Equal("No Enviado - ConectorCarpeta", u.lbPlugin.Text)
+            Clic(u.btnVolverEnviar)
+            Assert.Equal("Enviado con éxito - ConectorCarpeta", u.lbPlugin.Text)
+        End Using
+        Assert.True(File.Exists(Path.Combine(CarpetaRecibidos(), "F-1.pdf")))
+    End Sub
 End Class
