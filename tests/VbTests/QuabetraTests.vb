@@ -130,7 +130,7 @@ Public Class QuabetraTests
         Dim sd As ScanDoc = EscanerValidado()
         sd.PaginaSeparacion = True
         ' A certificate that is neither a file nor in the store counts as expired.
-        Assert.Equal(8, sd.AdquirirLoteCertificar(0, "no-existe.pfx", "", False, Nothing, tiffs, pdfs))
+        EnEspañol(Sub() Assert.Equal(8, sd.AdquirirLoteCertificar(0, "no-existe.pfx", "", False, Nothing, tiffs, pdfs)))
         Dim pfx As String = IO.Path.Combine(AppContext.BaseDirectory, "TestData", "LorroRa", "prueba.pfx")
         EnEspañol(Sub() Assert.Equal(10, sd.AdquirirLoteCertificar(0, pfx, "prueba", False, Nothing, tiffs, pdfs)))
         ' A batch that starts with its separator reaches the pages-to-PDF step, whose converter asks the licence
