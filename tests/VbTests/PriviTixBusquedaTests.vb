@@ -64,17 +64,22 @@ Public Class PriviTixBusquedaTests
     End Sub
 
     <Fact>
-    Public Sub FrmBusquedaAvanzada_EnviaLasFacturasMarcadasAlEnvioEnSegundoPlano()
+    Public Sub FrmBusquedaAvanzada_EnviaLasFacturasMarcadasALosConectoresPorElEnvioEnSegundoPlano()
         Dim dir = Preparar()
-        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
-        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
-        CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
-        Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(FenbeNiaTests.CopiaConector()))
+        ' A certified invoice registered as the processing screen registers it (under its order number), and one more.
+        CUserFact.m_TiposDatos = New ColTiposDatos
+        Dim factura = PriviTixProcesoTests.FacturaDe("F-2", Path.Combine(dir, "doc.tif"), "Factura Certificada")
+        Assert.True(factura.Registrar("", CrearPdf(Path.Combine(dir, "doc.pdf"), "F-2"), False), CUserFact.MensajesError)
+        Registrar(dir, factura.CuentaExplotacion, 7, "B11111111", "F-1", #3/5/2024#, 100)
+        Dim gestor = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
+        CUserFact.oGestorPlugins = gestor
+        Assert.Equal(0, gestor.AddConector(FenbeNiaTests.CopiaConector()))
+        Assert.Equal(0, gestor.AddUsuarioConector(factura.CuentaExplotacion.NIF, "ana", "", "", ""))
         Dim temporales = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp")
 
         Using f As New FrmBusquedaAvanzada()
             f.Show()
-            f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
+            f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("EMPRESA PRUEBA SL")
             Clic(f.btnBuscar)
             Dim espera = Diagnostics.Stopwatch.StartNew()
             Do Until (f.dgvResultados.Rows.Count = 2 AndAlso f.btnBuscar.Text = "&Buscar") OrElse espera.Elapsed.TotalSeconds > 30
@@ -85,11 +90,44 @@ Public Class PriviTixBusquedaTests
             fila.Cells(fila.Cells.Count - 1).Value = True
             Assert.Contains("FrmOpcEnviaraPlug: ", Aceptando(Sub() Clic(f.btnEnviarPlug)))
         End Using
-        ' The order numbers of the ticked invoices go in a temporary file to the background sender NtnSendToPugBG.exe
-        ' (a program of the suite that this checkout does not hold, so it does not start here).
-        Dim ordenes = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Where(Function(t) File.ReadAllText(t) = "2 ").ToArray()
-        Assert.Single(ordenes)
-        File.Delete(ordenes(0))
+        ' The order numbers of the ticked invoices go in a temporary file to NtnSendToPugBG.exe, started beside the program
+        ' (ended here: it would wait at the licence check's message).
+        Dim lista = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Single(Function(t) File.ReadAllText(t) = factura.NumOrden & " ")
+        Dim argumentos = ArgumentosDelEnvioEnSegundoPlano(lista)
+        Assert.Equal({"-todos", "0", "-archivo", lista}, argumentos)
+
+        ' Its Sub Main, run here (the usage-code gate can only be passed in-process). Its CUserFact reads the saved
+        ' configuration, makes its own plug-in manager, which stops at 024's usage code, and meets the licence check of a
+        ' fresh start, which refuses here: at the refusal's message, the state past both (the store's configuration).
+        Dim configuracion = CUserFact.m_Configuracion
+        EstadoLicencia.YaComprobado = False
+        EstadoLicencia.PermisoEjecutar = False
+        Dim mensajes As Integer
+        Dim reloj As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler reloj.Tick, Sub()
+                                   For Each m In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Where(Function(x) x.Modal).ToList()
+                                       mensajes += 1
+                                       EstadoLicencia.YaComprobado = True
+                                       EstadoLicencia.PermisoEjecutar = True
+                                       CUserFact.m_Configuracion = configuracion
+                                       CUserFact.oGestorPlugins = gestor
+                                       m.Close()
+                                   Next
+                               End Sub
+        reloj.Start()
+        NtnSendToPugBG.EnvioEnSegundoPlano.Main(argumentos)
+        reloj.Stop()
+        Assert.NotEqual(0, mensajes)
+        Assert.False(File.Exists(lista))
+        Dim recibidos = CarpetaRecibidos()
+        Dim recibido = Function() Directory.Exists(recibidos) AndAlso Directory.GetFiles(recibidos, "F-2.pdf").Any()
+        Dim espera2 = Diagnostics.Stopwatch.StartNew()
+        Do Until recibido() OrElse espera2.Elapsed.TotalSeconds > 30
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.True(recibido())
+        Dim envio = Windows.Forms.Application.OpenForms.OfType(Of FrmEnviaraPlugins)().Single()
+        envio.Invoke(Sub() envio.Close())
     End Sub
 
     Private Function Resultado(cuenta As String, numero As String) As CResultado

@@ -56,6 +56,30 @@ Friend Module AlmacenPriviTix
         Return errores
     End Function
 
+    ''' <summary>
+    ''' The arguments of NtnSendToPugBG.exe, started beside the program (IniciarEnvioBG; Mono runs it) for the list file
+    ''' lista; the process is ended.
+    ''' </summary>
+    Friend Function ArgumentosDelEnvioEnSegundoPlano(lista As String) As String()
+        Dim programa = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "NtnSendToPugBG.exe")
+        Dim espera = Stopwatch.StartNew()
+        Do While espera.Elapsed.TotalSeconds < 10
+            For Each p In Process.GetProcesses()
+                Dim linea As String() = Nothing
+                Try
+                    linea = File.ReadAllText("/proc/" & p.Id & "/cmdline").TrimEnd(ChrW(0)).Split(ChrW(0))
+                Catch ex As IOException
+                End Try
+                If linea IsNot Nothing AndAlso linea.Last() = lista AndAlso linea.Contains(programa) Then
+                    p.Kill()
+                    Return linea.Skip(Array.IndexOf(linea, programa) + 1).ToArray()
+                End If
+            Next
+            Thread.Sleep(100)
+        Loop
+        Return Nothing
+    End Function
+
     ''' <summary>Raises the control's Click, as a click on it does (also where the form keeps it out of sight).</summary>
     Friend Sub Clic(control As Control)
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
