@@ -342,7 +342,7 @@ Partial Friend Class FrmControlFacturasPro
         End If
 
         colConectores = New ColItem()
-        If colConectores.Count > 0 Then
+        If colConectores.Count = 0 Then
             DLLCOM.CUserFact.oGestorPlugins.ConectoresAsociados(colConectores)
         End If
 

@@ -112,6 +112,25 @@ Public Class PriviTixProceso3Tests
     End Sub
 
     <Fact>
+    Public Sub FinDeLote_EntregaLasFacturasEnColaAlEnvioEnSegundoPlano()
+        ' With the plug-ins extended but not run at registering, btnRegistrar queues the registered certified invoice and
+        ' the batch end (finalizarDigiAndOCR; that form does not load here) hands the queue to IniciarEnvioBG, all to be sent.
+        Dim raiz = PriviTixProcesoTests.PrepararSesion()
+        Dim pdf = Path.Combine(raiz, "doc.pdf")
+        File.WriteAllText(pdf, "%PDF-1.4 certificado")
+        Dim factura = PriviTixProcesoTests.FacturaDe("F-2024-0156", Path.Combine(raiz, "doc.tif"), "Factura Certificada")
+        Assert.True(factura.Registrar("", pdf, False), CUserFact.MensajesError)
+        CUserFact.factAEnviar.Add(factura)
+        Dim temporales = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp")
+
+        M_Global.IniciarEnvioBG(True, CUserFact.factAEnviar)
+        CUserFact.factAEnviar.Clear()
+        Dim lista = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Single(Function(t) File.ReadAllText(t) = factura.NumOrden & " ")
+        Assert.Equal({"-todos", "1", "-archivo", lista}, ArgumentosDelEnvioEnSegundoPlano(lista))
+        File.Delete(lista)
+    End Sub
+
+    <Fact>
     Public Sub DigitalizarFacturas_ComprobacionesAntesYDespuesDelEscaner()
         Dim raiz As String = Nothing
         Dim uf = Sesion(raiz)
