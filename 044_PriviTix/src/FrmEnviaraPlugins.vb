@@ -264,8 +264,8 @@ Public Class FrmEnviaraPlugins
     End Sub
 
     ''' <summary>
-    ''' Same flow as EnviarDocs, but for settlement periods. Here Enviados is used without ?., and
-    ''' periods match by directory prefix instead of file-name suffix.
+    ''' Same flow as EnviarDocs, but for settlement periods, which match by directory prefix instead
+    ''' of file-name suffix.
     ''' </summary>
     Public Sub EnviarPeriodosLiq()
         Dim Enviados As Xml.XmlNode
@@ -284,8 +284,8 @@ Public Class FrmEnviaraPlugins
             If bEnviarTodos = False Then
                 ' starts-with matches every record whose DirFichero lies under the period
                 ' directory.
-                Dim NodosDoc As Xml.XmlNodeList = Enviados.SelectNodes("//DOCUMENTO[@IdDocumento='" & "PeriodoCerrado" & "' and starts-with(@DirFichero,'" & Periodo.Directorio & "')]")
-                If NodosDoc.Count > 0 Then
+                Dim NodosDoc As Xml.XmlNodeList = Enviados?.SelectNodes("//DOCUMENTO[@IdDocumento='" & "PeriodoCerrado" & "' and starts-with(@DirFichero,'" & Periodo.Directorio & "')]")
+                If Not Enviados Is Nothing AndAlso NodosDoc.Count > 0 Then
                     For Each nodoDoc As XmlNode In NodosDoc
                         Dim conectoresF As XmlNodeList = nodoDoc.SelectNodes("CONECTORES/CONECTOR[@exito='0']")
                         If conectoresF.Count > 0 Then

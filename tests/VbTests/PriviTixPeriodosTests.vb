@@ -256,9 +256,8 @@ Public Class PriviTixPeriodosTests
         CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
         Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(conector))
         Assert.Equal(0, CUserFact.oGestorPlugins.AddUsuarioConector(Cuenta1.NIF, "ana", "dom", "secreto", ""))
-        ' The invoice was sent when it was registered (the manager keeps its sent list from the first sending on).
-        Assert.True(M_Global.EnviarDocumentoPorPlugins(New CFactura(RutaFactura(Cuenta1, #3/5/2024#, "B11111111", "F-1")), Nothing))
 
+        ' The first sending of all (the manager has no sent list yet), with the dialog's default option (only the unsent).
         Using f As New FrmPeriodosLiquidacion()
             f.Show()
             f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
