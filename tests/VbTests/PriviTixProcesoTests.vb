@@ -84,7 +84,7 @@ Public Class PriviTixProcesoTests
     <Fact>
     Public Sub DetectarDatosProveedorCompleto_LeeNumeroFechaYTotalDeLaFacturaEscaneada()
         PrepararSesion()
-        CUserFact.InstanciarMotorOcr("/usr/share/tesseract-ocr/5/tessdata")
+        CUserFact.InstanciarMotorOcr("") ' as the processing screen does: the tessdata folder beside TorneTra.dll
         CUserFact.m_Configuracion.LeerImporte = 1
         Dim provs As New ColProveedores
         provs.Add(New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, NifProveedor, "SUMINISTROS NORTE SL"))
