@@ -35,7 +35,7 @@ namespace TorneTra
         {
             InstanciaEstaticaMotorOcr = new TesseractEngine(TesseractDataPath, "spa", _tesseractEngineMode);
             InstanciaEstaticaMotorOcr.DefaultPageSegMode = PageSegMode.AutoOnly;
-            InstanciaEstaticaMotorOcr.SetVariable("tessedit_char_whitelist", "0123456789ABCDEFGHIJKLMNÑOPQRSTUVWXYZabcdefghijklmñopqrstuvwxyz.,-/\\ ");
+            InstanciaEstaticaMotorOcr.SetVariable("tessedit_char_whitelist", "0123456789ABCDEFGHIJKLMNÑOPQRSTUVWXYZabcdefghijklmnñopqrstuvwxyz.,-/\\ ");
         }
         public String TesseractDataPath { get; set; }
         private EngineMode _tesseractEngineMode;
@@ -435,7 +435,7 @@ namespace TorneTra
             {
                 var instanciaTesseract = new TesseractEngine(TesseractDataPath, "spa", _tesseractEngineMode);
                 instanciaTesseract.DefaultPageSegMode = PageSegMode.AutoOnly;
-                instanciaTesseract.SetVariable("tessedit_char_whitelist", "0123456789ABCDEFGHIJKLMNÑOPQRSTUVWXYZabcdefghijklmñopqrstuvwxyz.,-/\\ ");
+                instanciaTesseract.SetVariable("tessedit_char_whitelist", "0123456789ABCDEFGHIJKLMNÑOPQRSTUVWXYZabcdefghijklmnñopqrstuvwxyz.,-/\\ ");
                 _listaDeInstanciasTesseract.Add(instanciaTesseract);
             }
         }

@@ -22,7 +22,7 @@ namespace CsTests
         /// <summary>A scanned-looking invoice: black text on white, a few lines, optionally tilted.</summary>
         public static Bitmap Factura(float angulo = 0)
         {
-            var bmp = new Bitmap(900, 420, PixelFormat.Format24bppRgb);
+            var bmp = new Bitmap(900, 510, PixelFormat.Format24bppRgb);
             bmp.SetResolution(200, 200);
             using (var g = Graphics.FromImage(bmp))
             using (var font = new Font("DejaVu Sans", 26))
@@ -31,7 +31,7 @@ namespace CsTests
                 g.TranslateTransform(450, 210);
                 g.RotateTransform(angulo);
                 g.TranslateTransform(-450, -210);
-                string[] lineas = { "FACTURA 2024/0153", "NIF B12345678", "FECHA 15/03/2024", "TOTAL 1.210,00" };
+                string[] lineas = { "FACTURA 2024/0153", "NIF B12345678", "FECHA 15/03/2024", "TOTAL 1.210,00", "Cliente Juan Fernandez" };
                 for (int i = 0; i < lineas.Length; i++) g.DrawString(lineas[i], font, Brushes.Black, 60, 40 + i * 85);
             }
             return bmp;
@@ -51,9 +51,10 @@ namespace CsTests
                 ResultadoOcr r = ocr.RealizarOcrEstandarFiltroSeleccionado(bmp, Conjunto.SinFiltro);
                 Assert.Contains("FACTURA", r.Texto);
                 Assert.Contains("B12345678", r.Texto);
+                Assert.Contains("Cliente Juan Fernandez", r.Texto);
                 Assert.Equal(Conjunto.SinFiltro, r.ConjuntoDeFiltrosUsado);
                 // Score = mean confidence plus the count of space-separated words (line breaks do not split).
-                Assert.InRange(r.Confianza, 5, 6);
+                Assert.InRange(r.Confianza, 7, 8);
             }
         }
 
