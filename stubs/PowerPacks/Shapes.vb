@@ -20,6 +20,14 @@ Namespace Microsoft.VisualBasic.PowerPacks
             BackColor = Color.Transparent
         End Sub
 
+        ''' <summary>Shapes show behind the other controls of the container: it stays at the back of their z-order.</summary>
+        Protected Overrides Sub OnParentChanged(e As EventArgs)
+            MyBase.OnParentChanged(e)
+            If Parent Is Nothing Then Return
+            SendToBack()
+            AddHandler Parent.ControlAdded, Sub() SendToBack()
+        End Sub
+
         Private Function ShapeEn(p As Point) As Shape
             Return Shapes.Reverse().FirstOrDefault(Function(s) s.Visible AndAlso s.Contiene(p))
         End Function

@@ -74,6 +74,8 @@ Public Class PriviTixBusquedaTests
 
         Using f As New FrmBusquedaAvanzada()
             f.Show()
+            ' The form's lines and frames (PowerPacks shapes) are drawn behind the results, not over them.
+            Assert.Same(f.pnResultados, f.pnDisplay.GetChildAtPoint(f.pnResultados.Location + New Drawing.Size(5, 5), GetChildAtPointSkip.Invisible))
             f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
             Clic(f.btnBuscar)
             Dim espera = Diagnostics.Stopwatch.StartNew()
