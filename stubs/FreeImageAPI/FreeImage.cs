@@ -247,14 +247,17 @@ namespace FreeImageAPI
         public static FIBITMAP Threshold(FIBITMAP dib, byte t) { return Dib(FreeImage_Threshold(dib.data, t)); }
         public static FIBITMAP Copy(FIBITMAP dib, int left, int top, int right, int bottom) { return Dib(FreeImage_Copy(dib.data, left, top, right, bottom)); }
 
-        // System.Drawing bitmaps cross over as BMP files in memory.
+        // System.Drawing bitmaps cross over as BMP files in memory; the BMP loses the resolution, so it is set after.
         public static FIBITMAP CreateFromBitmap(Bitmap bitmap)
         {
             using (var stream = new MemoryStream())
             {
                 bitmap.Save(stream, System.Drawing.Imaging.ImageFormat.Bmp);
                 stream.Position = 0;
-                return LoadFromStream(stream, FREE_IMAGE_FORMAT.FIF_BMP);
+                FIBITMAP dib = LoadFromStream(stream, FREE_IMAGE_FORMAT.FIF_BMP);
+                SetResolutionX(dib, (uint)Math.Round(bitmap.HorizontalResolution));
+                SetResolutionY(dib, (uint)Math.Round(bitmap.VerticalResolution));
+                return dib;
             }
         }
 

@@ -114,6 +114,7 @@ Public Class GalreTecTests
 
         Using imagen = Image.FromFile(tif)
             Assert.Equal(2, imagen.GetFrameCount(Imaging.FrameDimension.Page))
+            Assert.Equal(200, CInt(imagen.HorizontalResolution))
         End Using
     End Sub
 
