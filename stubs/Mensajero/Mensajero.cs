@@ -3,10 +3,13 @@
 // (one XML file each) and answers the three operations: EnviarMensaje (one-way), EnviarMensajeSync (true once the
 // message is written) and Enviar_y_Recibir, whose answer carries in XMLData the document totals kept for the
 // client in <folder>/totales/<ClientIdUnique>.xml (<RESPUESTA><totalEscaneados/><totalRegistrados/></RESPUESTA>);
-// with no totals file for the client the answer has no XMLData, so the caller checks no limit.
+// with no totals file for the client the answer has no XMLData, so the caller checks no limit. It also answers
+// requests sent to it as an HTTP proxy ("POST http://host/path"), so a program whose proxy setting (http_proxy)
+// points here reaches it under the service addresses its code holds (050's reports).
 using System;
 using System.IO;
 using System.Net;
+using System.Net.Sockets;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
@@ -19,14 +22,14 @@ namespace Mensajero
         private const string Soap = "http://schemas.xmlsoap.org/soap/envelope/";
         private const string Contrato = "http://tempuri.org/";
         private const string Datos = "http://schemas.datacontract.org/2004/07/Lorvivex.obmezaMensajero.Interface";
-        private readonly HttpListener _listener = new HttpListener();
+        private readonly TcpListener _listener;
         private readonly string _carpeta;
 
         public Servidor(int port, string carpeta)
         {
             _carpeta = carpeta;
             Directory.CreateDirectory(Path.Combine(carpeta, "totales"));
-            _listener.Prefixes.Add($"http://127.0.0.1:{port}/");
+            _listener = new TcpListener(IPAddress.Loopback, port);
         }
 
         public void Iniciar()
@@ -39,24 +42,46 @@ namespace Mensajero
 
         private void Atender()
         {
-            while (_listener.IsListening)
+            while (true)
             {
-                HttpListenerContext ctx;
-                try { ctx = _listener.GetContext(); }
+                TcpClient cliente;
+                try { cliente = _listener.AcceptTcpClient(); }
                 catch (Exception) { return; }
-                try { Responder(ctx); }
-                catch (Exception ex)
+                using (cliente)
+                using (NetworkStream ctx = cliente.GetStream())
                 {
-                    ctx.Response.StatusCode = 500;
-                    Escribir(ctx, Sobre($"<s:Fault><faultcode>s:Server</faultcode><faultstring>{Escapar(ex.Message)}</faultstring></s:Fault>"));
+                    try { Responder(ctx, Leer(ctx)); }
+                    catch (Exception ex)
+                    {
+                        Escribir(ctx, Sobre($"<s:Fault><faultcode>s:Server</faultcode><faultstring>{Escapar(ex.Message)}</faultstring></s:Fault>"), "500 Internal Server Error");
+                    }
                 }
             }
         }
 
-        private void Responder(HttpListenerContext ctx)
+        // The body of the request: its headers up to the blank line (the request line may name this server's path or,
+        // through a proxy, the service's whole address: either is answered), then Content-Length bytes.
+        private static Stream Leer(NetworkStream ctx)
+        {
+            var cabecera = new StringBuilder();
+            while (!cabecera.ToString().EndsWith("\r\n\r\n"))
+            {
+                int b = ctx.ReadByte();
+                if (b < 0) break;
+                cabecera.Append((char)b);
+            }
+            if (Regex.IsMatch(cabecera.ToString(), @"^Expect:\s*100-continue", RegexOptions.IgnoreCase | RegexOptions.Multiline))
+                Enviar(ctx, "HTTP/1.1 100 Continue\r\n\r\n", new byte[0]);
+            Match largo = Regex.Match(cabecera.ToString(), @"^Content-Length:\s*(\d+)", RegexOptions.IgnoreCase | RegexOptions.Multiline);
+            var cuerpo = new byte[largo.Success ? int.Parse(largo.Groups[1].Value) : 0];
+            for (int leidos = 0, n; leidos < cuerpo.Length && (n = ctx.Read(cuerpo, leidos, cuerpo.Length - leidos)) > 0; leidos += n) { }
+            return new MemoryStream(cuerpo);
+        }
+
+        private void Responder(NetworkStream ctx, Stream cuerpo)
         {
             var peticion = new XmlDocument();
-            peticion.Load(ctx.Request.InputStream);
+            peticion.Load(cuerpo);
             var ns = new XmlNamespaceManager(peticion.NameTable);
             ns.AddNamespace("s", Soap);
             ns.AddNamespace("c", Contrato);
@@ -67,8 +92,7 @@ namespace Mensajero
             switch (operacion.LocalName)
             {
                 case "EnviarMensaje":
-                    ctx.Response.StatusCode = 202;
-                    ctx.Response.Close();
+                    Enviar(ctx, "HTTP/1.1 202 Accepted\r\nContent-Length: 0\r\nConnection: close\r\n\r\n", new byte[0]);
                     return;
                 case "EnviarMensajeSync":
                     Escribir(ctx, Sobre("<EnviarMensajeSyncResponse xmlns=\"" + Contrato + "\"><EnviarMensajeSyncResult>true</EnviarMensajeSyncResult></EnviarMensajeSyncResponse>"));
@@ -106,13 +130,17 @@ namespace Mensajero
 
         private static string Escapar(string s) => System.Security.SecurityElement.Escape(s);
 
-        private static void Escribir(HttpListenerContext ctx, string xml)
+        private static void Escribir(NetworkStream ctx, string xml, string estado = "200 OK")
         {
             byte[] bytes = Encoding.UTF8.GetBytes(xml);
-            ctx.Response.ContentType = "text/xml; charset=utf-8";
-            ctx.Response.ContentLength64 = bytes.Length;
-            ctx.Response.OutputStream.Write(bytes, 0, bytes.Length);
-            ctx.Response.Close();
+            Enviar(ctx, "HTTP/1.1 " + estado + "\r\nContent-Type: text/xml; charset=utf-8\r\nContent-Length: " + bytes.Length + "\r\nConnection: close\r\n\r\n", bytes);
+        }
+
+        private static void Enviar(NetworkStream ctx, string cabecera, byte[] cuerpo)
+        {
+            byte[] head = Encoding.ASCII.GetBytes(cabecera);
+            ctx.Write(head, 0, head.Length);
+            ctx.Write(cuerpo, 0, cuerpo.Length);
         }
 
         public static void Main(string[] args)

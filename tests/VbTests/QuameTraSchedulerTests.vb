@@ -23,4 +23,38 @@ Public Class QuameTraSchedulerTests
         Assert.Matches("installation-guid=\{[0-9A-F-]{36}\}", File.ReadAllText(ini))
     End Sub
 
+    <Fact>
+    Public Sub DigiGenTask_SendsItsReportToTheMensajeroThroughTheProxy()
+        NuevaConfiguracion()
+        LicenceAgentEnvironment.Prepare()
+        File.WriteAllText(UpdatesInfo.DefaultPath, "<updates><ilorvivex-tasks><ilorvivex-task name='ArchivosDigGenTask' selective='false'/></ilorvivex-tasks></updates>")
+        Dim clave = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\LorvivexDigigen_is1"
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(clave).SetValue("DisplayVersion", "4.2.1")
+        Dim datos = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Lorvivex")
+        Directory.CreateDirectory(datos)
+        File.Delete(Path.Combine(datos, "QuameTra", "Data", "DigiGenConfInfo.xml")) ' a report not sent yet
+        Dim mensajes = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "men_" & Guid.NewGuid.ToString("N"))).FullName
+        Dim puerto = New Random().Next(20000, 40000)
+        Dim servidor As New Mensajero.Servidor(puerto, mensajes)
+        servidor.Iniciar()
+        Dim proxy = Net.WebRequest.DefaultWebProxy
+        Try
+            ' As http_proxy does for the program: the service's own address goes through the stand-in.
+            Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & puerto)
+            Using form As New QuameTra.Scheduler.Planificador
+                form.Show()
+                Dim limite = DateTime.Now.AddSeconds(40)
+                While Directory.GetFiles(mensajes, "*_EnviarMensajeSync_*").Length = 0 AndAlso DateTime.Now < limite
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(100)
+                End While
+            End Using
+        Finally
+            Net.WebRequest.DefaultWebProxy = proxy
+            servidor.Detener()
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(clave, False)
+        End Try
+        Assert.Contains("archivos-digigen-v1", File.ReadAllText(Directory.GetFiles(mensajes, "*_EnviarMensajeSync_*").Single()))
+    End Sub
+
 End Class
