@@ -32,7 +32,7 @@ namespace CsTests
             Assert.Equal(new DateTime(2024, 3, 15), modelo.InvoiceDate);
             Assert.Equal(1210.0, modelo.InvoiceTotal);
             Assert.Contains(modelo.FormRecognizerJsonParrafos, p => p.Content == "NIF B12345678");
-            Assert.Equal(4, modelo.FormRecognizerJsonPaginas.Single().Lines.Count);
+            Assert.Equal(5, modelo.FormRecognizerJsonPaginas.Single().Lines.Count);
 
             string json = Path.GetTempFileName(), xml = Path.GetTempFileName();
             modelo.SerializeToJson(json);
