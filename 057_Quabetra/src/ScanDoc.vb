@@ -747,6 +747,9 @@ Public Class ScanDoc
             wProxy.Compression_type = TipoCompresionTif
             wProxy.CrearPDFMetadatoSecure = CrearPDFMetadatoSeguro
             wProxy.ShowDialog()
+            If wProxy.ErrorRetornado > 0 Then
+                Throw New Exception(wProxy.ErrorRetornado)
+            End If
             ImagenesTiff = wProxy.ImagenesTiff
         Catch ex As DirectoryNotFoundException
             szEx = Excepciones(2)
@@ -805,6 +808,9 @@ Public Class ScanDoc
             wProxy.Compression_type = TipoCompresionTif
             wProxy.CrearPDFMetadatoSecure = CrearPDFMetadatoSeguro
             wProxy.ShowDialog()
+            If wProxy.ErrorRetornado > 0 Then
+                Throw New Exception(wProxy.ErrorRetornado)
+            End If
             ImagenesTiff = wProxy.ImagenesTiff
         Catch ex As DirectoryNotFoundException
             szEx = Excepciones(2)
@@ -865,6 +871,9 @@ Public Class ScanDoc
             wProxy.Compression_type = TipoCompresionTif
             wProxy.CrearPDFMetadatoSecure = CrearPDFMetadatoSeguro
             wProxy.ShowDialog()
+            If wProxy.ErrorRetornado > 0 Then
+                Throw New Exception(wProxy.ErrorRetornado)
+            End If
         Catch ex As DirectoryNotFoundException
             szEx = Excepciones(2)
             Return 2
@@ -915,6 +924,9 @@ Public Class ScanDoc
             wProxy.EstadoDuplex = bEstadoDuplex
             wProxy.CrearPDFMetadatoSecure = CrearPDFMetadatoSeguro
             wProxy.ShowDialog()
+            If wProxy.ErrorRetornado > 0 Then
+                Throw New Exception(wProxy.ErrorRetornado)
+            End If
             ImagenesTiff = wProxy.ImagenesTiff
         Catch ex As DirectoryNotFoundException
             szEx = Excepciones(2)

@@ -112,6 +112,18 @@ Public Class QuabetraTests
     End Sub
 
     <Fact>
+    Public Sub AdquirirLotePaginaSeparadora_SinSeparadorAlPrincipioDevuelveCodigo10()
+        Dim carpeta As String = Alimentador({Texto}, {Banda}, {Texto})
+        Dim tiffs() As String = Nothing
+        Dim sd As ScanDoc = EscanerValidado()
+        EnEspañol(Sub() Assert.Equal(10, sd.AdquirirLotePaginaSeparadora(0, tiffs, IO.Path.Combine(carpeta, "salida"), 7)))
+        Assert.Equal("La primera página no es una página separadora de DigiFactIn", sd.UltimoError)
+        ' The same batch through AdquirirLote with the separator sheet switched on.
+        sd.PaginaSeparacion = True
+        EnEspañol(Sub() Assert.Equal(10, sd.AdquirirLote(0, tiffs, IO.Path.Combine(carpeta, "salida"))))
+    End Sub
+
+    <Fact>
     Public Sub AdquirirLoteCodigoDeBarras_CadaCodigoAbreUnDocumentoConSuNombre()
         Dim carpeta As String = Alimentador(CodigoDeBarras("FACTURA-1"), {Texto}, CodigoDeBarras("FACTURA/2"), {Texto})
         Dim tiffs() As String = Nothing, pdfs() As String = Nothing
