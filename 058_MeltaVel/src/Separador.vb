@@ -128,7 +128,7 @@ Public Class Separador
                             Else
                                 NomArchTemp = Path.Combine(Me.DirectorioLote, $"{Path.GetFileNameWithoutExtension(RutaImagen) & "_" & IdArch}.pdf")
                             End If
-                            NomArchTemp = NomArchTemp.Replace("/", "-")
+                            NomArchTemp = Path.Combine(Path.GetDirectoryName(NomArchTemp), Path.GetFileName(NomArchTemp).Replace("/", "-"))
                         Else
                             NomArchTemp = Path.Combine(Me.DirectorioLote, $"{Date.Now.ToString("ddMMyyyyHHmmssfff")}.pdf")
                         End If
@@ -205,7 +205,7 @@ Public Class Separador
                             NomArchTemp = Path.Combine(Me.DirectorioLote, $"{NombreArchivoValido(Codigo)}.pdf")
                         End If
 
-                        NomArchTemp = NomArchTemp.Replace("/", "-")
+                        NomArchTemp = Path.Combine(Path.GetDirectoryName(NomArchTemp), Path.GetFileName(NomArchTemp).Replace("/", "-"))
                     End If
 
                     If MetaENI Then
@@ -275,7 +275,7 @@ Public Class Separador
 
                         If Not String.IsNullOrEmpty(Me.DirectorioLote) Then
                             strRuta = Path.Combine(Me.DirectorioLote, $"{Path.GetFileNameWithoutExtension(filename)}.tif")
-                            strRuta = strRuta.Replace("/", "-")
+                            strRuta = Path.Combine(Path.GetDirectoryName(strRuta), Path.GetFileName(strRuta).Replace("/", "-"))
                         End If
                         paginasSeparadoras.Add(page)
                     End If
@@ -290,7 +290,7 @@ Public Class Separador
         Next
         If Not String.IsNullOrEmpty(Me.DirectorioLote) Then
             strRuta = Path.Combine(Me.DirectorioLote, $"{Path.GetFileNameWithoutExtension(filename)}.tif")
-            strRuta = strRuta.Replace("/", "-")
+            strRuta = Path.Combine(Path.GetDirectoryName(strRuta), Path.GetFileName(strRuta).Replace("/", "-"))
         End If
 
         Resultado = SepararDocumentos(imageStream, caras, firmar, OpcionesFirma, strRuta, facturas, False, Nothing, Nothing, Nothing, paginasSeparadoras)
@@ -338,7 +338,7 @@ Public Class Separador
                 ' Signed output goes to DirectorioLote; when that is empty, strRuta stays empty.
                 If Not String.IsNullOrEmpty(Me.DirectorioLote) Then
                     strRuta = Path.Combine(Me.DirectorioLote, $"{Path.GetFileNameWithoutExtension(archivoOriginal) & "_" & facturas}.pdf")
-                    strRuta = strRuta.Replace("/", "-")
+                    strRuta = Path.Combine(Path.GetDirectoryName(strRuta), Path.GetFileName(strRuta).Replace("/", "-"))
                 End If
 
                 If ENI Then
@@ -368,7 +368,7 @@ Public Class Separador
                 Dim archivo As String = String.Empty
                 ' Unsigned output goes beside archivoOriginal, not into DirectorioLote.
                 archivo = Path.Combine(Path.GetDirectoryName(archivoOriginal), $"{Path.GetFileNameWithoutExtension(archivoOriginal) & "_" & facturas}.pdf")
-                archivo = archivo.Replace("/", "-")
+                archivo = Path.Combine(Path.GetDirectoryName(archivo), Path.GetFileName(archivo).Replace("/", "-"))
 
                 ' Guardamos el tiff
                 If opcionesFirma.crearTIF Then
@@ -415,7 +415,7 @@ Public Class Separador
                 Dim strRuta = String.Empty
                 If Not String.IsNullOrEmpty(Me.DirectorioLote) Then
                     strRuta = Path.Combine(Me.DirectorioLote, $"{Path.GetFileNameWithoutExtension(archivoOriginal) & "_" & facturas}.pdf")
-                    strRuta = strRuta.Replace("/", "-")
+                    strRuta = Path.Combine(Path.GetDirectoryName(strRuta), Path.GetFileName(strRuta).Replace("/", "-"))
                 End If
 
                 If ENI Then
@@ -444,7 +444,7 @@ Public Class Separador
             ElseIf Not firmar And encoder.Frames.Count > 0 Then
                 Dim archivo As String = String.Empty
                 archivo = Path.Combine(Path.GetDirectoryName(archivoOriginal), $"{Path.GetFileNameWithoutExtension(archivoOriginal) & "_" & facturas}.pdf")
-                archivo = archivo.Replace("/", "-")
+                archivo = Path.Combine(Path.GetDirectoryName(archivo), Path.GetFileName(archivo).Replace("/", "-"))
 
                 ' Guardamos el tiff
                 If OpcionesFirma.crearTIF Then
@@ -842,7 +842,7 @@ Public Class Separador
                 Else
                     NomArchTemp = Path.Combine(Me.DirectorioLote, $"{Path.GetFileNameWithoutExtension(RutaImagen) & "_" & num}.pdf")
                 End If
-                NomArchTemp = NomArchTemp.Replace("/", "-")
+                NomArchTemp = Path.Combine(Path.GetDirectoryName(NomArchTemp), Path.GetFileName(NomArchTemp).Replace("/", "-"))
             Else
                 NomArchTemp = Path.Combine(Me.DirectorioLote, $"{Date.Now.ToString("ddMMyyyyHHmmssfff")}.pdf")
             End If

@@ -71,6 +71,24 @@ Public Class MeltaVelTests
         Assert.Equal({"A-1", "B/2"}, nombres)
     End Sub
 
+    <Fact>
+    Public Sub PartesPDF_QuedanEnLaCarpetaDelLoteConSuNombre()
+        ' PorNumeroDePaginasPDF and PorPaginaSeparadoraPDF split through the signer (behind the licence check), then
+        ' name each part with CalcularNombre and write it with CrearPDFMetadatoSeguro: those two are called here on
+        ' the parts the licensed signer splits at separator pages 1 and 3 of lote.pdf.
+        Dim carpeta As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "MeltaVelTests_" & Guid.NewGuid.ToString("N"))
+        System.IO.Directory.CreateDirectory(carpeta)
+        Dim sep As Separador = SeparadorConLicencia()
+        sep.DirectorioLote = carpeta
+        sep.RutaImagen = System.IO.Path.Combine(carpeta, "lote.pdf")
+        Dim firma = CType(GetType(Separador).GetField("oSignPdf", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(sep), GalreTec.SignPdf)
+        Dim partes = firma.SplitPdfsByteIntervalos(Pdf({Banda}, {Texto}, {Banda}, {Texto}), sep.RutaImagen, 1, New List(Of Integer) From {1, 3}, "")
+        For i As Integer = 0 To partes.Count - 1
+            Privado(sep, "CrearPDFMetadatoSeguro", partes(i), "", Privado(sep, "CalcularNombre", i + 1))
+        Next
+        Assert.Equal({"lote_1.pdf", "lote_2.pdf"}, System.IO.Directory.GetFiles(carpeta).Select(Function(f) System.IO.Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+    End Sub
+
     Private Shared ReadOnly Property Texto As Rectangle
         Get
             Return QuabetraTests.Texto
