@@ -32,6 +32,22 @@ Public Class DigiFactInDigitalizarTests
     End Function
 
     <Fact>
+    Public Sub PrimerInicio_EstableceLasOpcionesDeFirma()
+        ' A user's first start: no Configuracion.xml yet (a new user folder). General's constructor sets the signing
+        ' options so.
+        Dim usuario As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "DigitalizarTests_" & Guid.NewGuid.ToString("N"))).FullName)
+        Try
+            Dim cf As New Global.DigiFactIn.Digitalizar.EstablecerConfiguracionFirma
+            cf.Establecer()
+            Assert.Equal("", cf.OFV.password_selladoTiempo)
+            Assert.Equal("256", cf.OFV.sha)
+        Finally
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", usuario)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ModoToken_FirmaElPdfEnSuCarpetaDeNoProcesadas()
         Dim raiz As String = PriviTixProcesoTests.PrepararSesion()
         ' The certificate chosen and accepted in the options, as PriviTixOpcionesTests does (the time was checked).

@@ -110,7 +110,7 @@ Partial Public Class CConfiguracion
     Private Const C_USER_SELLADO_DE_TIEMPO As String = "userselladotiempo"
     Private m_UserSelladoTiempo As String
     Private Const C_PAS_SELLADO_DE_TIEMPO As String = "passelladotiempo"
-    Private m_PasSelladoTiempo As String
+    Private m_PasSelladoTiempo As String = ""
 
     Private Const C_RUTA_DE_EXPORTACION_FACTURAE As String = "rutaexportacionfacturae"
     Private m_rutaExportacionFacturaE As String
