@@ -264,4 +264,49 @@ Public Class PriviTixComTests
         ' sources): the count is refused.
         Assert.ThrowsAny(Of Security.Cryptography.CryptographicException)(Function() cuf.incrementarDigitalizaciones(2))
     End Sub
+
+    <Fact>
+    Public Sub IncrementarDigitalizaciones_CuentaLosDocumentosDelAnnoParaElArchivoDeControlLite()
+        Dim cuf = Crear()
+        ' Registered documents of this year (Procesadas\<account>\<year folder>, also in subfolders; the index folder apart) and
+        ' those waiting in NoProcesadas.
+        Dim anno = Today.Year
+        Dim procesadas = Path.Combine(_dir, "Procesadas")
+        Dim noProcesadas = Path.Combine(_dir, "NoProcesadas")
+        For Each f In {Path.Combine(procesadas, "A00000000", anno & "-03", "a.tif"), Path.Combine(procesadas, "A00000000", anno & "-03", "b.pdf"),
+                       Path.Combine(procesadas, "A00000000", anno & "-03", "c.txt"), Path.Combine(procesadas, "A00000000", anno & "-03", "otra", "d.TIFF"),
+                       Path.Combine(procesadas, "A00000000", (anno - 1) & "-12", "e.pdf"), Path.Combine(noProcesadas, "x.tif"), Path.Combine(noProcesadas, "y.tiff"),
+                       Path.Combine(noProcesadas, "w.pdf"), Path.Combine(noProcesadas, "Factura", "z.tif"), Path.Combine(procesadas, M_Global.C_DIR_INDX, "i.pdf")}
+            Directory.CreateDirectory(Path.GetDirectoryName(f))
+            File.WriteAllBytes(f, {})
+        Next
+        Dim c As New CConfiguracion()
+        CUserFact.m_Configuracion = c
+        Assert.Equal(0, c.CambiarProcesadas(procesadas))
+        Assert.Equal(0, c.CambiarNoProcesadas(noProcesadas))
+        ' The state the Lite licence check leaves: a document limit and both control files loaded, with no node for this year yet.
+        EstadoLicencia.LimiteDocumentosLite = 100
+        EstadoLicencia.MaxDocumentos = 100
+        Dim control = "<CONTROLLITE><BLOQUEADO valor=""0"" /><BASEDATOS ruta=""" & M_Global.ObtenerIDFicheroOCarpeta(procesadas) & """ /><USUARIO id="""" /></CONTROLLITE>"
+        M_Global.xmlFicControlLiteLocal = New Xml.XmlDocument()
+        M_Global.xmlFicControlLiteLocal.LoadXml(control)
+        M_Global.xmlFicControlLiteBD = New Xml.XmlDocument()
+        M_Global.xmlFicControlLiteBD.LoadXml(control)
+        M_Global.xmlFicControlPorPuesto = Nothing
+        Dim local = M_Global.pathFicheroControlLiteLocal()
+        Dim previo As Byte() = If(File.Exists(local), File.ReadAllBytes(local), Nothing)
+        Try
+            ' The counts go into the year's node of both control files; then the per-seat control file refuses, as above.
+            Assert.ThrowsAny(Of Security.Cryptography.CryptographicException)(Function() cuf.incrementarDigitalizaciones(1))
+        Finally
+            If previo Is Nothing Then File.Delete(local) Else File.WriteAllBytes(local, previo)
+            EstadoLicencia.LimiteDocumentosLite = 0
+            EstadoLicencia.MaxDocumentos = 0
+        End Try
+        For Each x In {M_Global.xmlFicControlLiteLocal, M_Global.xmlFicControlLiteBD}
+            Dim nodo = x.DocumentElement.SelectSingleNode("ANNO[@num='" & anno & "']")
+            Assert.NotNull(nodo)
+            Assert.Equal({"7", "3"}, {nodo.Attributes("docdigitalizados").Value, nodo.Attributes("docregistrados").Value})
+        Next
+    End Sub
 End Class
