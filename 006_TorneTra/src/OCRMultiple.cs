@@ -217,8 +217,13 @@ namespace TorneTra
                               resultadoOcr.ConjuntoDeFiltrosUsado = conjuntoFiltros.Key;
                               managedImage.Dispose();
                               managedImage = null;
-                              GC.Collect();
-                              GC.WaitForPendingFinalizers();
+                              // One task at a time: Mono wakes only one thread waiting for the finalizers, so tasks
+                              // waiting together could wait until some later collection (minutes, or for good).
+                              lock (_indiceLock)
+                              {
+                                  GC.Collect();
+                                  GC.WaitForPendingFinalizers();
+                              }
                               return resultadoOcr;
                           })
                       );
