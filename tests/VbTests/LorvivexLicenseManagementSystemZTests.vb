@@ -52,6 +52,18 @@ Public Class LorvivexLicenseManagementSystemZTests
     End Sub
 
     <Fact>
+    Public Sub CanIRun_SeveralChecksInOneProcess_EachRefusedAtOnce()
+        ' Every check asks the service for the licence file again; none waits for the send timeout (a minute).
+        For i = 1 To 3
+            Dim r As IResponse = Nothing
+            Dim reloj = Stopwatch.StartNew()
+            RunDialog(Sub() r = Invoke("CanIRun", "DigiFactIn", "83", "1", "4"), Sub(f) f.Close())
+            Assert.Equal(EnumResponseCode.CancelledByUser, r.Code)
+            Assert.InRange(reloj.Elapsed.TotalSeconds, 0, 20)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CanIRun_NoLicenceFile_ServerRefusesLogin()
         Dim r As IResponse = Nothing
         RunDialog(Sub() r = Invoke("CanIRun", "DigiFactIn", "83", "1", "4"),
