@@ -71,6 +71,7 @@ Friend Module AlmacenPriviTix
     End Function
 
     Private Cultura As Globalization.CultureInfo
+    Private ReadOnly CarpetaUsuario As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
 
     ''' <summary>Puts back what Preparar set (licence state, culture, configuration and lists), so the other 044 tests meet a fresh start.</summary>
     Friend Sub Restablecer()
@@ -85,6 +86,7 @@ Friend Module AlmacenPriviTix
         CUserFact.m_TiposDocumentos = Nothing
         CUserFact.oGestorPlugins = Nothing
         If Cultura IsNot Nothing Then Thread.CurrentThread.CurrentCulture = Cultura
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", CarpetaUsuario)
     End Sub
 
     Friend Function Preparar() As String
@@ -98,6 +100,9 @@ Friend Module AlmacenPriviTix
         Cultura = Thread.CurrentThread.CurrentCulture
         Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
         Dim dir = Carpeta()
+        ' A new user (XDG_CONFIG_HOME is where Mono puts %APPDATA%): the document types are the ones the program ships.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
+        CUserFact.m_TiposDocumentos = Nothing
         Dim c As New CConfiguracion()
         CUserFact.m_Configuracion = c
         Assert.Equal(0, c.CambiarProcesadas(Directory.CreateDirectory(Path.Combine(dir, "Procesadas")).FullName))
@@ -108,8 +113,6 @@ Friend Module AlmacenPriviTix
         File.WriteAllText(Path.Combine(dir, "cexp.xml"), "<CUENTASEXPLOTACION>" &
             "<CUENTAEXPLOTACION tipo=""1"" nif=""A00000000"" nombre=""Empresa Uno"" direccion=""C/ Sol 2"" codpostal=""28001"" ciudad=""Madrid"" provincia=""Madrid"" pais=""ESP - España"" periodotributario=""0"" />" &
             "<CUENTAEXPLOTACION tipo=""0"" nif=""99999999R"" nombre=""Ana Lopez"" direccion=""C/ Luna 3"" codpostal=""8001"" ciudad=""Barcelona"" provincia=""Barcelona"" pais="""" periodotributario=""1"" /></CUENTASEXPLOTACION>")
-        File.WriteAllText(Path.Combine(dir, "tipos.xml"), "<TIPOSDOCUMENTOS><TIPODOCUMENTO id=""Factura Certificada"" /></TIPOSDOCUMENTOS>")
-        Assert.Equal(0, c.CambiarXMLConfigTiposDocumentos(Path.Combine(dir, "tipos.xml")))
         Assert.Equal(0, c.CambiarXMLConfigProveedores(Path.Combine(dir, "prov.xml")))
         Assert.Equal(0, c.CambiarXMLConfigCuentasExplotacion(Path.Combine(dir, "cexp.xml")))
         Dim pfx = CrearPfx(Path.Combine(dir, "firma.pfx"), "")

@@ -127,18 +127,30 @@ Public Class PriviTixProcesoTests
     End Sub
 
     <Fact>
-    Public Sub Registrar_FacturaCertificadaQuedaEnElIndiceDelPeriodo()
-        Dim raiz = PrepararSesion()
-        Dim pdf = Path.Combine(raiz, "doc.pdf")
-        File.WriteAllText(pdf, "%PDF-1.4 certificado")
-        Dim factura = FacturaDe("F-2024-0154", Path.Combine(raiz, "doc.tif"), "Factura Certificada")
-        Assert.True(factura.Registrar("", pdf, False), CUserFact.MensajesError)
-        Dim indice = Directory.GetFiles(CUserFact.m_Configuracion.Procesadas, "indFacturas.xml", SearchOption.AllDirectories).Single()
-        Dim doc As New Xml.XmlDocument
-        doc.Load(indice)
-        Dim entrada = doc.SelectSingleNode("//FACTURAS/FACTURA[@numfact='F-2024-0154']")
-        Assert.Equal(NifProveedor, entrada.Attributes("nifproveedor").Value)
-        Assert.Equal("1", doc.SelectSingleNode("//CABECERA/TOTALFACTURAS").InnerText)
+    Public Sub Registrar_FacturaCertificadaQuedaEnElIndiceDelPeriodoYSeEncuentraSinTipo()
+        ' A new install: the document types are the ones the program ships.
+        PriviTixTests.ComoUsuarioNuevo(Sub()
+                                           Dim raiz = PrepararSesion()
+                                           Dim pdf = Path.Combine(raiz, "doc.pdf")
+                                           File.WriteAllText(pdf, "%PDF-1.4 certificado")
+                                           Dim factura = FacturaDe("F-2024-0154", Path.Combine(raiz, "doc.tif"), "Factura Certificada")
+                                           Assert.True(factura.Registrar("", pdf, False), CUserFact.MensajesError)
+                                           Dim indice = Directory.GetFiles(CUserFact.m_Configuracion.Procesadas, "indFacturas.xml", SearchOption.AllDirectories).Single()
+                                           Dim doc As New Xml.XmlDocument
+                                           doc.Load(indice)
+                                           Dim entrada = doc.SelectSingleNode("//FACTURAS/FACTURA[@numfact='F-2024-0154']")
+                                           Assert.Equal(NifProveedor, entrada.Attributes("nifproveedor").Value)
+                                           Assert.Equal("1", doc.SelectSingleNode("//CABECERA/TOTALFACTURAS").InnerText)
+
+                                           ' A search with no type looks in every type the search form loads; the result loads by its order number.
+                                           CUserFact.m_TiposDocumentos = M_Utilidades.ObtenerTiposDocumentos(True)
+                                           Dim resultados As ColResultados = Nothing
+                                           Call New CBuscador().Buscar(factura.CuentaExplotacion.NIF, "", "", "", "", resultados)
+                                           Assert.Equal("F-2024-0154", resultados.Cast(Of CResultado).Single().NumeroDocumento)
+                                           Dim cargado As New CResultado()
+                                           Assert.True(cargado.Cargar(CInt(factura.NumOrden)) = 0, cargado.UltimaExcepcion)
+                                           Assert.Equal("F-2024-0154", cargado.NumeroDocumento)
+                                       End Sub)
     End Sub
 
     <Fact>

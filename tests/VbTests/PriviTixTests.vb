@@ -26,6 +26,17 @@ Public Class PriviTixTests
         CUserFact.m_Configuracion = Nothing
     End Sub
 
+    ''' <summary>Runs accion as a new user whose program starts in a new process (CarpetaUsuarioNueva); then the run's user folder comes back.</summary>
+    Friend Shared Sub ComoUsuarioNuevo(accion As Action)
+        Dim carpetaDeLaEjecucion As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+        CarpetaUsuarioNueva()
+        Try
+            accion()
+        Finally
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", carpetaDeLaEjecucion)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Runs the action on an STA thread while another thread closes every message box it opens,
     ''' and returns their titles.

@@ -380,14 +380,9 @@ Partial Public Class CConfiguracion
 						If Not docAuxConfig.DocumentElement("TIPOSDOCUMENTOS") Is Nothing Then
 							docTiposDocumentos.LoadXml(docAuxConfig.DocumentElement("TIPOSDOCUMENTOS").OuterXml)
 						Else
-							' These four types are the default both when the extended
+							' The built-in types are the default both when the extended
 							' configuration lacks the section and when no file exists yet.
-							docTiposDocumentos.LoadXml("<TIPOSDOCUMENTOS>" & _
-														"<TIPODOCUMENTO id=""Factura"" />" & _
-														"<TIPODOCUMENTO id=""Albarán"" />" & _
-														" <TIPODOCUMENTO id=""Pedido"" />" & _
-														" <TIPODOCUMENTO id=""Nota"" />" & _
-														" </TIPOSDOCUMENTOS>")
+							docTiposDocumentos.LoadXml(Encoding.UTF8.GetString(My.Resources.tiposdocumentos).Trim)
 
 						End If
 
@@ -397,12 +392,7 @@ Partial Public Class CConfiguracion
 						If String.IsNullOrEmpty(m_tiposdocumentos_real) Then
 							Dim ArchivoTiposDocumentos As String = Path.Combine(M_Utilidades.DirectorioXMLConfiguracion(), "tiposdocumentos.xml")
 							If Not File.Exists(ArchivoTiposDocumentos) Then
-								docTiposDocumentos.LoadXml("<TIPOSDOCUMENTOS>" & _
-															"<TIPODOCUMENTO id=""Factura"" />" & _
-															"<TIPODOCUMENTO id=""Albarán"" />" & _
-															" <TIPODOCUMENTO id=""Pedido"" />" & _
-															" <TIPODOCUMENTO id=""Nota"" />" & _
-															" </TIPOSDOCUMENTOS>")
+								docTiposDocumentos.LoadXml(Encoding.UTF8.GetString(My.Resources.tiposdocumentos).Trim)
 								docTiposDocumentos.Save(ArchivoTiposDocumentos)
 							End If
 							m_XMLConfigTiposDocumentos = ArchivoTiposDocumentos
