@@ -26,18 +26,24 @@ Public Class PriviTixConfiguracionTests
 
     <Fact>
     Public Sub Opciones_LoGuardadoSeCargaEnElSiguienteInicio()
-        CUserFact.m_Configuracion = New CConfiguracion()
-        Dim antes = CUserFact.m_Configuracion.PdfEncriptar
-        Dim frm As New FrmOpciones()
-        PriviTixComTests.CerrandoMensajes(Sub()
-                                              frm.Show()
-                                              CType(frm.Controls.Find("chkEncriptacion", True).Single, CheckBox).Checked = Not antes
-                                              CType(frm.Controls.Find("cmbTipoDocumento", True).Single, ComboBox).SelectedIndex = 0
-                                              CType(frm.Controls.Find("btnGuardarCambios", True).Single, Button).PerformClick()
-                                              frm.Close()
-                                          End Sub)
-
-        Assert.Equal(Not antes, New CConfiguracion().PdfEncriptar)
+        ' A new install: its document type is the configured default the program ships (none is chosen here).
+        PriviTixTests.ComoUsuarioNuevo(Sub()
+                                           Sesion()
+                                           PriviTixComTests.CerrandoMensajes(Sub()
+                                                                                 Using frm As New FrmOpciones()
+                                                                                     frm.Show()
+                                                                                     Application.DoEvents()
+                                                                                     frm.chkEncriptacion.Checked = True
+                                                                                     frm.chkPaginaSeparadora.Checked = True
+                                                                                     frm.btnGuardarCambios.PerformClick()
+                                                                                 End Using
+                                                                             End Sub)
+                                           ' The next start is a new process: its first configuration is built before CUserFact holds one.
+                                           CUserFact.m_Configuracion = Nothing
+                                           Dim siguiente As New CConfiguracion()
+                                           Assert.True(siguiente.PdfEncriptar)
+                                           Assert.Equal(1, siguiente.PaginaSeparadora)
+                                       End Sub)
     End Sub
 
     <Fact>

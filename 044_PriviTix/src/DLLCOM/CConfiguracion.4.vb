@@ -29,6 +29,9 @@ Partial Public Class CConfiguracion
                 ' The file path comes from M_Utilidades on every call. Load throws if the file is
                 ' absent or not well-formed XML.
                 oXmlDoc.Load(M_Utilidades.ObtenerArchivoConfiguracion)
+                ' The first configuration of a process is the one the store reads while it loads
+                ' (ObtenerProveedores and ObtenerCuentasExplotacion in the Cambiar calls below).
+                If CUserFact.m_Configuracion Is Nothing Then CUserFact.m_Configuracion = Me
                 'Recorremos todas las opciones obteniendo su nombre y su valor. 
                 If oXmlDoc.DocumentElement(C_OPCIONES) IsNot Nothing Then
                     oEnum = oXmlDoc.DocumentElement(C_OPCIONES).Attributes.GetEnumerator()
