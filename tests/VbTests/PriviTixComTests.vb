@@ -211,25 +211,31 @@ Public Class PriviTixComTests
     End Sub
 
     <Fact>
-    Public Sub LocalizarProveedor_PorElTelefonoDeSuDiccionario()
-        Dim cuf = Crear()
-        Dim raiz = PriviTixProcesoTests.PrepararSesion()
-        Dim cuentas As New ColCuentasExplotacion
-        cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "A58818501", "Cuenta Norte"))
-        M_Utilidades.GuardarCuentasExplotacion(cuentas)
-        Dim proveedores As New ColProveedores
-        proveedores.Add(New CProveedor(CEmpresa.Persona.Juridica, CProveedor.Residencia.Residente, "B12345674", "Papelería Sur"))
-        M_Utilidades.GuardarProveedores(proveedores)
-        CUserFact.m_Proveedores = M_Utilidades.ObtenerProveedores()
-        Dim dicc = Directory.CreateDirectory(Path.Combine(raiz, "AutoProveedores")).FullName
-        Assert.Equal(0, CUserFact.m_Configuracion.CambiarDirConfigAutoProveedores(dicc))
-        M_Utilidades.AnnadirADiccionario(EDiccionario.Telefonos, "912345678", "B12345674")
+    Public Sub LocalizarProveedor_PorSuNifYPorElTelefonoDeSuDiccionarioEnUnProcesoNuevo()
+        PriviTixTests.ComoUsuarioNuevo(Sub()
+                                           Crear()
+                                           Dim cuentas As New ColCuentasExplotacion
+                                           cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "A58818501", "Cuenta Norte"))
+                                           M_Utilidades.GuardarCuentasExplotacion(cuentas)
+                                           Dim proveedores As New ColProveedores
+                                           proveedores.Add(New CProveedor(CEmpresa.Persona.Juridica, CProveedor.Residencia.Residente, "B12345674", "Papelería Sur"))
+                                           M_Utilidades.GuardarProveedores(proveedores)
+                                           M_Utilidades.AnnadirADiccionario(EDiccionario.Telefonos, "912345678", "B12345674")
 
-        Dim datos As New BelraFen.clsDatosFacturas
-        datos.colTelefonos.Add("600000000")
-        Assert.False(cuf.LocalizarProveedor(datos))
-        datos.colTelefonos.Add("912345678")
-        Assert.True(cuf.LocalizarProveedor(datos))
+                                           ' The next start is a new process: nothing of this one is held.
+                                           CUserFact.m_Configuracion = Nothing
+                                           CUserFact.m_Proveedores = Nothing
+                                           CUserFact.m_CuentasExplotacion = Nothing
+                                           Dim cuf = Crear()
+                                           Dim datos As New BelraFen.clsDatosFacturas
+                                           datos.colTelefonos.Add("600000000")
+                                           Assert.False(cuf.LocalizarProveedor(datos))
+                                           datos.colTelefonos.Add("912345678")
+                                           Assert.True(cuf.LocalizarProveedor(datos))
+                                           Dim porNif As New BelraFen.clsDatosFacturas
+                                           porNif.ProcesarResultadoDatosOCR("PAPELERIA SUR" & vbCrLf & "CIF: B12345674" & vbCrLf & "FACTURA F-77")
+                                           Assert.True(cuf.LocalizarProveedor(porNif))
+                                       End Sub)
     End Sub
 
     <Fact>

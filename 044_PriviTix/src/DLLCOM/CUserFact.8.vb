@@ -304,9 +304,17 @@ Partial Public Class CUserFact
                             If datosFactura.colCIF.Item(indice).ToLower.Trim <> CuentasExplotacion.First.NIF.ToLower.Trim Then
                                 If ProveedoresSesion IsNot Nothing Then
                                     For Each prov As CProveedor In ProveedoresSesion
+                                        If (ListaNegraProveedores Is Nothing OrElse Not ListaNegraProveedores.Contains(prov)) AndAlso prov.NIF.ToLower.Trim = datosFactura.colCIF.Item(indice).ToLower.Trim Then
+                                            Proveedor = prov
+                                            Return True
+                                        End If
                                     Next
                                 ElseIf m_Proveedores IsNot Nothing Then
                                     For Each prov As CProveedor In m_Proveedores
+                                        If (ListaNegraProveedores Is Nothing OrElse Not ListaNegraProveedores.Contains(prov)) AndAlso prov.NIF.ToLower.Trim = datosFactura.colCIF.Item(indice).ToLower.Trim Then
+                                            Proveedor = prov
+                                            Return True
+                                        End If
                                     Next
                                 End If
                             End If
@@ -317,9 +325,17 @@ Partial Public Class CUserFact
                         If datosFactura.colTelefonosCIF.Item(indice).ToLower.Trim <> CuentasExplotacion.First.NIF.ToLower.Trim Then
                             If ProveedoresSesion IsNot Nothing Then
                                 For Each prov As CProveedor In ProveedoresSesion
+                                    If (ListaNegraProveedores Is Nothing OrElse Not ListaNegraProveedores.Contains(prov)) AndAlso prov.NIF.ToLower.Trim.Substring(1) = datosFactura.colTelefonosCIF.Item(indice).ToLower.Trim Then
+                                        Proveedor = prov
+                                        Return True
+                                    End If
                                 Next
                             ElseIf m_Proveedores IsNot Nothing Then
                                 For Each prov As CProveedor In m_Proveedores
+                                    If (ListaNegraProveedores Is Nothing OrElse Not ListaNegraProveedores.Contains(prov)) AndAlso prov.NIF.ToLower.Trim.Substring(1) = datosFactura.colTelefonosCIF.Item(indice).ToLower.Trim Then
+                                        Proveedor = prov
+                                        Return True
+                                    End If
                                 Next
                             End If
                         End If
