@@ -94,8 +94,19 @@ Friend Module M_Utilidades
         Return Path.Combine(CUserFact.m_Configuracion.Procesadas, ruta)
     End Function
 
+    ''' <summary>
+    ''' XML del documento de la línea de índice. El de un período cerrado es el archivo del cierre
+    ''' con solo la factura que señala la XPath que sigue a '?'.
+    ''' </summary>
     Public Function ObtenerFacturaXML(sLinea As String) As String
-        Return File.ReadAllText(RutaXML(sLinea))
+        If Not sLinea.Contains("?") Then Return File.ReadAllText(RutaXML(sLinea))
+        Dim doc As New XmlDocument
+        doc.Load(RutaXML(sLinea))
+        Dim factura As XmlNode = doc.SelectSingleNode(sLinea.Split({"?"c}, 2)(1).Trim)
+        For Each otra As XmlNode In doc.SelectNodes("//CIERRE/FACTURAS/FACTURA").Cast(Of XmlNode).Where(Function(f) f IsNot factura).ToList()
+            otra.ParentNode.RemoveChild(otra)
+        Next
+        Return doc.OuterXml
     End Function
 
     ''' <summary>

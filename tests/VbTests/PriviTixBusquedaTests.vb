@@ -68,6 +68,7 @@ Public Class PriviTixBusquedaTests
         Dim dir = Preparar()
         Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
         Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
+        Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 3, 2024).Firmar()) ' both are closed invoices now
         CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
         Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(FenbeNiaTests.CopiaConector()))
         Dim temporales = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp")

@@ -195,6 +195,7 @@ Public Class PriviTixPeriodosTests
             Dim c = CUserFact.m_Configuracion
             Assert.Equal(0, c.CambiarRutaExportacionCSV(Directory.CreateDirectory(Path.Combine(dir, "csv")).FullName))
             Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+            Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
             Registrar(dir, Cuenta1, 3, "B11111111", "F-3", #4/2/2024#, 80)
             Registrar(dir, Cuenta1, 5, "B22222222", "F-5", #5/7/2024#, 60)
             Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 3, 2024).Firmar())
@@ -205,7 +206,7 @@ Public Class PriviTixPeriodosTests
                 f.Show()
                 f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
                 Application.DoEvents()
-                For Each caso In {(f.dgvPeriodos, f.btnExportarPeriodosAbiertosCSV, "F-3"), (f.dgvPeriodosCerrados, f.btnExportarPeriodosCerradosCSV, "F-1"),
+                For Each caso In {(f.dgvPeriodos, f.btnExportarPeriodosAbiertosCSV, "F-3"), (f.dgvPeriodosCerrados, f.btnExportarPeriodosCerradosCSV, "F-2;250.00(21%);52.50"),
                                   (f.dgvPeriodosSemiCerrados, f.btnExportarPeriodosCerradosConFacturasAbiertasCSV, "F-6")}
                     caso.Item1.Rows(0).Cells(caso.Item1.Columns.Count - 1).Value = True
                     Aceptando(Sub() Clic(caso.Item2))
