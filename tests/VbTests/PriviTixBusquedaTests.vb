@@ -132,6 +132,35 @@ Public Class PriviTixBusquedaTests
         envio.Invoke(Sub() envio.Close())
     End Sub
 
+    <Fact>
+    Public Sub FrmBusquedaAvanzada_EnviaElNumeroDeOrdenDeCadaFacturaCerrada()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
+        Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 3, 2024).Firmar()) ' both are closed invoices now
+        CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(FenbeNiaTests.CopiaConector()))
+        Dim temporales = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp")
+
+        Using f As New FrmBusquedaAvanzada()
+            f.Show()
+            f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
+            Clic(f.btnBuscar)
+            Dim espera = Diagnostics.Stopwatch.StartNew()
+            Do Until (f.dgvResultados.Rows.Count = 2 AndAlso f.btnBuscar.Text = "&Buscar") OrElse espera.Elapsed.TotalSeconds > 30
+                Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(50)
+            Loop
+            Dim fila = f.dgvResultados.Rows.Cast(Of Windows.Forms.DataGridViewRow).Single(Function(r) r.Cells.Cast(Of Windows.Forms.DataGridViewCell).Any(Function(c) "F-2".Equals(c.Value)))
+            fila.Cells(fila.Cells.Count - 1).Value = True
+            Assert.Contains("FrmOpcEnviaraPlug: ", Aceptando(Sub() Clic(f.btnEnviarPlug)))
+        End Using
+        ' The ticked closed invoice's own order number goes to the background sender (ended here).
+        Dim lista = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Single(Function(t) File.ReadAllText(t) = "2 ")
+        Assert.NotNull(ArgumentosDelEnvioEnSegundoPlano(lista))
+        File.Delete(lista)
+    End Sub
+
     Private Function Resultado(cuenta As String, numero As String) As CResultado
         Dim resultados As ColResultados = Nothing
         Call New CBuscador().Buscar(cuenta, numero, "", "Factura Certificada", "", resultados)

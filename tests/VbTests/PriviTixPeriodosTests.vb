@@ -95,6 +95,7 @@ Friend Module AlmacenPriviTix
     End Function
 
     Private Cultura As Globalization.CultureInfo
+    Private ReadOnly CarpetaUsuario As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
 
     ''' <summary>Puts back what Preparar set (licence state, culture, configuration and lists), so the other 044 tests meet a fresh start.</summary>
     Friend Sub Restablecer()
@@ -109,6 +110,7 @@ Friend Module AlmacenPriviTix
         CUserFact.m_TiposDocumentos = Nothing
         CUserFact.oGestorPlugins = Nothing
         If Cultura IsNot Nothing Then Thread.CurrentThread.CurrentCulture = Cultura
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", CarpetaUsuario)
     End Sub
 
     Friend Function Preparar() As String
@@ -122,6 +124,9 @@ Friend Module AlmacenPriviTix
         Cultura = Thread.CurrentThread.CurrentCulture
         Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
         Dim dir = Carpeta()
+        ' A new user (XDG_CONFIG_HOME is where Mono puts %APPDATA%): the document types are the ones the program ships.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
+        CUserFact.m_TiposDocumentos = Nothing
         Dim c As New CConfiguracion()
         CUserFact.m_Configuracion = c
         Assert.Equal(0, c.CambiarProcesadas(Directory.CreateDirectory(Path.Combine(dir, "Procesadas")).FullName))
@@ -132,8 +137,6 @@ Friend Module AlmacenPriviTix
         File.WriteAllText(Path.Combine(dir, "cexp.xml"), "<CUENTASEXPLOTACION>" &
             "<CUENTAEXPLOTACION tipo=""1"" nif=""A00000000"" nombre=""Empresa Uno"" direccion=""C/ Sol 2"" codpostal=""28001"" ciudad=""Madrid"" provincia=""Madrid"" pais=""ESP - España"" periodotributario=""0"" />" &
             "<CUENTAEXPLOTACION tipo=""0"" nif=""99999999R"" nombre=""Ana Lopez"" direccion=""C/ Luna 3"" codpostal=""8001"" ciudad=""Barcelona"" provincia=""Barcelona"" pais="""" periodotributario=""1"" /></CUENTASEXPLOTACION>")
-        File.WriteAllText(Path.Combine(dir, "tipos.xml"), "<TIPOSDOCUMENTOS><TIPODOCUMENTO id=""Factura Certificada"" /></TIPOSDOCUMENTOS>")
-        Assert.Equal(0, c.CambiarXMLConfigTiposDocumentos(Path.Combine(dir, "tipos.xml")))
         Assert.Equal(0, c.CambiarXMLConfigProveedores(Path.Combine(dir, "prov.xml")))
         Assert.Equal(0, c.CambiarXMLConfigCuentasExplotacion(Path.Combine(dir, "cexp.xml")))
         Dim pfx = CrearPfx(Path.Combine(dir, "firma.pfx"), "")
@@ -216,6 +219,7 @@ Public Class PriviTixPeriodosTests
             Dim c = CUserFact.m_Configuracion
             Assert.Equal(0, c.CambiarRutaExportacionCSV(Directory.CreateDirectory(Path.Combine(dir, "csv")).FullName))
             Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+            Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
             Registrar(dir, Cuenta1, 3, "B11111111", "F-3", #4/2/2024#, 80)
             Registrar(dir, Cuenta1, 5, "B22222222", "F-5", #5/7/2024#, 60)
             Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 3, 2024).Firmar())
@@ -226,7 +230,7 @@ Public Class PriviTixPeriodosTests
                 f.Show()
                 f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
                 Application.DoEvents()
-                For Each caso In {(f.dgvPeriodos, f.btnExportarPeriodosAbiertosCSV, "F-3"), (f.dgvPeriodosCerrados, f.btnExportarPeriodosCerradosCSV, "F-1"),
+                For Each caso In {(f.dgvPeriodos, f.btnExportarPeriodosAbiertosCSV, "F-3"), (f.dgvPeriodosCerrados, f.btnExportarPeriodosCerradosCSV, "F-2;250.00(21%);52.50"),
                                   (f.dgvPeriodosSemiCerrados, f.btnExportarPeriodosCerradosConFacturasAbiertasCSV, "F-6")}
                     caso.Item1.Rows(0).Cells(caso.Item1.Columns.Count - 1).Value = True
                     Aceptando(Sub() Clic(caso.Item2))
