@@ -138,8 +138,9 @@ Friend Module M_Utilidades
         Return doc
     End Function
 
+    ''' <summary>Escribe el atributo también vacío: ExportarProveedoresABd y ExportarCExpABd los leen todos.</summary>
     Private Sub Atributo(nodo As XmlElement, nombre As String, valor As Object)
-        If valor IsNot Nothing Then nodo.SetAttribute(nombre, CStr(valor))
+        nodo.SetAttribute(nombre, If(valor Is Nothing, "", CStr(valor)))
     End Sub
 
     Public Function ObtenerProveedores() As ColProveedores
@@ -148,7 +149,7 @@ Friend Module M_Utilidades
     End Function
 
     ''' <summary>
-    ''' Escribe los proveedores en la forma de atributos que lee New CProveedor(nodo).
+    ''' Escribe los proveedores en la forma de atributos que lee New CProveedor(nodo) (en minúsculas, como los lee ExportarProveedoresABd).
     ''' </summary>
     Public Sub GuardarProveedores(proveedores As ColProveedores)
         If M_SQLite.DesdeBD() Then
@@ -168,17 +169,17 @@ Friend Module M_Utilidades
             Atributo(nodo, "ciudad", p.Ciudad)
             Atributo(nodo, "provincia", p.Provincia)
             Atributo(nodo, "pais", p.Pais)
-            Atributo(nodo, CProveedor.C_TIENEFACTREG, p.TieneFactReg)
-            Atributo(nodo, CProveedor.C_FACT_IVA_GENERAL, p.FactIvaGeneral)
-            Atributo(nodo, CProveedor.C_FACT_IVA_REDUCIDO, p.FactIvaReducido)
-            Atributo(nodo, CProveedor.C_FACT_IVA_SUPERREDUCIDO, p.FactIvaSuperReducido)
-            Atributo(nodo, CProveedor.C_FACT_FORMATO_NUMERO, p.FactFormatoNumero)
-            Atributo(nodo, CProveedor.C_FACT_FORMATO_FECHA, p.FactFormatoFecha)
-            Atributo(nodo, CProveedor.C_FACT_PAG_TOTAL, p.FactPagTotal)
-            Atributo(nodo, CProveedor.C_FILTRO_OCR, p.FiltroOCR)
-            Atributo(nodo, CProveedor.C_FACT_BASE_EXENTA, p.FactBaseExenta)
-            Atributo(nodo, CProveedor.C_FACT_RETENCION, p.FactRetencion)
-            Atributo(nodo, CProveedor.C_FACT_PORCENTAJE_RETENCION, p.FactPorcentajeRetencion)
+            Atributo(nodo, "tienefactreg", p.TieneFactReg)
+            Atributo(nodo, "factivageneral", p.FactIvaGeneral)
+            Atributo(nodo, "factivareducido", p.FactIvaReducido)
+            Atributo(nodo, "factivasuperreducido", p.FactIvaSuperReducido)
+            Atributo(nodo, "factformatonumero", p.FactFormatoNumero)
+            Atributo(nodo, "factformatofecha", p.FactFormatoFecha)
+            Atributo(nodo, "factpagtotal", p.FactPagTotal)
+            Atributo(nodo, "filtroocr", p.FiltroOCR)
+            Atributo(nodo, "factbaseexenta", p.FactBaseExenta)
+            Atributo(nodo, "factretencion", p.FactRetencion)
+            Atributo(nodo, "factporcentajeretencion", p.FactPorcentajeRetencion)
             If p.Cuentas IsNot Nothing Then
                 Dim cuentas As XmlElement = nodo.AppendChild(doc.CreateElement("CUENTAS"))
                 For Each c As CProveedor.CCodigoCuentaCliente In p.Cuentas

@@ -19,12 +19,15 @@ Public Class PriviTixExportTests
         Dim dir = Preparar()
         Dim c = CUserFact.m_Configuracion
         c.BBDDConfig = Path.Combine(dir, "bbddDigifactin.db")
+        ' The supplier file as GuardarProveedores writes it, with a supplier known by NIF and name only.
+        CUserFact.m_Proveedores.Add(New CProveedor(CEmpresa.Persona.Juridica, CProveedor.Residencia.Residente, "B33333333", "Sin Direccion"))
+        M_Utilidades.GuardarProveedores(CUserFact.m_Proveedores)
 
         Assert.True(M_SQLite.ExportarProveedoresABd())
         Assert.True(M_SQLite.ExportarCExpABd())
 
         Dim proveedores = M_SQLite.ObtenerProveedoresBBDD()
-        Assert.Equal(2, proveedores.Count)
+        Assert.Equal(3, proveedores.Count)
         Assert.Equal("Papeleria Sur", proveedores.Item("B11111111").Nombre)
         Assert.Equal(15, proveedores.Item("B22222222").FactPorcentajeRetencion)
         Assert.Equal("dd/MM/yyyy", proveedores.Item("B22222222").FactFormatoFecha)

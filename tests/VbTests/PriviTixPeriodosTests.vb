@@ -102,15 +102,18 @@ Friend Module AlmacenPriviTix
         CUserFact.m_Configuracion = c
         Assert.Equal(0, c.CambiarProcesadas(Directory.CreateDirectory(Path.Combine(dir, "Procesadas")).FullName))
         c.SelladoTiempo = 0
-        File.WriteAllText(Path.Combine(dir, "prov.xml"), "<PROVEEDORES>" &
-            "<PROVEEDOR tipo=""1"" tiporesidencia=""2"" nif=""B11111111"" nombre=""Papeleria Sur"" direccion=""C/ Mayor 1"" codpostal=""41001"" ciudad=""Sevilla"" provincia=""Sevilla"" pais=""ESP - España"" tienefactreg=""True"" factivageneral=""1"" factivareducido=""0"" factivasuperreducido=""0"" />" &
-            "<PROVEEDOR tipo=""0"" tiporesidencia=""2"" nif=""B22222222"" nombre=""Juan Perez"" direccion=""C/ Rio 4"" codpostal=""41002"" ciudad=""Sevilla"" provincia=""Sevilla"" pais="""" tienefactreg=""False"" factivageneral=""0"" factivareducido=""1"" factivasuperreducido=""0"" factformatonumero=""#.##0,00"" factformatofecha=""dd/MM/yyyy"" factpagtotal=""1"" filtroocr=""3"" factbaseexenta=""0"" factretencion=""1"" factporcentajeretencion=""15"" /></PROVEEDORES>")
+        File.WriteAllText(Path.Combine(dir, "prov.xml"), "<PROVEEDORES/>")
         File.WriteAllText(Path.Combine(dir, "cexp.xml"), "<CUENTASEXPLOTACION>" &
             "<CUENTAEXPLOTACION tipo=""1"" nif=""A00000000"" nombre=""Empresa Uno"" direccion=""C/ Sol 2"" codpostal=""28001"" ciudad=""Madrid"" provincia=""Madrid"" pais=""ESP - España"" periodotributario=""0"" />" &
             "<CUENTAEXPLOTACION tipo=""0"" nif=""99999999R"" nombre=""Ana Lopez"" direccion=""C/ Luna 3"" codpostal=""8001"" ciudad=""Barcelona"" provincia=""Barcelona"" pais="""" periodotributario=""1"" /></CUENTASEXPLOTACION>")
         File.WriteAllText(Path.Combine(dir, "tipos.xml"), "<TIPOSDOCUMENTOS><TIPODOCUMENTO id=""Factura Certificada"" /></TIPOSDOCUMENTOS>")
         Assert.Equal(0, c.CambiarXMLConfigTiposDocumentos(Path.Combine(dir, "tipos.xml")))
         Assert.Equal(0, c.CambiarXMLConfigProveedores(Path.Combine(dir, "prov.xml")))
+        ' Two suppliers, in the file as the program writes it.
+        CUserFact.m_Proveedores.Add(New CProveedor(CEmpresa.Persona.Juridica, CProveedor.Residencia.Residente, "B11111111", "Papeleria Sur", "C/ Mayor 1", "41001", "Sevilla", "Sevilla") With {.TieneFactReg = True, .FactIvaReducido = 0, .FactIvaSuperReducido = 0})
+        CUserFact.m_Proveedores.Add(New CProveedor(CEmpresa.Persona.Fisica, CProveedor.Residencia.Residente, "B22222222", "Juan Perez", "C/ Rio 4", "41002", "Sevilla", "Sevilla", "") With {
+            .FactIvaGeneral = 0, .FactIvaSuperReducido = 0, .FactFormatoNumero = "#.##0,00", .FactFormatoFecha = "dd/MM/yyyy", .FactPagTotal = "1", .FiltroOCR = 3, .FactRetencion = 1, .FactPorcentajeRetencion = 15})
+        M_Utilidades.GuardarProveedores(CUserFact.m_Proveedores)
         Assert.Equal(0, c.CambiarXMLConfigCuentasExplotacion(Path.Combine(dir, "cexp.xml")))
         Dim pfx = CrearPfx(Path.Combine(dir, "firma.pfx"), "")
         Aceptando(Sub() Assert.True(c.AsignarCertificado(pfx) = 0, CUserFact.MensajesError))
