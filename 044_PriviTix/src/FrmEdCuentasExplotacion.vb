@@ -1030,10 +1030,10 @@ Friend Class FrmEdCuentasExplotacion
                 End If
             End If
         End If
-        DialogResult = System.Windows.Forms.DialogResult.OK
         NoPermitirCerrar = False
         ' The Close below raises FormClosing. Clearing these flags first keeps it from asking to
         ' save again. NoPermitirCerrar was cleared above so the close is not refused.
+        ' Mono raises it as soon as DialogResult is set, so that is set after them too.
         bHayCambios = False
         bCambiosCuentaSelec = False
         If bCambiosCuentaDefecto Then
@@ -1044,6 +1044,7 @@ Friend Class FrmEdCuentasExplotacion
                 DLLCOM.CUserFact.m_Configuracion.GuardarCambios()
             End If
         End If
+        DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
 

@@ -1509,12 +1509,11 @@ FinDeMismoNombre:
         End If
 
 
-        Me.DialogResult = System.Windows.Forms.DialogResult.OK
-
-
+        ' Mono raises FormClosing as soon as DialogResult is set, so the change flags are cleared before it.
         bHayCambios = False
 
         bCambiosProvSelec = False
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.TopMost = True
         ' Called even when no wait indicator was started.
         terminarEsperaPlain()

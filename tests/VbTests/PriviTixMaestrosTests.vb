@@ -36,19 +36,59 @@ Public Class PriviTixMaestrosTests
         PriviTixProcesoTests.PrepararSesion()
         M_Utilidades.GuardarProveedores(New ColProveedores)
         Using f As New FrmEdProveedores()
-            f.Show()
-            ' With no suppliers stored the form opens in add mode.
-            f.txtNif.Text = PriviTixProcesoTests.NifProveedor
-            f.txtNombre.Text = "SUMINISTROS NORTE SL"
-            f.btnAnnadir.PerformClick()
-            f.btnAnnadir.PerformClick()
-            f.txtNif.Text = "A87654323"
-            f.txtNombre.Text = "PAPELERIA SUR SA"
-            f.btnAnnadir.PerformClick()
-            f.btnGuardar.PerformClick()
+            Modal(f, Sub(d)
+                         ' With no suppliers stored the form opens in add mode.
+                         d.txtNif.Text = PriviTixProcesoTests.NifProveedor
+                         d.txtNombre.Text = "SUMINISTROS NORTE SL"
+                         d.btnAnnadir.PerformClick()
+                         d.btnAnnadir.PerformClick()
+                         d.txtNif.Text = "A87654323"
+                         d.txtNombre.Text = "PAPELERIA SUR SA"
+                         d.btnAnnadir.PerformClick()
+                         d.btnGuardar.PerformClick()
+                     End Sub)
         End Using
+        Assert.Equal(2, M_Utilidades.ObtenerProveedores().Count)
         Assert.Equal("PAPELERIA SUR SA", M_Utilidades.ProveedorPorNif("A87654323").Nombre)
         Assert.Equal("SUMINISTROS NORTE SL", M_Utilidades.ProveedorPorNif(PriviTixProcesoTests.NifProveedor).Nombre)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the editor modal, as the program does; rellenar fills it in and presses Guardar once it shows. A question
+    ''' asked meanwhile is answered Yes, as by a user who wants the changes kept.
+    ''' </summary>
+    Private Shared Sub Modal(Of T As Form)(f As T, rellenar As Action(Of T))
+        Dim preguntas As New Timer With {.Interval = 100}
+        AddHandler preguntas.Tick, Sub()
+                                       For Each m In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+                                           m.DialogResult = DialogResult.Yes
+                                       Next
+                                   End Sub
+        preguntas.Start()
+        PriviTixProcesoTests.Responder(rellenar)
+        f.ShowDialog()
+        preguntas.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub FrmEdCuentasExplotacion_RegistraUnaCuentaYLaGuardaUnaVez()
+        PriviTixProcesoTests.PrepararSesion()
+        ' Several accounts kept (the options' management type 1): the editor lets the user add one.
+        CUserFact.m_Configuracion.TipoGestion = 1
+        Dim cuentas As New ColCuentasExplotacion
+        cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "B11111119", "EMPRESA PRUEBA SL"))
+        M_Utilidades.GuardarCuentasExplotacion(cuentas)
+        Using f As New FrmEdCuentasExplotacion()
+            Modal(f, Sub(d)
+                         d.btnAnnadir.PerformClick()
+                         d.txtNif.Text = "A58818501"
+                         d.txtNombre.Text = "CUENTA NORTE SA"
+                         d.btnAnnadir.PerformClick()
+                         d.btnGuardar.PerformClick()
+                     End Sub)
+        End Using
+        Assert.Equal({"B11111119", "A58818501"}, M_Utilidades.ObtenerCuentasExplotacion().Select(Function(c) c.NIF).ToArray())
+        Assert.Equal("CUENTA NORTE SA", M_Utilidades.CuentaExplotacionPorNif("A58818501", True).Nombre)
     End Sub
 
     <Fact>
