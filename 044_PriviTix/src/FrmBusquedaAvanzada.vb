@@ -193,7 +193,7 @@ Friend Class FrmBusquedaAvanzada
         ' again.
         While SQueueCarpetas.Count > 0
             For Each carpeta As String In IO.Directory.GetDirectories(SQueueCarpetas.Dequeue)
-                carpeta = carpeta.Substring(carpeta.LastIndexOf("\") + 1)
+                carpeta = carpeta.Substring(carpeta.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
                 Dim letra As String = carpeta(0)
                 Dim inumero As Integer = 0
                 ' Only subfolders whose name starts with a digit become periods. Contains keeps a

@@ -64,7 +64,7 @@ Public Class PriviTixBusquedaTests
     End Sub
 
     <Fact>
-    Public Sub FrmBusquedaAvanzada_EnviaLasFacturasMarcadasAlEnvioEnSegundoPlano()
+    Public Sub FrmBusquedaAvanzada_ListaLosPeriodosYEnviaLasFacturasMarcadasAlEnvioEnSegundoPlano()
         Dim dir = Preparar()
         Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
         Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
@@ -72,8 +72,11 @@ Public Class PriviTixBusquedaTests
         Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(FenbeNiaTests.CopiaConector()))
         Dim temporales = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp")
 
+        ' The form opens on the default account and lists its periods.
+        CUserFact.m_Configuracion.CuentaPorDefecto = Cuenta1.NIF
         Using f As New FrmBusquedaAvanzada()
             f.Show()
+            Assert.Equal({"2024-03"}, f.cmbPeriodoTributario.Items.Cast(Of String)())
             f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
             Clic(f.btnBuscar)
             Dim espera = Diagnostics.Stopwatch.StartNew()
