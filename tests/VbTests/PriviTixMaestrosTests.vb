@@ -16,11 +16,15 @@ Public Class PriviTixMaestrosTests
     End Sub
 
     <Fact>
-    Public Sub FrmEdTiposDocumentos_AnnadeYGuardaUnTipo()
+    Public Sub FrmEdTiposDocumentos_ConSuIconoAnnadeYGuardaUnTipo()
         PriviTixProcesoTests.PrepararSesion()
         Dim tipo = "Ticket " & Guid.NewGuid.ToString("N").Substring(0, 6)
         Using f As New FrmEdTiposDocumentos()
             f.Show()
+            ' The icon the configuration names, read from the program's folder, not Windows Forms' default.
+            Using otra As New Form()
+                Assert.NotSame(otra.Icon, f.Icon)
+            End Using
             PriviTixProcesoTests.Responder(Of TormeNia.FrmInputBox)(Sub(d)
                                                    d.txtEntrada.Text = tipo
                                                    d.DialogResult = DialogResult.OK
