@@ -82,15 +82,7 @@ Public Class PriviTixBusquedaTests
             ' The form's lines and frames (PowerPacks shapes) are drawn behind the results, not over them.
             Assert.Same(f.pnResultados, f.pnDisplay.GetChildAtPoint(f.pnResultados.Location + New Drawing.Size(5, 5), GetChildAtPointSkip.Invisible))
             f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("EMPRESA PRUEBA SL")
-            Clic(f.btnBuscar)
-            Dim espera = Diagnostics.Stopwatch.StartNew()
-            Do Until (f.dgvResultados.Rows.Count = 2 AndAlso f.btnBuscar.Text = "&Buscar") OrElse espera.Elapsed.TotalSeconds > 30
-                Windows.Forms.Application.DoEvents()
-                Threading.Thread.Sleep(50)
-            Loop
-            Dim fila = f.dgvResultados.Rows.Cast(Of Windows.Forms.DataGridViewRow).Single(Function(r) r.Cells.Cast(Of Windows.Forms.DataGridViewCell).Any(Function(c) "F-2".Equals(c.Value)))
-            fila.Cells(fila.Cells.Count - 1).Value = True
-            Assert.Contains("FrmOpcEnviaraPlug: ", Aceptando(Sub() Clic(f.btnEnviarPlug)))
+            BuscarMarcarF2YEnviar(f)
         End Using
         ' The order numbers of the ticked invoices go in a temporary file to NtnSendToPugBG.exe, started beside the program
         ' (ended here: it would wait at the licence check's message).
@@ -148,6 +140,16 @@ Public Class PriviTixBusquedaTests
             f.Show()
             Assert.Equal({"2024-03"}, f.cmbPeriodoTributario.Items.Cast(Of String)())
             f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
+            BuscarMarcarF2YEnviar(f)
+        End Using
+        ' The ticked closed invoice's own order number goes to the background sender (ended here).
+        Dim lista = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Single(Function(t) File.ReadAllText(t) = "2 ")
+        Assert.NotNull(ArgumentosDelEnvioEnSegundoPlano(lista))
+        File.Delete(lista)
+    End Sub
+
+    ''' <summary>Searches in the open form, ticks F-2 of the two results and sends it to the plug-ins.</summary>
+    Private Sub BuscarMarcarF2YEnviar(f As FrmBusquedaAvanzada)
             Clic(f.btnBuscar)
             Dim espera = Diagnostics.Stopwatch.StartNew()
             Do Until (f.dgvResultados.Rows.Count = 2 AndAlso f.btnBuscar.Text = "&Buscar") OrElse espera.Elapsed.TotalSeconds > 30
@@ -157,11 +159,6 @@ Public Class PriviTixBusquedaTests
             Dim fila = f.dgvResultados.Rows.Cast(Of Windows.Forms.DataGridViewRow).Single(Function(r) r.Cells.Cast(Of Windows.Forms.DataGridViewCell).Any(Function(c) "F-2".Equals(c.Value)))
             fila.Cells(fila.Cells.Count - 1).Value = True
             Assert.Contains("FrmOpcEnviaraPlug: ", Aceptando(Sub() Clic(f.btnEnviarPlug)))
-        End Using
-        ' The ticked closed invoice's own order number goes to the background sender (ended here).
-        Dim lista = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Single(Function(t) File.ReadAllText(t) = "2 ")
-        Assert.NotNull(ArgumentosDelEnvioEnSegundoPlano(lista))
-        File.Delete(lista)
     End Sub
 
     Private Function Resultado(cuenta As String, numero As String) As CResultado
