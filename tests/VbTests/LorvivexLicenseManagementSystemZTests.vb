@@ -24,7 +24,7 @@ Public Class LorvivexLicenseManagementSystemZTests
         Dim i = 0
         Dim t As New Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
-                               Dim forms = Application.OpenForms.Cast(Of Form)().ToList()
+                               Dim forms = FormulariosAbiertos().ToList()
                                Dim box = forms.FirstOrDefault(Function(f) f.GetType().Name.Contains("MessageBox"))
                                If box IsNot Nothing Then
                                    texts.Add(String.Join("|", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(box)))))

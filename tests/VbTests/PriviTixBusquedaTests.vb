@@ -99,7 +99,7 @@ Public Class PriviTixBusquedaTests
         Dim mensajes As Integer
         Dim reloj As New Windows.Forms.Timer With {.Interval = 100}
         AddHandler reloj.Tick, Sub()
-                                   For Each m In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Where(Function(x) x.Modal).ToList()
+                                   For Each m In FormulariosAbiertos().Where(Function(x) x.Modal).ToList()
                                        mensajes += 1
                                        EstadoLicencia.YaComprobado = True
                                        EstadoLicencia.PermisoEjecutar = True
@@ -120,8 +120,8 @@ Public Class PriviTixBusquedaTests
             Threading.Thread.Sleep(100)
         Loop
         Assert.True(recibido())
-        Dim envio = Windows.Forms.Application.OpenForms.OfType(Of FrmEnviaraPlugins)().Single()
-        envio.Invoke(Sub() envio.Close())
+        Dim envio = FormulariosAbiertos().OfType(Of FrmEnviaraPlugins)().Single()
+        envio.EndInvoke(Publicar(envio, Sub() envio.Close()))
     End Sub
 
     <Fact>

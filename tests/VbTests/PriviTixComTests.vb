@@ -43,7 +43,7 @@ Public Class PriviTixComTests
         Dim textos As New List(Of String)
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso Not x.GetType().Assembly.FullName.StartsWith("xunit")).ToList()
+                               For Each f As Form In FormulariosAbiertos().Where(Function(x) x.Visible AndAlso Not x.GetType().Assembly.FullName.StartsWith("xunit")).ToList()
                                    textos.Add(f.GetType().Name & ": " & String.Join("|", f.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f)))))
                                    f.Close()
                                Next
@@ -65,11 +65,11 @@ Public Class PriviTixComTests
                                                  While Not hecho
                                                      Threading.Thread.Sleep(300)
                                                      Try
-                                                         For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.IsHandleCreated).ToList()
+                                                         For Each f In FormulariosAbiertos().Where(Function(x) x.Visible AndAlso x.IsHandleCreated).ToList()
                                                              SyncLock vistas
                                                                  If Not vistas.Contains(f.GetType().Name) Then vistas.Add(f.GetType().Name)
                                                              End SyncLock
-                                                             f.BeginInvoke(New Action(AddressOf f.Close))
+                                                             Publicar(f, AddressOf f.Close)
                                                          Next
                                                      Catch ex As InvalidOperationException ' the list changed meanwhile
                                                      End Try
@@ -192,10 +192,10 @@ Public Class PriviTixComTests
         Dim cerrador As New Threading.Thread(Sub()
                                                  Dim limite = Date.Now.AddSeconds(30)
                                                  While visto Is Nothing AndAlso Date.Now < limite
-                                                     visto = Application.OpenForms.OfType(Of FrmOpciones).FirstOrDefault()
+                                                     visto = FormulariosAbiertos().OfType(Of FrmOpciones).FirstOrDefault()
                                                      Threading.Thread.Sleep(200)
                                                  End While
-                                                 If visto IsNot Nothing Then visto.BeginInvoke(New Action(AddressOf visto.Close))
+                                                 If visto IsNot Nothing Then Publicar(visto, AddressOf visto.Close)
                                              End Sub)
         cerrador.Start()
         Assert.True(cuf.MostrarFormOpciones(), cuf.UltimaExcepcion)

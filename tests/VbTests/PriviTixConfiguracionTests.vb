@@ -69,7 +69,7 @@ Public Class PriviTixConfiguracionTests
         Dim eleccion As Func(Of FrmNoConfiguracion, RadioButton) = Function(f) f.rbContinuarRecuperar
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.OfType(Of FrmNoConfiguracion).Where(Function(x) x.Visible).ToList()
+                               For Each f In FormulariosAbiertos().OfType(Of FrmNoConfiguracion).Where(Function(x) x.Visible).ToList()
                                    vistos.Add(f.Name)
                                    eleccion(f).Checked = True
                                    f.btnAceptar.PerformClick()
@@ -137,7 +137,7 @@ Public Class PriviTixConfiguracionTests
         ' after it; the first one is chosen.
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+                               For Each f In FormulariosAbiertos().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
                                    Dim lista = If(TypeOf f Is FrmSelecDspUtilizar, CType(GetType(FrmSelecDspUtilizar).GetField("cmbDispositivos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), ComboBox), Nothing)
                                    If lista IsNot Nothing AndAlso lista.Items.Count > 0 Then
                                        lista.SelectedIndex = 0
@@ -165,7 +165,7 @@ Public Class PriviTixConfiguracionTests
     Private Shared Sub ConOpciones(accion As Action(Of FrmOpciones), responder As Func(Of Form, Boolean))
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+                               For Each f In FormulariosAbiertos().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
                                    If Not responder(f) Then f.Close()
                                Next
                            End Sub

@@ -64,7 +64,7 @@ Public Class PriviTixMaestrosTests
     Private Shared Sub Modal(Of T As Form)(f As T, rellenar As Action(Of T))
         Dim preguntas As New Timer With {.Interval = 100}
         AddHandler preguntas.Tick, Sub()
-                                       For Each m In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+                                       For Each m In FormulariosAbiertos().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
                                            m.DialogResult = DialogResult.Yes
                                        Next
                                    End Sub

@@ -49,7 +49,7 @@ Public Class PriviTixPanelTests
             panel.Show()
             Dim mensajes = PriviTixComTests.CerrandoMensajes(Sub() panel.AbrirControlFacturas())
             Assert.Contains(mensajes, Function(m) m.Contains("procesado de documentos"))
-            Assert.DoesNotContain(Application.OpenForms.Cast(Of Form), Function(f) TypeOf f Is FrmControlFacturasPro)
+            Assert.DoesNotContain(FormulariosAbiertos(), Function(f) TypeOf f Is FrmControlFacturasPro)
 
             ' Leaving (tray menu Salir) asks first; closing the question (not Yes) keeps the panel.
             mensajes = PriviTixComTests.CerrandoMensajes(Sub() panel.tsmnSalir.PerformClick())
@@ -79,11 +79,11 @@ Public Class PriviTixPanelTests
             GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(panel.CmdAbrirConfigurador, {EventArgs.Empty})
             Dim opciones As FrmOpciones = Nothing
             Assert.True(Esperar(Function()
-                                    opciones = Application.OpenForms.OfType(Of FrmOpciones).FirstOrDefault()
+                                    opciones = FormulariosAbiertos().OfType(Of FrmOpciones).FirstOrDefault()
                                     Return opciones IsNot Nothing AndAlso Not panel.CmdAbrirConfigurador.Enabled
                                 End Function))
             Assert.False(panel.Visible) ' in the tray meanwhile
-            opciones.BeginInvoke(New Action(AddressOf opciones.Close))
+            Publicar(opciones, AddressOf opciones.Close)
             Assert.True(Esperar(Function() panel.CmdAbrirConfigurador.Enabled))
             ' Back from the tray icon's menu.
             panel.tsmnMostrar.PerformClick()

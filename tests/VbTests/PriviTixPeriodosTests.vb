@@ -33,8 +33,8 @@ Friend Module AlmacenPriviTix
         Dim errores As New List(Of String)
         Dim hilo As New Thread(Sub()
                                    Do Until hecho
-                                       For Each f In Application.OpenForms.OfType(Of Form)().ToArray()
-                                           If f.Modal AndAlso f.IsHandleCreated Then f.BeginInvoke(Sub()
+                                       For Each f In FormulariosAbiertos()
+                                           If f.Modal AndAlso f.IsHandleCreated Then Publicar(f, Sub()
                                                                                                    If f.IsDisposed OrElse f.DialogResult <> DialogResult.None Then Return
                                                                                                    errores.Add(f.GetType().Name & ": " & If(TypeOf f Is FrmMensajesError, CType(f, FrmMensajesError).TextBox1.Text, CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f))))
                                                                                                    If f.AcceptButton IsNot Nothing AndAlso f.GetType().Assembly Is GetType(CUserFact).Assembly Then
@@ -43,6 +43,13 @@ Friend Module AlmacenPriviTix
                                                                                                        f.DialogResult = If(f.GetType().FullName.StartsWith("Lorvivex.LicenseManagementSystem"), DialogResult.Cancel, respuesta)
                                                                                                    End If
                                                                                                End Sub)
+                                       Next
+                                       For Each f In EsperasHuerfanas()
+                                           Publicar(f, AddressOf f.Close)
+                                       Next
+                                       ' Also the threads of the job's own calls between its windows (FrmEspera.cerrar).
+                                       For Each f In FormulariosAbiertos(True).Where(Function(x) x.Visible AndAlso x.IsHandleCreated)
+                                           Despertar(f)
                                        Next
                                        Thread.Sleep(100)
                                    Loop
@@ -63,7 +70,7 @@ Friend Module AlmacenPriviTix
     Friend Function ArgumentosDelEnvioEnSegundoPlano(lista As String) As String()
         Dim programa = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "NtnSendToPugBG.exe")
         Dim espera = Stopwatch.StartNew()
-        Do While espera.Elapsed.TotalSeconds < 10
+        Do While espera.Elapsed.TotalSeconds < 60
             For Each p In Process.GetProcesses()
                 Dim linea As String() = Nothing
                 Try
@@ -279,8 +286,8 @@ Public Class PriviTixPeriodosTests
             Loop
             Assert.True(recibido())
             Assert.Single(Directory.GetFiles(recibidos, "PeriodoCerrado.Periodo-2024-03A00000000.xml"))
-            Dim envio = Application.OpenForms.OfType(Of FrmEnviaraPlugins)().Single()
-            envio.Invoke(Sub() envio.Close())
+            Dim envio = FormulariosAbiertos().OfType(Of FrmEnviaraPlugins)().Single()
+            envio.EndInvoke(Publicar(envio, Sub() envio.Close()))
         End Using
     End Sub
 

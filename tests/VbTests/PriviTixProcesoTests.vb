@@ -73,7 +73,7 @@ Public Class PriviTixProcesoTests
     Friend Shared Sub Responder(Of T As Form)(respuesta As Action(Of T))
         Dim reloj As New Timer With {.Interval = 100}
         AddHandler reloj.Tick, Sub()
-                                   Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Modal)
+                                   Dim f = FormulariosAbiertos().OfType(Of T)().FirstOrDefault(Function(x) x.Modal)
                                    If f Is Nothing Then Return
                                    reloj.Stop()
                                    respuesta(f)

@@ -48,12 +48,12 @@ Public Class PriviTixTests
         Dim cerrador As New Thread(Sub()
                                        While Not hecho
                                            Thread.Sleep(300)
-                                           For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                           For Each f As Form In FormulariosAbiertos().ToList()
                                                Try
-                                                   f.Invoke(Sub()
-                                                                titulos.Add(f.Text)
-                                                                f.Close()
-                                                            End Sub)
+                                                   f.EndInvoke(Publicar(f, Sub()
+                                                                               titulos.Add(f.Text)
+                                                                               f.Close()
+                                                                           End Sub))
                                                Catch
                                                End Try
                                            Next
@@ -148,5 +148,34 @@ Public Class PriviTixTests
         Assert.Equal("B12345674", M_Utilidades.LimpiarCaracteresCIF("es b-1234.5674"))
         Assert.False(M_Utilidades.comprobarNombreArchivo("COM1"))
         Assert.True(M_Utilidades.comprobarNombreArchivo("Factura_2024"))
+    End Sub
+
+    ''' <summary>
+    ''' The job's close of a waiting window (terminarEsperaPlain) can come before the window's own thread has shown it:
+    ''' the window then closes as it loads, on its thread, and ShowDialog returns.
+    ''' </summary>
+    <Fact>
+    Public Sub FrmEspera_CerradaAntesDeMostrarseSeCierraEnSuHilo()
+        Dim espera As FrmEsperaPlain = Nothing
+        Dim construida As New ManualResetEventSlim, cerrada As New ManualResetEventSlim
+        Dim fallo As Exception = Nothing
+        Dim hilo As New Thread(Sub()
+                                   espera = New FrmEsperaPlain
+                                   construida.Set()
+                                   cerrada.Wait()
+                                   Try
+                                       espera.ShowDialog()
+                                   Catch ex As Exception
+                                       fallo = ex
+                                   End Try
+                               End Sub) With {.IsBackground = True}
+        hilo.SetApartmentState(ApartmentState.STA)
+        hilo.Start()
+        construida.Wait()
+        espera.cerrar()
+        cerrada.Set()
+        Assert.True(hilo.Join(10000))
+        Assert.Null(fallo)
+        Assert.True(espera.IsDisposed)
     End Sub
 End Class

@@ -23,9 +23,9 @@ Public Class PriviTixVisorTests
                                    Dim f As T = Nothing
                                    Do Until f IsNot Nothing AndAlso f.IsHandleCreated AndAlso f.Visible
                                        Thread.Sleep(100)
-                                       f = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                       f = FormulariosAbiertos().OfType(Of T)().FirstOrDefault()
                                    Loop
-                                   f.BeginInvoke(Sub()
+                                   Publicar(f, Sub()
                                                      Try
                                                          en(f)
                                                      Catch ex As Exception
@@ -64,7 +64,7 @@ Public Class PriviTixVisorTests
         Dim dialogos = Aceptando(Sub() Assert.Equal(0, r.VisorDocumento()), DialogResult.Yes)
 
         Assert.Null(falloVisor)
-        Assert.Equal({"FrmMetadatos: ", "FrmDocEnviado: ", "MessageBoxForm: Se"}, dialogos.Where(Function(d) Not d.StartsWith("FrmEspera") AndAlso Not d.StartsWith("frmClient")).Select(Function(d) Left(d, 18)).ToArray())
+        Assert.Equal({"FrmMetadatos: ", "FrmDocEnviado: ", "MessageBoxForm: Se"}, dialogos.Where(Function(d) Not d.StartsWith("frmClient")).Select(Function(d) Left(d, 18)).ToArray())
         resultados = Nothing
         Call New CBuscador().Buscar(Cuenta1.NIF, "F-1", "B22222222", "Factura Certificada", "", resultados)
         Assert.Single(resultados.Cast(Of CResultado))

@@ -66,7 +66,7 @@ Public Class QuabetraTests
         CultureInfo.CurrentCulture = New CultureInfo("es-ES")
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "frmClient").ToList()
+                               For Each f As Form In FormulariosAbiertos().Where(Function(x) x.GetType().Name = "frmClient").ToList()
                                    f.Close()
                                Next
                            End Sub

@@ -10,10 +10,10 @@ Public Class TormeNiaTests
     Private Shared Sub AlAbrirDialogos(accion As Action, alAbrir As Func(Of Form, Boolean))
         Dim fallo As Exception = Nothing
         Dim vistos As New List(Of Form)
-        Dim previos As List(Of Form) = Application.OpenForms.Cast(Of Form).ToList()
+        Dim previos As List(Of Form) = FormulariosAbiertos().ToList()
         Dim t As New System.Windows.Forms.Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso Not previos.Contains(x)).ToList()
+                               For Each f As Form In FormulariosAbiertos().Where(Function(x) x.Visible AndAlso Not previos.Contains(x)).ToList()
                                    Dim cerrar As Boolean = True
                                    If Not vistos.Contains(f) Then
                                        vistos.Add(f)
@@ -171,7 +171,7 @@ Public Class TormeNiaTests
             Dim limite As Date = Now.AddSeconds(20)
             Do While resultados.Count = 0 AndAlso Now < limite
                 Application.DoEvents()
-                Dim r As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Name = "FrmResultados" AndAlso x.Visible)
+                Dim r As Form = FormulariosAbiertos().FirstOrDefault(Function(x) x.Name = "FrmResultados" AndAlso x.Visible)
                 If r IsNot Nothing Then
                     r.Invoke(Sub()
                                  resultados.AddRange(r.Controls.Find("txtResultado", True).Select(Function(c) c.Text))
