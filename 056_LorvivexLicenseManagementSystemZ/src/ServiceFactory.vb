@@ -1,3 +1,6 @@
+Imports System.Runtime.Remoting
+Imports System.Runtime.Remoting.Messaging
+Imports System.Runtime.Remoting.Proxies
 Imports System.ServiceModel
 Imports Lorvivex.LicenseManagementSystem.ServiceProxy
 
@@ -20,8 +23,44 @@ Public Class ServiceFactory
     Public Function CreateMasterLicensesWebservice() As IMasterLicensesWebservice Implements IServiceFactory.CreateMasterLicensesWebservice
         Dim Factory As New ChannelFactory(Of IMasterLicensesWebservice)(New BasicHttpBinding With {.MaxReceivedMessageSize = Integer.MaxValue},
                                                                         New EndpointAddress(My.Settings.MasterLicensesWebservice))
-        Return Factory.CreateChannel()
+        Return CType(New SinContexto(Factory.CreateChannel()).GetTransparentProxy(), IMasterLicensesWebservice)
     End Function
+
+    ''' <summary>
+    ''' Makes each call of the channel on a pool thread. Under Mono the channel's HTTP request goes on in the caller's
+    ''' synchronization context; on a thread with windows (the agent's dialogs, the programs) that thread waits for the
+    ''' answer meanwhile, and now and then the call waited so for the whole send timeout (a minute).
+    ''' </summary>
+    Private Class SinContexto
+        Inherits RealProxy
+        Implements IRemotingTypeInfo
+
+        Private ReadOnly Canal As IMasterLicensesWebservice
+
+        Sub New(Canal As IMasterLicensesWebservice)
+            MyBase.New(GetType(IMasterLicensesWebservice))
+            Me.Canal = Canal
+        End Sub
+
+        Public Overrides Function Invoke(msg As IMessage) As IMessage
+            Dim Llamada = CType(msg, IMethodCallMessage)
+            Try
+                Dim Resultado = Task.Run(Function() Llamada.MethodBase.Invoke(Canal, Llamada.Args)).Result
+                Return New ReturnMessage(Resultado, Nothing, 0, Llamada.LogicalCallContext, Llamada)
+            Catch ex As AggregateException
+                Dim Fallo = ex.InnerException
+                If TypeOf Fallo Is Reflection.TargetInvocationException Then Fallo = Fallo.InnerException
+                Return New ReturnMessage(Fallo, Llamada)
+            End Try
+        End Function
+
+        Public Property TypeName As String Implements IRemotingTypeInfo.TypeName
+
+        ' The agent closes the channel through ICommunicationObject (CloseAndDispose).
+        Public Function CanCastTo(fromType As Type, o As Object) As Boolean Implements IRemotingTypeInfo.CanCastTo
+            Return fromType.IsInstanceOfType(Canal)
+        End Function
+    End Class
 
     Public Sub CloseAndDispose(Service As IMasterLicensesWebservice) Implements IServiceFactory.CloseAndDispose
         Dim Channel = CType(Service, ICommunicationObject)
