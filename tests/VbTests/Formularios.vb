@@ -39,7 +39,10 @@ Friend Module Formularios
     Private Function XFlush(pantalla As IntPtr) As Integer
     End Function
 
+    ' The display and the lock of Mono's X11 driver, read on each wake-up (the driver sets them when it starts).
     Private ReadOnly X11 As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11")
+    Private ReadOnly CampoPantalla As FieldInfo = X11.GetField("DisplayHandle", BindingFlags.NonPublic Or BindingFlags.Static)
+    Private ReadOnly CampoBloqueo As FieldInfo = X11.GetField("XlibLock", BindingFlags.NonPublic Or BindingFlags.Static)
 
     ''' <summary>
     ''' Wakes the thread of f. Mono's X11 driver has one wake-up socket that one thread running forms waits on at a time:
@@ -50,8 +53,8 @@ Friend Module Formularios
         If Not f.IsHandleCreated Then Return
         Try
             Dim ventana = f.Handle
-            Dim pantalla = CType(X11.GetField("DisplayHandle", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), IntPtr)
-            SyncLock X11.GetField("XlibLock", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+            Dim pantalla = CType(CampoPantalla.GetValue(Nothing), IntPtr)
+            SyncLock CampoBloqueo.GetValue(Nothing)
                 ' An XClientMessageEvent (type 33, format 32) in the 24 longs of an XEvent.
                 Dim evento(23) As Long
                 evento(0) = 33 : evento(3) = pantalla.ToInt64() : evento(4) = ventana.ToInt64() : evento(6) = 32
