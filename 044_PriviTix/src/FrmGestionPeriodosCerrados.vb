@@ -1294,7 +1294,7 @@ Public Class FrmGestionPeriodosCerrados
                                 If resultadoBusqueda.Factura_Certificada.Suplidos > 0 Then buffer = buffer & Format(Math.Round(resultadoBusqueda.Factura_Certificada.Suplidos, 2), "0.00").Replace(",", ".") & ";" Else buffer &= ";"
                                 If resultadoBusqueda.Factura_Certificada.Retencion > 0 Then buffer = buffer & Format(Math.Round(resultadoBusqueda.Factura_Certificada.Retencion, 2), "0.00").Replace(",", ".") & ";" Else buffer &= ";"
                                 buffer = buffer & Format(Math.Round(resultadoBusqueda.Factura_Certificada.Total, 2), "0.00").Replace(",", ".") & ";"
-                                buffer = buffer & IO.File.GetLastWriteTime(resultadoBusqueda.Factura_Certificada.RutaDocumento).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture) & ";"
+                                buffer = buffer & IO.File.GetLastWriteTime(resultadoBusqueda.RutaArchivo).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture) & ";"
                                 Dim rutaIndice As String = M_Global.rutaArchivoIndice(resultadoBusqueda.Factura_Certificada.NumOrden, resultadoBusqueda.Factura_Certificada.TipoDocumento.Tipo)
                                 buffer = buffer & IO.File.GetLastWriteTime(rutaIndice).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture) & ";"
                                 buffer = buffer & resultadoBusqueda.Factura_Certificada.RutaDocumento.ToString & ";"

@@ -1411,7 +1411,7 @@ Friend Class FrmPeriodosLiquidacion
                     ' The digitization date is the last write time of the document file, and the
                     ' registration date is the last write time of its index file. Both use the
                     ' invariant format "dd/MM/yyyy HH:mm".
-                    buffer &= System.IO.File.GetLastWriteTime(res.Factura_Certificada.RutaDocumento).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture) & ";"
+                    buffer &= System.IO.File.GetLastWriteTime(res.RutaArchivo).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture) & ";"
                     Dim rutaIndice As String = M_Global.rutaArchivoIndice(res.Factura_Certificada.NumOrden, res.Factura_Certificada.TipoDocumento.Tipo)
                     ' The last field of a line has no trailing separator.
                     buffer &= System.IO.File.GetLastWriteTime(rutaIndice).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture)

@@ -245,6 +245,10 @@ Public Class PriviTixPeriodosTests
                     caso.Item1.Rows(0).Cells(caso.Item1.Columns.Count - 1).Value = True
                     Aceptando(Sub() Clic(caso.Item2))
                     Assert.Contains(";" & caso.Item3 & ";", File.ReadAllText(Path.Combine(dir, "csv", "ResultadosPeriodos.csv")))
+                    ' Each line's digitization date is its own PDF's last write time.
+                    For Each l In File.ReadAllLines(Path.Combine(dir, "csv", "ResultadosPeriodos.csv")).Skip(1).Select(Function(x) x.Split(";"c))
+                        Assert.Equal(File.GetLastWriteTime(Path.ChangeExtension(RutaFactura(Cuenta1, CDate(l(1)), l(4), l(5)), "pdf")).ToString("dd/MM/yyyy HH:mm", Globalization.CultureInfo.InvariantCulture), l(16))
+                    Next
                 Next
                 Dim csv = File.ReadAllText(Path.Combine(dir, "csv", "ResultadosPeriodos.csv"))
                 Assert.Contains("Empresa Uno;", csv)
@@ -342,6 +346,7 @@ Public Class PriviTixPeriodosTests
             Aceptando(Sub() Clic(f.btnExportarPeriodosAbiertosCSV))
             Dim csv = File.ReadAllText(Path.Combine(dir, "csv", "ResultadosPeriodos.csv"))
             Assert.Contains(vbNewLine & "Ana Lopez;09/05/2024;2024-04--06;Papeleria Sur;B11111111;E-1;", csv)
+            Assert.Equal(File.GetLastWriteTime(Path.Combine(noProcesadas, "E-1.pdf")).ToString("dd/MM/yyyy HH:mm", Globalization.CultureInfo.InvariantCulture), csv.Split({vbNewLine}, StringSplitOptions.None)(1).Split(";"c)(16))
 
             marcar()
             Assert.Contains("No tiene licencia", String.Join("", Aceptando(Sub() Clic(f.firmarPeriodo))))

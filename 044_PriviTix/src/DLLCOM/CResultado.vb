@@ -1886,6 +1886,7 @@ Namespace DLLCOM
             If Not File.Exists(dirBusqueda) Then
                 dirBusqueda = Path.Combine(CUserFact.m_Configuracion.NoProcesadas, tipoDocumento, UsuarioWeb, m_Direccion)
             End If
+            m_Direccion = dirBusqueda
             Dim certificadoBuffer As Byte() = sBtiff.ToByteArray(dirBusqueda)
 
 
