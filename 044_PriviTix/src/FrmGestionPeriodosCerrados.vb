@@ -511,12 +511,12 @@ Public Class FrmGestionPeriodosCerrados
         Dim fechafactura As String = nodo.Attributes("fecha").Value
         Dim fechaFactura_Date = CargaGeneralLic.FechaADate(fechafactura)
         Dim fechaPeriodo = periodo.Split("-")(0)
-        ' Period folder names are expected as year, "-", start month, "--", end month. For
-        ' example, "AAAA-01--03" gives the range from day 1 of month 01 to the last day of month
-        ' 03. Without "--", IndexOf returns -1 and Substring throws, which aborts the whole import
-        ' in the caller.
-        Dim mesPeriodo = periodo.Substring(periodo.IndexOf("--") - 2, 2)
-        Dim olPeriodo = periodo.Substring(periodo.IndexOf("--") + 2)
+        ' Period folder names are year, "-", month for a monthly account, or year, "-", start
+        ' month, "--", end month for a quarterly one. For example, "AAAA-01--03" gives the range
+        ' from day 1 of month 01 to the last day of month 03, and "AAAA-05" the whole of month 05:
+        ' the start month follows the first "-" and the end month the last one.
+        Dim mesPeriodo = periodo.Split("-")(1)
+        Dim olPeriodo = periodo.Substring(periodo.LastIndexOf("-") + 1)
         ' DaysInMonth with the year and the end month gives that month's last day, so a period
         ' ending in February ends on the 29th in leap years.
         Dim agnoBisiesto = Date.DaysInMonth(fechaPeriodo, olPeriodo).ToString("D2")

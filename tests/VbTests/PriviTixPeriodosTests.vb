@@ -356,6 +356,26 @@ Public Class PriviTixPeriodosTests
     End Sub
 
     <Fact>
+    Public Sub FrmGestionPeriodosCerrados_ImportaDelErpAlPeriodoDeUnaCuentaMensual()
+        Dim dir = Preparar()
+        Dim c = CUserFact.m_Configuracion
+        Dim noProcesadas = Directory.CreateDirectory(Path.Combine(dir, "NoProcesadas", "Factura Certificada")).FullName
+        Assert.Equal(0, c.CambiarNoProcesadas(Path.GetDirectoryName(noProcesadas)))
+        CrearPdf(Path.Combine(noProcesadas, "E-1.pdf"), "E-1")
+        Dim erp = Path.Combine(dir, "erp.xml")
+        File.WriteAllText(erp, "<FACTURAS><FACTURA periodo=""2024-05"" numerofactura=""E-1"" fecha=""09/05/2024"" total=""121"" numeroregistro=""R1"" baseexenta=""0"" pdffirmado=""E-1.pdf"">" &
+                               "<CUENTAEXPLOTACION nif=""A00000000"" /><PROVEEDOR nif=""B11111111"" /><REGISTROSIVA><REGISTROIVA tipo=""21"" iva=""21"" baseimponible=""100"" /></REGISTROSIVA></FACTURA></FACTURAS>")
+        Dim f As FrmGestionPeriodosCerrados = Nothing
+        Aceptando(Sub() f = New FrmGestionPeriodosCerrados())
+        CUserFact.m_Configuracion = c
+        Using f
+            f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
+            Dim avisos = Aceptando(Sub() Assert.True(f.ImportarFacturas(erp)))
+            Assert.True(File.Exists(Path.Combine(c.Procesadas, "A00000000", "2024-05", "indFacturas.xml")), String.Join(" ", avisos))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FrmGestionPeriodosCerrados_AvisaDeUnNumeroDeFacturaRepetidoAlImportar()
         Dim dir = Preparar()
         Dim c = CUserFact.m_Configuracion
