@@ -311,9 +311,12 @@ Public Class PriviTixPeriodosTests
         Assert.Equal(0, c.CambiarRutaExportacionCSV(Directory.CreateDirectory(Path.Combine(dir, "csv")).FullName))
         c.GestionPeriodosCerrados = 1
         CrearPdf(Path.Combine(noProcesadas, "E-1.pdf"), "E-1")
+        CrearPdf(Path.Combine(noProcesadas, "E-2.pdf"), "E-2")
         Dim erp = Path.Combine(dir, "erp.xml")
         File.WriteAllText(erp, "<FACTURAS><FACTURA periodo=""2024-05"" numerofactura=""E-1"" fecha=""09/05/2024"" total=""121"" numeroregistro=""R1"" baseexenta=""0"" pdffirmado=""E-1.pdf"">" &
-                               "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B11111111"" /><REGISTROSIVA><REGISTROIVA tipo=""21"" iva=""21"" baseimponible=""100"" /></REGISTROSIVA></FACTURA></FACTURAS>")
+                               "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B11111111"" /><REGISTROSIVA><REGISTROIVA tipo=""21"" iva=""21"" baseimponible=""100"" /></REGISTROSIVA></FACTURA>" &
+                               "<FACTURA periodo=""2024-05"" numerofactura=""E-2"" fecha=""20/05/2024"" total=""220"" numeroregistro=""R2"" baseexenta=""0"" pdffirmado=""E-2.pdf"">" &
+                               "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B22222222"" /><REGISTROSIVA><REGISTROIVA tipo=""10"" iva=""20"" baseimponible=""200"" /></REGISTROSIVA></FACTURA></FACTURAS>")
 
         Dim f As FrmGestionPeriodosCerrados = Nothing
         ' The form's own CUserFact loads the saved configuration; the store's is put back.
@@ -335,13 +338,14 @@ Public Class PriviTixPeriodosTests
             PruebasPdf.Validado(New GalreTec.SignPdf()).CrearIndPeriodos(indPeriodos, New GalreTec.CCuentaExplotacionSignPDF With {.NIF = "99999999R"}, "2024-04--06", indice, rutaIndPeriodos, facturas, True)
             Aceptando(Sub() f.cbSemi.Checked = Not f.cbSemi.Checked)
             Assert.Equal({"2024-04--06"}, f.dgvPeriodos.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
-            Assert.Equal(1, CInt(f.dgvPeriodos.Rows(0).Cells(1).Value))
+            Assert.Equal(2, CInt(f.dgvPeriodos.Rows(0).Cells(1).Value))
 
             Dim marcar = Sub() f.dgvPeriodos.Rows(0).Cells(f.dgvPeriodos.Columns.Count - 1).Value = True
             marcar()
             Aceptando(Sub() Clic(f.btnExportarPeriodosAbiertosCSV))
             Dim csv = File.ReadAllText(Path.Combine(dir, "csv", "ResultadosPeriodos.csv"))
-            Assert.Contains(vbNewLine & "Ana Lopez;09/05/2024;2024-04--06;Papeleria Sur;B11111111;E-1;", csv)
+            Assert.Contains(vbNewLine & "Ana Lopez;09/05/2024;2024-04--06;Papeleria Sur;B11111111;E-1;100.00(21%);21.00;;;;;;;;121.00;", csv)
+            Assert.Contains(vbNewLine & "Ana Lopez;20/05/2024;2024-04--06;Juan Perez;B22222222;E-2;200.00(10%);20.00;;;;;;;;220.00;", csv)
 
             marcar()
             Assert.Contains("No tiene licencia", String.Join("", Aceptando(Sub() Clic(f.firmarPeriodo))))

@@ -742,6 +742,8 @@ Namespace DLLCOM
                 Catch ex As Exception
                     m_Datos.Add(CDatoFactura.ETipoDato.Fecha, CDatoFactura.ETipoIntroduccion.Manual, nodo.Attributes("fecha").Value)
                     m_Datos.Add(CDatoFactura.ETipoDato.Numero, CDatoFactura.ETipoIntroduccion.Manual, nodo.Attributes("numerofactura").Value)
+                    m_Datos.Add(CDatoFactura.ETipoDato.Total, CDatoFactura.ETipoIntroduccion.Manual, nodo.Attributes("total").Value)
+                    m_RutaDocumento = nodo.Attributes("pdffirmado").Value
 
                     m_NumeroFacturaRec = nodo.Attributes("numerofactura").Value
                 End Try
@@ -882,7 +884,7 @@ Namespace DLLCOM
                                 ' TIPOIVA is written with ',' as decimal separator, so CDbl gives
                                 ' 10.5 for "10,5" only under a culture whose decimal separator is
                                 ' ','.
-                                If vtip.Valor(CDate(Datos.Item(CDatoFactura.ETipoDato.Fecha).Valor)) = CDbl(nodDatoFactura.SelectSingleNode(C_TIPO_IVA).InnerText) Then
+                                If vtip.Valor(CDate(Datos.Item(CDatoFactura.ETipoDato.Fecha).Valor)) = CDbl(If(nodDatoFactura.SelectSingleNode(C_TIPO_IVA), nodDatoFactura.Attributes("tipo")).InnerText) Then
                                     tipoIva = vtip
                                     Exit For
                                 End If
@@ -898,8 +900,8 @@ Namespace DLLCOM
                         tipoIva = CUserFact.m_Configuracion.TiposIVA.Item("General")
                     End If
 
-                    m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Base_Imponible), AsignarTipoIntroduccion(nodDatoFactura.SelectSingleNode(C_BASE_IMPONIBLE)), tipoIva, Nothing, nodDatoFactura.SelectSingleNode(C_BASE_IMPONIBLE).InnerText)
-                    m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Impuesto), AsignarTipoIntroduccion(nodDatoFactura.SelectSingleNode(C_IMPORTE_IVA)), tipoIva, Nothing, nodDatoFactura.SelectSingleNode(C_IMPORTE_IVA).InnerText)
+                    m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Base_Imponible), AsignarTipoIntroduccion(If(nodDatoFactura.SelectSingleNode(C_BASE_IMPONIBLE), nodDatoFactura)), tipoIva, Nothing, If(nodDatoFactura.SelectSingleNode(C_BASE_IMPONIBLE), nodDatoFactura.Attributes("baseimponible")).InnerText)
+                    m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Impuesto), AsignarTipoIntroduccion(If(nodDatoFactura.SelectSingleNode(C_IMPORTE_IVA), nodDatoFactura)), tipoIva, Nothing, If(nodDatoFactura.SelectSingleNode(C_IMPORTE_IVA), nodDatoFactura.Attributes("iva")).InnerText)
                 ElseIf nodDatoFactura.Name = C_LINEADETALLE Then
                     tipo = CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.LineasDetalle)
                     Dim vlinDetalle As New CLineaDetalleFactura
