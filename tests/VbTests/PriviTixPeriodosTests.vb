@@ -315,9 +315,12 @@ Public Class PriviTixPeriodosTests
         Assert.Equal(0, c.CambiarRutaExportacionCSV(Directory.CreateDirectory(Path.Combine(dir, "csv")).FullName))
         c.GestionPeriodosCerrados = 1
         CrearPdf(Path.Combine(noProcesadas, "E-1.pdf"), "E-1")
+        CrearPdf(Path.Combine(noProcesadas, "E-2.pdf"), "E-2")
         Dim erp = Path.Combine(dir, "erp.xml")
         File.WriteAllText(erp, "<FACTURAS><FACTURA periodo=""2024-05"" numerofactura=""E-1"" fecha=""09/05/2024"" total=""121"" numeroregistro=""R1"" baseexenta=""0"" pdffirmado=""E-1.pdf"">" &
-                               "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B11111111"" /><REGISTROSIVA><REGISTROIVA tipo=""21"" iva=""21"" baseimponible=""100"" /></REGISTROSIVA></FACTURA></FACTURAS>")
+                               "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B11111111"" /><REGISTROSIVA><REGISTROIVA tipo=""21"" iva=""21"" baseimponible=""100"" /></REGISTROSIVA></FACTURA>" &
+                               "<FACTURA periodo=""2024-05"" numerofactura=""E-2"" fecha=""20/05/2024"" total=""220"" numeroregistro=""R2"" baseexenta=""0"" pdffirmado=""E-2.pdf"">" &
+                               "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B22222222"" /><REGISTROSIVA><REGISTROIVA tipo=""10"" iva=""20"" baseimponible=""200"" /></REGISTROSIVA></FACTURA></FACTURAS>")
 
         Dim f As FrmGestionPeriodosCerrados = Nothing
         ' The form's own CUserFact loads the saved configuration; the store's is put back.
@@ -339,13 +342,14 @@ Public Class PriviTixPeriodosTests
             PruebasPdf.Validado(New GalreTec.SignPdf()).CrearIndPeriodos(indPeriodos, New GalreTec.CCuentaExplotacionSignPDF With {.NIF = "99999999R"}, "2024-04--06", indice, rutaIndPeriodos, facturas, True)
             Aceptando(Sub() f.cbSemi.Checked = Not f.cbSemi.Checked)
             Assert.Equal({"2024-04--06"}, f.dgvPeriodos.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
-            Assert.Equal(1, CInt(f.dgvPeriodos.Rows(0).Cells(1).Value))
+            Assert.Equal(2, CInt(f.dgvPeriodos.Rows(0).Cells(1).Value))
 
             Dim marcar = Sub() f.dgvPeriodos.Rows(0).Cells(f.dgvPeriodos.Columns.Count - 1).Value = True
             marcar()
             Aceptando(Sub() Clic(f.btnExportarPeriodosAbiertosCSV))
             Dim csv = File.ReadAllText(Path.Combine(dir, "csv", "ResultadosPeriodos.csv"))
-            Assert.Contains(vbNewLine & "Ana Lopez;09/05/2024;2024-04--06;Papeleria Sur;B11111111;E-1;", csv)
+            Assert.Contains(vbNewLine & "Ana Lopez;09/05/2024;2024-04--06;Papeleria Sur;B11111111;E-1;100.00(21%);21.00;;;;;;;;121.00;", csv)
+            Assert.Contains(vbNewLine & "Ana Lopez;20/05/2024;2024-04--06;Juan Perez;B22222222;E-2;200.00(10%);20.00;;;;;;;;220.00;", csv)
             Assert.Equal(File.GetLastWriteTime(Path.Combine(noProcesadas, "E-1.pdf")).ToString("dd/MM/yyyy HH:mm", Globalization.CultureInfo.InvariantCulture), csv.Split({vbNewLine}, StringSplitOptions.None)(1).Split(";"c)(16))
 
             marcar()
@@ -357,6 +361,26 @@ Public Class PriviTixPeriodosTests
             Assert.False(File.Exists(indice))
             Assert.Equal("-99", CUserFact.ObtenerPeriodos(Cuenta2).Cast(Of CPeriodoLiquidacion).Single().Estado)
             Assert.Empty(f.dgvPeriodos.Rows)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FrmGestionPeriodosCerrados_ImportaDelErpAlPeriodoDeUnaCuentaMensual()
+        Dim dir = Preparar()
+        Dim c = CUserFact.m_Configuracion
+        Dim noProcesadas = Directory.CreateDirectory(Path.Combine(dir, "NoProcesadas", "Factura Certificada")).FullName
+        Assert.Equal(0, c.CambiarNoProcesadas(Path.GetDirectoryName(noProcesadas)))
+        CrearPdf(Path.Combine(noProcesadas, "E-1.pdf"), "E-1")
+        Dim erp = Path.Combine(dir, "erp.xml")
+        File.WriteAllText(erp, "<FACTURAS><FACTURA periodo=""2024-05"" numerofactura=""E-1"" fecha=""09/05/2024"" total=""121"" numeroregistro=""R1"" baseexenta=""0"" pdffirmado=""E-1.pdf"">" &
+                               "<CUENTAEXPLOTACION nif=""A00000000"" /><PROVEEDOR nif=""B11111111"" /><REGISTROSIVA><REGISTROIVA tipo=""21"" iva=""21"" baseimponible=""100"" /></REGISTROSIVA></FACTURA></FACTURAS>")
+        Dim f As FrmGestionPeriodosCerrados = Nothing
+        Aceptando(Sub() f = New FrmGestionPeriodosCerrados())
+        CUserFact.m_Configuracion = c
+        Using f
+            f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
+            Dim avisos = Aceptando(Sub() Assert.True(f.ImportarFacturas(erp)))
+            Assert.True(File.Exists(Path.Combine(c.Procesadas, "A00000000", "2024-05", "indFacturas.xml")), String.Join(" ", avisos))
         End Using
     End Sub
 
