@@ -96,7 +96,9 @@ Friend Module M_Utilidades
 
     ''' <summary>
     ''' XML del documento de la línea de índice. El de un período cerrado es el archivo del cierre
-    ''' con solo la factura que señala la XPath que sigue a '?'.
+    ''' con solo la factura que señala la XPath que sigue a '?'; con GestionPeriodosCerrados = 0, esa
+    ''' factura firmada en la forma de modFactura: RECEPTOR el NIF del cierre, PERIODO la carpeta del
+    ''' cierre y VERIFICADA True, como toda factura de un período cerrado.
     ''' </summary>
     Public Function ObtenerFacturaXML(sLinea As String) As String
         If Not sLinea.Contains("?") Then Return File.ReadAllText(RutaXML(sLinea))
@@ -106,7 +108,14 @@ Friend Module M_Utilidades
         For Each otra As XmlNode In doc.SelectNodes("//CIERRE/FACTURAS/FACTURA").Cast(Of XmlNode).Where(Function(f) f IsNot factura).ToList()
             otra.ParentNode.RemoveChild(otra)
         Next
-        Return doc.OuterXml
+        If CUserFact.m_Configuracion.GestionPeriodosCerrados <> 0 Then Return doc.OuterXml
+        Dim unica As New XmlDocument
+        unica.LoadXml(My.Resources.modFactura)
+        unica.SelectSingleNode("//CABECERA/RECEPTOR").InnerText = factura.SelectSingleNode("../../RECEPTOR/NIF").InnerText
+        unica.SelectSingleNode("//CABECERA/PERIODO").InnerText = Path.GetFileName(Path.GetDirectoryName(RutaXML(sLinea)))
+        unica.SelectSingleNode("//CABECERA/VERIFICADA").InnerText = CStr(True)
+        unica.DocumentElement.ReplaceChild(unica.ImportNode(factura, True), unica.DocumentElement("FACTURA"))
+        Return unica.OuterXml
     End Function
 
     ''' <summary>

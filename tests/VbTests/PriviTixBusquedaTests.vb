@@ -65,16 +65,7 @@ Public Class PriviTixBusquedaTests
 
     <Fact>
     Public Sub FrmBusquedaAvanzada_EnviaLasFacturasMarcadasALosConectoresPorElEnvioEnSegundoPlano()
-        Dim dir = Preparar()
-        ' A certified invoice registered as the processing screen registers it (under its order number), and one more.
-        CUserFact.m_TiposDatos = New ColTiposDatos
-        Dim factura = PriviTixProcesoTests.FacturaDe("F-2", Path.Combine(dir, "doc.tif"), "Factura Certificada")
-        Assert.True(factura.Registrar("", CrearPdf(Path.Combine(dir, "doc.pdf"), "F-2"), False), CUserFact.MensajesError)
-        Registrar(dir, factura.CuentaExplotacion, 7, "B11111111", "F-1", #3/5/2024#, 100)
-        Dim gestor = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
-        CUserFact.oGestorPlugins = gestor
-        Assert.Equal(0, gestor.AddConector(FenbeNiaTests.CopiaConector()))
-        Assert.Equal(0, gestor.AddUsuarioConector(factura.CuentaExplotacion.NIF, "ana", "", "", ""))
+        Dim factura = RegistrarF2YF1(Preparar())
         Dim temporales = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp")
 
         Using f As New FrmBusquedaAvanzada()
@@ -89,11 +80,19 @@ Public Class PriviTixBusquedaTests
         Dim lista = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Single(Function(t) File.ReadAllText(t) = factura.NumOrden & " ")
         Dim argumentos = ArgumentosDelEnvioEnSegundoPlano(lista)
         Assert.Equal({"-todos", "0", "-archivo", lista}, argumentos)
+        EnviarEnSegundoPlano(argumentos)
+    End Sub
 
-        ' Its Sub Main, run here (the usage-code gate can only be passed in-process). Its CUserFact reads the saved
-        ' configuration, makes its own plug-in manager, which stops at 024's usage code, and meets the licence check of a
-        ' fresh start, which refuses here: at the refusal's message, the state past both (the store's configuration).
+    ''' <summary>
+    ''' Runs the background sender's Sub Main with argumentos here (the usage-code gate can only be passed in-process). Its
+    ''' CUserFact reads the saved configuration, makes its own plug-in manager, which stops at 024's usage code, and meets
+    ''' the licence check of a fresh start, which refuses here: at the refusal's message, the state past both (the store's
+    ''' configuration and plug-in manager). F-2's PDF then reaches the folder connector and the list file is gone.
+    ''' </summary>
+    Private Sub EnviarEnSegundoPlano(argumentos As String())
+        Dim lista = argumentos.Last()
         Dim configuracion = CUserFact.m_Configuracion
+        Dim gestor = CUserFact.oGestorPlugins
         EstadoLicencia.YaComprobado = False
         EstadoLicencia.PermisoEjecutar = False
         Dim mensajes As Integer
@@ -108,12 +107,13 @@ Public Class PriviTixBusquedaTests
                                        m.Close()
                                    Next
                                End Sub
+        Dim recibidos = CarpetaRecibidos()
+        If File.Exists(Path.Combine(recibidos, "F-2.pdf")) Then File.Delete(Path.Combine(recibidos, "F-2.pdf")) ' left by the other send
         reloj.Start()
         NtnSendToPugBG.EnvioEnSegundoPlano.Main(argumentos)
         reloj.Stop()
         Assert.NotEqual(0, mensajes)
         Assert.False(File.Exists(lista))
-        Dim recibidos = CarpetaRecibidos()
         Dim recibido = Function() Directory.Exists(recibidos) AndAlso Directory.GetFiles(recibidos, "F-2.pdf").Any()
         Dim espera2 = Diagnostics.Stopwatch.StartNew()
         Do Until recibido() OrElse espera2.Elapsed.TotalSeconds > 30
@@ -126,27 +126,36 @@ Public Class PriviTixBusquedaTests
 
     <Fact>
     Public Sub FrmBusquedaAvanzada_ListaLosPeriodosYEnviaElNumeroDeOrdenDeCadaFacturaCerrada()
-        Dim dir = Preparar()
-        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
-        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
-        Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 3, 2024).Firmar()) ' both are closed invoices now
-        CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
-        Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(FenbeNiaTests.CopiaConector()))
+        Dim factura = RegistrarF2YF1(Preparar())
+        Assert.Equal(0, New CPeriodoLiquidacion(factura.CuentaExplotacion, 3, 2024).Firmar(True)) ' both are closed invoices now
         Dim temporales = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp")
 
         ' The form opens on the default account and lists its periods.
-        CUserFact.m_Configuracion.CuentaPorDefecto = Cuenta1.NIF
+        CUserFact.m_Configuracion.CuentaPorDefecto = factura.CuentaExplotacion.NIF
         Using f As New FrmBusquedaAvanzada()
             f.Show()
             Assert.Equal({"2024-03"}, f.cmbPeriodoTributario.Items.Cast(Of String)())
-            f.cmbCuentasExplotacion.SelectedIndex = f.cmbCuentasExplotacion.FindStringExact("Empresa Uno")
             BuscarMarcarF2YEnviar(f)
         End Using
-        ' The ticked closed invoice's own order number goes to the background sender (ended here).
-        Dim lista = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Single(Function(t) File.ReadAllText(t) = "2 ")
-        Assert.NotNull(ArgumentosDelEnvioEnSegundoPlano(lista))
-        File.Delete(lista)
+        ' The ticked closed invoice's own order number goes to the background sender, which sends it.
+        Dim lista = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporales).Single(Function(t) File.ReadAllText(t) = factura.NumOrden & " ")
+        EnviarEnSegundoPlano(ArgumentosDelEnvioEnSegundoPlano(lista))
     End Sub
+
+    ''' <summary>
+    ''' F-2, a certified invoice registered as the processing screen registers it (under its order number), and F-1 in the
+    ''' same account and period; the folder connector, with a user for the account, in the plug-in manager.
+    ''' </summary>
+    Private Function RegistrarF2YF1(dir As String) As CFactura
+        CUserFact.m_TiposDatos = New ColTiposDatos
+        Dim factura = PriviTixProcesoTests.FacturaDe("F-2", Path.Combine(dir, "doc.tif"), "Factura Certificada")
+        Assert.True(factura.Registrar("", CrearPdf(Path.Combine(dir, "doc.pdf"), "F-2"), False), CUserFact.MensajesError)
+        Registrar(dir, factura.CuentaExplotacion, 7, "B11111111", "F-1", #3/5/2024#, 100)
+        CUserFact.oGestorPlugins = FenbeNiaTests.GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddConector(FenbeNiaTests.CopiaConector()))
+        Assert.Equal(0, CUserFact.oGestorPlugins.AddUsuarioConector(factura.CuentaExplotacion.NIF, "ana", "", "", ""))
+        Return factura
+    End Function
 
     ''' <summary>Searches in the open form, ticks F-2 of the two results and sends it to the plug-ins.</summary>
     Private Sub BuscarMarcarF2YEnviar(f As FrmBusquedaAvanzada)

@@ -71,6 +71,33 @@ Public Class PriviTixVisorTests
     End Sub
 
     <Fact>
+    Public Sub VisorDocumento_AbreLaFacturaCerradaCargadaConSusDatos()
+        Dim dir = Preparar()
+        ' A certified invoice registered as the processing screen registers it, in a period closed then.
+        CUserFact.m_TiposDatos = New ColTiposDatos
+        Dim factura = PriviTixProcesoTests.FacturaDe("F-2", Path.Combine(dir, "doc.tif"), "Factura Certificada")
+        Assert.True(factura.Registrar("", CrearPdf(Path.Combine(dir, "doc.pdf"), "F-2"), False), CUserFact.MensajesError)
+        CUserFact.m_Proveedores.Add(factura.Proveedor) ' its supplier, as the processing screen keeps it
+        Assert.Equal(0, New CPeriodoLiquidacion(factura.CuentaExplotacion, 3, 2024).Firmar(True))
+        ' Loaded by its order number, from the period closure its index line now names.
+        Dim r As New CResultado
+        Assert.True(0 = r.Cargar(CInt(factura.NumOrden)), r.UltimaExcepcion)
+        Assert.Equal({"F-2", PriviTixProcesoTests.NifProveedor, "B11111119", "2024-03", "True", "True"}, {r.NumeroDocumento, r.Proveedor, r.CuentaExplotacion, r.Periodo, CStr(r.FacturaCerrada), CStr(r.Factura_Certificada.Verificada)})
+        Assert.True(File.Exists(r.RutaArchivo))
+
+        Dim falloVisor As Exception = Nothing
+        Dim todos As Func(Of Control, IEnumerable(Of Control)) = Nothing
+        todos = Function(c) c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(todos(h)))
+        AlMostrarse(Of FrmVisorPDF)(Sub(v)
+                                        Assert.Equal({"SUMINISTROS NORTE SL", "EMPRESA PRUEBA SL"}, {v.ComboProveedor.Text, v.cmbCuentasExplotacion.Text})
+                                        Assert.Contains(todos(v.pnZonas), Function(c) c.Text = "F-2")
+                                        Clic(v.btnAceptar)
+                                    End Sub, Sub(ex) falloVisor = ex)
+        Aceptando(Sub() Assert.Equal(0, r.VisorDocumento()))
+        Assert.Null(falloVisor)
+    End Sub
+
+    <Fact>
     Public Sub UCEnviadosPlugin_VuelveAEnviarAlConectorQueFallo()
         Dim dir = Preparar()
         Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
