@@ -45,6 +45,9 @@ namespace CsTests
             var revisados = (List<Document>)com.GetReviewedDocuments(DateTime.Now.AddHours(-1)).Result;
             Assert.Contains(revisados, d => d.Id == doc.Id && d.Assets.originals[0].content_href.StartsWith(url));
             Assert.Empty((List<Document>)com.GetReviewedDocuments(DateTime.Now.AddHours(1)).Result);
+            // Each call closes its connection: none is left open for the stand-in's shutdown to answer unread.
+            Assert.DoesNotContain(File.ReadAllLines("/proc/net/tcp").Select(l => l.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)),
+                c => c[2].EndsWith(":" + new Uri(url).Port.ToString("X4")) && c[3] == "01");
         }
 
         [Fact]

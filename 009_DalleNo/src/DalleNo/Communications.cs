@@ -66,6 +66,7 @@ namespace DalleNo
 
             // Execute the request
             var response = client.Execute(request);
+            client.Dispose();
 
             if (response.StatusCode.Equals(HttpStatusCode.Unauthorized))
                 res.status = 401;
@@ -98,6 +99,7 @@ namespace DalleNo
             // Execute the request
             RestSharpDoc.RestClient clientLess = new RestSharpDoc.RestClient(new RestSharpDoc.RestClientOptions(_urlDocDigitizer) { FollowRedirects = false });
             var response = await clientLess.ExecuteAsync(request);
+            clientLess.Dispose();
 
             return JsonSerializer.Deserialize<Result>(response.Content);
         }
@@ -118,6 +120,7 @@ namespace DalleNo
             // Execute the request
             RestSharpDoc.RestClient clientLess = new RestSharpDoc.RestClient(new RestSharpDoc.RestClientOptions(_urlDocDigitizer) { FollowRedirects = false });
             var response = await clientLess.ExecuteAsync(request);
+            clientLess.Dispose();
 
             return JsonSerializer.Deserialize<DocDigitizerDocument>(response.Content);
         }
@@ -151,6 +154,7 @@ namespace DalleNo
                 // Execute the request
                 RestSharpDoc.RestClient clientLess = new RestSharpDoc.RestClient(new RestSharpDoc.RestClientOptions(_urlDocDigitizer) { FollowRedirects = false });
                 var response = await clientLess.ExecuteAsync(request);
+                clientLess.Dispose();
 
                 var documents = JsonSerializer.Deserialize<DocDigitizerListDocuments>(response.Content, new JsonSerializerOptions() {IncludeFields = true});
 
