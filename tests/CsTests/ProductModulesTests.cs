@@ -84,6 +84,10 @@ namespace CsTests
         {
             var modulo = new Lorvivex.DigiIdentidad.DigiIdentidadMain(this);
             UpdatesInfo = Lista(Producto("DigiIdentidad", "4", "4.0"), Producto("DigiIdentidad", "5", "5.0"));
+            // The agent's IoC file where an installation puts it (ALLUSERSPROFILE); without it the agent waits on a message box.
+            string ioc = Directory.CreateDirectory(Path.Combine(_dir, "Lorvivex", "licenses", "IoC")).FullName;
+            File.Copy(Path.Combine(AppContext.BaseDirectory, "IoC", "AgentUnity.Config"), Path.Combine(ioc, "AgentUnity.Config"));
+            Environment.SetEnvironmentVariable("ALLUSERSPROFILE", _dir);
             Instalar(modulo, "3.2");
             try
             {
