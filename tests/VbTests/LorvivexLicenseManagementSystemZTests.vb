@@ -263,15 +263,3 @@ Friend Module LicenceAgentEnvironment
         End Try
     End Sub
 End Module
-
-' The 044 tests build the agent (ControlLicencias, CUserFact): its environment is made before the first of them runs.
-<CollectionDefinition("PriviTix")>
-Public Class ColeccionPriviTix
-    Implements ICollectionFixture(Of EntornoAgentePriviTix)
-End Class
-
-Public Class EntornoAgentePriviTix
-    Public Sub New()
-        LicenceAgentEnvironment.Prepare()
-    End Sub
-End Class
