@@ -17,15 +17,18 @@ Public Class CertificadoDePrueba
 
     Public Sub New()
         ' Mono opens New X509Store() (other parts' code does) as "MY"; under MONO_IOMAP=all its twin
-        ' "My" would then be found or not at random: what stands in "MY" joins "My".
+        ' "My" would then be found or not at random: what stands in "MY" goes to "My".
         Dim certs As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "certs")
         Dim twin As String = Path.Combine(certs, "MY")
         Dim stores As String() = If(Directory.Exists(certs), Directory.GetDirectories(certs).Select(AddressOf Path.GetFileName).ToArray(), {})
-        If stores.Contains("MY") AndAlso stores.Contains("My") Then
-            For Each f In Directory.GetFiles(twin)
+        If stores.Contains("MY") Then
+            ' Moved aside first: under MONO_IOMAP=all "My" would name "MY" itself while that stands.
+            Directory.Move(twin, twin & "_")
+            Directory.CreateDirectory(Path.Combine(certs, "My"))
+            For Each f In Directory.GetFiles(twin & "_")
                 File.Copy(f, Path.Combine(certs, "My", Path.GetFileName(f)), True)
             Next
-            Directory.Delete(twin, True)
+            Directory.Delete(twin & "_", True)
         End If
         Dim pfx As String = Path.Combine(_datos, "prueba.pfx")
         _cert = New X509Certificate2(pfx, "prueba")
