@@ -143,12 +143,16 @@ namespace TorneTra
                         // Enderezamiento lives in the page dictionary rather than the standard
                         // one, so it is looked up separately.
                         result = DiccionarioConjuntosDeFiltrosPagina.Where(x => x.Key == filtroSeleccionado).FirstOrDefault();
-                        bitmapFiltrado = AplicarSecuenciaFiltros(grayImage, result.Value).ToManagedImage();
+                        UnmanagedImage imagenFiltrada = AplicarSecuenciaFiltros(grayImage, result.Value);
+                        bitmapFiltrado = imagenFiltrada.ToManagedImage();
+                        if (imagenFiltrada != grayImage) imagenFiltrada.Dispose();
                     }
                     else
                     {
                         result = DiccionarioConjuntosDeFiltrosEstandar.Where(x => x.Key == filtroSeleccionado).FirstOrDefault();
-                        bitmapFiltrado = AplicarSecuenciaFiltros(grayImage, result.Value).ToManagedImage();
+                        UnmanagedImage imagenFiltrada = AplicarSecuenciaFiltros(grayImage, result.Value);
+                        bitmapFiltrado = imagenFiltrada.ToManagedImage();
+                        if (imagenFiltrada != grayImage) imagenFiltrada.Dispose();
                     }
                 }
                 ResultadoOcr resultado = DoOCRObtenerResultado(bitmapFiltrado, InstanciaEstaticaMotorOcr);
@@ -180,7 +184,7 @@ namespace TorneTra
                     resultado.ConjuntoDeFiltrosUsado = item.Key;
                     resultados.Add(resultado);
                     bitmapFiltrado.Dispose();
-                    imagenFiltraca.Dispose();
+                    if (imagenFiltraca != grayImage) imagenFiltraca.Dispose();
                 }
                 grayImage.Dispose();
                 return resultados;
@@ -198,7 +202,6 @@ namespace TorneTra
             UnmanagedImage workingBitmap = ProcesarImagenParaSerFiltrada(bitmap);
             // Resetting the index hands out engines from the start of the pool on every call.
             _indiceListaInstanciasTesseract = 0;
-            UnmanagedImage imagefiltered = null;
             foreach (KeyValuePair<RelacionConjuntoFiltrosEstandar, List<IFilterItem>> conjuntoFiltros in diccionarioConjuntosDeFiltrosEstandar)
             {
                 var engineActual = _listaDeInstanciasTesseract[_indiceListaInstanciasTesseract];
@@ -208,8 +211,9 @@ namespace TorneTra
                           {
                               // Every task reads the same grayscale source image, so the filters
                               // are expected to return new images rather than change their input.
-                              imagefiltered = AplicarSecuenciaFiltros(workingBitmap, conjuntoFiltros.Value);
-                              Bitmap managedImage = imagefiltered.ToManagedImage();
+                              UnmanagedImage imagenFiltradaTarea = AplicarSecuenciaFiltros(workingBitmap, conjuntoFiltros.Value);
+                              Bitmap managedImage = imagenFiltradaTarea.ToManagedImage();
+                              if (imagenFiltradaTarea != workingBitmap) imagenFiltradaTarea.Dispose();
                               ResultadoOcr resultadoOcr = DoOCRObtenerResultado(managedImage, engineActual);
                               // Imagen points to a bitmap that is disposed on the next line; only
                               // Texto, Confianza and the filter set remain usable.
@@ -232,11 +236,6 @@ namespace TorneTra
             // The source image is disposed only after every task has finished, because all tasks
             // read from it.
             Task.WaitAll(taskArray);
-            // Only the last filtered image assigned by any task is disposed here.
-            if (imagefiltered != null)
-            {
-                imagefiltered.Dispose();
-            }
             workingBitmap.Dispose();
             workingBitmap = null;
             foreach (Task<ResultadoOcr> task in ListaTask)
@@ -267,7 +266,10 @@ namespace TorneTra
             }
             else
             {
-                resultado = Grayscale.CommonAlgorithms.BT709.Apply(UnmanagedImage.FromManagedImage(bitmap));
+                using (UnmanagedImage imagenTemporal = UnmanagedImage.FromManagedImage(bitmap))
+                {
+                    resultado = Grayscale.CommonAlgorithms.BT709.Apply(imagenTemporal);
+                }
             }
 
             return resultado;
@@ -285,7 +287,9 @@ namespace TorneTra
             UnmanagedImage actualImage = image;
             foreach (IFilterItem item in secuenciaFiltros)
             {
-                actualImage = item.CreateFilter().Apply(actualImage);
+                UnmanagedImage siguienteImagen = item.CreateFilter().Apply(actualImage);
+                if (actualImage != image && actualImage != siguienteImagen) actualImage.Dispose();
+                actualImage = siguienteImagen;
             }
             return actualImage;
         }
@@ -458,7 +462,13 @@ namespace TorneTra
             // page dictionary.
             UnmanagedImage filteredImage = AplicarSecuenciaFiltros(workingBitmap, DiccionarioConjuntosDeFiltrosPagina.First().Value);
 
-            byte[] managedImageInBytes = convertirBitmapEnTifEnMemoria(filteredImage.ToManagedImage());
+            byte[] managedImageInBytes;
+            using (Bitmap managedImage = filteredImage.ToManagedImage())
+            {
+                managedImageInBytes = convertirBitmapEnTifEnMemoria(managedImage);
+            }
+            if (filteredImage != workingBitmap) filteredImage.Dispose();
+            workingBitmap.Dispose();
             PageIteratorLevel level = PageIteratorLevel.Word;
             using (Pix img = Pix.LoadTiffFromMemory(managedImageInBytes))
             {

@@ -90,13 +90,15 @@ namespace CsTests
         {
             using (var bmp = TorneTraFixture.Factura())
             {
+                // An empty set reads the grayscale image itself, which the sets after it read too.
                 var sets = new Dictionary<Conjunto, List<IFilterItem>>
                 {
+                    { Conjunto.SinFiltro, new List<IFilterItem>() },
                     { Conjunto.Tres, new List<IFilterItem> { new AddBorderFilterItem(), new ThresholdFilterItem(), new SharpenFilterItem() } }
                 };
-                var r = ocr.RealizarOcrDiccionarioFiltrosPersonalizados(bmp, sets).Single();
-                Assert.Equal(Conjunto.Tres, r.ConjuntoDeFiltrosUsado);
-                Assert.Contains("FECHA", r.Texto);
+                var resultados = ocr.RealizarOcrDiccionarioFiltrosPersonalizados(bmp, sets);
+                Assert.Equal(new List<Conjunto> { Conjunto.SinFiltro, Conjunto.Tres }, resultados.Select(r => r.ConjuntoDeFiltrosUsado));
+                Assert.All(resultados, r => Assert.Contains("FECHA", r.Texto));
             }
         }
 
