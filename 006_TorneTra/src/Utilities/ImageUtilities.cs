@@ -31,12 +31,16 @@ namespace TorneTra.Utilities
                     break;
                 default:
                     {
-                        // Any other format is drawn onto a new 8-bit bitmap through Graphics.
-                        tmpIndexedImage = new Bitmap(bmp.Width, bmp.Height
-                                                     , PixelFormat.Format8bppIndexed);
-                        using (Graphics gx = Graphics.FromImage(tmpIndexedImage))
+                        // Any other format is drawn onto a 24-bit bitmap through Graphics and then
+                        // cloned to 8-bit indexed.
+                        using (Bitmap tmp24 = new Bitmap(bmp.Width, bmp.Height
+                                                     , PixelFormat.Format24bppRgb))
                         {
-                            gx.DrawImage(bmp, 0, 0, bmp.Width, bmp.Height);
+                            using (Graphics gx = Graphics.FromImage(tmp24))
+                            {
+                                gx.DrawImage(bmp, 0, 0, bmp.Width, bmp.Height);
+                            }
+                            tmpIndexedImage = tmp24.Clone(new Rectangle(0, 0, bmp.Width, bmp.Height), PixelFormat.Format8bppIndexed);
                         }
                         // The new bitmap does not carry the source DPI, so it is copied here to
                         // keep physical size for recognition.
