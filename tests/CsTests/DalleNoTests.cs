@@ -66,6 +66,7 @@ namespace CsTests
             db.ConfigDatabase(bd);
             db.SaveDocumentDocDigitizer("/tmp/f1.tif", "t1", "d1");
             db.SaveDocumentDocDigitizer("/tmp/f2.tif", "t2", "");
+            Assert.Equal(new[] { "t2" }, db.FindDocumentsWithoutDocumentId().Select(d => d.TaskId));
             db.SetDocumentData("d1", "{\"id\":\"d1\"}");
             db.SetDocumentOriginalPath("d1", "/tmp/d1.pdf");
             var d1 = db.FindDocument("d1");

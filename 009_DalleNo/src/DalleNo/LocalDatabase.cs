@@ -123,8 +123,8 @@ namespace DalleNo
 
                 var getCommand = connection.CreateCommand();
                 // Rows inserted through SaveDocumentDocDigitizer get an empty string, not NULL,
-                // for a missing id, so this query does not return them.
-                getCommand.CommandText = @"SELECT DocDigitizerTaskId FROM Documents WHERE DocDigitizerDocumentId is null";
+                // for a missing id, so this query matches both.
+                getCommand.CommandText = @"SELECT DocDigitizerTaskId FROM Documents WHERE DocDigitizerDocumentId is null OR DocDigitizerDocumentId = ''";
                 using (var reader = getCommand.ExecuteReader())
                 {
                     while (reader.Read())
