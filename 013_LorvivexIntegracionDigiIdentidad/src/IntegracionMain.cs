@@ -60,12 +60,13 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
                     strRet = "3x";
                 else
                 {
-                    // Only the major part is compared, as text: "1" and "2" are below "3", but
-                    // "10" is too, since the comparison is by characters, not by number.
+                    // Only the major part is compared, as a number when it parses, otherwise as
+                    // text.
                     string strVersion = this._digiIdentidad.GetVersionInstalada().Split('.')[0];
+                    int intMayor;
                     // Text comparison ignores case; an empty version string also sorts below "3"
                     // and gives "1x-2x".
-                    if (Strings.StrComp(strVersion, "3", Microsoft.VisualBasic.CompareMethod.Text) < 0)
+                    if (int.TryParse(strVersion, out intMayor) ? intMayor < 3 : Strings.StrComp(strVersion, "3", Microsoft.VisualBasic.CompareMethod.Text) < 0)
                         strRet = "1x-2x";
                     else
                         strRet = "3x";

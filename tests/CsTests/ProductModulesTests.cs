@@ -142,6 +142,15 @@ namespace CsTests
             Assert.Equal("3xbis", integracion.Branch);
             Assert.Equal(AccionSiNoInstaladoEnum.NoHacerNada, integracion.AccionSiNoInstalado);
             Assert.Equal("3x", new Lorvivex.Integracion.DigiIdentidad.EscanIdentidad.IntegracionMain(digiIdentidad).Branch);
+            // DigiIdentidad's major version is compared as a number: 10 is past 3.
+            Instalar(digiIdentidad, "10.1");
+            Instalar(integracion, "3.0.0.2");
+            try
+            {
+                Assert.Equal("3x", new Lorvivex.Integracion.DigiIdentidad.EscanIdentidad.IntegracionMain(digiIdentidad).Branch);
+                Assert.Equal("3x", integracion.InstalledBranch);
+            }
+            finally { Desinstalar(digiIdentidad); Desinstalar(integracion); }
 
             var digigen = new Lorvivex.DigigenV4Lexnet.DigigenV4LexnetMain { AccionSiNoInstalado = AccionSiNoInstaladoEnum.Instalar };
             string msg = "";
