@@ -16,7 +16,7 @@ namespace Lorvivex.LicenseManagementSystem.Misc.Main
         }
         public static bool InterfaceImplementsInterface<T, Y>()
         {
-            return typeof(T).GetInterfaces().Any(c => c.IsGenericType && c.GetGenericTypeDefinition() == typeof(Y));
+            return typeof(T).GetInterfaces().Any(c => c == typeof(Y));
         }
 
     }
