@@ -30,9 +30,11 @@ namespace Lorvivex.DigiIdentidad
 			// Only update entries whose Product matches ProductID ordinally are considered; null
 			// values compare as empty strings.
 			var availableBranches = _objWithUpdatesInfo.UpdatesInfo.Where(x => string.CompareOrdinal(x.Product ?? string.Empty, ProductID ?? string.Empty) == 0);
-			// The lowest numeric branch is the one offered, so an installed line never jumps past
-			// the next available one. Convert.ToInt32 throws on a non-numeric branch.
-			var branchDisponibleMenor = availableBranches.OrderBy(x => Convert.ToInt32(x.Branch)).FirstOrDefault();
+			// The lowest numeric branch not below the installed one is offered, so an installed line
+			// never jumps past the next available one. Convert.ToInt32 throws on a non-numeric branch.
+			int ramaInstalada;
+			bool ramaInstaladaNumerica = int.TryParse(mibranchInstalado, out ramaInstalada);
+			var branchDisponibleMenor = availableBranches.Where(x => !ramaInstaladaNumerica || Convert.ToInt32(x.Branch) >= ramaInstalada).OrderBy(x => Convert.ToInt32(x.Branch)).FirstOrDefault();
 
 			// No matching entry means nothing to offer, so the installed branch is reported.
 			if (branchDisponibleMenor is null)

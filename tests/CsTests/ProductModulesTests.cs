@@ -95,6 +95,9 @@ namespace CsTests
                 Assert.Contains("licencias", Assert.ThrowsAny<Exception>(() => modulo.Branch).Message);
                 Instalar(modulo, "4.1");
                 Assert.Equal("4", modulo.Branch);
+                // An older branch still listed is never offered: the installed one is the lowest not below it.
+                Instalar(modulo, "5.0");
+                Assert.Equal("5", modulo.Branch);
             }
             finally { Desinstalar(modulo); }
         }
