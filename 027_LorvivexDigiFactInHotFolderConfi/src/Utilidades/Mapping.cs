@@ -45,9 +45,8 @@ namespace Lorvivex.DigiFactIn.HotFolder.Config.Utilidades
         public static List<Y> GenericMappingList<T, Y>(IEnumerable<T> lstFrom) where Y : new()
         {
             List<Y> Result = new List<Y>();
-            // Enumerating a parallel query with foreach does not keep the source order, so the
-            // result order may differ from the input order.
-            foreach (T item in lstFrom.AsParallel())
+            // The parallel query is ordered so that the result keeps the input order.
+            foreach (T item in lstFrom.AsParallel().AsOrdered())
             {                
                 var item1 = new Y();
                 item1 = Conversions.ToGenericParameter<Y>(GenericMapping(item, item1));
@@ -60,7 +59,7 @@ namespace Lorvivex.DigiFactIn.HotFolder.Config.Utilidades
         public static List<Y> GenericMappingList2<T, Y>(IEnumerable<T> lstFrom)
         {
             List<Y> Result = new List<Y>();
-            foreach (T item in lstFrom.AsParallel())
+            foreach (T item in lstFrom.AsParallel().AsOrdered())
             {
                 var item1 =                     Activator.CreateInstance<Y>();
                 item1 = Conversions.ToGenericParameter<Y>(GenericMapping(item, item1));
