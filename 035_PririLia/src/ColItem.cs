@@ -132,8 +132,8 @@ namespace PririLia
         bool ICollection<CItem>.Remove(CItem item) => Remove(item);
         bool _ColItem.Remove(CItem item) => Remove(item);
         /// <summary>
-        /// Every matching item is nulled, not just the first, and the result is always false even
-        /// when something was removed.
+        /// Every matching item is nulled, not just the first, and the result is true when
+        /// something was removed.
         /// </summary>
         public virtual bool Remove(CItem item)
         {
@@ -146,7 +146,10 @@ namespace PririLia
                     try
                     {
                         if (Microsoft.VisualBasic.CompilerServices.Operators.CompareString(m.Texto, item.Texto, false) == 0 && Microsoft.VisualBasic.CompilerServices.Operators.ConditionalCompareObjectEqual(m.Valor, item.Valor, false))
+                        {
                             m_ArrayItems[n] = null;
+                            D_Remove = true;
+                        }
                     }
                     catch (Exception ex)
                     {

@@ -38,7 +38,7 @@ namespace CsTests
         public void Remove_DropsEveryMatchAndKeepsTheRest()
         {
             var col = Coleccion(("A", 1), ("B", 2), ("A", 1), ("C", 3));
-            Assert.False(col.Remove(new CItem("A", 1)));
+            Assert.True(col.Remove(new CItem("A", 1)));
             Assert.Equal(new[] { "B", "C" }, col.Select(i => i.Texto));
             col.Remove(new CItem("B", 2));
             col.Remove(new CItem("C", 3));
