@@ -212,8 +212,7 @@ namespace zalvaLin
         {
             get
             {
-                // The rebuild is skipped once ResultadoString holds text, so reading
-                // ResultadoString first leaves this list as it was.
+                // The list is rebuilt on every read after a successful scan.
                 JsonToListOfLine();
                 return _ResultadoListOfLine;
             }
@@ -224,8 +223,7 @@ namespace zalvaLin
         }
 
         /// <summary>
-        /// Like ResultadoListOfLine, this is rebuilt on read and is skipped once ResultadoString
-        /// holds text.
+        /// Like ResultadoListOfLine, this is rebuilt on read after a successful scan.
         /// </summary>
         public List<Word> ResultadoListOfWord
         {
@@ -242,7 +240,7 @@ namespace zalvaLin
 
         /// <summary>
         /// Built once from the raw response; later reads return the same document until it is set
-        /// back to null.
+        /// back to null or the next scan starts.
         /// </summary>
         public XmlDocument ResultadoXML
         {
@@ -258,8 +256,7 @@ namespace zalvaLin
         }
 
         /// <summary>
-        /// Built on the first read after a successful scan and cached, so a value left from an
-        /// earlier scan is returned unchanged.
+        /// Built on the first read after a successful scan and cached until the next scan starts.
         /// </summary>
         public string ResultadoString
         {
@@ -353,24 +350,27 @@ namespace zalvaLin
         }
 
         /// <summary>
-        /// The Bitmap opened here is never disposed, so the file can stay locked until the object
-        /// is finalized.
+        /// The Bitmap opened here is disposed when the scan returns, which releases the file.
         /// </summary>
         public bool docOCRFile(string rutaarchivo)
         {
-            Bitmap BMP = new Bitmap(rutaarchivo);
-            return doOCRBMP(BMP);
+            using (Bitmap BMP = new Bitmap(rutaarchivo))
+            {
+                return doOCRBMP(BMP);
+            }
         }
 
         /// <summary>
-        /// Returns the same value as ResponseIsOcrOk. When the text is read, ProcessStatus is left
-        /// with its previous value.
+        /// Returns the same value as ResponseIsOcrOk. When the text is read, ProcessStatus is set
+        /// to Ok.
         /// </summary>
         public bool doOCR(byte[] inputstream)
         {
             bool result;
             try
             {
+                _ResultadoString = null;
+                _ResultadoXML = null;
                 // Checked before any network work, so a missing key never reaches the service.
                 if (string.IsNullOrEmpty(_SubcriptionKey))
                 {
@@ -437,6 +437,7 @@ namespace zalvaLin
                             // The result properties depend on this flag: they stay empty while it
                             // is false.
                             _ResponseIsOcrOk = true;
+                            _ProcessStatus = EnumResultOCRCognitive.Ok;
                         }
                     }
                 }
@@ -542,9 +543,9 @@ namespace zalvaLin
                 result.SetResolution(bmp.HorizontalResolution, bmp.VerticalResolution);
                 using (Graphics graphics = Graphics.FromImage(result))
                 {
-                    // The drawing starts at y = bmp.Height, so the image is shifted down and rows
-                    // beyond the canvas are cut off.
-                    graphics.DrawImage(bmp, 0, bmp.Height, newWidth, newHeight);
+                    // The drawing starts at the top-left corner, so the whole image fits on the
+                    // canvas.
+                    graphics.DrawImage(bmp, 0, 0, newWidth, newHeight);
                 }
             }
             catch (Exception ex)
@@ -586,7 +587,7 @@ namespace zalvaLin
 
         private void JsonToListOfWord()
         {
-            if (!string.IsNullOrEmpty(_ResultadoString) || !_ResponseIsOcrOk)
+            if (!_ResponseIsOcrOk)
             {
                 return;
             }
@@ -606,7 +607,7 @@ namespace zalvaLin
 
         private void JsonToListOfLine()
         {
-            if (!string.IsNullOrEmpty(_ResultadoString) || !_ResponseIsOcrOk)
+            if (!_ResponseIsOcrOk)
             {
                 return;
             }
@@ -651,7 +652,10 @@ namespace zalvaLin
                 }
             }
 
-            Debugger.Break();
+            if (Debugger.IsAttached)
+            {
+                Debugger.Break();
+            }
             return doc;
         }
 
