@@ -333,9 +333,9 @@ namespace ObneRel
 							FreeImage.AppendPage(destino, pagina);
 							FreeImage.UnlockPage(origen, pagina, false);
 						}
-						// The last page is at numPaginas - 1. With a one-page file both locks
-						// target index 0, so that page is appended twice.
-						pagina = FreeImage.LockPage(origen, checked(numPaginas - 1));
+						// The last page is at numPaginas - 1. With a one-page file that page is
+						// already copied, so the last page is only taken when there are more.
+						pagina = numPaginas > 1 ? FreeImage.LockPage(origen, checked(numPaginas - 1)) : default(FIBITMAP);
 						if (!pagina.IsNull)
 						{
 							FreeImage.AppendPage(destino, pagina);
@@ -448,9 +448,10 @@ namespace ObneRel
 
 		public bool ExtraerNumeroPagina2(string strRutaImagen, int NumPag, string strRutaAGuardar, ref int TotalImgs)
 		{
+			Stream fileStream = null;
 			try
 			{
-				Stream fileStream = new FileStream(strRutaImagen, FileMode.Open, FileAccess.Read);
+				fileStream = new FileStream(strRutaImagen, FileMode.Open, FileAccess.Read);
 				TiffBitmapDecoder tiffBitmapDecoder = new TiffBitmapDecoder(fileStream, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.Default);
 				// The frame index is also NumPag - 1. An out-of-range page throws here, before
 				// TotalImgs is set, and ends in the catch.
@@ -466,16 +467,24 @@ namespace ObneRel
 				ProjectData.ClearProjectError();
 				return false;
 			}
+			finally
+			{
+				if (fileStream != null)
+				{
+					fileStream.Dispose();
+				}
+			}
 			return true;
 		}
 
 		public Bitmap GetBitmap(BitmapSource source)
 		{
 			// The result is always 24bpp RGB, whatever the pixel format of the source.
+			source = new FormatConvertedBitmap(source, PixelFormats.Bgr24, null, 0);
 			Bitmap bitmap = new Bitmap(source.PixelWidth, source.PixelHeight, System.Drawing.Imaging.PixelFormat.Format24bppRgb);
 			System.Drawing.Imaging.BitmapData bitmapData = bitmap.LockBits(new Rectangle(System.Drawing.Point.Empty, bitmap.Size), System.Drawing.Imaging.ImageLockMode.WriteOnly, System.Drawing.Imaging.PixelFormat.Format24bppRgb);
-			// The pixels are copied raw, so the source rows land in a 24bpp RGB layout with no
-			// format conversion. The buffer size is Height * Stride: a 100x50 image has a stride
+			// The source is first converted to Bgr24, so its rows match the 24bpp RGB layout
+			// byte for byte. The buffer size is Height * Stride: a 100x50 image has a stride
 			// of 300 bytes (100 * 3, already a multiple of 4), giving 15000 bytes.
 			source.CopyPixels(System.Windows.Int32Rect.Empty, bitmapData.Scan0, checked(bitmapData.Height * bitmapData.Stride), bitmapData.Stride);
 			bitmap.UnlockBits(bitmapData);

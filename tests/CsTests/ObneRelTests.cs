@@ -73,6 +73,9 @@ namespace CsTests
             string ruta = Tiff("doc.tif", 10, 20, 30, 40);
             Assert.True(new CKitImagen().QuedarsePrimeraUltimaPagina(ruta));
             Assert.Equal(new uint[] { 10, 40 }, Paginas(ruta).Select(p => p.ancho));
+            string una = Tiff("una.tif", 10);
+            Assert.True(new CKitImagen().QuedarsePrimeraUltimaPagina(una));
+            Assert.Equal(new uint[] { 10 }, Paginas(una).Select(p => p.ancho));
         }
 
         [Fact]
