@@ -77,6 +77,8 @@ namespace WCF_Interprocess_Server
                     Console.WriteLine(Resultado_Fi);
                     Console.WriteLine(list.Count);
                     Console.WriteLine(ClasePdffit.lastError);
+
+                    return (Resultado_Fi) ? 0 : -1;
                 }
                 else
                 {
@@ -111,7 +113,7 @@ namespace WCF_Interprocess_Server
                 Console.Write(Resultado_Fi);
                 Console.Write(ClasePdffit.lastError);
 
-                return (Resultado_Fi) ? -1 : 0;
+                return (Resultado_Fi) ? 0 : -1;
             }
             catch (Exception ex)
             {
@@ -148,9 +150,11 @@ namespace WCF_Interprocess_Server
             {
                 FIBITMAP bitmap = FreeImage.LoadFromStream(pagStream);
                 paginasActuales.Add(bitmap);
+                return true;
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                Console.Write("Error:  " + ex.Message + "\r\n");
             }
             return false;
         }

@@ -49,8 +49,8 @@ public class WCFInterprocessServerTests
         try
         {
             var opciones = new PropiedadesFirma { sha = "256", pagFirmaVisible = 1 };
-            // SignPdf's licence check refuses here: the stored pages are not merged and the document is not signed (0).
-            Assert.Equal(0, canal.FirmarDocumento(new byte[] { 37 }, "/tmp/no.pdf", "0BADC0FFEE", opciones));
+            // SignPdf's licence check refuses here: the stored pages are not merged and the document is not signed (-1).
+            Assert.Equal(-1, canal.FirmarDocumento(new byte[] { 37 }, "/tmp/no.pdf", "0BADC0FFEE", opciones));
             Assert.Equal(-1, canal.FirmarPdfRuta("/tmp/no.pdf", "/tmp/no2.pdf", "0BADC0FFEE", opciones));
         }
         finally
