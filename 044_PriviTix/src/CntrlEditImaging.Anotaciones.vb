@@ -413,7 +413,7 @@ Partial Friend Class CntrlEditImaging
                                     If xItem.ZonasPuntoCorte Is Nothing Then
                                         Dim num = nuevaplantillaV4page.ZonasSobreImagen.Count
                                         For i As Integer = 1 To num
-                                            nuevaplantillaV4page.ZonasPuntoCorte.Add(CType(0, OCRMultiple.RelacionConjuntoFiltrosEstandar))
+                                            nuevaplantillaV4page.ZonasPuntoCorte.Add(OCRMultiple.RelacionConjuntoFiltrosEstandar.Indeterminado)
                                         Next
                                     Else
                                         nuevaplantillaV4page.ZonasPuntoCorte = xItem.ZonasPuntoCorte

@@ -340,9 +340,9 @@ Partial Friend Class CntrlEditImaging
 
             End If
 
-            ' Any result other than zero counts as failure. The caller then falls back to the
+            ' Any result other than Ok counts as failure. The caller then falls back to the
             ' local OCR.
-            If Not CInt(OcrCognitivo.OcrIsSuccesfull) = 0 Then
+            If Not OcrCognitivo.OcrIsSuccesfull = usezalvaLin.EnumResultOCRCognitive.Ok Then
 
                 If OcrCognitivo.OcrIsSuccesfull = usezalvaLin.EnumResultOCRCognitive.ErrorServicio Then
                     ' Each message box is wrapped so that a failure to show it still leaves a log
@@ -663,8 +663,8 @@ Partial Friend Class CntrlEditImaging
         Dim pintado As Boolean = False
         Try
 
-            ' Zone type 0 is passed as the automatic zone type.
-            EditImageWpf.CrearZonaSobreImagen(ZonasRec, CType(0, garlaVik.EnumTipoZonaAutomatica))
+            ' Encontrada is passed as the automatic zone type.
+            EditImageWpf.CrearZonaSobreImagen(ZonasRec, garlaVik.EnumTipoZonaAutomatica.Encontrada)
 
             Return True
 

@@ -175,8 +175,8 @@ Partial Friend Class CntrlEditImaging
 
                             For i As Integer = 0 To pla.ZonasPuntoCorte.Count - 1
                                 If ListoriginalRelacionConjuntoFiltrosEstandar(i) <> pla.ZonasPuntoCorte(i) Then
-                                    ' A changed cut point equal to 9 does not raise the event.
-                                    If pla.ZonasPuntoCorte(i) <> 9 Then
+                                    ' A changed cut point equal to NoSeLee does not raise the event.
+                                    If pla.ZonasPuntoCorte(i) <> OCRMultiple.RelacionConjuntoFiltrosEstandar.NoSeLee Then
                                         RaiseEvent ZonaFiltroModificado()
                                         Exit For
                                     End If

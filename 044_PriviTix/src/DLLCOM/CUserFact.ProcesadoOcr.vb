@@ -256,7 +256,7 @@ Partial Public Class CUserFact
                         Lbmps.Add(CloneBmp)
                         ' Every crop goes to OCR with filter set 0. The order of Lbmps is the
                         ' order of resultado, which OrdOCR indexes into below.
-                        LFiltros.Add(CType(0, OCRMultiple.RelacionConjuntoFiltrosEstandar))
+                        LFiltros.Add(OCRMultiple.RelacionConjuntoFiltrosEstandar.Indeterminado)
                     Next
 
                     resultado = (FactoriaOcr.PorcesarOcrListaBMPConFiltros(Lbmps, LFiltros, ColFiltros))
