@@ -218,10 +218,7 @@ Partial Friend Class CntrlEditImaging
 
                     If String.IsNullOrEmpty(lResultadoOCR(i)) Then
 
-                        Dim opsOcr As New ResultadoOcr
-
-                        opsOcr = FactoriaOcr.PorcesarOcrUnSoloBMP(EditImageWpf.ListaZonasBitmap(i))
-                        lResultadoOCR(i) = opsOcr.Texto
+                        lResultadoOCR(i) = FactoriaOcr.PorcesarOcrUnSoloBMP(EditImageWpf.ListaZonasBitmap(i)).Texto
 
                     End If
 

@@ -403,7 +403,7 @@ Partial Public Class CConfiguracion
         ' Only a non-empty text is written. Setting TextoPersonalizado to Nothing or an empty
         ' string leaves the attribute holding whatever the file had before. A newly created
         ' attribute stays empty.
-        If Not String.IsNullOrEmpty(TextoPersonalizado) Then XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_TEXTOPERSONALIZADO).Value = CStr(TextoPersonalizado).ToString
+        If Not String.IsNullOrEmpty(TextoPersonalizado) Then XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_TEXTOPERSONALIZADO).Value = TextoPersonalizado
         XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_PAGINADONDEDIBUJARPRIMERAFIRMAPRIMERAPAGINA).Value = CInt(PaginaDondeDibujarFirmaPrimeraPagina).ToString
         XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_PAGINADONDEDIBUJARFIRMAULTIMAPAGINA).Value = CInt(PaginaDondeDibujarFirmaUltimaPagina).ToString
         XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_PAGINADONDEDIBUJARFIRMANUMEROFIJO).Value = CInt(PaginaDondeDibujarFirmaNumeroFijo).ToString

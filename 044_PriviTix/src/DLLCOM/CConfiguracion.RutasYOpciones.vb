@@ -682,8 +682,7 @@ Namespace DLLCOM
 
         Private Function ObtenerVersion() As String
             Dim assemblyName As System.Reflection.AssemblyName = System.Reflection.Assembly.GetExecutingAssembly().GetName()
-            Dim str As String = assemblyName.Version.Major.ToString() & "." & assemblyName.Version.Minor.ToString() & "." & assemblyName.Version.Build.ToString()
-            Return str
+            Return assemblyName.Version.Major.ToString() & "." & assemblyName.Version.Minor.ToString() & "." & assemblyName.Version.Build.ToString()
         End Function
 
         Private ReadOnly Property Version() As String

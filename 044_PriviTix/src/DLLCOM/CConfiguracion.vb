@@ -794,7 +794,7 @@ Partial Public Class CConfiguracion
 
 
                 Loop While Reintentar
-                reg.Escribir(3, "Todo Coreecto el nuevo archivo de configuración es: " + CStr(ArchivoConfiguracion), 1, 511)
+                reg.Escribir(3, "Todo Coreecto el nuevo archivo de configuración es: " + ArchivoConfiguracion, 1, 511)
                 'Hacemos una copia de seguridad de la configuración
                 Try
                     ' Overwrites the backup with the file just validated, so the next restore

@@ -306,11 +306,10 @@ Namespace DLLCOM
         Private Shared Function comprobarFecha(ByVal fecha As String) As String
             Dim ano, mes, dia As String
             If fecha <> "" Then
-                Dim fe As String = CStr(fecha)
                 Dim date1 As Date
                 ' DateTime.Parse uses the current culture, and text it cannot read throws a
                 ' FormatException.
-                date1 = System.DateTime.Parse(fe)
+                date1 = System.DateTime.Parse(fecha)
 
                 ano = date1.Year.ToString
                 mes = date1.Month.ToString
@@ -474,7 +473,7 @@ Namespace DLLCOM
 
                 Dim fileBytes As Byte() = File.ReadAllBytes(rutaPDF)
                 request.AddFile("UploadedImage", fileBytes, Path.GetFileName(rutaPDF))
-                request.AddParameter("User", CStr(user))
+                request.AddParameter("User", user)
                 request.AddParameter("pdfa", True)
                 request.AddParameter("certificate", OpcionesSubirWebApi.CERTIFICATE)
                 request.AddParameter("creartif", OpcionesSubirWebApi.CrearTifWebApi)
