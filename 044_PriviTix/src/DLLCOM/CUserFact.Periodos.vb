@@ -33,7 +33,6 @@ Partial Public Class CUserFact
 
         Try
             m_UltimaExcepcion = ""
-            'Incidencia 20230608
             ''-Licencia
             If Not LicenciaCorrecta() Then
                 m_UltimaExcepcion = Excepciones(8)
