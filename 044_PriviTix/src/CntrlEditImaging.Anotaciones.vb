@@ -360,16 +360,16 @@ Partial Friend Class CntrlEditImaging
 
         Dim Rnombrefichero As String
         'Obtener el nombre de fichero correcto
-        Dim Item = ObtenerAnotaciones(pagina)
+        Dim anotacionPagina = ObtenerAnotaciones(pagina)
 
-        If Item Is Nothing Then
+        If anotacionPagina Is Nothing Then
             Rnombrefichero = RutaPlantillaActual & strnPagina.Trim & EditImageWpf.cteExtensionArchivosZonas
         Else
-            Rnombrefichero = Item.RutaAnotacioneV4
+            Rnombrefichero = anotacionPagina.RutaAnotacioneV4
             ' The stored path of an existing annotation is always overwritten with the name
             ' computed from the current template path and page.
             Rnombrefichero = RutaPlantillaActual & strnPagina.Trim & EditImageWpf.cteExtensionArchivosZonas
-            Item.RutaAnotacioneV4 = Rnombrefichero
+            anotacionPagina.RutaAnotacioneV4 = Rnombrefichero
         End If
         QuararelLog.LogServidor(Rnombrefichero)
 
@@ -391,7 +391,7 @@ Partial Friend Class CntrlEditImaging
                 EditImageWpf.GuardarZonas("")
                 ' A new annotation is recorded only when an annotation collection has already been
                 ' assigned.
-                If Item Is Nothing Then
+                If anotacionPagina Is Nothing Then
                     If m_Anotaciones IsNot Nothing Then
                         Dim oAnotacion As New CAnotacion(pagina)
                         oAnotacion.RutaAnotacioneV4 = Rnombrefichero

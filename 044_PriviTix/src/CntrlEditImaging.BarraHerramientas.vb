@@ -196,7 +196,7 @@ Partial Friend Class CntrlEditImaging
     Private Sub tsbtnInsertarEnWord_Click(sender As System.Object, e As System.EventArgs) Handles tsbtnInsertarEnWord.Click
         Try
             Dim wordApp As Object
-            Dim sel As Int32
+            Dim paginaUsuario As Int32
             Try
                 ' An already running Word instance is reused. A new one is created only when none
                 ' is running.
@@ -226,7 +226,7 @@ Partial Friend Class CntrlEditImaging
             If wordApp.documents.Count = 0 Then wordApp.documents.Add()
             ' The loop below moves PaginaActual through every page, so the user's page is saved
             ' here and restored after the loop.
-            sel = Me.EditImageWpf.PaginaActual
+            paginaUsuario = Me.EditImageWpf.PaginaActual
 
             ' Pages are 1-based. Each page goes through the clipboard, which replaces whatever the
             ' user had copied.
@@ -245,7 +245,7 @@ Partial Friend Class CntrlEditImaging
                 CmdPagAnterior.Enabled = EditImageWpf.PaginaActual > 1
                 CmdPagSiguiente.Enabled = EditImageWpf.PaginaActual < EditImageWpf.TotalPaginas
             Next
-            EditImageWpf.PaginaActual = sel
+            EditImageWpf.PaginaActual = paginaUsuario
 
             ' Word is shown only after every page has been pasted.
             wordApp.Visible = True
@@ -270,9 +270,9 @@ Partial Friend Class CntrlEditImaging
             End If
             ' The image path is the process file name, so the file opens in the program Windows
             ' associates with its extension.
-            Dim info As New System.Diagnostics.Process
-            info.StartInfo.FileName = Me.EditImageWpf.CurrentImagenPath
-            info.Start()
+            Dim proceso As New System.Diagnostics.Process
+            proceso.StartInfo.FileName = Me.EditImageWpf.CurrentImagenPath
+            proceso.Start()
         Catch ex As Exception
 
             MessageBox.Show("Error" & ex.Message, "Lorvivex DigiFactIn", MessageBoxButtons.OK, MessageBoxIcon.Information)

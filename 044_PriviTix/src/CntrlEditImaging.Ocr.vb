@@ -126,8 +126,8 @@ Partial Friend Class CntrlEditImaging
             Clipboard.Clear()
 
             If DLLCOM.CUserFact.opcUsarOCRCognitivo Then
-                Dim nqjson As New usezalvaLin
-                _ResultadoOCRCompleto = nqjson.ProcesarOcrConResultadoAlPortapapeles(Me.EditImageWpf.GetBitmapZonaSelectedIndex(0))
+                Dim ocrCognitivo As New usezalvaLin
+                _ResultadoOCRCompleto = ocrCognitivo.ProcesarOcrConResultadoAlPortapapeles(Me.EditImageWpf.GetBitmapZonaSelectedIndex(0))
             Else
 
                 FactoriaOcr.ProcesarOcrConResultadoAlPortapapeles(Me.EditImageWpf.GetBitmapZonaSelectedIndex(0), Me.EditImageWpf.PaginaActual)
@@ -162,8 +162,8 @@ Partial Friend Class CntrlEditImaging
 
                 Me.AutomaticoCopiaTexto = False
                 If DLLCOM.CUserFact.opcUsarOCRCognitivo Then
-                    Dim nqjson As New usezalvaLin
-                    _ResultadoOCRCompleto = nqjson.ProcesarOcrConResultadoAlPortapapeles(Me.EditImageWpf.GetBitmapZonaSelectedIndex(0))
+                    Dim ocrCognitivo As New usezalvaLin
+                    _ResultadoOCRCompleto = ocrCognitivo.ProcesarOcrConResultadoAlPortapapeles(Me.EditImageWpf.GetBitmapZonaSelectedIndex(0))
                 Else
 
                     FactoriaOcr.ProcesarOcrConResultadoAlPortapapeles(Me.EditImageWpf.GetBitmapZonaSelectedIndex(0), Me.EditImageWpf.PaginaActual)
@@ -180,7 +180,7 @@ Partial Friend Class CntrlEditImaging
 
                 If bEliminarZonasOCR Then
                     If Not bPortaPapeles Then
-                        Dim strFiltro As TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar = TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar.TodosFiltrosSalpicadoSapC
+                        Dim conjuntoFiltros As TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar = TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar.TodosFiltrosSalpicadoSapC
                         Dim OtrosResultados As New List(Of TorneTra.ResultadoOcr)
                         M_Global.ComenzarEsperaPlain("O.C.R., obteniendo proveedor y datos, espere por favor,....", "Obteniendo Proveedor y Datos")
                         ' PDF text longer than 100 characters is used as the OCR result, and no
@@ -222,7 +222,7 @@ Partial Friend Class CntrlEditImaging
                         ' This is the fallback when neither the PDF text nor form recognition
                         ' produced a result.
                         If Not bRes Then
-                            bRes = StartTorneTraArchivo(Me.EditImageWpf.PaginaActual, strFiltro, OtrosResultados, False, Nothing)
+                            bRes = StartTorneTraArchivo(Me.EditImageWpf.PaginaActual, conjuntoFiltros, OtrosResultados, False, Nothing)
 
                         End If
 
@@ -561,18 +561,18 @@ Partial Friend Class CntrlEditImaging
 
                 RaiseEvent ProgresoOCR(10)
             Else
-                Dim nUno As Integer = 1
+                Dim nPorcentaje As Integer = 1
                 ' VB "/" divides as Double and the assignment rounds to Integer, so page 2 of 3
                 ' gives 66.67, which becomes 67. Only an exact 100 (last page of TotalPaginas) can
                 ' finish. A TotalPaginas of zero makes the division infinite, and the conversion
                 ' throws OverflowException.
-                nUno = (NumPag * 100) / Me.TotalPaginas
-                ' The branches above 100 and below 1 only adjust nUno; no event is raised in them.
-                If nUno > 100 Then
-                    nUno = 99
-                ElseIf nUno < 1 Then
-                    nUno = 10
-                ElseIf nUno = 100 Then
+                nPorcentaje = (NumPag * 100) / Me.TotalPaginas
+                ' The branches above 100 and below 1 only adjust nPorcentaje; no event is raised in them.
+                If nPorcentaje > 100 Then
+                    nPorcentaje = 99
+                ElseIf nPorcentaje < 1 Then
+                    nPorcentaje = 10
+                ElseIf nPorcentaje = 100 Then
                     If Finalizar Then
                         Me.LanzarEventoOCRCompletado()
                     Else
@@ -583,7 +583,7 @@ Partial Friend Class CntrlEditImaging
                 Else
                     ' The event receives four times the page share: page 1 of 4 gives 25, which is
                     ' reported as 100.
-                    RaiseEvent ProgresoOCR(nUno * 4)
+                    RaiseEvent ProgresoOCR(nPorcentaje * 4)
                 End If
             End If
         Else

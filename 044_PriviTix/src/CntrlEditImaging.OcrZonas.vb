@@ -27,7 +27,7 @@ Partial Friend Class CntrlEditImaging
         Try
 #Region "Reconocimiento"
 
-            Dim lista3 As New List(Of ResultadoOcr)
+            Dim resultadosOcrLocal As New List(Of ResultadoOcr)
 
 
 #Region "Imagen completa OCR"
@@ -168,7 +168,7 @@ Partial Friend Class CntrlEditImaging
                                 pla.ZonasPuntoCorte.Add(OCRMultiple.RelacionConjuntoFiltrosEstandar.Inferior)
                             Next
                         End If
-                        lista3 = FactoriaOcr.PorcesarOcrListaBMPConFiltros(EditImageWpf.ListaZonasBitmap, pla.ZonasPuntoCorte,
+                        resultadosOcrLocal = FactoriaOcr.PorcesarOcrListaBMPConFiltros(EditImageWpf.ListaZonasBitmap, pla.ZonasPuntoCorte,
                                                                    OtrosResultados)
 
                         If Not ListoriginalRelacionConjuntoFiltrosEstandar Is Nothing Then
@@ -189,7 +189,7 @@ Partial Friend Class CntrlEditImaging
                             RaiseEvent ZonaFiltroModificado()
                         End If
 
-                        resultado = lista3
+                        resultado = resultadosOcrLocal
 
                     End If
 
@@ -233,23 +233,23 @@ Partial Friend Class CntrlEditImaging
 
             Else
 
-                ' lista3 starts as an empty list, so this is Nothing only if the factory returned
+                ' resultadosOcrLocal starts as an empty list, so this is Nothing only if the factory returned
                 ' Nothing.
-                If lista3 Is Nothing Then
+                If resultadosOcrLocal Is Nothing Then
 
                     VFalloOCR = True
                     Return lResultadoOCR
                 End If
 
 
-                For Each s As ResultadoOcr In lista3
+                For Each s As ResultadoOcr In resultadosOcrLocal
 
                     If String.IsNullOrEmpty(s.Texto) Then iNumerrores = iNumerrores + 1
 
 
                 Next
 
-                For Each s As ResultadoOcr In lista3
+                For Each s As ResultadoOcr In resultadosOcrLocal
 
                     lResultadoOCR.Add(s.Texto)
 
@@ -463,8 +463,8 @@ Partial Friend Class CntrlEditImaging
         If DLLCOM.CUserFact.opcUsarFormRecognition Then
 
 
-            Dim fo As New UseQueryFormRecognizer(DLLCOM.CUserFact.ResultadoFormRecognition)
-            fo.AbrirVisorJson(PaginaActual)
+            Dim queryFormRecognizer As New UseQueryFormRecognizer(DLLCOM.CUserFact.ResultadoFormRecognition)
+            queryFormRecognizer.AbrirVisorJson(PaginaActual)
 
         Else
             If DLLCOM.CUserFact.opcUsarOCRCognitivo Then
@@ -475,13 +475,13 @@ Partial Friend Class CntrlEditImaging
                         If String.IsNullOrEmpty(ResultadoOCRCompleto) Then
                             MessageBox.Show("No ha realizado el proceso de O.C.R.", "DigiFactIn. Visor Texto", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Else
-                            Dim otsTornetra As New usemelleTia
-                            otsTornetra.AbrirVisorString(ResultadoOCRCompleto)
+                            Dim oMelleTia As New usemelleTia
+                            oMelleTia.AbrirVisorString(ResultadoOCRCompleto)
                         End If
 
                     Else
-                        Dim otsTornetra As New usemelleTia
-                        otsTornetra.AbrirVisorString(TextoPDF)
+                        Dim oMelleTia As New usemelleTia
+                        oMelleTia.AbrirVisorString(TextoPDF)
                     End If
 
                 Else
@@ -490,18 +490,18 @@ Partial Friend Class CntrlEditImaging
             Else
                 ' In the local-only branch, stored OCR text is preferred over PDF text, which is
                 ' the reverse of the cognitive branch.
-                Dim otsTornetra As New usemelleTia
+                Dim oMelleTia As New usemelleTia
                 If String.IsNullOrEmpty(ResultadoOCRCompleto) Then
                     If String.IsNullOrEmpty(TextoPDF) Then
 
                         MessageBox.Show("No ha realizado el proceso de O.C.R.", "DigiFactIn. Visor Texto", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
                     Else
-                        otsTornetra.AbrirVisorString(TextoPDF)
+                        oMelleTia.AbrirVisorString(TextoPDF)
                     End If
 
                 Else
-                    otsTornetra.AbrirVisorString(ResultadoOCRCompleto)
+                    oMelleTia.AbrirVisorString(ResultadoOCRCompleto)
 
                 End If
             End If
