@@ -125,7 +125,7 @@ Partial Public Class CConfiguracion
 	''' </summary>
 	Public Sub New
 		QuararelLog.LogServidor("Entro a la configuracion")
-		Dim fun As DalteRix.CRegFuncion = M_Global.Registrar("CConfiguracion", "Constructor", 1, "Comienza la carga de la configuración de DigiFactIn", _
+		Dim reg As DalteRix.CRegFuncion = M_Global.Registrar("CConfiguracion", "Constructor", 1, "Comienza la carga de la configuración de DigiFactIn", _
 		1, 265)
 		Try
 
@@ -569,7 +569,7 @@ Partial Public Class CConfiguracion
 		Finally
 			' Runs on every early Return as well, so the log entry opened at the start is always
 			' disposed.
-			If Not IsNothing(fun) Then fun.dispose
+			If Not IsNothing(reg) Then reg.dispose
 		End Try
 		QuararelLog.LogServidor("Salgo de la configuracion")
 	End Sub

@@ -27,72 +27,72 @@ Namespace DLLCOM
         ''' </summary>
         Public Property PasSelladoTiempo() As String
             Get
-                Dim encriptado As String
-                Dim ToC As Integer
-                ToC = 0
+                Dim descifrado As String
+                Dim posicion As Integer
+                posicion = 0
                 ' With an empty stored value the loop never runs and the getter returns Nothing,
                 ' not "".
                 For Each car As Char In m_PasSelladoTiempo
                     ' Wraps the position counter so characters 0, 10, 20 and so on share the first
                     ' offset.
-                    If ToC = 10 Then ToC = 0
-                    Select Case ToC
+                    If posicion = 10 Then posicion = 0
+                    Select Case posicion
                         Case 0
-                            encriptado = encriptado + Chr(Asc(car) - 15)
+                            descifrado = descifrado + Chr(Asc(car) - 15)
                         Case 1
-                            encriptado = encriptado + Chr(Asc(car) - 1)
+                            descifrado = descifrado + Chr(Asc(car) - 1)
                         Case 2
-                            encriptado = encriptado + Chr(Asc(car) - 17)
+                            descifrado = descifrado + Chr(Asc(car) - 17)
                         Case 3
-                            encriptado = encriptado + Chr(Asc(car) - 6)
+                            descifrado = descifrado + Chr(Asc(car) - 6)
                         Case 4
-                            encriptado = encriptado + Chr(Asc(car) - 3)
+                            descifrado = descifrado + Chr(Asc(car) - 3)
                         Case 5
-                            encriptado = encriptado + Chr(Asc(car) - 7)
+                            descifrado = descifrado + Chr(Asc(car) - 7)
                         Case 6
-                            encriptado = encriptado + Chr(Asc(car) - 10)
+                            descifrado = descifrado + Chr(Asc(car) - 10)
                         Case 7
-                            encriptado = encriptado + Chr(Asc(car) - 11)
+                            descifrado = descifrado + Chr(Asc(car) - 11)
                         Case 8
-                            encriptado = encriptado + Chr(Asc(car) - 9)
+                            descifrado = descifrado + Chr(Asc(car) - 9)
                         Case 9
-                            encriptado = encriptado + Chr(Asc(car) - 14)
+                            descifrado = descifrado + Chr(Asc(car) - 14)
                     End Select
-                    ToC = ToC + 1
+                    posicion = posicion + 1
                 Next
-                Return encriptado
+                Return descifrado
             End Get
-            Set(ByVal encriptado As String)
-                Dim armado As String
-                Dim ToC As Integer
-                ToC = 0
-                For Each car As Char In encriptado
-                    If ToC = 10 Then ToC = 0
-                    Select Case ToC
+            Set(ByVal textoClaro As String)
+                Dim cifrado As String
+                Dim posicion As Integer
+                posicion = 0
+                For Each car As Char In textoClaro
+                    If posicion = 10 Then posicion = 0
+                    Select Case posicion
                         Case 0
-                            armado = armado + Chr(Asc(car) + 15)
+                            cifrado = cifrado + Chr(Asc(car) + 15)
                         Case 1
-                            armado = armado + Chr(Asc(car) + 1)
+                            cifrado = cifrado + Chr(Asc(car) + 1)
                         Case 2
-                            armado = armado + Chr(Asc(car) + 17)
+                            cifrado = cifrado + Chr(Asc(car) + 17)
                         Case 3
-                            armado = armado + Chr(Asc(car) + 6)
+                            cifrado = cifrado + Chr(Asc(car) + 6)
                         Case 4
-                            armado = armado + Chr(Asc(car) + 3)
+                            cifrado = cifrado + Chr(Asc(car) + 3)
                         Case 5
-                            armado = armado + Chr(Asc(car) + 7)
+                            cifrado = cifrado + Chr(Asc(car) + 7)
                         Case 6
-                            armado = armado + Chr(Asc(car) + 10)
+                            cifrado = cifrado + Chr(Asc(car) + 10)
                         Case 7
-                            armado = armado + Chr(Asc(car) + 11)
+                            cifrado = cifrado + Chr(Asc(car) + 11)
                         Case 8
-                            armado = armado + Chr(Asc(car) + 9)
+                            cifrado = cifrado + Chr(Asc(car) + 9)
                         Case 9
-                            armado = armado + Chr(Asc(car) + 14)
+                            cifrado = cifrado + Chr(Asc(car) + 14)
                     End Select
-                    ToC = ToC + 1
+                    posicion = posicion + 1
                 Next
-                m_PasSelladoTiempo = armado
+                m_PasSelladoTiempo = cifrado
             End Set
         End Property
 
@@ -595,11 +595,11 @@ Namespace DLLCOM
         ''' </summary>
         Public Function CambiarIcono(ByVal archIcono As String) As Integer
 
-            Dim Dir As String
-            Dir = PathDigiFactIn()
+            Dim carpetaPrograma As String
+            carpetaPrograma = PathDigiFactIn()
             ' GetDirectoryName returns a path without a trailing separator, so the program folder
             ' is trimmed the same way for the comparison below to match.
-            If Dir(Dir.Length - 1) = "\" Then Dir = Dir.Substring(0, Dir.Length - 1)
+            If carpetaPrograma(carpetaPrograma.Length - 1) = "\" Then carpetaPrograma = carpetaPrograma.Substring(0, carpetaPrograma.Length - 1)
 
             Try
                 Dim archivo As String
@@ -614,15 +614,15 @@ Namespace DLLCOM
                 End If
 
                 ' An icon already inside the program folder is reused without copying.
-                If directorio = Dir AndAlso IO.File.Exists(IO.Path.Combine(Dir, archivo)) Then
+                If directorio = carpetaPrograma AndAlso IO.File.Exists(IO.Path.Combine(carpetaPrograma, archivo)) Then
                     m_Icono = archivo
                 Else
                     ' Refuses to overwrite an existing file with a different icon of the same
                     ' name.
-                    If IO.File.Exists(IO.Path.Combine(Dir, archivo)) Then
+                    If IO.File.Exists(IO.Path.Combine(carpetaPrograma, archivo)) Then
                         Return 3 'archivo ya existe
                     Else
-                        IO.File.Copy(archIcono, IO.Path.Combine(Dir, archivo))
+                        IO.File.Copy(archIcono, IO.Path.Combine(carpetaPrograma, archivo))
                         m_Icono = archivo
                     End If
                 End If
