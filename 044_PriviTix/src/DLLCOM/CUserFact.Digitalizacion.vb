@@ -607,8 +607,8 @@ Namespace DLLCOM
                     Fecha = comprobarFecha(dCarac.OtraFecha)
                 ElseIf dCarac.OtrasFechas.Count >= 1 Then
                     bRealizandoOCR = True
-                    Dim i As String = dCarac.OtrasFechas(dCarac.OtrasFechas.Count - 1).ToString
-                    Fecha = comprobarFecha(i)
+                    Dim ultimaFecha As String = dCarac.OtrasFechas(dCarac.OtrasFechas.Count - 1).ToString
+                    Fecha = comprobarFecha(ultimaFecha)
                 ElseIf formatoFecha <> "" And Fecha = "" Then
                     Fecha = comprobarFecha("")
                     Resultado = False

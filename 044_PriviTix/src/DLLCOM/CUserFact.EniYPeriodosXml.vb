@@ -388,9 +388,9 @@ Namespace DLLCOM
                 m_UltimaExcepcion = Excepciones(14)
                 Return False
             End If
-            Dim fInvo As New FrmGestionPeriodosCerrados
+            Dim frmPeriodosCerrados As New FrmGestionPeriodosCerrados
 
-            Return fInvo.ImportarFacturas(fileName)
+            Return frmPeriodosCerrados.ImportarFacturas(fileName)
 
         End Function
 

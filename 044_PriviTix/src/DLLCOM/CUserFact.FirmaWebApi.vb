@@ -84,11 +84,11 @@ Namespace DLLCOM
                 ' here.
                 If Not File.Exists(rutaFactura) Then Return resultado
                 If Not File.Exists(rutaPlantilla) Then Return resultado
-                Dim p As New TemplateForm
-                p.DeserializarDesdeXML(rutaPlantilla)
+                Dim plantillaForm As New TemplateForm
+                plantillaForm.DeserializarDesdeXML(rutaPlantilla)
                 QuararelLog.LogServidor("--Fin deserializar--")
 
-                Dim antRuta As String = p.RutaTIF
+                Dim antRuta As String = plantillaForm.RutaTIF
                 QuararelLog.LogServidor("--existe ruta tif--")
 
             Catch ex As Exception

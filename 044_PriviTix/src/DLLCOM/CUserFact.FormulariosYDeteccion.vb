@@ -237,8 +237,8 @@ Partial Public Class CUserFact
         End If
 
         ' These editors run modally on the caller's own thread, not on a separate STA thread.
-        Dim m_ed As New FrmEdCuentasExplotacion
-        With m_ed
+        Dim frmEdicion As New FrmEdCuentasExplotacion
+        With frmEdicion
             .StartPosition = FormStartPosition.CenterParent
             .ShowDialog()
         End With
@@ -262,8 +262,8 @@ Partial Public Class CUserFact
             Exit Sub
         End If
 
-        Dim m_ed As New FrmEdProveedores
-        With m_ed
+        Dim frmEdicion As New FrmEdProveedores
+        With frmEdicion
             .StartPosition = FormStartPosition.CenterParent
             .ShowDialog()
         End With
@@ -284,8 +284,8 @@ Partial Public Class CUserFact
             Exit Sub
         End If
 
-        Dim m_ed As New FrmEdProveedores(Proveedores)
-        With m_ed
+        Dim frmEdicion As New FrmEdProveedores(Proveedores)
+        With frmEdicion
             .StartPosition = FormStartPosition.CenterParent
             .ShowDialog()
         End With
@@ -309,8 +309,8 @@ Partial Public Class CUserFact
             Exit Sub
         End If
 
-        Dim m_ed As New FrmEdTiposDocumentos
-        With m_ed
+        Dim frmEdicion As New FrmEdTiposDocumentos
+        With frmEdicion
             .StartPosition = FormStartPosition.CenterParent
             .ShowDialog()
         End With
@@ -333,8 +333,8 @@ Partial Public Class CUserFact
             Exit Sub
         End If
 
-        Dim m_ed As New FrmDirPlantillas
-        With m_ed
+        Dim frmEdicion As New FrmDirPlantillas
+        With frmEdicion
             .StartPosition = FormStartPosition.CenterParent
             .ShowDialog()
         End With
@@ -435,19 +435,19 @@ Partial Public Class CUserFact
                 oReg.Escribir(TipoTraza.Informacion, "Comprobamos que la cuenta de explotación tiene nombre y nif")
                 If String.IsNullOrEmpty(cuentaExplotacion.Nombre) OrElse String.IsNullOrEmpty(cuentaExplotacion.NIF) Then
                     oReg.Escribir(TipoTraza.Informacion, "La cuenta de explotación proporcionada no es correcta, se lo indicamos")
-                    Dim m_ed As New FrmEdCuentasExplotacion(cuentaExplotacion)
-                    m_ed.lbTitulo.Text = "Introduzca, al menos, Nombre y NIF de la cuenta de Explotacion"
-                    m_ed.lbTitulo.AutoSize = False
-                    m_ed.lbTitulo.Height = 40
-                    m_ed.StartPosition = FormStartPosition.CenterParent
-                    If m_ed.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then
+                    Dim frmEdicion As New FrmEdCuentasExplotacion(cuentaExplotacion)
+                    frmEdicion.lbTitulo.Text = "Introduzca, al menos, Nombre y NIF de la cuenta de Explotacion"
+                    frmEdicion.lbTitulo.AutoSize = False
+                    frmEdicion.lbTitulo.Height = 40
+                    frmEdicion.StartPosition = FormStartPosition.CenterParent
+                    If frmEdicion.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then
                         oReg.Escribir(TipoTraza.Informacion, "Cancela la operación de registrar una cuenta de Explotación")
                         m_UltimaExcepcion = Excepciones(1)
                         Return False
                     End If
                     oReg.Escribir(TipoTraza.Informacion, "Introduce correctamente la cuenta de Explotación")
                     ' From here on the account chosen in the form replaces the one passed in.
-                    cuentaExplotacion = m_ed.CuentaSeleccionada
+                    cuentaExplotacion = frmEdicion.CuentaSeleccionada
                 End If
 
                 oReg.Escribir(TipoTraza.Informacion, "Insertamos la cuenta de Explotación en la base de datos de cuentas de Explotación")

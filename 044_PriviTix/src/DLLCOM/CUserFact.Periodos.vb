@@ -88,8 +88,8 @@ Partial Public Class CUserFact
 
         Dim formProcesarDocs As FrmControlFacturasPro
         If Not IsNothing(Objeto) Then
-            Dim carpeta1 As String
-            carpeta1 = Objeto(0)
+            Dim carpetaProcesar As String
+            carpetaProcesar = Objeto(0)
 
             Dim tiposDocumentos As ColTiposDocumentos
             tiposDocumentos = Objeto(1)
@@ -97,7 +97,7 @@ Partial Public Class CUserFact
             Dim proveedores As ColProveedores
             proveedores = Objeto(2)
 
-            formProcesarDocs = New FrmControlFacturasPro(carpeta1, tiposDocumentos, proveedores)
+            formProcesarDocs = New FrmControlFacturasPro(carpetaProcesar, tiposDocumentos, proveedores)
         Else
             formProcesarDocs = New FrmControlFacturasPro
         End If

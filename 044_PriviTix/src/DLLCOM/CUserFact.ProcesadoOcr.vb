@@ -273,8 +273,8 @@ Partial Public Class CUserFact
                     num_zonas_en_pagina = 0
 
                     For ind = pagLeida To plantillaProveedor.Zonas.Length - 1
-                        Dim NImagen As New CntrlEditImaging
-                        Dim nPlantillaOcr As New CPlantillaOCR(NImagen, rutaPlantilla, NTipoDocumento, plantillaProveedor.Proveedor)
+                        Dim cntrlImagen As New CntrlEditImaging
+                        Dim nPlantillaOcr As New CPlantillaOCR(cntrlImagen, rutaPlantilla, NTipoDocumento, plantillaProveedor.Proveedor)
                         nPlantillaOcr.m_Zonas = plantillaProveedor.Zonas
                         Dim nZona As CZona
                         If Not IsNothing(plantillaProveedor.Zonas(ind)) Then
