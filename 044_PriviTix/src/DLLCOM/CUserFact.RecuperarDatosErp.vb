@@ -62,13 +62,13 @@ Namespace DLLCOM
                     If Not lArchivosIndx(indice).Contains("recipient") And Not lArchivosIndx(indice).Contains("000000000000") Then
                         Dim reader As New StreamReader(lArchivosIndx(indice))
                         Dim archivoDOM As XmlElement = docXML.CreateElement("Archivo")
-                        Dim p = reader.ReadLine
+                        Dim linea = reader.ReadLine
                         Dim pArchivo As String
                         ' The first line holds a key and then a path after the first '='. Without
                         ' '=', pArchivo is empty.
-                        If p.Contains("=") Then
+                        If linea.Contains("=") Then
                             ' Splitting with a limit of 2 keeps any later '=' inside the path.
-                            pArchivo = p.Split({"="c}, 2)(1)
+                            pArchivo = linea.Split({"="c}, 2)(1)
                         Else
                             pArchivo = ""
                         End If
@@ -82,8 +82,8 @@ Namespace DLLCOM
                             Dim xNode As XmlNode = xDoc.DocumentElement.SelectSingleNode("//FACTURA/SHA1_PDF")
                             archivoDOM.SetAttribute("SHA1", xNode.ChildNodes(0).Value)
                         End If
-                        p = reader.ReadLine
-                        Dim tArchivo As String() = p.Split("="c)
+                        linea = reader.ReadLine
+                        Dim tArchivo As String() = linea.Split("="c)
                         ' In VB "\\" is two characters, so only doubled backslashes become '/'.
                         archivoDOM.SetAttribute("Ruta", lArchivosIndx(indice).Replace("\\", "/"))
                         ' The timestamp is the text after the last '=' on the second line, up to
