@@ -128,7 +128,7 @@ Partial Friend Class CntrlEditImaging
                     tsbtnVerTexto.Visible = True
                     ' With SAP integration on, all zone creation and deletion buttons are hidden.
                     ' This check exists only in the ZonasOCR branch.
-                    If DLLCOM.CUserFact.m_Configuracion.IntegracionSap = 1 Then
+                    If DLLCOM.CUserFact.m_Configuracion.IntegracionSap = DLLCOM.CConfiguracion.BbddActiva.AccessAS400 Then
                         tsbtnCrearZonaOCR.Visible = False
                         tsbtnEliUltimaZona.Visible = False
                         tsbtnEliTodasZonas.Visible = False

@@ -277,7 +277,7 @@ Namespace DLLCOM
                     Dim ArchivosDest() As String = Nothing
                     ' Splitting by separator page or barcode is skipped under SAP integration,
                     ' which always takes the plain certified batch.
-                    If (m_Configuracion.PaginaSeparadora = 1 Or m_Configuracion.SeparacionPorCodigoDeBarras = 1) AndAlso m_Configuracion.IntegracionSap = 0 Then
+                    If (m_Configuracion.PaginaSeparadora = 1 Or m_Configuracion.SeparacionPorCodigoDeBarras = 1) AndAlso m_Configuracion.IntegracionSap = CConfiguracion.BbddActiva.SQLite Then
                         If m_Configuracion.SeparacionPorCodigoDeBarras Then
                             Escaner.PaginaSeparacionCodigoDeBarras = True
                             Escaner.ConfiguracionSeparacionPorCodigoDeBarras = New ConfiguracionSeparacionPorCodigoDeBarras With
@@ -363,7 +363,7 @@ Namespace DLLCOM
                     Else
                         ' The SAP integration flag is passed to the scanner, which receives all
                         ' pages as one batch here.
-                        Resultado = Escaner.AdquirirLoteCertificar(m_Configuracion.APartirDE, m_Configuracion.certificado, CntCrr, False, Metadatos, FacturasScaneadas, ArchResultado, CarpetaResultados, m_Configuracion.IntegracionSap = 1)
+                        Resultado = Escaner.AdquirirLoteCertificar(m_Configuracion.APartirDE, m_Configuracion.certificado, CntCrr, False, Metadatos, FacturasScaneadas, ArchResultado, CarpetaResultados, m_Configuracion.IntegracionSap = CConfiguracion.BbddActiva.AccessAS400)
 
                         If Resultado > 0 Then
                             m_UltimaExcepcion = Escaner.UltimoError
@@ -408,7 +408,7 @@ Namespace DLLCOM
                            .ExpresionRegular = m_Configuracion.MascaraBusquedaCodeBar
                         }
                     End If
-                    If m_Configuracion.PaginaSeparadora = 1 AndAlso m_Configuracion.IntegracionSap = 0 Then
+                    If m_Configuracion.PaginaSeparadora = 1 AndAlso m_Configuracion.IntegracionSap = CConfiguracion.BbddActiva.SQLite Then
                         ' The counter rules match the certified branch: the user gives the start,
                         ' and an existing <start>.pdf stops the batch.
                         Dim oCntPagSeparadoraNoCertificada As New CContadorSeparadorDocumentos
