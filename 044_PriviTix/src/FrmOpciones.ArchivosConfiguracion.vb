@@ -196,7 +196,7 @@ Partial Friend Class FrmOpciones
         End If
     End Sub
 
-    Private Sub btnImportarCuentaExplotacion_Click(sender As Object, e As EventArgs) Handles btnImportarTipoDocumentos.Click, btnImportarImpuestos.Click, btnImportarProveedores.Click, btnImportarCuentaExplotacion.Click
+    Private Sub ImportarConfiguracionXML(sender As Object, e As EventArgs) Handles btnImportarTipoDocumentos.Click, btnImportarImpuestos.Click, btnImportarProveedores.Click, btnImportarCuentaExplotacion.Click
         If bInicializado Then
             Dim Nombre As String
             Dim NombreArchivo As String

@@ -11,7 +11,7 @@ Imports PriviTix.DLLCOM
 Partial Class FrmOpciones
     Inherits System.Windows.Forms.Form
 
-    Private Sub Button1_Click_1(sender As System.Object, e As System.EventArgs) Handles btnConfigExtenPlugins.Click
+    Private Sub btnConfigExtenPlugins_Click(sender As System.Object, e As System.EventArgs) Handles btnConfigExtenPlugins.Click
         'si tengo el TopMost irá debajo de la configuracion del gestor
         Dim bTopMost As Boolean = Me.TopMost
         Me.TopMost = False
@@ -322,12 +322,12 @@ Partial Class FrmOpciones
     Private Sub bCopiarCExpABd_Click(sender As Object, e As EventArgs) Handles copiarBd.Click
         ExportarCExpABd()
     End Sub
-    Private Sub cbBBDD_CheckedChanged(sender As Object, e As EventArgs) Handles chkBBDD.CheckedChanged
+    Private Sub chkBBDD_CheckedChanged(sender As Object, e As EventArgs) Handles chkBBDD.CheckedChanged
         If bInicializado Then
             CUserFact.m_Configuracion.Basededatos = IIf(chkBBDD.Checked = True, 1, 0)
         End If
     End Sub
-    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles chkCodigodebarras.CheckedChanged
+    Private Sub chkCodigodebarras_CheckedChanged(sender As Object, e As EventArgs) Handles chkCodigodebarras.CheckedChanged
         ' Unlike the checkbox handlers guarded by bInicializado, this writes the setting on every
         ' change.
         CUserFact.m_Configuracion.SeparacionPorCodigoDeBarras = IIf(chkCodigodebarras.Checked = True, 1, 0)
