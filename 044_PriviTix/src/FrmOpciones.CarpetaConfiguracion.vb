@@ -34,7 +34,7 @@ Partial Friend Class FrmOpciones
             Dim rutaCuenta As String, rutaProveedores As String, rutaTipos As String
             Dim rutaImpuestos As String
 
-            Dim xmlCuentaExplotacion As New XmlDocument
+            Dim xmlFicheroLeido As New XmlDocument
             'Hacemos copia para no modificar los ficheros iniciales
             Dim xmlCuentaExplotacionCopia As New XmlDocument, xmlProveedoresCopia As New XmlDocument, xmlTiposDocumentoCopia As New XmlDocument, xmlImpuestosCopia As New XmlDocument
             'Variable para controlar si existe alguna coincidencia en los archivos de configuración con tipos de datos
@@ -45,48 +45,48 @@ Partial Friend Class FrmOpciones
 
             Try
                 Dim FicherosXML As String() = System.IO.Directory.GetFiles(selecFolder, "*.xml")
-                Dim strFichero As String, strFicheroConfin As String
+                Dim strFichero As String, strRaizFichero As String
                 ' The first file found for each root element wins, and later files with the same
                 ' root are ignored. A file that fails to load ends the whole method through the
                 ' outer handler, with no path changed.
                 For Each strFichero In FicherosXML
                     'Recorremos los ficheros para verificar el tipo de cada uno
 
-                    xmlCuentaExplotacion.Load(strFichero)
-                    strFicheroConfin = xmlCuentaExplotacion.DocumentElement.Name
-                    Select Case strFicheroConfin
+                    xmlFicheroLeido.Load(strFichero)
+                    strRaizFichero = xmlFicheroLeido.DocumentElement.Name
+                    Select Case strRaizFichero
                         Case "CUENTASEXPLOTACION"
                             If Not bFichCuenta Then
                                 rutaCuenta = strFichero
-                                ' Clone is needed because xmlCuentaExplotacion is reloaded for
+                                ' Clone is needed because xmlFicheroLeido is reloaded for
                                 ' every file. Without it, the kept copy would change with each
                                 ' later Load.
-                                xmlCuentaExplotacionCopia = xmlCuentaExplotacion.Clone
+                                xmlCuentaExplotacionCopia = xmlFicheroLeido.Clone
                                 bFichCuenta = True
                             End If
                         Case "PROVEEDORES"
                             If Not bFichProveedores Then
                                 rutaProveedores = strFichero
-                                xmlProveedoresCopia = xmlCuentaExplotacion.Clone
+                                xmlProveedoresCopia = xmlFicheroLeido.Clone
                                 bFichProveedores = True
                             End If
                         Case "TIPOSDOCUMENTOS"
                             If Not bFichTipos Then
                                 rutaTipos = strFichero
-                                xmlTiposDocumentoCopia = xmlCuentaExplotacion.Clone
+                                xmlTiposDocumentoCopia = xmlFicheroLeido.Clone
                                 bFichTipos = True
                             End If
 
                         Case "IMPUESTOS"
                             If Not bFichImpuestos Then
                                 rutaImpuestos = strFichero
-                                xmlImpuestosCopia = xmlCuentaExplotacion.Clone
+                                xmlImpuestosCopia = xmlFicheroLeido.Clone
                                 bFichImpuestos = True
                             End If
                         Case "TIPOSTIPODATOS"
                             If Not bFichTiposDatos Then
                                 rutaTiposDatos = strFichero
-                                xmlTiposDatosCopia = xmlCuentaExplotacion.Clone
+                                xmlTiposDatosCopia = xmlFicheroLeido.Clone
                                 bFichTiposDatos = True
                             End If
                     End Select
@@ -100,16 +100,16 @@ Partial Friend Class FrmOpciones
                 ' Each file has its own Try, so a bad map is logged and skipped.
                 For Each FichConfig As String In FichConfiguracion
                     Try
-                        xmlCuentaExplotacion.Load(FichConfig)
-                        If xmlCuentaExplotacion.DocumentElement.Name = "CONFIGURACION" Then
+                        xmlFicheroLeido.Load(FichConfig)
+                        If xmlFicheroLeido.DocumentElement.Name = "CONFIGURACION" Then
                             'Si tiene Configuracion es un archivo Mapa de configuracion
-                            If xmlCuentaExplotacion.DocumentElement("PROVEEDORES") IsNot Nothing Then
+                            If xmlFicheroLeido.DocumentElement("PROVEEDORES") IsNot Nothing Then
                                 'Metemos los proveedores en el fichero
                                 Dim nodoProveedores As New XmlDocument
                                 ' The section is loaded as a standalone document so it can be
                                 ' saved as a file of its own when the folder had no base file of
                                 ' that type.
-                                nodoProveedores.LoadXml(xmlCuentaExplotacion.DocumentElement("PROVEEDORES").OuterXml)
+                                nodoProveedores.LoadXml(xmlFicheroLeido.DocumentElement("PROVEEDORES").OuterXml)
                                 Try
                                     If bFichProveedores Then
                                         ' Entries already in the base file win, since matching is
@@ -137,10 +137,10 @@ Partial Friend Class FrmOpciones
                                 bProveedoresAsignado = True
                                 Me.txtProveedores.Text = Path.Combine(Path.GetDirectoryName(FichConfig), "proveedores.xml")
                             End If
-                            If xmlCuentaExplotacion.DocumentElement("CUENTASEXPLOTACION") IsNot Nothing Then
+                            If xmlFicheroLeido.DocumentElement("CUENTASEXPLOTACION") IsNot Nothing Then
                                 'Metemos los conceptos Dcho en el fichero
                                 Dim nodoCuentasExplotacion As New XmlDocument
-                                nodoCuentasExplotacion.LoadXml(xmlCuentaExplotacion.DocumentElement("CUENTASEXPLOTACION").OuterXml)
+                                nodoCuentasExplotacion.LoadXml(xmlFicheroLeido.DocumentElement("CUENTASEXPLOTACION").OuterXml)
                                 Try
                                     If bFichCuenta Then
                                         For Each Concepto As XmlNode In nodoCuentasExplotacion.DocumentElement.ChildNodes
@@ -162,10 +162,10 @@ Partial Friend Class FrmOpciones
                                 bCuentaAsignada = True
                                 Me.txtCuentaExplotacion.Text = Path.Combine(Path.GetDirectoryName(FichConfig), "cuentasexplotacion.xml")
                             End If
-                            If xmlCuentaExplotacion.DocumentElement("TIPOSDOCUMENTOS") IsNot Nothing Then
+                            If xmlFicheroLeido.DocumentElement("TIPOSDOCUMENTOS") IsNot Nothing Then
                                 'Metemos los tipos de documentos en el fichero
                                 Dim nodoTiposDocumentos As New XmlDocument
-                                nodoTiposDocumentos.LoadXml(xmlCuentaExplotacion.DocumentElement("TIPOSDOCUMENTOS").OuterXml)
+                                nodoTiposDocumentos.LoadXml(xmlFicheroLeido.DocumentElement("TIPOSDOCUMENTOS").OuterXml)
                                 Try
                                     If bFichTipos Then
                                         For Each TipoDoc As XmlNode In nodoTiposDocumentos.DocumentElement.ChildNodes

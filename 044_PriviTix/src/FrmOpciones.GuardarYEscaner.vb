@@ -63,10 +63,10 @@ Partial Friend Class FrmOpciones
     End Sub
 
     Private Sub btnEdDatosProveedores_Click(sender As Object, e As EventArgs) Handles btnEdDatosProveedores.Click
-        Dim frCuenta As FrmEdProveedores
-        frCuenta = New FrmEdProveedores
-        frCuenta.StartPosition = FormStartPosition.CenterParent
-        frCuenta.ShowDialog()
+        Dim frmProveedores As FrmEdProveedores
+        frmProveedores = New FrmEdProveedores
+        frmProveedores.StartPosition = FormStartPosition.CenterParent
+        frmProveedores.ShowDialog()
     End Sub
 
     Private Sub btnEdTipoDocs_Click(sender As Object, e As EventArgs) Handles btnEdTipoDocs.Click

@@ -521,9 +521,9 @@ Partial Friend Class FrmOpciones
 
     ''' <summary>
     ''' Checks the chosen file before switching the data-type path, because data types already used
-    ''' in templates must not be lost. The current file is documento2 and the chosen file is
-    ''' documento. Only a root named TIPOSTIPODATOS is considered. Any other root leaves the path
-    ''' unchanged without a message.
+    ''' in templates must not be lost. The current file is documentoActual and the chosen file
+    ''' is documentoEscogido. Only a root named TIPOSTIPODATOS is considered. Any other root leaves
+    ''' the path unchanged without a message.
     ''' </summary>
     Private Sub Click_En_BotonSeleccTipoDatos(sender As Object, e As EventArgs) Handles btnSeleccTipoDatos.Click
         If bInicializado Then
@@ -540,7 +540,7 @@ Partial Friend Class FrmOpciones
             Catch
             End Try
             If openfile.ShowDialog() = DialogResult.OK Then
-                Dim documento As System.Xml.XmlDocument
+                Dim documentoEscogido As System.Xml.XmlDocument
                 Try
                     ' A new file name starts as a copy of the current data-type file and is used
                     ' right away.
@@ -548,46 +548,46 @@ Partial Friend Class FrmOpciones
                         IO.File.Copy(txtRuta.Text, openfile.FileName)
                         txtRuta.Text = openfile.FileName
                     Else
-                        documento = New System.Xml.XmlDocument
+                        documentoEscogido = New System.Xml.XmlDocument
                         Dim error_config_tipo As Boolean = False
-                        documento.Load(openfile.FileName)
+                        documentoEscogido.Load(openfile.FileName)
                         Dim xmlcargar As String = openfile.FileName
                         ' Comprobación de que el archivo de configuracion de tipos de datos está vacío para machacar su contenido con el nuevo
-                        If documento.DocumentElement.Name = "TIPOSTIPODATOS" AndAlso Not bUsado Then
-                            Dim documento2 As New System.Xml.XmlDocument
+                        If documentoEscogido.DocumentElement.Name = "TIPOSTIPODATOS" AndAlso Not bUsado Then
+                            Dim documentoActual As New System.Xml.XmlDocument
                             Dim err As Boolean = False
 
                             ' If the current data-type file cannot be loaded, nothing is compared
                             ' and the path stays as it was.
-                            If Not M_Global.CargarXML(documento2, m_Configuracion.XMLConfigTiposDatos, "archivo de configuración de tipos de datos") Then
+                            If Not M_Global.CargarXML(documentoActual, m_Configuracion.XMLConfigTiposDatos, "archivo de configuración de tipos de datos") Then
                                 'estamos cargando un archivo corrupto
                                 error_config_tipo = True
                                 err = True
                             End If
                             If Not err Then
                                 Dim nodoTiposXML As System.Xml.XmlNodeList
-                                Dim ntodosTipoDocumentos As Integer
-                                Dim ntodosTipoDocumentosP As Integer
-                                Dim ntodosTipoDocumentosN As Integer
-                                Dim ntodosTipoDocumentosPN As Integer
-                                nodoTiposXML = documento2.DocumentElement.SelectNodes("//TIPOSTIPODATOS/TIPODATO")
-                                ntodosTipoDocumentos = nodoTiposXML.Count
-                                ntodosTipoDocumentosP = documento.DocumentElement.SelectNodes("//TIPOSTIPODATOS/TIPODATO").Count
+                                Dim nTiposDatosActual As Integer
+                                Dim nTiposDatosEscogido As Integer
+                                Dim nUsadosActual As Integer
+                                Dim nUsadosEscogido As Integer
+                                nodoTiposXML = documentoActual.DocumentElement.SelectNodes("//TIPOSTIPODATOS/TIPODATO")
+                                nTiposDatosActual = nodoTiposXML.Count
+                                nTiposDatosEscogido = documentoEscogido.DocumentElement.SelectNodes("//TIPOSTIPODATOS/TIPODATO").Count
                                 'NODOS USADOS
-                                ntodosTipoDocumentosN = documento2.DocumentElement.SelectNodes("//TIPOSTIPODATOS/TIPODATO[@usado='True']").Count
-                                ntodosTipoDocumentosPN = documento.DocumentElement.SelectNodes("//TIPOSTIPODATOS/TIPODATO[@usado='True']").Count
+                                nUsadosActual = documentoActual.DocumentElement.SelectNodes("//TIPOSTIPODATOS/TIPODATO[@usado='True']").Count
+                                nUsadosEscogido = documentoEscogido.DocumentElement.SelectNodes("//TIPOSTIPODATOS/TIPODATO[@usado='True']").Count
                                 ' Switches straight to the chosen file when the current file has
                                 ' no types, has no used types, or has the same XML as the chosen
                                 ' file.
-                                If ntodosTipoDocumentos = 0 OrElse ntodosTipoDocumentosN = 0 _
-                                    OrElse documento2.InnerXml = documento.InnerXml Then
+                                If nTiposDatosActual = 0 OrElse nUsadosActual = 0 _
+                                    OrElse documentoActual.InnerXml = documentoEscogido.InnerXml Then
                                     ' No hay tipos de datos usados o ambos archivos son iguales, por tanto copiamos el que el usuario ha escogido
                                     txtRuta.Text = openfile.FileName
                                     bUsado = True
                                 Else
                                     ' When the current file has used types, the chosen file is
                                     ' refused if it also has used types of its own.
-                                    If ntodosTipoDocumentosP > 0 AndAlso ntodosTipoDocumentosPN > 0 Then ' Si ya hay tipos usados en el archivo escogido, avisamos de q no se puede cambiar
+                                    If nTiposDatosEscogido > 0 AndAlso nUsadosEscogido > 0 Then ' Si ya hay tipos usados en el archivo escogido, avisamos de q no se puede cambiar
                                         error_config_tipo = True
                                         MessageBox.Show("No se puede cambiar la ruta de tipos de datos porque ya se han definido y usado en plantillas tipos de datos personalizados", "Ruta de Tipos de Datos No Cambiada", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                     Else
