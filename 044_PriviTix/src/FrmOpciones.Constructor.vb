@@ -70,13 +70,13 @@ Partial Friend Class FrmOpciones
         chkUSarTwain32.Checked = CUserFact.m_Configuracion.USarTwain32 <> 0
         chkContadorSeparador.Checked = CUserFact.m_Configuracion.ContadorSeparador <> 0
         ChkPreguntar.Checked = CUserFact.m_Configuracion.NoMostrarForm = 0
-        chkAutoCorregir.Checked = CUserFact.m_Configuracion.AutoCorregir = 1
+        chkAutoCorregir.Checked = CUserFact.m_Configuracion.AutoCorregir = EAutocorregir.SoloCorreccionDeUsuario
         txtCertificado.Text = CUserFact.m_Configuracion.Certificado
-        chkIntegracionSap.Checked = CUserFact.m_Configuracion.IntegracionSap = 1
+        chkIntegracionSap.Checked = CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.Sap
         chkAutoProveedores.Checked = CUserFact.m_Configuracion.AutoDetectarProveedores = 1
         chkExtenPlugins.Checked = CUserFact.m_Configuracion.ExtenderPlugins = 1
         btnConfigADP.Enabled = CUserFact.m_Configuracion.AutoDetectarProveedores = 1
-        chkLeerImportes.Checked = CUserFact.m_Configuracion.LeerImporte = 1
+        chkLeerImportes.Checked = CUserFact.m_Configuracion.LeerImporte = EImportesAutomaticosOCR.Permite_la_lectura
 
         chkGestionPeriodosCerrados.Checked = CUserFact.m_Configuracion.GestionPeriodosCerrados <> 0
         txtMascara.Text = CUserFact.m_Configuracion.MascaraBusquedaCodeBar
@@ -239,11 +239,11 @@ Partial Friend Class FrmOpciones
         ' Only mode 2 enables the timestamp configuration button. Any value other than 0, 1 or 2
         ' leaves no option checked.
         Select Case CUserFact.m_Configuracion.SelladoTiempo
-            Case 0
+            Case E_TipoSellado.HoraSistema
                 rdBHoraSistema.Checked = True
-            Case 1
+            Case E_TipoSellado.SincronizacionROA
                 rdBSincronizacionROA.Checked = True
-            Case 2
+            Case E_TipoSellado.TimeStamping
                 rdBTimeStamping.Checked = True
                 btnConfSelladoTiempo.Enabled = True
         End Select

@@ -431,7 +431,7 @@ Partial Class FrmOpciones
                 btnConfSelladoTiempo.Enabled = True
                 Dim frmFormSell = New FrmSelladoTiempo
                 If frmFormSell.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                    CUserFact.m_Configuracion.SelladoTiempo = 2
+                    CUserFact.m_Configuracion.SelladoTiempo = E_TipoSellado.TimeStamping
                 Else
                     rdBSincronizacionROA.Checked = True
                 End If

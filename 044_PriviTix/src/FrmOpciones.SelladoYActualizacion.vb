@@ -177,9 +177,9 @@ Partial Friend Class FrmOpciones
     Private Sub chkIntegracionSap_CheckedChanged(sender As Object, e As EventArgs) Handles chkIntegracionSap.CheckedChanged
         If bInicializado Then
             If chkIntegracionSap.Checked Then
-                m_Configuracion.IntegracionSap = 1
+                m_Configuracion.IntegracionSap = EIntegracionSap.Sap
             Else
-                m_Configuracion.IntegracionSap = 0
+                m_Configuracion.IntegracionSap = EIntegracionSap.ninguna
             End If
         End If
     End Sub
@@ -418,9 +418,9 @@ Partial Friend Class FrmOpciones
     Private Sub chkLeerImportes_CheckedChanged(sender As Object, e As EventArgs) Handles chkLeerImportes.CheckedChanged
         If bInicializado Then
             If chkLeerImportes.Checked Then
-                m_Configuracion.LeerImporte = 1
+                m_Configuracion.LeerImporte = EImportesAutomaticosOCR.Permite_la_lectura
             Else
-                m_Configuracion.LeerImporte = 0
+                m_Configuracion.LeerImporte = EImportesAutomaticosOCR.No_permite_la_lectura
             End If
         End If
     End Sub
