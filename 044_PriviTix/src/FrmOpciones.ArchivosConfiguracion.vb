@@ -183,9 +183,7 @@ Partial Friend Class FrmOpciones
             Dialogo.Filter = "Archivos XML (*.xml)|*.xml|" & _
                              "Todos los archivos (*.*)|*.*"
             Dialogo.Title = "Exportar archivo de configuración " & Nombre
-            Dim _Resultado As System.Windows.Forms.DialogResult
-            _Resultado = Dialogo.ShowDialog()
-            If _Resultado = Windows.Forms.DialogResult.OK Then
+            If Dialogo.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Try
                     ' Overwrites the destination. A failed copy is only logged.
                     System.IO.File.Copy(NombreArchivo, Dialogo.FileName, True)
@@ -235,9 +233,7 @@ Partial Friend Class FrmOpciones
             Dialogo.Filter = "Archivos XML (*.xml)|*.xml|" & _
                              "Todos los archivos (*.*)|*.*"
             Dialogo.Title = "Exportar archivo de configuración " & Nombre
-            Dim _Resultado As System.Windows.Forms.DialogResult
-            _Resultado = Dialogo.ShowDialog()
-            If _Resultado = Windows.Forms.DialogResult.OK Then
+            If Dialogo.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 ' Picking the configured file itself does nothing.
                 If Dialogo.FileName <> NombreArchivo Then
                     Dim xDoc = New Xml.XmlDocument

@@ -102,8 +102,7 @@ Partial Class FrmOpciones
             ' The icon is set before the colour, so a bad colour string still keeps the new icon.
             ' Any failure is logged and the form keeps its defaults for what was not applied.
             iconPath = Path.Combine(curPath, CUserFact.m_Configuracion.Icono)
-            Dim icono = New Icon(iconPath)
-            Me.Icon = icono
+            Me.Icon = New Icon(iconPath)
 
             Dim conv As New ColorConverter
             Me.BackColor = conv.ConvertFromString(CUserFact.m_Configuracion.ColorDeFondo)
@@ -359,12 +358,11 @@ Partial Class FrmOpciones
             seleccionarArchivoDialog.Filter = "Archivos de SQLite (*.db)|*.db|Todos los archivos (*.*)|*.*"
             seleccionarArchivoDialog.Title = "Seleccionar archivo de base de datos " & sender.tag
 
-            Dim txt = txtBaseDatos
             Try
                 ' Starts the dialog in the current database's folder. Any path error is ignored
                 ' and the dialog opens at its default location.
-                If Not String.IsNullOrEmpty(txt.Text) AndAlso Directory.Exists(Path.GetDirectoryName(txt.Text)) Then
-                    seleccionarArchivoDialog.InitialDirectory = Path.GetDirectoryName(txt.Text)
+                If Not String.IsNullOrEmpty(txtBaseDatos.Text) AndAlso Directory.Exists(Path.GetDirectoryName(txtBaseDatos.Text)) Then
+                    seleccionarArchivoDialog.InitialDirectory = Path.GetDirectoryName(txtBaseDatos.Text)
                 End If
             Catch
             End Try
@@ -374,8 +372,8 @@ Partial Class FrmOpciones
                     ' Choosing a file name that does not exist copies the current database there
                     ' and points the box at the copy. Choosing an existing file switches to it.
                     If Not File.Exists(seleccionarArchivoDialog.FileName) Then
-                        File.Copy(txt.Text, seleccionarArchivoDialog.FileName)
-                        txt.Text = seleccionarArchivoDialog.FileName
+                        File.Copy(txtBaseDatos.Text, seleccionarArchivoDialog.FileName)
+                        txtBaseDatos.Text = seleccionarArchivoDialog.FileName
                     Else
                         txtBaseDatos.Text = seleccionarArchivoDialog.FileName
                         CUserFact.m_Configuracion.BBDDConfig = txtBaseDatos.Text
@@ -411,8 +409,7 @@ Partial Class FrmOpciones
             Dim mensaje As New FrmMensajeBox("Activar esta característica puede ocultar informacion valiosa de la factura ya que se superpondrá un cuadro de texto sobre ella. ¿Desea activar esta característica?",
                                             "Debe responder una pregunta")
 
-            Dim rslt As DialogResult = mensaje.ShowDialog()
-            If rslt = Windows.Forms.DialogResult.OK Then
+            If mensaje.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Else
                 hacerFirmaVisibleCheckBox.Checked = False
                 abrirOpcionesFirmaVisibleButton.Enabled = False
