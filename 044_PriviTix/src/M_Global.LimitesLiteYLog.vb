@@ -476,7 +476,7 @@ Partial Module M_Global
     End Function
 #Region "Versioncion"
 
-    Private Sub SurroundingSub()
+    Private Sub AbrirHKLMSegunArquitectura()
         'En una arquitectura de 64 bits y tenemos que acceder a KEY_WOW64_32KEY desde una
         'aplicación de 32 bits, el acceso siempre se redirige a KEY_WOW64_64KEY, incluso
         'si se especifica explícitamente, a menos que utilice RegistryView.Registry32 (o
