@@ -59,7 +59,7 @@ Partial Module M_Global
     Public Const DicFrases As String = "Frases.xml"
     Public Const DicNombres As String = "Nombres.xml"
 
-    Public SalirDeDigiFactIn As Boolean             '03*** para saber si tenemos que salir de DigiFactIn
+    Public SalirDeDigiFactIn As Boolean             'para saber si tenemos que salir de DigiFactIn
     ''' <summary>
     ''' 0 converts to False.
     ''' </summary>
