@@ -416,7 +416,7 @@ Partial Module M_Global
     Public Function TratarConexion() As Boolean
         Dim servidor As New NTPClient("hora.roa.es")
         Dim ahora As DateTime = Now
-        Dim TimePlay As Boolean = True
+        Dim horaDesfasada As Boolean = True
         Try
             servidor.Connect(False)
             Return True
@@ -443,7 +443,7 @@ Partial Module M_Global
         Try
             Dim servidor As New NTPClient("hora.roa.es")
             Dim ahora As DateTime = Now
-            Dim TimePlay As Boolean = True
+            Dim horaDesfasada As Boolean = True
             Try
                 servidor.Connect(False)
                 If servidor.ReceiveTimestamp.Year = ahora.Year Then
@@ -454,14 +454,14 @@ Partial Module M_Global
                                 ' equal. For example, 10:59:58 against 11:00:01 is reported as a
                                 ' mismatch even though the gap is 3 seconds.
                                 If (servidor.ReceiveTimestamp.Minute - ahora.Minute) > -1 AndAlso (servidor.ReceiveTimestamp.Minute - ahora.Minute) < 1 Then
-                                    TimePlay = False
+                                    horaDesfasada = False
                                 End If
                             End If
                         End If
                     End If
                 End If
 
-                If TimePlay Then
+                If horaDesfasada Then
                     If CUserFact.m_Configuracion.SelladoTiempo = 0 Then
                         Advertencia("La hora del sistema no corresponde con la hora Oficial del Estado" & vbCrLf & _
                                "Hora Sistema: " & ahora.ToShortDateString & " " & ahora.ToShortTimeString & vbCrLf & _
