@@ -462,7 +462,7 @@ Partial Module M_Global
                 End If
 
                 If horaDesfasada Then
-                    If CUserFact.m_Configuracion.SelladoTiempo = 0 Then
+                    If CUserFact.m_Configuracion.SelladoTiempo = E_TipoSellado.HoraSistema Then
                         Advertencia("La hora del sistema no corresponde con la hora Oficial del Estado" & vbCrLf & _
                                "Hora Sistema: " & ahora.ToShortDateString & " " & ahora.ToShortTimeString & vbCrLf & _
                                "Hora Oficial: " & servidor.ReceiveTimestamp.ToShortDateString & " " & servidor.ReceiveTimestamp.ToShortTimeString)
@@ -478,7 +478,7 @@ Partial Module M_Global
 
                     ' In mode 0 a second warning is shown. In the other modes the user must accept
                     ' the agreement, and acceptance is written to the event log.
-                    If CUserFact.m_Configuracion.SelladoTiempo = 0 Then
+                    If CUserFact.m_Configuracion.SelladoTiempo = E_TipoSellado.HoraSistema Then
                         Advertencia("No se ha podido comprobar de forma automática que la hora del sistema fuera la oficial.")
                     Else
                         'Mostrar Acuerdo
