@@ -11,7 +11,7 @@ Imports PriviTix.DLLCOM
 Partial Class FrmOpciones
     Inherits System.Windows.Forms.Form
 
-    Private Sub Button1_Click_1(sender As System.Object, e As System.EventArgs) Handles btnConfigExtenPlugins.Click
+    Private Sub btnConfigExtenPlugins_Click(sender As System.Object, e As System.EventArgs) Handles btnConfigExtenPlugins.Click
         'si tengo el TopMost irá debajo de la configuracion del gestor
         Dim bTopMost As Boolean = Me.TopMost
         Me.TopMost = False
@@ -102,8 +102,7 @@ Partial Class FrmOpciones
             ' The icon is set before the colour, so a bad colour string still keeps the new icon.
             ' Any failure is logged and the form keeps its defaults for what was not applied.
             iconPath = Path.Combine(curPath, CUserFact.m_Configuracion.Icono)
-            Dim icono = New Icon(iconPath)
-            Me.Icon = icono
+            Me.Icon = New Icon(iconPath)
 
             Dim conv As New ColorConverter
             Me.BackColor = conv.ConvertFromString(CUserFact.m_Configuracion.ColorDeFondo)
@@ -322,12 +321,12 @@ Partial Class FrmOpciones
     Private Sub bCopiarCExpABd_Click(sender As Object, e As EventArgs) Handles copiarBd.Click
         ExportarCExpABd()
     End Sub
-    Private Sub cbBBDD_CheckedChanged(sender As Object, e As EventArgs) Handles chkBBDD.CheckedChanged
+    Private Sub chkBBDD_CheckedChanged(sender As Object, e As EventArgs) Handles chkBBDD.CheckedChanged
         If bInicializado Then
             CUserFact.m_Configuracion.Basededatos = IIf(chkBBDD.Checked = True, 1, 0)
         End If
     End Sub
-    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles chkCodigodebarras.CheckedChanged
+    Private Sub chkCodigodebarras_CheckedChanged(sender As Object, e As EventArgs) Handles chkCodigodebarras.CheckedChanged
         ' Unlike the checkbox handlers guarded by bInicializado, this writes the setting on every
         ' change.
         CUserFact.m_Configuracion.SeparacionPorCodigoDeBarras = IIf(chkCodigodebarras.Checked = True, 1, 0)
@@ -359,12 +358,11 @@ Partial Class FrmOpciones
             seleccionarArchivoDialog.Filter = "Archivos de SQLite (*.db)|*.db|Todos los archivos (*.*)|*.*"
             seleccionarArchivoDialog.Title = "Seleccionar archivo de base de datos " & sender.tag
 
-            Dim txt = txtBaseDatos
             Try
                 ' Starts the dialog in the current database's folder. Any path error is ignored
                 ' and the dialog opens at its default location.
-                If Not String.IsNullOrEmpty(txt.Text) AndAlso Directory.Exists(Path.GetDirectoryName(txt.Text)) Then
-                    seleccionarArchivoDialog.InitialDirectory = Path.GetDirectoryName(txt.Text)
+                If Not String.IsNullOrEmpty(txtBaseDatos.Text) AndAlso Directory.Exists(Path.GetDirectoryName(txtBaseDatos.Text)) Then
+                    seleccionarArchivoDialog.InitialDirectory = Path.GetDirectoryName(txtBaseDatos.Text)
                 End If
             Catch
             End Try
@@ -374,8 +372,8 @@ Partial Class FrmOpciones
                     ' Choosing a file name that does not exist copies the current database there
                     ' and points the box at the copy. Choosing an existing file switches to it.
                     If Not File.Exists(seleccionarArchivoDialog.FileName) Then
-                        File.Copy(txt.Text, seleccionarArchivoDialog.FileName)
-                        txt.Text = seleccionarArchivoDialog.FileName
+                        File.Copy(txtBaseDatos.Text, seleccionarArchivoDialog.FileName)
+                        txtBaseDatos.Text = seleccionarArchivoDialog.FileName
                     Else
                         txtBaseDatos.Text = seleccionarArchivoDialog.FileName
                         CUserFact.m_Configuracion.BBDDConfig = txtBaseDatos.Text
@@ -411,8 +409,7 @@ Partial Class FrmOpciones
             Dim mensaje As New FrmMensajeBox("Activar esta característica puede ocultar informacion valiosa de la factura ya que se superpondrá un cuadro de texto sobre ella. ¿Desea activar esta característica?",
                                             "Debe responder una pregunta")
 
-            Dim rslt As DialogResult = mensaje.ShowDialog()
-            If rslt = Windows.Forms.DialogResult.OK Then
+            If mensaje.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Else
                 hacerFirmaVisibleCheckBox.Checked = False
                 abrirOpcionesFirmaVisibleButton.Enabled = False
@@ -431,7 +428,7 @@ Partial Class FrmOpciones
                 btnConfSelladoTiempo.Enabled = True
                 Dim frmFormSell = New FrmSelladoTiempo
                 If frmFormSell.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                    CUserFact.m_Configuracion.SelladoTiempo = 2
+                    CUserFact.m_Configuracion.SelladoTiempo = E_TipoSellado.TimeStamping
                 Else
                     rdBSincronizacionROA.Checked = True
                 End If
