@@ -388,9 +388,9 @@ Partial Public Class PdfNet
     ''' order of the two parts is part of the result: swapping it gives a different value.
     ''' </summary>
     Private Function obtenerHashDocumentoYCertificado(ByVal certificado As System.Security.Cryptography.X509Certificates.X509Certificate2, ByVal rutaFichero As String) As String
-        Dim hAshCert As String = certificado.GetCertHashString
+        Dim hashCert As String = certificado.GetCertHashString
 
-        Dim hasher As String = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashArchivo_Str(rutaFichero, GartaRia.CalcularValoresHash.Algorithm.SHA256) & hAshCert, GartaRia.CalcularValoresHash.Algorithm.SHA256)
+        Dim hasher As String = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashArchivo_Str(rutaFichero, GartaRia.CalcularValoresHash.Algorithm.SHA256) & hashCert, GartaRia.CalcularValoresHash.Algorithm.SHA256)
 
         Return hasher
 
@@ -404,7 +404,7 @@ Partial Public Class PdfNet
     Private Function obtenerHashCertificado(ByVal rutaCertificado As String, ByVal Password As String) As String
         Dim clavePublica As Org.BouncyCastle.Crypto.AsymmetricKeyParameter
         Dim cadenaCertificados As Org.BouncyCastle.Pkcs.X509CertificateEntry()
-        Dim certicficadoBounCastle As Org.BouncyCastle.X509.X509Certificate()
+        Dim certificadosBouncyCastle As Org.BouncyCastle.X509.X509Certificate()
         Dim alias_fallback As String
         Dim nParentCertIndex As Integer
         Dim x As System.Collections.IEnumerator
@@ -467,10 +467,10 @@ Partial Public Class PdfNet
                 ' nParentCertIndex points at the last certificate of the chain. That certificate
                 ' is the one re-packaged and hashed below.
                 nParentCertIndex = cadenaCertificados.Length() - 1
-                ReDim certicficadoBounCastle(nParentCertIndex)
+                ReDim certificadosBouncyCastle(nParentCertIndex)
                 '''''''''''''Certifico si tiene Cadena de certificacios'''''''''
                 For k As Integer = 0 To cadenaCertificados.Length() - 1
-                    certicficadoBounCastle(k) = cadenaCertificados(k).Certificate
+                    certificadosBouncyCastle(k) = cadenaCertificados(k).Certificate
                 Next k
 
                 Dim nCerFicheroPfx As Org.BouncyCastle.Pkcs.Pkcs12Store
@@ -484,8 +484,8 @@ Partial Public Class PdfNet
                 nCerFicheroPfx = CrearPkcs12Store()
                 ' Builds an in-memory PKCS#12 holding only that certificate and the key, under the
                 ' same password, so it can be loaded as an X509Certificate2.
-                certAlias = certicficadoBounCastle(nParentCertIndex).SubjectDN.ToString
-                certEntry = New Org.BouncyCastle.Pkcs.X509CertificateEntry(certicficadoBounCastle(nParentCertIndex))
+                certAlias = certificadosBouncyCastle(nParentCertIndex).SubjectDN.ToString
+                certEntry = New Org.BouncyCastle.Pkcs.X509CertificateEntry(certificadosBouncyCastle(nParentCertIndex))
                 nCerFicheroPfx.SetCertificateEntry(certAlias, certEntry)
                 nCerFicheroPfx.SetKeyEntry(certAlias, New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(clavePublica), New Org.BouncyCastle.Pkcs.X509CertificateEntry() {certEntry})
                 OSecureRandom = New Org.BouncyCastle.Security.SecureRandom()
@@ -525,12 +525,12 @@ Partial Public Class PdfNet
     ''' </summary>
     Private Function obtenerHashDocumentoByteArrayYCertificado(ByVal rutaCertificado As String,
                                                    ByVal Password As String, ByVal documento As Byte()) As String
-        Dim ahshCertificado As String
+        Dim hashCertificado As String
         Dim hasher As String
-        ahshCertificado = obtenerHashCertificado(rutaCertificado, Password)
-        If ahshCertificado Is Nothing = True Then Return Nothing
+        hashCertificado = obtenerHashCertificado(rutaCertificado, Password)
+        If hashCertificado Is Nothing = True Then Return Nothing
 
-        hasher = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashByteArray_Str(documento, GartaRia.CalcularValoresHash.Algorithm.SHA256) & ahshCertificado, GartaRia.CalcularValoresHash.Algorithm.SHA256)
+        hasher = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashByteArray_Str(documento, GartaRia.CalcularValoresHash.Algorithm.SHA256) & hashCertificado, GartaRia.CalcularValoresHash.Algorithm.SHA256)
 
         Return hasher
 

@@ -499,13 +499,13 @@ Public Class UserControlEditImage
                 Dim Datos() As String = Linea.Split(vbCr)
                 Dim NuevoAlto As Double
                 Dim NuevoAncho As Double
-                Dim NuevoScrollHorinzontal As Double
+                Dim NuevoScrollHorizontal As Double
                 Dim NuevoScrollVertical As Double
 
                 If Double.TryParse(Datos(0), NuevoAlto) Then inkCanvas.Height = NuevoAlto
                 If Double.TryParse(Datos(1), NuevoAncho) Then inkCanvas.Width = NuevoAncho
 
-                If Double.TryParse(Datos(2), NuevoScrollHorinzontal) Then scrollPicture.ScrollToHorizontalOffset(NuevoScrollHorinzontal)
+                If Double.TryParse(Datos(2), NuevoScrollHorizontal) Then scrollPicture.ScrollToHorizontalOffset(NuevoScrollHorizontal)
                 If Double.TryParse(Datos(3), NuevoScrollVertical) Then scrollPicture.ScrollToVerticalOffset(NuevoScrollVertical)
 
                 inkCanvas.UpdateLayout()
@@ -547,12 +547,12 @@ Public Class UserControlEditImage
                 Dim Datos() As String = Linea.Split(vbCr)
                 Dim NuevoAlto As Double
                 Dim NuevoAncho As Double
-                Dim NuevoScrollHorinzontal As Double
+                Dim NuevoScrollHorizontal As Double
                 Dim NuevoScrollVertical As Double
 
                 If Double.TryParse(Datos(0), NuevoAlto) Then inkCanvas.Height = NuevoAlto
                 If Double.TryParse(Datos(1), NuevoAncho) Then inkCanvas.Width = NuevoAncho
-                If Double.TryParse(Datos(2), NuevoScrollHorinzontal) Then scrollPicture.ScrollToHorizontalOffset(NuevoScrollHorinzontal)
+                If Double.TryParse(Datos(2), NuevoScrollHorizontal) Then scrollPicture.ScrollToHorizontalOffset(NuevoScrollHorizontal)
                 If Double.TryParse(Datos(3), NuevoScrollVertical) Then scrollPicture.ScrollToVerticalOffset(NuevoScrollVertical)
                 inkCanvas.UpdateLayout()
                 Me.UpdateLayout()
@@ -1210,11 +1210,11 @@ Public Class UserControlEditImage
 
     End Function
 
-    Private Function GeRectStrokeRelativoRectImagen(ByVal Rectmagen As Rectangle) As Rect
-        Return New Rect With {.X = Rectmagen.X * inkCanvas.ActualWidth / _CurrentBitmap.Width,
-                                    .Y = Rectmagen.Y * inkCanvas.ActualHeight / _CurrentBitmap.Height,
-                                    .Height = Rectmagen.Height * inkCanvas.ActualHeight / _CurrentBitmap.Height,
-                                    .Width = Rectmagen.Width * inkCanvas.ActualWidth / _CurrentBitmap.Width}
+    Private Function GeRectStrokeRelativoRectImagen(ByVal RectImagen As Rectangle) As Rect
+        Return New Rect With {.X = RectImagen.X * inkCanvas.ActualWidth / _CurrentBitmap.Width,
+                                    .Y = RectImagen.Y * inkCanvas.ActualHeight / _CurrentBitmap.Height,
+                                    .Height = RectImagen.Height * inkCanvas.ActualHeight / _CurrentBitmap.Height,
+                                    .Width = RectImagen.Width * inkCanvas.ActualWidth / _CurrentBitmap.Width}
     End Function
 
     ''' <summary>

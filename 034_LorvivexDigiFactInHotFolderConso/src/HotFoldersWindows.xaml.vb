@@ -365,12 +365,12 @@ Public Class HotFoldersWindows
 
     End Sub
     Private Sub AbrirCarpetaConfiguracionHotFolder_Click(sender As Object, e As RoutedEventArgs)
-        Dim rutaCarpta = _Conf.ObtenerCarpetaConfig
-        If Directory.Exists(rutaCarpta) Then
+        Dim rutaCarpeta = _Conf.ObtenerCarpetaConfig
+        If Directory.Exists(rutaCarpeta) Then
             ' Passing a folder to Process.Start opens it in Explorer.
-            Process.Start(rutaCarpta)
+            Process.Start(rutaCarpeta)
         Else
-            MessageBox.Show("No se tiene acceso a la carpeta de confiuración." & vbCr & rutaCarpta, "DigiFactIn.HotFolder", MessageBoxButton.OK, MessageBoxImage.Information)
+            MessageBox.Show("No se tiene acceso a la carpeta de confiuración." & vbCr & rutaCarpeta, "DigiFactIn.HotFolder", MessageBoxButton.OK, MessageBoxImage.Information)
         End If
     End Sub
 End Class

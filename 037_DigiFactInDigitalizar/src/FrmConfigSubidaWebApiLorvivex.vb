@@ -199,12 +199,12 @@ Public Class FrmConfigSubidaWebApiLorvivex
 
             End If
             'comprobamos los certificados disponibles
-            Dim ceritficados = PriviTix.DLLCOM.CUserFact.CertificatesWebApi(txtUrlServicio.Text, txtUsuarioServicio.Text, login)
+            Dim certificados = PriviTix.DLLCOM.CUserFact.CertificatesWebApi(txtUrlServicio.Text, txtUsuarioServicio.Text, login)
 
             ' The empty serial of this entry equals the String.Empty default below, so it is
             ' preselected when no certificate was ever saved.
-            ceritficados.Insert(0, New PriviTix.DLLCOM.CUserFact.CertificateWebApi() With {.name = "Certificado por defecto", .serial = ""})
-            For Each cer In ceritficados
+            certificados.Insert(0, New PriviTix.DLLCOM.CUserFact.CertificateWebApi() With {.name = "Certificado por defecto", .serial = ""})
+            For Each cer In certificados
                 cbCertificado.Items.Add(cer)
                 ' If several serials match, the last one stays selected.
                 If cer.serial.Equals(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "CERTIFICATE", String.Empty)) Then

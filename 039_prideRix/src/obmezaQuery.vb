@@ -58,13 +58,13 @@ Public Class obmezaQuery
     Public Function ConvertirDatosFacturaToStringConceptos() As String
         Return ConvertirLineasDetalleTablasToString(_ResultadoDatos)
     End Function
-    Private Function ConvertirLineasDetalleTablasToString(datosFacturaFormREcognizer As ObmezaFormRecognizerModel) As String
+    Private Function ConvertirLineasDetalleTablasToString(datosFacturaFormRecognizer As ObmezaFormRecognizerModel) As String
         Dim result As String = ""
         Try
 
             ' A missing model returns an empty string and leaves IsResultOK and MensajeError
             ' unchanged.
-            If datosFacturaFormREcognizer Is Nothing Then Return result
+            If datosFacturaFormRecognizer Is Nothing Then Return result
 
             result = "Cod. Producto" + vbTab +
                      "Fecha" + vbTab +
@@ -75,7 +75,7 @@ Public Class obmezaQuery
                      "IVA" + vbTab +
                      "Total" + vbCrLf + vbCrLf
 
-            For Each linea As ObmezaFormRecognizerModel.LineItem In datosFacturaFormREcognizer.Lines
+            For Each linea As ObmezaFormRecognizerModel.LineItem In datosFacturaFormRecognizer.Lines
                 result = result & linea.Codigo & vbTab & linea.Fecha & vbTab & linea.Descripcion & vbTab &
                           linea.Cantidad & vbTab & linea.Unidades & vbTab & linea.ImporteUnitario & vbTab &
                           linea.ImporteIva & vbTab & linea.Total & vbCrLf & vbCr
@@ -95,11 +95,11 @@ Public Class obmezaQuery
     Public Function ConvertirDatosFacturaToStringEstructurado() As String
         Return ConvertirFormRecognizeToString(_ResultadoDatos)
     End Function
-    Private Function ConvertirFormRecognizeToString(datosFacturaFormREcognizer As ObmezaFormRecognizerModel) As String
+    Private Function ConvertirFormRecognizeToString(datosFacturaFormRecognizer As ObmezaFormRecognizerModel) As String
         Dim result As String = ""
         Try
 
-            If datosFacturaFormREcognizer Is Nothing Then Return result
+            If datosFacturaFormRecognizer Is Nothing Then Return result
 
             ' The header has ten columns, but each row writes only eight values.
             result += "ProductCode" + vbTab +
@@ -113,7 +113,7 @@ Public Class obmezaQuery
                       "Description" & vbTab &
                       "lINEA" + vbCrLf + vbCrLf
 
-            For Each linea As ObmezaFormRecognizerModel.LineItem In datosFacturaFormREcognizer.Lines
+            For Each linea As ObmezaFormRecognizerModel.LineItem In datosFacturaFormRecognizer.Lines
                 result = result & linea.Codigo & vbTab & linea.Fecha & vbTab & linea.Descripcion & vbTab &
                           linea.Cantidad & vbTab & linea.Unidades & vbTab & linea.ImporteUnitario & vbTab &
                           linea.ImporteIva & vbTab & linea.Total & vbCrLf & vbCr
@@ -122,12 +122,12 @@ Public Class obmezaQuery
             ' The key-value pairs, tables, paragraphs and pages follow the line items in this
             ' fixed order. The whole report is one string, so any exception discards it all.
             result += "**************** PARES CLAVE VALOR******************" & vbCrLf & vbCr
-            For Each value As ObmezaFormRecognizerModel.KeyValuesPair In datosFacturaFormREcognizer.KeyValuePairs
+            For Each value As ObmezaFormRecognizerModel.KeyValuesPair In datosFacturaFormRecognizer.KeyValuePairs
                 result += value.Key + " -> " + value.Value + vbCrLf & vbCr
             Next
 
             'TABLAS 
-            For Each myTablas As FormRecognizerJsonTables.Table In datosFacturaFormREcognizer.FormRecognizerJsonTables
+            For Each myTablas As FormRecognizerJsonTables.Table In datosFacturaFormRecognizer.FormRecognizerJsonTables
                 result += "******************* TABLAS ***************" & vbCrLf & vbCr
                 If IsNothing(myTablas.RowCount) = False AndAlso IsNothing(myTablas.ColumnCount) = False Then
                     For j As Integer = 0 To myTablas.RowCount - 1
@@ -149,12 +149,12 @@ Public Class obmezaQuery
             Next
 
             result += vbCrLf & vbCr + "*********Parrafos************" + vbCrLf & vbCr
-            For Each myDtParr As FormRecognizerJsonParrafos.Paraghraf In datosFacturaFormREcognizer.FormRecognizerJsonParrafos
+            For Each myDtParr As FormRecognizerJsonParrafos.Paraghraf In datosFacturaFormRecognizer.FormRecognizerJsonParrafos
                 result = result + myDtParr.Content + " -> " & myDtParr.Role & vbCrLf & vbCr
             Next
 
             result += vbCrLf & vbCr + "*********Paginas************" + vbCrLf & vbCr
-            For Each myDtPagin As FormRecognizerJsonPaginas.Pagina In datosFacturaFormREcognizer.FormRecognizerJsonPaginas
+            For Each myDtPagin As FormRecognizerJsonPaginas.Pagina In datosFacturaFormRecognizer.FormRecognizerJsonPaginas
                 result += "PAGINA Nª: " + myDtPagin.PageNumber.ToString() + "- Ancho: " + myDtPagin.Width.ToString + " - Alto: " + myDtPagin.Height.ToString + " -Lineas:  " + myDtPagin.Lines.Count.ToString() + " -Palabras:  " + myDtPagin.Words.Count.ToString + " -Angulo:  " + myDtPagin.Angle.ToString
                 result += vbCrLf & vbCr + "*************** LINEAS *******************" + vbCrLf & vbCr
                 result += CStr(vbTab) + "Confianza" + vbTab + "X" + vbTab + "Y" + vbTab + "Content" + Chr(13)
@@ -240,23 +240,23 @@ Public Class obmezaQuery
         sb.AppendLine("<head><meta charset=""UTF-8""</head>")
         sb.AppendLine(String.Format("{0}<body>", vbTab))
         Dim maxchar As Integer = 0
-        Dim increse As Integer = 0
+        Dim incremento As Integer = 0
         For Each page As Pagina In _ResultadoDatos.FormRecognizerJsonPaginas
             For Each line As Pagina.Line In page.Lines
                 Dim rect As Rectangle = createRectFromListBounding(line.BoundingPolygon)
                 ' The offset pushes each page below the earlier ones. maxchar is never reset
                 ' between pages, so it holds the largest shifted top seen so far.
-                Dim newtop As Integer = rect.Top + increse
+                Dim newtop As Integer = rect.Top + incremento
                 If newtop > maxchar Then maxchar = newtop
                 sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px"">{5}</div>", vbTab, vbTab, newtop, rect.Left, rect.Height, System.Net.WebUtility.HtmlEncode(line.Content)))
             Next
             ' Example for page 1 with a lowest line top of 900: the offset becomes 910, the page
             ' label goes at 910, and the next page starts at 915. The label and the extra 5 are
             ' added only when there is more than one page.
-            increse += maxchar + 10
+            incremento += maxchar + 10
             If _ResultadoDatos.FormRecognizerJsonPaginas.Count > 1 Then
-                sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px""> PÁGINA {5}</div>", vbTab, vbTab, increse, 20, 18, page.PageNumber))
-                increse += 5
+                sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px""> PÁGINA {5}</div>", vbTab, vbTab, incremento, 20, 18, page.PageNumber))
+                incremento += 5
             End If
         Next
         sb.AppendLine(String.Format("{0}</body>", vbTab))
@@ -289,18 +289,18 @@ Public Class obmezaQuery
         sb.AppendLine("<head><meta charset=""UTF-8""</head>")
         sb.AppendLine(String.Format("{0}<body>", vbTab))
         Dim maxchar As Integer = 0
-        Dim increse As Integer = 0
+        Dim incremento As Integer = 0
         For Each page As Pagina In _ResultadoDatos.FormRecognizerJsonPaginas
             For Each palabra As Pagina.Word In page.Words
                 Dim rect As Rectangle = createRectFromListBounding(palabra.BoundingPolygon)
-                Dim newtop As Integer = rect.Top + increse
+                Dim newtop As Integer = rect.Top + incremento
                 If newtop > maxchar Then maxchar = newtop
                 sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2} ;left:{3};font-size:{4}px"">{5}</div>", vbTab, vbTab, newtop, rect.Left, rect.Height, System.Net.WebUtility.HtmlEncode(palabra.Content)))
             Next
-            increse += maxchar + 10
+            incremento += maxchar + 10
             If _ResultadoDatos.FormRecognizerJsonPaginas.Count > 1 Then
-                sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px""> PÁGINA {5}</div>", vbTab, vbTab, increse, 20, 18, page.PageNumber))
-                increse += 5
+                sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px""> PÁGINA {5}</div>", vbTab, vbTab, incremento, 20, 18, page.PageNumber))
+                incremento += 5
             End If
         Next
         sb.AppendLine(String.Format("{0}</body>", vbTab))

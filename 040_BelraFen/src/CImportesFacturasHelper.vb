@@ -93,16 +93,16 @@ Module CImportesFacturasHelper
 	''' </summary>
 	Public Sub TestFuncionesCalculo()
 		Dim dImporteIVa As Double = 0.0#
-		Dim dPorcenajeIva As Double = 21.0#
+		Dim dPorcentajeIva As Double = 21.0#
 		Dim dBaseImpo As Double = 100.0#
-		Dim dIva As Double = Math.Round(dBaseImpo * (dPorcenajeIva / 100), 2)
+		Dim dIva As Double = Math.Round(dBaseImpo * (dPorcentajeIva / 100), 2)
 		Dim dTotal As Double = dIva + dBaseImpo
-		dImporteIVa = CalculoBaseImponibleSoloconIva(dIva, dPorcenajeIva)
-		dImporteIVa = CalculoBaseImponibleSoloconTotal(dTotal, dPorcenajeIva)
-		dImporteIVa = CalculoImporteIvaSoloconBase(dBaseImpo, dPorcenajeIva)
-		dImporteIVa = CalculoImporteIvaSoloConTotal(dTotal, dPorcenajeIva)
-		dImporteIVa = CalculoTotalSoloconBase(dBaseImpo, dPorcenajeIva)
-		dImporteIVa = CalculoTotalSoloconIva(dIva, dPorcenajeIva)
+		dImporteIVa = CalculoBaseImponibleSoloconIva(dIva, dPorcentajeIva)
+		dImporteIVa = CalculoBaseImponibleSoloconTotal(dTotal, dPorcentajeIva)
+		dImporteIVa = CalculoImporteIvaSoloconBase(dBaseImpo, dPorcentajeIva)
+		dImporteIVa = CalculoImporteIvaSoloConTotal(dTotal, dPorcentajeIva)
+		dImporteIVa = CalculoTotalSoloconBase(dBaseImpo, dPorcentajeIva)
+		dImporteIVa = CalculoTotalSoloconIva(dIva, dPorcentajeIva)
 
 	End Sub
 	''' <summary>
@@ -111,9 +111,9 @@ Module CImportesFacturasHelper
 	''' </summary>
 	Public Sub TestCImportesFactura()
 		Dim dImporteIVa As Double = 0.0#
-		Dim dPorcenajeIva As Double = 21.0#
+		Dim dPorcentajeIva As Double = 21.0#
 		Dim dBaseImpo As Double = 100.0#
-		Dim dIva As Double = Math.Round(dBaseImpo * (dPorcenajeIva / 100), 2)
+		Dim dIva As Double = Math.Round(dBaseImpo * (dPorcentajeIva / 100), 2)
 		Dim dTotal As Double = dIva + dBaseImpo
 		Dim CBase As New BelraFen.CImportesFactura("General")
 

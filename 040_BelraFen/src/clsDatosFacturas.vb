@@ -1583,9 +1583,9 @@ L1:
                         Dim dbIvaFactura As Double = Math.Round(resdbImpIVASuperReducido + resdbImpIVAReducido + resdbImpIVAGeneral, 2)
                         Dim dbRetencionFactura As Double = resdbImporteRetencion
                         Dim dbTotalFactura As Double = resdbTotalFactura
-                        Dim dbBaseeEternta As Double = CalcularEncontrarBaseExenta(dbBaseFactura, dbIvaFactura, dbRetencionFactura, dbTotalFactura)
+                        Dim dbBaseExentaEncontrada As Double = CalcularEncontrarBaseExenta(dbBaseFactura, dbIvaFactura, dbRetencionFactura, dbTotalFactura)
                         resdbTotalFactura = dbTotalFactura
-                        resdbBaseExenta = dbBaseeEternta
+                        resdbBaseExenta = dbBaseExentaEncontrada
                     End If
                     Dim bExisteTotal As Boolean = False
                     Dim bExisteTotalSuper As Boolean = False

@@ -594,23 +594,23 @@ Public Class FormCertificar
             ' would throw InvalidOperationException. Messages added by other processes during the
             ' retry are not in the snapshot and stay pending, which the closing message at the end
             ' reports.
-            Dim ListMensajesNoSuvidosTemp As New List(Of GestionMensajesProcesamiento)
+            Dim ListMensajesNoSubidosTemp As New List(Of GestionMensajesProcesamiento)
             For Each miMensaje As GestionMensajesProcesamiento In ListMensajesNoSubido
-                ListMensajesNoSuvidosTemp.Add(miMensaje)
+                ListMensajesNoSubidosTemp.Add(miMensaje)
 
             Next
 
             'Limpiamos la selección de la lista
             ListBoxNoSubidos.ClearSelected()
-            Dim numDocNoSuvidos As Integer = 0
-            For Each miMensaje As GestionMensajesProcesamiento In ListMensajesNoSuvidosTemp
+            Dim numDocNoSubidos As Integer = 0
+            For Each miMensaje As GestionMensajesProcesamiento In ListMensajesNoSubidosTemp
                 ' Keep the displayed name, because the list box entry is removed by its text, not
                 ' by its index.
                 Dim strDevuelto As String = miMensaje.NomPdfCertificado
 
                 If (Not UseUserfact.SubirUnDocumentoPDf(miMensaje.PdfCertificado, "", "")) Then
                     'Hubo error en el reintendo de subida
-                    numDocNoSuvidos = numDocNoSuvidos + 1
+                    numDocNoSubidos = numDocNoSubidos + 1
                     AñadirLog("Error Reintendo subida documento: " & UseUserfact.CUSerF.UltimaExcepcion & ":" & miMensaje.PdfCertificado, "")
                     MostrarAviso("Error Reintendo subida documento: " & UseUserfact.CUSerF.UltimaExcepcion & ":" & miMensaje.PdfCertificado, False)
                 Else
@@ -645,8 +645,8 @@ Public Class FormCertificar
 
             Next
 
-            If numDocNoSuvidos > 0 Then
-                MostrarAviso("Proceso de reintento de subida Finalizado. " & numDocNoSuvidos.ToString & " documentos no subidos. Recuerde que es más óptimo ejecutar esta función, cuando no quedan documentos procesados por subir.", True)
+            If numDocNoSubidos > 0 Then
+                MostrarAviso("Proceso de reintento de subida Finalizado. " & numDocNoSubidos.ToString & " documentos no subidos. Recuerde que es más óptimo ejecutar esta función, cuando no quedan documentos procesados por subir.", True)
             Else
                 ' All retried documents went up, but the list holds messages added while the retry
                 ' ran.

@@ -89,19 +89,19 @@ Public Class GestionMensajesProcesamiento
     End Sub
 
     Private Sub ConstruirInformacion()
-        Dim Munuevo As String = "Información Documento" & vbCrLf
-        Munuevo += "Mensaje: " & MensajeResultadoProceso & vbCrLf & vbCrLf
-        Munuevo += "Fecha Creación: " & FechaCreacion.ToString & vbCrLf
+        Dim textoInformacion As String = "Información Documento" & vbCrLf
+        textoInformacion += "Mensaje: " & MensajeResultadoProceso & vbCrLf & vbCrLf
+        textoInformacion += "Fecha Creación: " & FechaCreacion.ToString & vbCrLf
         If Not String.IsNullOrEmpty(NomPdfCertificado) Then
-            Munuevo += "Documento Certificado: " & NomPdfCertificado & vbCrLf
-            Munuevo += "Carpeta: " & CarpetaPdfCertificado & vbCrLf & vbCrLf
+            textoInformacion += "Documento Certificado: " & NomPdfCertificado & vbCrLf
+            textoInformacion += "Carpeta: " & CarpetaPdfCertificado & vbCrLf & vbCrLf
         End If
-        Munuevo += "Documento Origen: " & NomPdfOrigen & vbCrLf
-        Munuevo += "Carpeta: " & CarpetaPdfOrigen & vbCrLf & vbCrLf
+        textoInformacion += "Documento Origen: " & NomPdfOrigen & vbCrLf
+        textoInformacion += "Carpeta: " & CarpetaPdfOrigen & vbCrLf & vbCrLf
 
-        Munuevo += "Nombre HotFolder: " & NombreHotFolder & vbCrLf
+        textoInformacion += "Nombre HotFolder: " & NombreHotFolder & vbCrLf
 
-        _Informacion = Munuevo
+        _Informacion = textoInformacion
     End Sub
 
     Private Sub ConstruirMensajeSalidaSinCert()

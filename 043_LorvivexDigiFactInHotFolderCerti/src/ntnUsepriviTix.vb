@@ -183,7 +183,7 @@ Public Class ntnUsepriviTix
         Dim Resultado As Boolean = False
         Try
             Dim Intentos As Integer = 1
-            Dim erroro As Integer = 0
+            Dim codigoRespuesta As Integer = 0
 
             'Antes de Subir los archivos esperemos que exista el archivo Pdf.
             If Not IO.File.Exists(RutaPdf) Then
@@ -196,10 +196,10 @@ Public Class ntnUsepriviTix
             ' codes count an attempt and wait. With REINTENTOS = 3 there are up to 3 calls; with 0
             ' or less, none, and the result is False.
             While Not Resultado And Intentos <= NUMREINTENTOS_HOTFOLDER
-                erroro = _cUSerF.EnvioWebapiPDF(RutaPdf, carpetaServidor, ArchivoServidor)
-                If erroro = 200 Then
+                codigoRespuesta = _cUSerF.EnvioWebapiPDF(RutaPdf, carpetaServidor, ArchivoServidor)
+                If codigoRespuesta = 200 Then
                     Resultado = True
-                ElseIf erroro = 1970 Then
+                ElseIf codigoRespuesta = 1970 Then
                     ' The current time down to milliseconds is appended to the name without a
                     ' separator, so each retry gets a new server file name.
                     Dim NewNomArchivo As String = $"{IO.Path.GetFileNameWithoutExtension(RutaPdf)}{Format(Now, "yyyy-MM-ddThh_m_ss_fff")}.pdf"

@@ -143,9 +143,9 @@ Partial Public Class ArchivosAdjuntosInfoTask
 
         Dim baseHttpWsBinding As New ServiceModel.BasicHttpBinding()
         Dim url As String = "http://mensajero.example/Lorvivex.ntnMensajero.Implementacion.ntnMensajero.svc/ntnMensajero"
-        Dim endpointAddresss As New ServiceModel.EndpointAddress(url)
+        Dim endpointAddress As New ServiceModel.EndpointAddress(url)
 
-        Dim mensajeroClient As New IntnMensajeroClient(baseHttpWsBinding, endpointAddresss)
+        Dim mensajeroClient As New IntnMensajeroClient(baseHttpWsBinding, endpointAddress)
 
         Dim result As Boolean = mensajeroClient.EnviarMensajeSync(msg)
 

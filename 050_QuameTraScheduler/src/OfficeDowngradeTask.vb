@@ -50,14 +50,14 @@ Public Class OfficeDowngradeTask
         Dim lockFilePath = Path.Combine(_confUtl.CarpetaArchivosAdicionales, Path.GetFileNameWithoutExtension(officeZipName) & ".lock")
 
         Using fLock = New FileLock(lockFilePath)
-            Dim maxAttemps = 5
+            Dim maxAttempts = 5
             Dim count = 0
             Do
                 fLock.TryGetLock()
                 If fLock.LockAdquired Then Exit Do Else count += 1
                 ' Six lock attempts with a 30-second wait after each of the first five failures; a
                 ' sixth failure returns without touching the files.
-                If count <= maxAttemps Then System.Threading.Thread.Sleep(New TimeSpan(0, 0, 30)) Else Return 'pasados 2:30 ya me cansé 'skip task
+                If count <= maxAttempts Then System.Threading.Thread.Sleep(New TimeSpan(0, 0, 30)) Else Return 'pasados 2:30 ya me cansé 'skip task
             Loop
 
             Dim extractDirPath = Path.Combine(_confUtl.CarpetaArchivosAdicionales, Path.GetFileNameWithoutExtension(officeZipName))

@@ -117,7 +117,7 @@ Partial Friend Class ProxyWnd
     Private bloqueoPrimeraPasada As Boolean = False
     Private nombreDeArchivoAGuardar As String = String.Empty
     Private deboCerrarArchivo As Boolean = False
-    Private ListaStreamActules As New List(Of System.IO.Stream)
+    Private ListaStreamActuales As New List(Of System.IO.Stream)
     Friend EsprimeraPaginaDigitalizada As Boolean = True
     Friend DPIHorizontal As Double
     Friend DPIVertical As Double
@@ -312,7 +312,7 @@ Partial Friend Class ProxyWnd
                         Return False
                     End If
                 End If
-                Dim esValit As Boolean = False
+                Dim esValido As Boolean = False
                 Dim twsts As STS
                 SourceId = Nothing
                 twsts = m_twain.DatIdentity(TWAIN.DG.CONTROL, TWAIN.MSG.GETFIRST, SourceId)
@@ -323,11 +323,11 @@ Partial Friend Class ProxyWnd
                 Else
                     If Not String.IsNullOrEmpty(SourceId.ProductName.Get) Then
                         If Not SourceId.ProductName.Get.Contains("WIA") Then
-                            esValit = True
+                            esValido = True
                         End If
                     End If
                 End If
-                If Not esValit Then
+                If Not esValido Then
                     SourceId = Nothing
                     twsts = m_twain.DatIdentity(TWAIN.DG.CONTROL, TWAIN.MSG.GETDEFAULT, SourceId)
                     If twsts <> STS.SUCCESS Then
@@ -364,7 +364,7 @@ Partial Friend Class ProxyWnd
                         Return False
                     End If
                 End If
-                Dim esValit As Boolean = False
+                Dim esValido As Boolean = False
                 Dim NombreEscanerGuardado As String = SourceId.ProductName.Get
                 Dim twsts As STS
 
@@ -379,18 +379,18 @@ Partial Friend Class ProxyWnd
                         ' no hace nada
                     Else
                         If SourceId.ProductName.Get = NombreEscanerGuardado Then
-                            esValit = True
+                            esValido = True
                         Else
                             twsts = STS.SUCCESS
                             While twsts = STS.SUCCESS
                                 twsts = m_twain.DatIdentity(TWAIN.DG.CONTROL, TWAIN.MSG.GETNEXT, SourceId)
                                 If SourceId.ProductName.Get = NombreEscanerGuardado Then
-                                    esValit = True
+                                    esValido = True
                                     Exit While
                                 End If
                             End While
                         End If
-                        If Not esValit Then
+                        If Not esValido Then
                             ScanDoc.Log("No se ha encontrado el escáner. No se puede seleccionar el escáner. Función AbrirDispositivo() de ProxyWnd")
                             CerrarManejadorDispositivo()
                             Return False
@@ -1137,7 +1137,7 @@ Partial Friend Class ProxyWnd
     End Sub
 
     Public Function CovertirListStreamToPdfByte() As Byte()
-        Dim listPdfBytres As New List(Of Byte())
+        Dim listPdfBytes As New List(Of Byte())
         Dim Combinado As Byte() = Nothing
         Dim page As Integer = 0
         If oPdf.estadoValidacion = False Then
@@ -1153,7 +1153,7 @@ Partial Friend Class ProxyWnd
                 ic = oPdf.ConvertirStreamAPDF(DatosMemoria, False)
             Next
             If Not IsNothing(ic) Then
-                listPdfBytres.Add(ic)
+                listPdfBytes.Add(ic)
 
             Else
                 ScanDoc.Log(itPgCertAdd.ToString & ". No se ha convertido el PDF " & PDFCertificados.Last & "." & oPdf.UltimoError)
@@ -1164,14 +1164,14 @@ Partial Friend Class ProxyWnd
             page += 1
 
         Next
-        If listPdfBytres.Count > 1 Then
-            Combinado = osignpdf.CombinarPdfs(listPdfBytres, 0, -1, "")
+        If listPdfBytes.Count > 1 Then
+            Combinado = osignpdf.CombinarPdfs(listPdfBytes, 0, -1, "")
         End If
-        If listPdfBytres.Count = 1 Then
-            Combinado = listPdfBytres(0)
+        If listPdfBytes.Count = 1 Then
+            Combinado = listPdfBytes(0)
         End If
 
-        listPdfBytres = Nothing
+        listPdfBytes = Nothing
 
         Return Combinado
 
@@ -1408,7 +1408,7 @@ Partial Friend Class ProxyWnd
     Private Function crearPDFConMetadatoSeguro() As Boolean
         If CrearPDFMetadatoSecure Then
             Dim page As Integer = 0
-            Dim listPdfBytres As New List(Of Byte())
+            Dim listPdfBytes As New List(Of Byte())
             Dim Combinado As Byte() = Nothing
             Dim bytesReferencia As Byte() = New Byte(31) {} ' clave de referencia (32 bytes)
             Dim ValueEncrypt As Byte() = New Byte(15) {} ' vector de cifrado (16 bytes)
@@ -1426,7 +1426,7 @@ Partial Friend Class ProxyWnd
                     Next
 
                     If Not IsNothing(ic) Then
-                        listPdfBytres.Add(ic)
+                        listPdfBytes.Add(ic)
 
                     Else
                         ScanDoc.Log(itPgCertAdd.ToString & ". No se ha convertido el PDF ")
@@ -1436,13 +1436,13 @@ Partial Friend Class ProxyWnd
                 page += 1
 
             Next
-            If listPdfBytres.Count > 1 Then
+            If listPdfBytes.Count > 1 Then
                 Dim firmaMeta As New GalreTec.SignPdf
                 firmaMeta.ValidarLicencia(ScanDoc.LicVersionId, ScanDoc.LicMayorVersion, ScanDoc.LicModeId, ScanDoc.LicProgramName)
                 oPdf.oMetaDatos.AnnadirMetaDato("Referencia Homologacion", "0520A319F218D85C")
-                Combinado = firmaMeta.CombinarPdfs(listPdfBytres, 0, -1, DigifactinCrypt.M_Encriptar.Encriptar("Digitalizar.ST.lorvivex.es", bytesReferencia, ValueEncrypt))
+                Combinado = firmaMeta.CombinarPdfs(listPdfBytes, 0, -1, DigifactinCrypt.M_Encriptar.Encriptar("Digitalizar.ST.lorvivex.es", bytesReferencia, ValueEncrypt))
             End If
-            If IsNothing(Combinado) Then Combinado = listPdfBytres(0)
+            If IsNothing(Combinado) Then Combinado = listPdfBytes(0)
 
             IO.File.WriteAllBytes(System.IO.Path.ChangeExtension(ImagenesTiff(ImagenesTiff.Length - 1), "pdf"), Combinado)
             Combinado = Nothing
