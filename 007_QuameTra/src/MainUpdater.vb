@@ -659,7 +659,7 @@ Public Class MainUpdater
     ''' <param name="updInfo">Descriptor del actualizador: la clase UpdateInfo contiene la información 
     ''' necesaria sobre el producto, obtenida de la lista central de actualizaciones</param>
     ''' <remarks>Sólo debe lanzarse desde el primer nivel (no llamarse recurrentemente)</remarks>
-    Private Function DownloadProducUpdates(ByVal product As IActualizarLibLorvivex, ByVal updInfo As UpdateInfo) As DownloadQuameTraResult
+    Private Function DownloadProductUpdates(ByVal product As IActualizarLibLorvivex, ByVal updInfo As UpdateInfo) As DownloadQuameTraResult
         'Descargmos el producto
         Dim updResult As New DownloadQuameTraResult
         Dim nTry As Integer = 1
@@ -708,7 +708,7 @@ Public Class MainUpdater
         Return updResult
     End Function
 
-    Private Function LaunchProducInstaller(ByVal product As IActualizarLibLorvivex,
+    Private Function LaunchProductInstaller(ByVal product As IActualizarLibLorvivex,
                                            ByVal updInfo As UpdateInfo,
                                            ByVal optQuameTra As RestartCheckUpdatesEnum) As LaunchUpdateQuameTraResult
         Dim ret As New LaunchUpdateQuameTraResult
@@ -759,7 +759,7 @@ Public Class MainUpdater
         End If
         'Si hay actualizaciones hay que descargarlas
         SimpleLog.Log("Actualizaciones encontradas")
-        Dim updDownload As DownloadQuameTraResult = DownloadProducUpdates(Main.MainObject.Productos.Updater, updaterInfo)
+        Dim updDownload As DownloadQuameTraResult = DownloadProductUpdates(Main.MainObject.Productos.Updater, updaterInfo)
         If updDownload.DownloadResult <> ResultDescargarEnum.Descargado Then
             checkResult.ErrorCode = CheckDownloadinstallResultEnum.ErrorDescargandoActualizaciones
             checkResult.ErrorMessage = updDownload.ErrorMessage
@@ -785,7 +785,7 @@ Public Class MainUpdater
         'Miramos si debe elevar
         Dim priv As New PrivilegesUtl
         If priv.ElevatedPrivileges Then
-            Dim ret = LaunchProducInstaller(Main.MainObject.Productos.Updater, updaterInfo, optQuameTra)
+            Dim ret = LaunchProductInstaller(Main.MainObject.Productos.Updater, updaterInfo, optQuameTra)
             If ret.ErrorProcess Then
                 checkResult.ErrorCode = CheckDownloadinstallResultEnum.ErrorInstalandoActualizaciones
                 checkResult.ErrorMessage = ret.ErrorMessage
@@ -831,7 +831,7 @@ Public Class MainUpdater
         'Si hay actualizaciones hay que descargarlas
         For Each product In listaSiDescargados
             Dim updInfo = Main.MainObject.UpdatesInfo.FindProduct(product.ProductID, product.Branch)
-            Dim updDownload As DownloadQuameTraResult = DownloadProducUpdates(product, updInfo)
+            Dim updDownload As DownloadQuameTraResult = DownloadProductUpdates(product, updInfo)
             If updDownload.DownloadResult <> ResultDescargarEnum.Descargado Then
                 ret.ErrorCode = CheckDownloadinstallResultEnum.ErrorDescargandoActualizaciones
                 ret.ErrorMessage = updDownload.ErrorMessage
@@ -881,7 +881,7 @@ Public Class MainUpdater
                 SimpleLog.Log("Iniciando actualización de " & product.ProductID)
                 Dim updInfo = Main.MainObject.UpdatesInfo.FindProduct(product.ProductID, product.Branch)
                 ' Products are always installed with NoRestart, whatever flags the run has.
-                Dim updLaunch = LaunchProducInstaller(product, updInfo, RestartCheckUpdatesEnum.NoRestart)
+                Dim updLaunch = LaunchProductInstaller(product, updInfo, RestartCheckUpdatesEnum.NoRestart)
                 If updLaunch.ErrorProcess Then
                     ret.ErrorCode = CheckDownloadinstallResultEnum.ErrorInstalandoActualizaciones
                     ret.ErrorMessage = updLaunch.ErrorMessage

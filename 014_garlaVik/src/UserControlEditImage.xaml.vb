@@ -154,7 +154,7 @@ Public Class UserControlEditImage
         End Get
         Set(value As Bitmap)
             _CurrentBitmap = value
-            LoadImagenBtimMap()
+            LoadImagenBitmap()
         End Set
     End Property
 
@@ -258,7 +258,7 @@ Public Class UserControlEditImage
 
                 _CurrentImagenPath = strimage
                 _CurrentBitmap = New System.Drawing.Bitmap(strimage)
-                LoadImagenBtimMap()
+                LoadImagenBitmap()
                 Exit Sub
             Catch ex As Exception
                 ' The constructor threw before assigning, so _CurrentBitmap still holds the
@@ -271,14 +271,14 @@ Public Class UserControlEditImage
             End Try
 
             ' From here on, pages come one per file from temporary extraction. SelectActiveFrame
-            ' is no longer used, and LoadImagenBtimMap keeps the existing _TotalPaginas instead of
+            ' is no longer used, and LoadImagenBitmap keeps the existing _TotalPaginas instead of
             ' counting frames.
             _DocumentoGrande = True
             Dim KitImgn As New ObneRel.CKitImagen
             strimage = GestArchTemp.ObtenerRutaArchivoPagina(_CurrentImagenPath, 1)
             If KitImgn.ExtraerNumeroPagina2(_CurrentImagenPath, 1, strimage, _TotalPaginas) Then
                 _CurrentBitmap = New System.Drawing.Bitmap(strimage)
-                LoadImagenBtimMap()
+                LoadImagenBitmap()
             End If
             If IsNothing(_CurrentBitmap) Then
                 MessageBox.Show("No se ha podido extraer la página 1", vbInformation, MessageBoxButton.OK)
@@ -294,7 +294,7 @@ Public Class UserControlEditImage
         End Try
     End Sub
 
-    Private Sub LoadImagenBtimMap()
+    Private Sub LoadImagenBitmap()
 
         Try
             If Not _DocumentoGrande Then
@@ -674,7 +674,7 @@ Public Class UserControlEditImage
         Dim NewPointBottonRight As New Point
 
         For Each rect As Rectangle In lRect
-            Dim rectStroke As Rect = GeRectStrokeRelativoRectImagen(rect)
+            Dim rectStroke As Rect = GetRectStrokeRelativoRectImagen(rect)
 
             NewPointTopLeft.X = rectStroke.Left
             NewPointTopLeft.Y = rectStroke.Top
@@ -702,7 +702,7 @@ Public Class UserControlEditImage
         Dim NewPointBottonRight As New Point
         Dim AltoZona As Integer = 4
         Dim AnchoZona As Integer = 20
-        Dim rectStroke As Rect = GeRectStrokeRelativoRectImagen(r)
+        Dim rectStroke As Rect = GetRectStrokeRelativoRectImagen(r)
         ' An empty converted rectangle creates no zone.
         If rectStroke = New System.Windows.Rect(0, 0, 0, 0) Then Exit Sub
         NewPointTopLeft.X = IIf(rectStroke.Left - AnchoZona > 0, rectStroke.Left - AnchoZona, rectStroke.Left)
@@ -1210,7 +1210,7 @@ Public Class UserControlEditImage
 
     End Function
 
-    Private Function GeRectStrokeRelativoRectImagen(ByVal RectImagen As Rectangle) As Rect
+    Private Function GetRectStrokeRelativoRectImagen(ByVal RectImagen As Rectangle) As Rect
         Return New Rect With {.X = RectImagen.X * inkCanvas.ActualWidth / _CurrentBitmap.Width,
                                     .Y = RectImagen.Y * inkCanvas.ActualHeight / _CurrentBitmap.Height,
                                     .Height = RectImagen.Height * inkCanvas.ActualHeight / _CurrentBitmap.Height,

@@ -87,7 +87,7 @@ Public Class FrmGestUsuarios
     ''' <summary>
     ''' Closes a form whose constructor failed to load the manager, right after it first appears.
     ''' </summary>
-    Private Sub FrmGestUusuario_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub FrmGestUsuarios_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         If bCerrarAplicacion = True Then Me.Close()
     End Sub
 

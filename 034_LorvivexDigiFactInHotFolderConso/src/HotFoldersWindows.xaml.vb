@@ -39,10 +39,10 @@ Public Class HotFoldersWindows
             Exit Sub
         End If
 
-        CargarArcchivosConfiguracion()
+        CargarArchivosConfiguracion()
 
     End Sub
-    Private Sub CargarArcchivosConfiguracion()
+    Private Sub CargarArchivosConfiguracion()
 
         If _listArchConfiguracion.Count = 0 Then Exit Sub
         For Each item In _listArchConfiguracion
@@ -130,7 +130,7 @@ Public Class HotFoldersWindows
             sender.Parent.ToolTip = "HotFolder Seleccionado"
             sender.parent.Children(0).Opacity = 0.6
             Dim strRutaXml As String = item.Content.ToString
-            ActualizarHotFolderSeleccinado(strRutaXml)
+            ActualizarHotFolderSeleccionado(strRutaXml)
             EjecutarHotFolder()
         Catch ex As Exception
             MessageBox.Show("Error: " & ex.Message, "DigiFactIn.HotFolder.Consola", MessageBoxButton.OK, MessageBoxImage.Information)
@@ -146,7 +146,7 @@ Public Class HotFoldersWindows
             sender.Opacity = 0.6
             sender.Stretch = Stretch.Fill
             Dim strRutaXml As String = binImg.Tag
-            ActualizarHotFolderSeleccinado(strRutaXml)
+            ActualizarHotFolderSeleccionado(strRutaXml)
 
         Catch ex As Exception
             MessageBox.Show("Error: " & ex.Message, "DigiFactIn.HotFolder.Consola", MessageBoxButton.OK, MessageBoxImage.Information)
@@ -220,7 +220,7 @@ Public Class HotFoldersWindows
                 File.Delete(_ArchConfiguracionSeleccionado.RutaFileConfigHotFolder)
             End If
             'Deja vacío el objeto de configuración y actualiza la interfaz de usuario
-            ActualizarHotFolderSeleccinado("")
+            ActualizarHotFolderSeleccionado("")
             ' The old cards are removed first, otherwise CargarElementos would append a second
             ' set.
             TiposDocumento.Children.Clear()
@@ -246,7 +246,7 @@ Public Class HotFoldersWindows
             MessageBox.Show("Error: " & ex.Message, "DigiFactIn.HotFolder.Consola", MessageBoxButton.OK, MessageBoxImage.Information)
         End Try
     End Sub
-    Private Sub ActualizarHotFolderSeleccinado(strRutaXml As String)
+    Private Sub ActualizarHotFolderSeleccionado(strRutaXml As String)
         ' An empty path means "nothing selected". Every action tests RutaFileConfigHotFolder for
         ' that before it runs.
         If strRutaXml = "" Then
@@ -354,13 +354,13 @@ Public Class HotFoldersWindows
                 itemCard.Content.Children(0).Opacity = 0.6
                 itemCard.ToolTip = "HotFolder Seleccionado"
                 Dim rutaArchivo As String = itemCard.Tag
-                ActualizarHotFolderSeleccinado(rutaArchivo)
+                ActualizarHotFolderSeleccionado(rutaArchivo)
                 ' Set when a card was under the pointer, so the selection is kept.
                 clickFalla = True
             End If
         Next
         If Not clickFalla Then
-            ActualizarHotFolderSeleccinado("")
+            ActualizarHotFolderSeleccionado("")
         End If
 
     End Sub
