@@ -406,7 +406,7 @@ Public Module obmezaUseSignLibForPDF
                 ' Close writes the Info dictionary and trailer. ToArray still works on the closed
                 ' MemoryStream.
                 newFile.Close()
-                Return DirectCast(outStream, MemoryStream).ToArray()
+                Return outStream.ToArray()
             End Using
 
 

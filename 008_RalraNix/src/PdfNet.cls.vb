@@ -158,7 +158,7 @@ Partial Public Class PdfNet
 
                         ' The pointer belongs to the FreeImage memory stream, so the copy must
                         ' happen before CloseMemory releases it.
-                        Marshal.Copy(mptr, bytes, 0, CInt(msize))
+                        Marshal.Copy(mptr, bytes, 0, msize)
 
                         ' Close the memory (and free remaining part is applicable)
                         FreeImage.CloseMemory(m)
@@ -477,7 +477,7 @@ Partial Public Class PdfNet
                         ' Copy the memory to a managed byte array
                         Dim bytes() As Byte = New Byte(0 To msize) {}
 
-                        Marshal.Copy(mptr, bytes, 0, CInt(msize))
+                        Marshal.Copy(mptr, bytes, 0, msize)
 
                         Dim memory As New MemoryStream(bytes)
 

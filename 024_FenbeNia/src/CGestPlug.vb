@@ -219,7 +219,7 @@ Imports System.Reflection
                 Call M_UtlConfiguracion.Log(ex)
                 Exit Sub
             End Try
-            dll = DirectCast(Configuracion.DocumentElement, XmlElement).SelectNodes("//PROPIEDAD[@name='" & C_ENSAMBLADOS_CARGADOS & "']/*")
+            dll = Configuracion.DocumentElement.SelectNodes("//PROPIEDAD[@name='" & C_ENSAMBLADOS_CARGADOS & "']/*")
             If dll.Count > 0 Then
                 i = 0
                 For Each Conector As XmlNode In dll
@@ -250,7 +250,7 @@ Imports System.Reflection
                             ' an apostrophe breaks this XPath, and the empty Catch then skips that
                             ' DLL. AddConector still returns -2 for a case or space variant of a
                             ' loaded path.
-                            Dim cond As XmlNode = DirectCast(Configuracion.DocumentElement, XmlElement).SelectSingleNode("//PROPIEDAD[@name='" & C_ENSAMBLADOS_CARGADOS & "']/*/PROPIEDAD[@valor='" & arc & "']")
+                            Dim cond As XmlNode = Configuracion.DocumentElement.SelectSingleNode("//PROPIEDAD[@name='" & C_ENSAMBLADOS_CARGADOS & "']/*/PROPIEDAD[@valor='" & arc & "']")
                             If cond IsNot Nothing Then Continue For
                             ' The result code is ignored, and warnings do not stop the scan.
                             AddConector(arc)
@@ -437,9 +437,9 @@ Imports System.Reflection
             Try
                 rutaConfig = Path.Combine(DirectorioConfiguracion, "Propiedades.xml")
                 xDoc.Load(Path.Combine(DirectorioConfiguracion, "Propiedades.xml"))
-                Dim ConectorEnsamblado As XmlNode = DirectCast(xDoc.DocumentElement, XmlElement).SelectSingleNode("//PROPIEDAD[@name='" & C_ENSAMBLADOS_CARGADOS & _
+                Dim ConectorEnsamblado As XmlNode = xDoc.DocumentElement.SelectSingleNode("//PROPIEDAD[@name='" & C_ENSAMBLADOS_CARGADOS & _
                                                                                              "']/PROPIEDAD[PROPIEDAD[@valor='" & strRuta & "' ]]")
-                If ConectorEnsamblado IsNot Nothing Then DirectCast(xDoc.DocumentElement, XmlElement).SelectSingleNode("//PROPIEDAD[@name='" & C_ENSAMBLADOS_CARGADOS & "']").RemoveChild(ConectorEnsamblado)
+                If ConectorEnsamblado IsNot Nothing Then xDoc.DocumentElement.SelectSingleNode("//PROPIEDAD[@name='" & C_ENSAMBLADOS_CARGADOS & "']").RemoveChild(ConectorEnsamblado)
                 xDoc.Save(rutaConfig)
             Catch ex As Exception
                 Call M_UtlConfiguracion.Log(DirectorioConfiguracion, ex)

@@ -27,7 +27,7 @@ Public Class ntnUsePdfSing
         Dim pdfbytes As Byte()
         Using FileStream As FileStream = File.Open(strRutaPdf, FileMode.Open)
             FileStream.Position = 0 'Reinicia la posición del flujo de datos
-            pdfbytes = _ntnPdfSing.ToByteArray(CType(FileStream, Stream))
+            pdfbytes = _ntnPdfSing.ToByteArray(FileStream)
         End Using
         Dim tamArchivo As Integer = pdfbytes.Length
         Return pdfbytes

@@ -157,7 +157,7 @@ Public Class obmezaQuery
             For Each myDtPagin As FormRecognizerJsonPaginas.Pagina In datosFacturaFormRecognizer.FormRecognizerJsonPaginas
                 result += "PAGINA Nª: " + myDtPagin.PageNumber.ToString() + "- Ancho: " + myDtPagin.Width.ToString + " - Alto: " + myDtPagin.Height.ToString + " -Lineas:  " + myDtPagin.Lines.Count.ToString() + " -Palabras:  " + myDtPagin.Words.Count.ToString + " -Angulo:  " + myDtPagin.Angle.ToString
                 result += vbCrLf & vbCr + "*************** LINEAS *******************" + vbCrLf & vbCr
-                result += CStr(vbTab) + "Confianza" + vbTab + "X" + vbTab + "Y" + vbTab + "Content" + Chr(13)
+                result += vbTab + "Confianza" + vbTab + "X" + vbTab + "Y" + vbTab + "Content" + Chr(13)
                 For Each myLine As Pagina.Line In myDtPagin.Lines
                     ' X and Y are the first polygon point. An empty polygon throws, and the catch
                     ' then returns Nothing for the whole report.

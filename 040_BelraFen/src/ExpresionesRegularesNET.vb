@@ -148,7 +148,7 @@ Module ExpresionesRegularesNET
                 ' Codes 48 to 57 are "0" to "9". A leading digit keeps the first nine characters.
                 ' Otherwise the leading character is the one before the digits and the last nine
                 ' are kept, so "€12.345.678Z" becomes "€12345678Z" and then "12345678Z".
-                If Asc(CStr(Left(NIFTEMPORAL, 1))) >= 48 And Asc(CStr(Left(NIFTEMPORAL, 1))) <= 57 Then
+                If Asc(Left(NIFTEMPORAL, 1)) >= 48 And Asc(Left(NIFTEMPORAL, 1)) <= 57 Then
                   NIFTEMPORAL = Left(NIFTEMPORAL, 9)
                 Else
                   NIFTEMPORAL = Right(NIFTEMPORAL, 9)

@@ -1573,7 +1573,7 @@ Partial Friend Class ProxyWnd
                                 End If
 
                                 If iterador > 0 Then
-                                    gArchivo = Path.Combine(Path.GetDirectoryName(NombreArchivo), Path.GetFileNameWithoutExtension(NombreArchivo) & Format(CInt(iterador), "0000") & Path.GetExtension(NombreArchivo))
+                                    gArchivo = Path.Combine(Path.GetDirectoryName(NombreArchivo), Path.GetFileNameWithoutExtension(NombreArchivo) & Format(iterador, "0000") & Path.GetExtension(NombreArchivo))
                                 End If
 
                                 'Here we'll try to get file info
