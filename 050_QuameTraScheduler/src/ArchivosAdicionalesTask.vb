@@ -138,7 +138,7 @@ Public Class ArchivosAdicionalesTask
 
                                     ' This setting is process-wide and affects every later
                                     ' connection in the process, not just this WebClient.
-                                    System.Net.ServicePointManager.SecurityProtocol = DirectCast(3072, System.Net.SecurityProtocolType)
+                                    System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
 
                                     'Descargamos el archivo adicional
                                     Log("Descargando " & archivoAdicional.Ubicacion & " => " & archivoAdicional.FilePath)
