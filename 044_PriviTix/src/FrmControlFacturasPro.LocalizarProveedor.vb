@@ -88,11 +88,11 @@ Partial Friend Class FrmControlFacturasPro
                 If DLLCOM.CUserFact.opcUsarFormRecognition AndAlso IsNothing(DLLCOM.CUserFact.ResultadoFormRecognition) Then
 
                     If DLLCOM.CUserFact.opcUsarFormRecognition AndAlso Not IsNothing(DLLCOM.CUserFact.ResultadoFormRecognition) Then
-                        Dim oGestisnProv As New GestionProveedoresFormRecognition(DLLCOM.CUserFact.ResultadoFormRecognition, CuentaExplotacion)
-                        oGestisnProv.GetDatosProveedor()
-                        If Not IsNothing(oGestisnProv.ResProveedor.Nombre) Then M_Global.obDatosFactura.colNombresProveed.Add(oGestisnProv.ResProveedor.Nombre)
-                        If Not IsNothing(oGestisnProv.ResProveedor.NIF) Then M_Global.obDatosFactura.colCIF.Add(oGestisnProv.ResProveedor.NIF)
-                        If Not IsNothing(oGestisnProv.ResProveedor.Ciudad) Then M_Global.obDatosFactura.colNombresProveed.Add(oGestisnProv.ResProveedor.Ciudad)
+                        Dim oGestionProv As New GestionProveedoresFormRecognition(DLLCOM.CUserFact.ResultadoFormRecognition, CuentaExplotacion)
+                        oGestionProv.GetDatosProveedor()
+                        If Not IsNothing(oGestionProv.ResProveedor.Nombre) Then M_Global.obDatosFactura.colNombresProveed.Add(oGestionProv.ResProveedor.Nombre)
+                        If Not IsNothing(oGestionProv.ResProveedor.NIF) Then M_Global.obDatosFactura.colCIF.Add(oGestionProv.ResProveedor.NIF)
+                        If Not IsNothing(oGestionProv.ResProveedor.Ciudad) Then M_Global.obDatosFactura.colNombresProveed.Add(oGestionProv.ResProveedor.Ciudad)
                     End If
                     If Not IsNothing(DLLCOM.CUserFact.ResultadoFormRecognition) Then datosFactura.colFrasesDescriptivas.Add(DLLCOM.CUserFact.ResultadoFormRecognition.PaymentTerm)
                 End If
