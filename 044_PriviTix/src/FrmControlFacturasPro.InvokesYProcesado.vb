@@ -436,26 +436,26 @@ Partial Class FrmControlFacturasPro
                     ' electronic types, tif otherwise. The *.tif pattern also returns .tiff names,
                     ' but only names ending in .tif are added below.
                     Dim sarchivos() As String = Directory.GetFiles(sCurrentFolder, "*." & strFileExt)
-                    For Each sFile6 As String In sarchivos
-                        If sFile6.ToLower.EndsWith(".pdf") Then
+                    For Each sFile As String In sarchivos
+                        If sFile.ToLower.EndsWith(".pdf") Then
                             If Not TipoDoc Is Nothing Then
                                 Select Case Me.TipoDoc
                                     Case "Factura Certificada", "Nota de Gasto Certificada"
                                         ' A certified PDF needs metadata or a secure token.
                                         ' Otherwise it is reported, its message cleared, and
                                         ' Continue For leaves it out of both arrays.
-                                        If ControlArchivoOrigenPorTipoDocumento.DocumentoConMetadatos(sFile6) OrElse ControlArchivoOrigenPorTipoDocumento.DocumentoConTokenSeguro(sFile6) Then
+                                        If ControlArchivoOrigenPorTipoDocumento.DocumentoConMetadatos(sFile) OrElse ControlArchivoOrigenPorTipoDocumento.DocumentoConTokenSeguro(sFile) Then
 
                                             ' Creates the TIFF beside the PDF only when it does
                                             ' not already exist.
-                                            If Not ControlArchivoOrigenPorTipoDocumento.ExisteTIFFdelPDF(sFile6) Then
-                                                MyCUserFac.CrearTifDesdePdf(sFile6, ControlArchivoOrigenPorTipoDocumento.GetRutaTIFdesdePDF(sFile6), "")
+                                            If Not ControlArchivoOrigenPorTipoDocumento.ExisteTIFFdelPDF(sFile) Then
+                                                MyCUserFac.CrearTifDesdePdf(sFile, ControlArchivoOrigenPorTipoDocumento.GetRutaTIFdesdePDF(sFile), "")
                                             End If
-                                            Dim strNoAmpliado As String = Path.GetFileNameWithoutExtension(sFile6)
+                                            Dim strNoAmpliado As String = Path.GetFileNameWithoutExtension(sFile)
                                             If strNoAmpliado.StartsWith("FC_", StringComparison.Ordinal) OrElse strNoAmpliado.StartsWith("FSC_", StringComparison.Ordinal) Then
                                                 If bprimer Then
                                                     Dim objTextosPdf As New GalreTec.SignPdf()
-                                                    Me.cntrlEdImg.TextoPDF = objTextosPdf.getTextLayerFromPDF(sFile6, "")
+                                                    Me.cntrlEdImg.TextoPDF = objTextosPdf.getTextLayerFromPDF(sFile, "")
                                                     bprimer = False
                                                 End If
                                             End If
@@ -470,13 +470,13 @@ Partial Class FrmControlFacturasPro
                                     Case "Factura Electrónica"
                                         If bprimer Then
                                             Dim objTextosPdf As New GalreTec.SignPdf()
-                                            Me.cntrlEdImg.TextoPDF = objTextosPdf.getTextLayerFromPDF(sFile6, "")
+                                            Me.cntrlEdImg.TextoPDF = objTextosPdf.getTextLayerFromPDF(sFile, "")
                                             bprimer = False
                                         End If
 
                                     Case Else
-                                        If Not ControlArchivoOrigenPorTipoDocumento.ExisteTIFFdelPDF(sFile6) Then
-                                            MyCUserFac.CrearTifDesdePdf(sFile6, ControlArchivoOrigenPorTipoDocumento.GetRutaTIFdesdePDF(sFile6), "")
+                                        If Not ControlArchivoOrigenPorTipoDocumento.ExisteTIFFdelPDF(sFile) Then
+                                            MyCUserFac.CrearTifDesdePdf(sFile, ControlArchivoOrigenPorTipoDocumento.GetRutaTIFdesdePDF(sFile), "")
                                         End If
                                 End Select
                             End If
@@ -485,16 +485,16 @@ Partial Class FrmControlFacturasPro
                             ' PDF runs keep them the same length.
                             ReDim Preserve ImagenesTIFF(indiceArchivosTIFF)
                             ReDim Preserve CertificadoPDF(indiceArchivosTIFF)
-                            CertificadoPDF(indiceArchivosTIFF) = sFile6
+                            CertificadoPDF(indiceArchivosTIFF) = sFile
                             ' For "Factura Electrónica" no TIFF is created here, but the derived
                             ' TIFF path is still recorded.
-                            ImagenesTIFF(indiceArchivosTIFF) = ControlArchivoOrigenPorTipoDocumento.GetRutaTIFdesdePDF(sFile6)
+                            ImagenesTIFF(indiceArchivosTIFF) = ControlArchivoOrigenPorTipoDocumento.GetRutaTIFdesdePDF(sFile)
                             indiceArchivosTIFF += 1
 
                         End If
-                        If sFile6.ToLower.EndsWith(".tif") Then
+                        If sFile.ToLower.EndsWith(".tif") Then
                             ReDim Preserve ImagenesTIFF(indiceArchivosTIFF)
-                            ImagenesTIFF(indiceArchivosTIFF) = sFile6
+                            ImagenesTIFF(indiceArchivosTIFF) = sFile
                             indiceArchivosTIFF += 1
                         End If
 
