@@ -240,8 +240,8 @@ Partial Class FrmControlFacturasPro
                     End If
                 Next
                 If bnuevosTipos Then
-                    Dim cttador As DLLCOM.ColTiposDatos = New DLLCOM.ColTiposDatos
-                    For Each tpt As DLLCOM.CTipoDato In cttador
+                    Dim tiposDatos As DLLCOM.ColTiposDatos = New DLLCOM.ColTiposDatos
+                    For Each tpt As DLLCOM.CTipoDato In tiposDatos
                         ' A created type is added only if m_TiposDatos has no entry under its
                         ' enXML key.
                         If tpt.DatoCreado AndAlso DLLCOM.CUserFact.m_TiposDatos.Item(tpt.enXML) Is Nothing Then DLLCOM.CUserFact.m_TiposDatos.Add(tpt)
