@@ -119,8 +119,7 @@ Partial Friend Class FrmControlFacturasPro
 
     Private Sub pctAyuda_MouseEnter(sender As Object, e As EventArgs) Handles pctAyuda.MouseEnter
         ' The colour is opaque ARGB (255, 229, 229, 229).
-        Dim AliceBlue As Color = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(229, Byte), Integer), CType(CType(229, Byte), Integer), CType(CType(229, Byte), Integer))
-        Me.pctAyuda.BackColor = AliceBlue
+        Me.pctAyuda.BackColor = System.Drawing.Color.FromArgb(255, 229, 229, 229)
         Me.pctAyuda.BorderStyle = BorderStyle.FixedSingle
         Me.pctAyuda.Select()
     End Sub
