@@ -116,9 +116,8 @@ Partial Friend Class FrmControlFacturasPro
         tsstabpOCR.Visible = True
         bRealizandoDetectProveedores = True
         If Not Plantilla Is Nothing Then Plantilla.bAutoDectProv = True
-        Dim bIniciadoOCR As String = "1"
         ' The flag set above is overwritten here by what IniciarOCR returns.
-        bRealizandoDetectProveedores = cntrlEdImg.IniciarOCR(False, False, False, bIniciadoOCR, False, True, Me.ArchOCRAutoProv, -1)
+        bRealizandoDetectProveedores = cntrlEdImg.IniciarOCR(False, False, False, "1", False, True, Me.ArchOCRAutoProv, -1)
         ' The progress bar is hidden whatever the OCR run returned.
         quitaravisoOcr()
     End Sub
