@@ -346,7 +346,7 @@ Partial Friend Class FrmControlFacturasPro
         Dim dr As FrmDocDigitizer = New FrmDocDigitizer
         Dim col As ColFacturas
         ' Only the first qualifying PDF supplies the text layer shown in cntrlEdImg.
-        Dim primerPdf As Object = True
+        Dim primerPdf As Boolean = True
         ComenzarEsperaPlain("Obteniendo los documentos")
         col = Await dr.ObtenerDocumentosAsync(Date.MinValue)
         ComenzarEsperaPlain($"Encontrados {col.Count} documentos")
@@ -375,7 +375,7 @@ Partial Friend Class FrmControlFacturasPro
                                     ' The prefix check is ordinal, so it is case- and
                                     ' culture-sensitive.
                                     If nombre.StartsWith("FC_", StringComparison.Ordinal) OrElse nombre.StartsWith("FSC_", StringComparison.Ordinal) Then
-                                        If CBool(primerPdf) = True Then
+                                        If primerPdf = True Then
                                             Dim signpdf As New SignPdf
                                             Me.cntrlEdImg.TextoPDF = signpdf.getTextLayerFromPDF(ruta, "")
                                             primerPdf = False
@@ -390,7 +390,7 @@ Partial Friend Class FrmControlFacturasPro
                                     Continue For
                                 End If
                             Case "Factura Electrónica"
-                                If CBool(primerPdf) = True Then
+                                If primerPdf = True Then
                                     Dim signpdf As New SignPdf
                                     Me.cntrlEdImg.TextoPDF = signpdf.getTextLayerFromPDF(ruta, "")
                                     primerPdf = False
