@@ -267,8 +267,8 @@ Partial Class FrmControlFacturasPro
         Else
             ' Read late-bound through Object. With nothing selected, Proveedor keeps its previous
             ' value.
-            If Not CType(cmbProveedor.SelectedItem, Object) Is Nothing Then
-                Proveedor = CType(cmbProveedor.SelectedItem, Object).Empresa
+            If Not cmbProveedor.SelectedItem Is Nothing Then
+                Proveedor = cmbProveedor.SelectedItem.Empresa
             End If
         End If
     End Sub
