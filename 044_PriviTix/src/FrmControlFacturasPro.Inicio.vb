@@ -403,8 +403,7 @@ Partial Class FrmControlFacturasPro
         Dim dir As String = M_Utilidades.PathDigiFactIn()
         Try
             Dim file As String = System.IO.Path.Combine(dir, CUserFact.m_Configuracion.Icono)
-            Dim icono As Icon = New Icon(file)
-            Me.Icon = icono
+            Me.Icon = New Icon(file)
             Dim colorConverter As New ColorConverter
             Me.BackColor = colorConverter.ConvertFromString(CUserFact.m_Configuracion.ColorDeFondo)
             ' If the icon or the colour cannot be loaded, this step is skipped along with them.
