@@ -423,7 +423,7 @@ Partial Class FrmControlFacturasPro
                     If ModificarSoloNumero = False OrElse IsNothing(obzona.Dato.Valor) Then
                         If Not String.IsNullOrEmpty(CUserFact.Fecha) Then
                         End If
-                        Dim errores As Integer = obzona.Dato.cambiarValor(CUserFact.Fecha, CDatoFactura.ETipoIntroduccion.OCR)
+                        obzona.Dato.cambiarValor(CUserFact.Fecha, CDatoFactura.ETipoIntroduccion.OCR)
                     End If
                 ElseIf obzona.Dato.Tipo.TextoExtendido = "LineasDetalle" Then
                     ' The detail-lines zone is marked as read. It receives the Form Recognition

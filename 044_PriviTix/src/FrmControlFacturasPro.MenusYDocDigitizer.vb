@@ -308,7 +308,7 @@ Partial Friend Class FrmControlFacturasPro
                 End If
             ElseIf dato.Dato.Tipo.Texto = "Fecha" Then
                 If Not res2 OrElse IsNothing(dato.Dato.Valor) Then
-                    Dim res3 As Integer = dato.Dato.cambiarValor(CUserFact.Fecha, PriviTix.DLLCOM.CDatoFactura.ETipoIntroduccion.OCR)
+                    dato.Dato.cambiarValor(CUserFact.Fecha, PriviTix.DLLCOM.CDatoFactura.ETipoIntroduccion.OCR)
                 End If
             ElseIf dato.Dato.Tipo.Texto = "Total" Then
                 dato.Dato.cambiarValor(CUserFact.Total)
