@@ -144,7 +144,6 @@ Partial Friend Class FrmControlFacturasPro
             ' so templates end up above the fixed entries. Num restarts for every root, so later
             ' roots come first. Roots A {a1, a2} then B {b1} give b1, a1, a2, Sin Plantilla,
             ' Añadir…, Cargar….
-            Dim N As Integer = 0
             For Each Dir As String In Dirs
                 ' A root that is missing or unreadable is logged and skipped, and the remaining
                 ' roots are still searched.
