@@ -230,15 +230,15 @@ Partial Friend Class FrmControlFacturasPro
     Private Sub btnFinalizarLote_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFinalizarLote.Click
         Try
 
-            Dim bLogin As Boolean = False
+            Dim bEliminarDemas As Boolean = False
 
             ' With no open document, the batch ends without asking and ResultadoFormRecognition is
             ' left as it is.
             If cntrlEdImg.Imagen = "" Then
                 MsgBox("No tiene abierto ningún documento que procesar", MsgBoxStyle.Information, "Ningún Documento Abierto")
-                ' Because bLogin is False, the files are kept and the current image goes through
+                ' Because bEliminarDemas is False, the files are kept and the current image goes through
                 ' LimpiarGuardarSalir instead of LimpiarSalir.
-                finalizarDigiAndOCR(bLogin)
+                finalizarDigiAndOCR(bEliminarDemas)
                 Return
             End If
 
@@ -248,7 +248,7 @@ Partial Friend Class FrmControlFacturasPro
                              MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.Yes Then
 
                 DLLCOM.CUserFact.ResultadoFormRecognition = Nothing
-                finalizarDigiAndOCR(bLogin)
+                finalizarDigiAndOCR(bEliminarDemas)
                 cntrlEdImg.ResultadoOCRCompleto = ""
             End If
 
