@@ -94,23 +94,23 @@ Partial Friend Class FrmControlFacturasPro
                 Dim ListaResultadosAuxiliares As New List(Of TorneTra.ResultadoOcr)
                 Dim enumAccion As TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar
                 Dim busquedaCampoFecha As Boolean = False
-                enumAccion = 10
+                enumAccion = TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar.Enderezamiento
                 ' FiltroOCR 0 or -1 means the provider has no stored filter. A number or date
                 ' format then starts a search with filter 0. Without one, the default of 10 is
                 ' kept.
                 If Proveedor.FiltroOCR = 0 OrElse Proveedor.FiltroOCR = -1 Then
                     If Not String.IsNullOrEmpty(Proveedor.FactFormatoNumero) OrElse Not String.IsNullOrEmpty(Proveedor.FactFormatoFecha) Then
                         busquedaCampoFecha = True
-                        enumAccion = 0
+                        enumAccion = TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar.Indeterminado
                     Else
-                        enumAccion = 10
+                        enumAccion = TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar.Enderezamiento
                     End If
                 Else
                     CUserFact.Filtro = Proveedor.FiltroOCR
                     If Plantilla.OCRXPortapapeles Then
                         busquedaCampoFecha = True
                         If Not String.IsNullOrEmpty(Proveedor.FactFormatoNumero) OrElse Not String.IsNullOrEmpty(Proveedor.FactFormatoFecha) Then
-                            enumAccion = 0
+                            enumAccion = TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar.Indeterminado
                         End If
                     Else
                         enumAccion = CType(Proveedor.FiltroOCR, TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar)
