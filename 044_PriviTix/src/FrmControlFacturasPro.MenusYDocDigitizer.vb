@@ -119,8 +119,7 @@ Partial Friend Class FrmControlFacturasPro
 
     Private Sub pctAyuda_MouseEnter(sender As Object, e As EventArgs) Handles pctAyuda.MouseEnter
         ' The colour is opaque ARGB (255, 229, 229, 229).
-        Dim AliceBlue As Color = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(229, Byte), Integer), CType(CType(229, Byte), Integer), CType(CType(229, Byte), Integer))
-        Me.pctAyuda.BackColor = AliceBlue
+        Me.pctAyuda.BackColor = System.Drawing.Color.FromArgb(255, 229, 229, 229)
         Me.pctAyuda.BorderStyle = BorderStyle.FixedSingle
         Me.pctAyuda.Select()
     End Sub
@@ -309,7 +308,7 @@ Partial Friend Class FrmControlFacturasPro
                 End If
             ElseIf dato.Dato.Tipo.Texto = "Fecha" Then
                 If Not res2 OrElse IsNothing(dato.Dato.Valor) Then
-                    Dim res3 As Integer = dato.Dato.cambiarValor(CUserFact.Fecha, PriviTix.DLLCOM.CDatoFactura.ETipoIntroduccion.OCR)
+                    dato.Dato.cambiarValor(CUserFact.Fecha, PriviTix.DLLCOM.CDatoFactura.ETipoIntroduccion.OCR)
                 End If
             ElseIf dato.Dato.Tipo.Texto = "Total" Then
                 dato.Dato.cambiarValor(CUserFact.Total)
@@ -347,7 +346,7 @@ Partial Friend Class FrmControlFacturasPro
         Dim dr As FrmDocDigitizer = New FrmDocDigitizer
         Dim col As ColFacturas
         ' Only the first qualifying PDF supplies the text layer shown in cntrlEdImg.
-        Dim primerPdf As Object = True
+        Dim primerPdf As Boolean = True
         ComenzarEsperaPlain("Obteniendo los documentos")
         col = Await dr.ObtenerDocumentosAsync(Date.MinValue)
         ComenzarEsperaPlain($"Encontrados {col.Count} documentos")
@@ -376,7 +375,7 @@ Partial Friend Class FrmControlFacturasPro
                                     ' The prefix check is ordinal, so it is case- and
                                     ' culture-sensitive.
                                     If nombre.StartsWith("FC_", StringComparison.Ordinal) OrElse nombre.StartsWith("FSC_", StringComparison.Ordinal) Then
-                                        If CBool(primerPdf) = True Then
+                                        If primerPdf = True Then
                                             Dim signpdf As New SignPdf
                                             Me.cntrlEdImg.TextoPDF = signpdf.getTextLayerFromPDF(ruta, "")
                                             primerPdf = False
@@ -391,7 +390,7 @@ Partial Friend Class FrmControlFacturasPro
                                     Continue For
                                 End If
                             Case "Factura Electrónica"
-                                If CBool(primerPdf) = True Then
+                                If primerPdf = True Then
                                     Dim signpdf As New SignPdf
                                     Me.cntrlEdImg.TextoPDF = signpdf.getTextLayerFromPDF(ruta, "")
                                     primerPdf = False
