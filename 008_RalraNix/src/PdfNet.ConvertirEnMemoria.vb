@@ -376,7 +376,7 @@ Partial Public Class PdfNet
             m_UltimaExcepcion = Excepciones(10)
             Return Nothing
         End If
-        Dim Error_Renamed As Boolean = False
+        Dim hayError As Boolean = False
         Dim memoriaMulti As Object
         Dim multi As FIMULTIBITMAP
         Dim bitmap As FIBITMAP
@@ -409,9 +409,9 @@ Partial Public Class PdfNet
                     If (agnadirMetadatos) Then
                         Dim metas As IDictionary = Me.oMetaDatos.ObtenerInfo()
                         If Not metas Is Nothing Then
-                            Dim denumerator As IDictionaryEnumerator = metas.GetEnumerator()
-                            While denumerator.MoveNext()
-                                Dim item As DictionaryEntry = DirectCast(denumerator.Current, DictionaryEntry)
+                            Dim enumerador As IDictionaryEnumerator = metas.GetEnumerator()
+                            While enumerador.MoveNext()
+                                Dim item As DictionaryEntry = DirectCast(enumerador.Current, DictionaryEntry)
                                 ' Each metadata entry becomes an Info key named as-is with a
                                 ' string value.
                                 writer.Info.Put(New PdfName(item.Key.ToString), New PdfString(item.Value.ToString))
@@ -490,7 +490,7 @@ Partial Public Class PdfNet
         Catch ex As System.Exception
             ' The full text, including the stack trace, is kept here.
             m_UltimaExcepcion = ex.ToString()
-            Error_Renamed = True
+            hayError = True
         Finally
             Try
                 If (documento IsNot Nothing) Then
@@ -498,11 +498,11 @@ Partial Public Class PdfNet
                 End If
 
             Catch ex As System.Exception
-                If Error_Renamed Then
+                If hayError Then
                     m_UltimaExcepcion = m_UltimaExcepcion & vbCrLf & "Puede que que document.Close() no se haya ejecutado correctamente. Excepcion: " & ex.ToString()
                 Else
                     m_UltimaExcepcion = "Puede que que document.Close() no se haya ejecutado correctamente. Excepcion: " & ex.ToString()
-                    Error_Renamed = True
+                    hayError = True
                 End If
             End Try
             Try
@@ -510,15 +510,15 @@ Partial Public Class PdfNet
                 System.GC.WaitForPendingFinalizers()
 
             Catch ex As System.Exception
-                If Error_Renamed Then
+                If hayError Then
                     m_UltimaExcepcion = m_UltimaExcepcion & vbCrLf & "Puede que que FileStream.Close() no se haya ejecutado correctamente. Excepcion: " & ex.ToString()
                 Else
                     m_UltimaExcepcion = ex.ToString()
-                    Error_Renamed = True
+                    hayError = True
                 End If
             End Try
         End Try
-        If Error_Renamed Then
+        If hayError Then
             Return Nothing
         Else
             ' documento.Close normally closes ms through the writer, so callers should read it

@@ -97,11 +97,11 @@ Partial Public Class PdfNet
                             If iDict IsNot Nothing Then
                                 Dim enumerator As System.Collections.IDictionaryEnumerator = iDict.GetEnumerator()
                                 While enumerator.MoveNext()
-                                    Dim net As DictionaryEntry = CType(enumerator.Current, DictionaryEntry)
+                                    Dim entry As DictionaryEntry = CType(enumerator.Current, DictionaryEntry)
                                     ' Every metadata key becomes an entry name in the document
                                     ' information dictionary. Keys and values are written through
                                     ' ToString.
-                                    writer.Info.Put(New PdfName(net.Key.ToString()), New PdfString(net.Value.ToString()))
+                                    writer.Info.Put(New PdfName(entry.Key.ToString()), New PdfString(entry.Value.ToString()))
                                 End While
                             End If
                         End If
@@ -251,9 +251,9 @@ Partial Public Class PdfNet
                             If iDict IsNot Nothing Then
                                 Dim enumerator As System.Collections.IDictionaryEnumerator = iDict.GetEnumerator()
                                 While enumerator.MoveNext()
-                                    Dim net As DictionaryEntry = CType(enumerator.Current, DictionaryEntry)
+                                    Dim entry As DictionaryEntry = CType(enumerator.Current, DictionaryEntry)
 
-                                    writer.Info.Put(New PdfName(net.Key.ToString()), New PdfString(net.Value.ToString()))
+                                    writer.Info.Put(New PdfName(entry.Key.ToString()), New PdfString(entry.Value.ToString()))
                                 End While
                             End If
                         End If
@@ -358,9 +358,9 @@ Partial Public Class PdfNet
             Return 3
 
         End If
-        Dim cs As Integer = 0
+        Dim codError As Integer = 0
 
-        cs = ResolverRuta(rutaPDF)
+        codError = ResolverRuta(rutaPDF)
 
         Try
 
@@ -559,12 +559,12 @@ Partial Public Class PdfNet
                             storeTemp.SetKeyEntry(m_alias, New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(pk), New Org.BouncyCastle.Pkcs.X509CertificateEntry() {entrada})
 
                             Dim random As New SecureRandom()
-                            Dim bipas As New MemoryStream()
+                            Dim msPfx As New MemoryStream()
 
-                            storeTemp.Save(bipas, password.ToCharArray(), random)
+                            storeTemp.Save(msPfx, password.ToCharArray(), random)
 
                             'Convertir el almacén temporal en un X509Certificate2
-                            TSASign.SignHashed(New System.Security.Cryptography.X509Certificates.X509Certificate2(bipas.ToArray(), password, System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.PersistKeySet Or System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.Exportable), chain, sap, WebSelladoTiempo, UsuarioSelladoTiempo, PasswordSelladoTiempo)
+                            TSASign.SignHashed(New System.Security.Cryptography.X509Certificates.X509Certificate2(msPfx.ToArray(), password, System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.PersistKeySet Or System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.Exportable), chain, sap, WebSelladoTiempo, UsuarioSelladoTiempo, PasswordSelladoTiempo)
 
                         End If
                     Else
@@ -588,10 +588,10 @@ Partial Public Class PdfNet
 
                         Catch ex As Exception
                             m_UltimaExcepcion = ex.Message
-                            cs = 500
+                            codError = 500
                             ' This Return runs both Finally blocks and skips the last lines of the
                             ' function, so m_UltimaExcepcion keeps the exception text.
-                            Return cs
+                            Return codError
                         Finally
                             almacen.Close()
                         End Try
@@ -670,9 +670,9 @@ Partial Public Class PdfNet
 
                 Catch wex As WebException
                     ' Network failures, such as contacting the timestamp service, map to 11.
-                    cs = 11
+                    codError = 11
                 Catch ex As Exception
-                    cs = 5
+                    codError = 5
                 Finally
                     ' Only the file-certificate path without timestamp closes the stamper here. In
                     ' that path iTextSharp signs during st.Close with the key given to SetCrypto.
@@ -683,7 +683,7 @@ Partial Public Class PdfNet
                     Try
                         ' The length is read before closing. If nothing was written, the empty
                         ' file is removed so no zero-byte PDF is left at rutaPDF. Errors in this
-                        ' cleanup are swallowed so they do not replace cs.
+                        ' cleanup are swallowed so they do not replace codError.
                         Dim nTamanoFichero As Long = istr.Length
                         istr.Close()
                         If nTamanoFichero = 0 Then File.Delete(rutaPDF)
@@ -693,18 +693,18 @@ Partial Public Class PdfNet
                 End Try
             Else
                 ' A file that exists but yields no image gives the same code as a missing file.
-                cs = 3
+                codError = 3
             End If
 
         Catch ex As Exception
             m_UltimaExcepcion = ex.Message
-            cs = 500
+            codError = 500
         End Try
 
         ' Except for 500, the message is taken from Excepciones at the returned code, including on
         ' success.
-        If cs <> 500 Then m_UltimaExcepcion = Excepciones(cs)
-        Return cs
+        If codError <> 500 Then m_UltimaExcepcion = Excepciones(codError)
+        Return codError
 
     End Function
 

@@ -14,10 +14,10 @@ Partial Public Class PdfNet
             Return 10
         End If
 
-        Dim erroresValidar As Integer = 0
+        Dim codError As Integer = 0
         ' The ResolverRuta result becomes the starting return code, and conversion goes ahead
         ' regardless of it.
-        erroresValidar = ResolverRuta(rutaPDF)
+        codError = ResolverRuta(rutaPDF)
         Dim documento = New iTextSharp.text.Document(PageSize.A4, 50.0F, 50.0F, 50.0F, 50.0F)
         Dim writer = PdfWriter.GetInstance(documento, New FileStream(rutaPDF, System.IO.FileMode.Create, System.IO.FileAccess.Write))
         ' PDF/A-1b conformance has to be set on the writer before the document is opened.
@@ -65,7 +65,7 @@ Partial Public Class PdfNet
                                 documento.Add(New Paragraph(sr.ReadToEnd))
                                 documento.NewPage()
                             Catch
-                                erroresValidar = 2
+                                codError = 2
                             Finally
                                 sr.Close()
                             End Try
@@ -83,7 +83,7 @@ Partial Public Class PdfNet
                                 img.SetAbsolutePosition(0, 0)
                                 cb.AddImage(img)
                             Catch
-                                erroresValidar = 2
+                                codError = 2
                             Finally
                                 bmp.Dispose()
                                 bmp = Nothing
@@ -109,7 +109,7 @@ Partial Public Class PdfNet
                                 Catch ex As Exception
                                     ' A failed frame only sets code 2, and the remaining frames
                                     ' are still converted.
-                                    erroresValidar = 2
+                                    codError = 2
                                 End Try
                                 documento.NewPage()
                             Next
@@ -129,11 +129,11 @@ Partial Public Class PdfNet
         End Try
 
 
-        If erroresValidar <> 500 Then
-            m_UltimaExcepcion = Excepciones(erroresValidar)
+        If codError <> 500 Then
+            m_UltimaExcepcion = Excepciones(codError)
         End If
 
-        Return erroresValidar
+        Return codError
     End Function
     <System.Runtime.InteropServices.ComVisible(True)>
     Public Function convertirPDF(ByVal rutaTiff As String) As Boolean
@@ -283,10 +283,10 @@ Partial Public Class PdfNet
             m_UltimaExcepcion = Excepciones(10)
             Return 10
         End If
-        Dim erroresValidadar As Integer = 0
+        Dim codError As Integer = 0
         ' rutaPDF is ByRef, so the path ResolverRuta leaves in it is the one the PDF is written
         ' to.
-        erroresValidadar = ResolverRuta(rutaPDF)
+        codError = ResolverRuta(rutaPDF)
         Dim document As Document
         Try
             Dim multibitmap As FIMULTIBITMAP
@@ -455,13 +455,13 @@ Partial Public Class PdfNet
                 End If
             Else
                 ' Code 3 means the first image could not be loaded.
-                erroresValidadar = 3
+                codError = 3
             End If
         Catch ex As Exception
             ' Code 500 keeps the exception message. Every other code takes its message from
             ' Excepciones at the end.
             m_UltimaExcepcion = ex.Message
-            erroresValidadar = 500
+            codError = 500
         Finally
             Try
                 ' The empty Catch also covers the case where the exception came before document
@@ -472,10 +472,10 @@ Partial Public Class PdfNet
             Catch
             End Try
         End Try
-        If erroresValidadar <> 500 Then
-            m_UltimaExcepcion = Excepciones(erroresValidadar)
+        If codError <> 500 Then
+            m_UltimaExcepcion = Excepciones(codError)
         End If
-        Return erroresValidadar
+        Return codError
     End Function
     ''' <summary>
     ''' Keeps only letters, digits, whitespace, "_", "-" and "@". Example: "A/B.c" gives "ABc".

@@ -82,10 +82,10 @@ Partial Public Class PdfNet
                         Dim data(sizeInBytes) As Byte
                         Marshal.Copy(MemImage, data, 0, sizeInBytes)
                         FreeImage.CloseMemory(memoria)
-                        Dim image9 As Image = Image.GetInstance(data)
-                        image9.ScalePercent(CSng((((72.0! / widthDPI)) * 100)))
-                        image9.SetAbsolutePosition(0.0!, 0.0!)
-                        cb.AddImage(image9, True)
+                        Dim imagenPagina As Image = Image.GetInstance(data)
+                        imagenPagina.ScalePercent(CSng((((72.0! / widthDPI)) * 100)))
+                        imagenPagina.SetAbsolutePosition(0.0!, 0.0!)
+                        cb.AddImage(imagenPagina, True)
 
 
                     End If

@@ -129,12 +129,12 @@ Partial Public Class PdfNet
                             Dim pBuffer As IntPtr = 0
                             Dim bufferLength As Integer = 0
                             FreeImage.AcquireMemory(fmem, pBuffer, bufferLength)
-                            Dim bu(bufferLength) As Byte
-                            System.Runtime.InteropServices.Marshal.Copy(pBuffer, bu, 0, bufferLength)
+                            Dim bytesImagen(bufferLength) As Byte
+                            System.Runtime.InteropServices.Marshal.Copy(pBuffer, bytesImagen, 0, bufferLength)
 
                             'Ahora cerramos la memoria y creamos la imagen
                             FreeImage.CloseMemory(fmem)
-                            pdfImg = Image.GetInstance(bu)
+                            pdfImg = Image.GetInstance(bytesImagen)
                             pdfImg.ScalePercent(72F / resX * 100)
 
                             pdfImg.SetAbsolutePosition(0, 0)
@@ -435,11 +435,11 @@ Partial Public Class PdfNet
 
                     Try
 
-                        Dim lng As Long = fsPdf.Length
+                        Dim tamanoPdf As Long = fsPdf.Length
 
                         fsPdf.Close()
 
-                        If lng = 0 Then
+                        If tamanoPdf = 0 Then
 
                             System.IO.File.Delete(rutaPDF)
 
@@ -570,12 +570,12 @@ Partial Public Class PdfNet
                             Dim pBuffer As IntPtr = 0
                             Dim bufferLength As Integer = 0
                             FreeImage.AcquireMemory(fmem, pBuffer, bufferLength)
-                            Dim bu(bufferLength) As Byte
-                            System.Runtime.InteropServices.Marshal.Copy(pBuffer, bu, 0, bufferLength)
+                            Dim bytesImagen(bufferLength) As Byte
+                            System.Runtime.InteropServices.Marshal.Copy(pBuffer, bytesImagen, 0, bufferLength)
 
                             'Ahora cerramos la memoria y creamos la imagen
                             FreeImage.CloseMemory(fmem)
-                            pdfImg = Image.GetInstance(bu)
+                            pdfImg = Image.GetInstance(bytesImagen)
                             pdfImg.ScalePercent(72F / resX * 100)
 
                             pdfImg.SetAbsolutePosition(0, 0)
@@ -882,11 +882,11 @@ Partial Public Class PdfNet
 
                     Try
 
-                        Dim lng As Long = fsPdf.Length
+                        Dim tamanoPdf As Long = fsPdf.Length
 
                         fsPdf.Close()
 
-                        If lng = 0 Then
+                        If tamanoPdf = 0 Then
 
                             System.IO.File.Delete(rutaPDF)
 

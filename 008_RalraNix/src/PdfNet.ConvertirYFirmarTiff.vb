@@ -19,8 +19,8 @@ Partial Public Class PdfNet
             m_UltimaExcepcion = Excepciones(10)
             Return 10
         End If
-        Dim Ok As Integer = 0
-        Ok = ResolverRuta(rutaPDF)
+        Dim codError As Integer = 0
+        codError = ResolverRuta(rutaPDF)
 
         Dim doc As New Document(PageSize.A4, 50.0F, 50.0F, 50.0F, 50.0F)
         Dim writer As PdfWriter = PdfWriter.GetInstance(doc, New FileStream(rutaPDF, FileMode.Create, FileAccess.Write))
@@ -39,7 +39,7 @@ Partial Public Class PdfNet
                                 doc.Add(Chunk)
                                 doc.NewPage()
                             Catch ex As Exception
-                                Ok = 2
+                                codError = 2
                             Finally
                                 sr.Close()
                             End Try
@@ -56,7 +56,7 @@ Partial Public Class PdfNet
                                 cb.AddImage(img)
 
                             Catch ex As Exception
-                                Ok = 2
+                                codError = 2
                             Finally
                                 bmp.Dispose()
                                 bmp = Nothing
@@ -77,7 +77,7 @@ Partial Public Class PdfNet
                                     img.SetAbsolutePosition(0, 0)
                                     cb.AddImage(img)
                                 Catch ex As Exception
-                                    Ok = 2
+                                    codError = 2
                                 End Try
                                 doc.NewPage()
                             Next
@@ -101,12 +101,12 @@ Partial Public Class PdfNet
         Finally
             doc.Close()
         End Try
-        If Ok = 500 Then
+        If codError = 500 Then
 
         Else
-            m_UltimaExcepcion = Excepciones(Ok)
+            m_UltimaExcepcion = Excepciones(codError)
         End If
-        Return Ok
+        Return codError
     End Function
 
 
@@ -126,8 +126,8 @@ Partial Public Class PdfNet
             m_UltimaExcepcion = Excepciones(3)
             Return 3
         End If
-        Dim Ok As Integer = 0
-        Ok = ResolverRuta(rutaPDF)
+        Dim codError As Integer = 0
+        codError = ResolverRuta(rutaPDF)
         Try
             Dim multiBitmap As FIMULTIBITMAP
             Dim Bitmap As FIBITMAP
@@ -240,19 +240,19 @@ Partial Public Class PdfNet
 
                 Try
                     Dim appearance As PdfSignatureAppearance = stamper.SignatureAppearance
-                    Dim alias_Renamed As String
+                    Dim aliasPfx As String
 
                     If usaPfx Then
-                        Dim iamAliases As System.Collections.IEnumerator = pfx.Aliases.GetEnumerator()
-                        Do While iamAliases.MoveNext()
-                            alias_Renamed = CType(iamAliases.Current, String)
-                            If pfx.IsKeyEntry(alias_Renamed) Then
+                        Dim aliases As System.Collections.IEnumerator = pfx.Aliases.GetEnumerator()
+                        Do While aliases.MoveNext()
+                            aliasPfx = CType(aliases.Current, String)
+                            If pfx.IsKeyEntry(aliasPfx) Then
                                 Exit Do
                             End If
                         Loop
 
-                        Dim pk As Org.BouncyCastle.Crypto.AsymmetricKeyParameter = pfx.GetKey(alias_Renamed).Key
-                        Dim ce As Org.BouncyCastle.Pkcs.X509CertificateEntry() = pfx.GetCertificateChain(alias_Renamed)
+                        Dim pk As Org.BouncyCastle.Crypto.AsymmetricKeyParameter = pfx.GetKey(aliasPfx).Key
+                        Dim ce As Org.BouncyCastle.Pkcs.X509CertificateEntry() = pfx.GetCertificateChain(aliasPfx)
                         Dim ultimoCertficado As Integer = ce.Length - 1
                         Dim chain As Org.BouncyCastle.X509.X509Certificate() = New Org.BouncyCastle.X509.X509Certificate(ultimoCertficado) {}
                         For k As Integer = 0 To ce.Length - 1
@@ -294,8 +294,8 @@ Partial Public Class PdfNet
                             End If
                         Catch ex As Exception
                             m_UltimaExcepcion = ex.Message
-                            Ok = 500
-                            Return Ok
+                            codError = 500
+                            Return codError
                         Finally
                             store.Close()
                         End Try
@@ -362,17 +362,17 @@ Partial Public Class PdfNet
 
                     End If
                 Catch ex As System.Net.WebException
-                    Ok = 11
+                    codError = 11
                 Catch ex As Exception
-                    Ok = 5
+                    codError = 5
                 Finally
                     If usaPfx AndAlso Not usarServicioSelladoTiempo Then
                         stamper.Close()
                     End If
                     Try
-                        Dim tamaneo As Long = fs.Length
+                        Dim tamanoPdf As Long = fs.Length
                         fs.Close()
-                        If tamaneo = 0 Then
+                        If tamanoPdf = 0 Then
                             File.Delete(rutaPDF)
                         End If
                     Catch ex As Exception
@@ -380,18 +380,18 @@ Partial Public Class PdfNet
                     End Try
                 End Try
             Else
-                Ok = 3
+                codError = 3
             End If
         Catch ex As Exception
             m_UltimaExcepcion = ex.Message
-            Ok = 500
+            codError = 500
         End Try
-        If Ok = 500 Then
+        If codError = 500 Then
 
         Else
-            m_UltimaExcepcion = Excepciones(Ok)
+            m_UltimaExcepcion = Excepciones(codError)
         End If
-        Return Ok
+        Return codError
 
     End Function
 

@@ -148,11 +148,11 @@ Partial Public Class PdfNet
                     'Pasamos a byte para guardarlo temporalmente
                     Dim pkTemp As Pkcs12Store = CrearPkcs12Store()
 
-                    Dim miX509Defincion As String = chain(iChain).SubjectDN.ToString
-                    Dim miNustraOtraEntry As New X509CertificateEntry(chain(iChain))
+                    Dim nombreSujeto As String = chain(iChain).SubjectDN.ToString
+                    Dim entradaCertificado As New X509CertificateEntry(chain(iChain))
 
-                    pkTemp.SetCertificateEntry(miX509Defincion, miNustraOtraEntry)
-                    pkTemp.SetKeyEntry(miX509Defincion, New AsymmetricKeyEntry(pk), New X509CertificateEntry() {miNustraOtraEntry})
+                    pkTemp.SetCertificateEntry(nombreSujeto, entradaCertificado)
+                    pkTemp.SetKeyEntry(nombreSujeto, New AsymmetricKeyEntry(pk), New X509CertificateEntry() {entradaCertificado})
 
                     Dim rndG As New Org.BouncyCastle.Security.SecureRandom
 

@@ -39,7 +39,7 @@ Partial Public Class PdfNet
 
         Dim certificado As X509Certificate2
         Dim Huboerror As Boolean = False
-        Dim ErrorTouch As Boolean = False
+        Dim errorSellado As Boolean = False
         Dim store As X509Store
         Dim pfxStore As Pkcs12Store
         Dim nombreAlias As String
@@ -236,19 +236,19 @@ Partial Public Class PdfNet
 
                             ' SHA1 is computed over the signed byte ranges, read in 8 KB blocks
                             ' until Read returns 0.
-                            Dim shaentro As HashAlgorithm = New SHA1CryptoServiceProvider
+                            Dim hashSha1 As HashAlgorithm = New SHA1CryptoServiceProvider
                             Dim s As Stream = sap.RangeStream
                             Dim q As Integer = 0
                             Dim buf(8191) As Byte
                             q = s.Read(buf, 0, 8192)
                             While q > 0
-                                shaentro.TransformBlock(buf, 0, q, buf, 0)
+                                hashSha1.TransformBlock(buf, 0, q, buf, 0)
                                 q = s.Read(buf, 0, 8192)
                             End While
-                            shaentro.TransformFinalBlock(buf, 0, 0)
+                            hashSha1.TransformFinalBlock(buf, 0, 0)
                             ' With detached False, the SHA1 digest of the byte ranges is carried
                             ' inside the CMS message, as the adbe.pkcs7.sha1 subfilter expects.
-                            Dim pk As Byte() = SignMsg(shaentro.Hash, certificado, False)
+                            Dim pk As Byte() = SignMsg(hashSha1.Hash, certificado, False)
                             ' The signature is zero-padded to exactly the reserved 4000 bytes. A
                             ' signature longer than that makes Array.Copy throw, and the Catch
                             ' below turns that into code 5.
@@ -264,7 +264,7 @@ Partial Public Class PdfNet
                     End If
                 Catch ex As System.Net.WebException
                     '"Fallo de conexión con la TSA, se retirado el sello de tiempo"
-                    ErrorTouch = True
+                    errorSellado = True
                     Huboerror = True
                 Catch ex As Exception
                     m_UltimaExcepcion = ex.Message
@@ -285,7 +285,7 @@ Partial Public Class PdfNet
                 Catch ex As Exception
                 End Try
             Else
-                If ErrorTouch Then
+                If errorSellado Then
                     m_UltimaExcepcion = Excepciones(11)
                     nCiclo = 11
                 Else

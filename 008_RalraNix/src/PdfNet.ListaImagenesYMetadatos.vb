@@ -157,7 +157,7 @@ Partial Public Class PdfNet
                 End If
             Next
             pdfBuilder.Close()
-            Dim hsGigante As PdfReader = New PdfReader(msBytes.ToArray)
+            Dim lector As PdfReader = New PdfReader(msBytes.ToArray)
 
             ' MemoryStream.ToArray still works after Close has closed the stream.
             Return msBytes.ToArray
