@@ -388,9 +388,9 @@ Partial Public Class PdfNet
     ''' order of the two parts is part of the result: swapping it gives a different value.
     ''' </summary>
     Private Function obtenerHashDocumentoYCertificado(ByVal certificado As System.Security.Cryptography.X509Certificates.X509Certificate2, ByVal rutaFichero As String) As String
-        Dim hAshCert As String = certificado.GetCertHashString
+        Dim hashCertificado As String = certificado.GetCertHashString
 
-        Dim hasher As String = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashArchivo_Str(rutaFichero, GartaRia.CalcularValoresHash.Algorithm.SHA256) & hAshCert, GartaRia.CalcularValoresHash.Algorithm.SHA256)
+        Dim hasher As String = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashArchivo_Str(rutaFichero, GartaRia.CalcularValoresHash.Algorithm.SHA256) & hashCertificado, GartaRia.CalcularValoresHash.Algorithm.SHA256)
 
         Return hasher
 
@@ -402,10 +402,10 @@ Partial Public Class PdfNet
     ''' the current user's personal store. Otherwise it is opened as a PKCS#12 file with Password.
     ''' </summary>
     Private Function obtenerHashCertificado(ByVal rutaCertificado As String, ByVal Password As String) As String
-        Dim clavePublica As Org.BouncyCastle.Crypto.AsymmetricKeyParameter
+        Dim clavePrivada As Org.BouncyCastle.Crypto.AsymmetricKeyParameter
         Dim cadenaCertificados As Org.BouncyCastle.Pkcs.X509CertificateEntry()
-        Dim certicficadoBounCastle As Org.BouncyCastle.X509.X509Certificate()
-        Dim alias_fallback As String
+        Dim certificadosBouncyCastle As Org.BouncyCastle.X509.X509Certificate()
+        Dim aliasClave As String
         Dim nParentCertIndex As Integer
         Dim x As System.Collections.IEnumerator
         Dim miFich As System.IO.FileStream
@@ -454,23 +454,23 @@ Partial Public Class PdfNet
                 ' Stops at the first alias that holds a private key; the key and chain below are
                 ' read under that alias.
                 While x.MoveNext()
-                    alias_fallback = DirectCast(x.Current(), String)
-                    If stConstructor.IsKeyEntry(alias_fallback) Then
+                    aliasClave = DirectCast(x.Current(), String)
+                    If stConstructor.IsKeyEntry(aliasClave) Then
                         Exit While
                     End If
                 End While
 
-                Dim nSim As Org.BouncyCastle.Pkcs.AsymmetricKeyEntry = stConstructor.GetKey(alias_fallback)
+                Dim entradaClave As Org.BouncyCastle.Pkcs.AsymmetricKeyEntry = stConstructor.GetKey(aliasClave)
 
-                clavePublica = nSim.Key()
-                cadenaCertificados = stConstructor.GetCertificateChain(alias_fallback)
+                clavePrivada = entradaClave.Key()
+                cadenaCertificados = stConstructor.GetCertificateChain(aliasClave)
                 ' nParentCertIndex points at the last certificate of the chain. That certificate
                 ' is the one re-packaged and hashed below.
                 nParentCertIndex = cadenaCertificados.Length() - 1
-                ReDim certicficadoBounCastle(nParentCertIndex)
+                ReDim certificadosBouncyCastle(nParentCertIndex)
                 '''''''''''''Certifico si tiene Cadena de certificacios'''''''''
                 For k As Integer = 0 To cadenaCertificados.Length() - 1
-                    certicficadoBounCastle(k) = cadenaCertificados(k).Certificate
+                    certificadosBouncyCastle(k) = cadenaCertificados(k).Certificate
                 Next k
 
                 Dim nCerFicheroPfx As Org.BouncyCastle.Pkcs.Pkcs12Store
@@ -484,10 +484,10 @@ Partial Public Class PdfNet
                 nCerFicheroPfx = CrearPkcs12Store()
                 ' Builds an in-memory PKCS#12 holding only that certificate and the key, under the
                 ' same password, so it can be loaded as an X509Certificate2.
-                certAlias = certicficadoBounCastle(nParentCertIndex).SubjectDN.ToString
-                certEntry = New Org.BouncyCastle.Pkcs.X509CertificateEntry(certicficadoBounCastle(nParentCertIndex))
+                certAlias = certificadosBouncyCastle(nParentCertIndex).SubjectDN.ToString
+                certEntry = New Org.BouncyCastle.Pkcs.X509CertificateEntry(certificadosBouncyCastle(nParentCertIndex))
                 nCerFicheroPfx.SetCertificateEntry(certAlias, certEntry)
-                nCerFicheroPfx.SetKeyEntry(certAlias, New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(clavePublica), New Org.BouncyCastle.Pkcs.X509CertificateEntry() {certEntry})
+                nCerFicheroPfx.SetKeyEntry(certAlias, New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(clavePrivada), New Org.BouncyCastle.Pkcs.X509CertificateEntry() {certEntry})
                 OSecureRandom = New Org.BouncyCastle.Security.SecureRandom()
                 MemoriaIO = New System.IO.MemoryStream
                 nCerFicheroPfx.Save(MemoriaIO, Password.ToCharArray, OSecureRandom)
@@ -525,12 +525,12 @@ Partial Public Class PdfNet
     ''' </summary>
     Private Function obtenerHashDocumentoByteArrayYCertificado(ByVal rutaCertificado As String,
                                                    ByVal Password As String, ByVal documento As Byte()) As String
-        Dim ahshCertificado As String
+        Dim hashCertificado As String
         Dim hasher As String
-        ahshCertificado = obtenerHashCertificado(rutaCertificado, Password)
-        If ahshCertificado Is Nothing = True Then Return Nothing
+        hashCertificado = obtenerHashCertificado(rutaCertificado, Password)
+        If hashCertificado Is Nothing = True Then Return Nothing
 
-        hasher = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashByteArray_Str(documento, GartaRia.CalcularValoresHash.Algorithm.SHA256) & ahshCertificado, GartaRia.CalcularValoresHash.Algorithm.SHA256)
+        hasher = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashByteArray_Str(documento, GartaRia.CalcularValoresHash.Algorithm.SHA256) & hashCertificado, GartaRia.CalcularValoresHash.Algorithm.SHA256)
 
         Return hasher
 
