@@ -423,9 +423,8 @@ Partial Public Class PdfNet
                 ' When several match, the first one is used.
                 Dim certCollection As System.Security.Cryptography.X509Certificates.X509Certificate2Collection = store.Certificates.Find(Security.Cryptography.X509Certificates.X509FindType.FindBySerialNumber, rutaCertificado, False)
                 If certCollection.Count > 0 Then
-                    Dim oCert As System.Security.Cryptography.X509Certificates.X509Certificate2 = certCollection.Item(0)
+                    certificado = certCollection.Item(0)
 
-                    certificado = oCert
                 Else
                     m_UltimaExcepcion = Excepciones(9)
                     Return Nothing
