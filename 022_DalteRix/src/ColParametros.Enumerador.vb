@@ -79,9 +79,9 @@ Partial Public Class ColParametros
         ''' Keeps the array reference as given, not a copy. A Nothing array makes MoveNext
         ''' return False and Current return Nothing.
         ''' </summary>
-        Friend Sub New(ByVal factura() As CParametro)
+        Friend Sub New(ByVal parametros() As CParametro)
 
-            m_TodosParametros = factura
+            m_TodosParametros = parametros
 
         End Sub
 

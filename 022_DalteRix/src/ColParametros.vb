@@ -16,7 +16,7 @@ Partial Public Class ColParametros
     ''' </summary>
     Private m_ArrayParametros As CParametro()
 
-    Friend Property ArratFacturas As CParametro()
+    Friend Property ArrayParametros As CParametro()
         Get
             Return m_ArrayParametros
         End Get
