@@ -819,8 +819,8 @@ L1:
                                     bIsTelefono = True
                                     Me.colFechas.Add(StrNumero)
                                 Else
-                                    Dim DateValue As DateTime
-                                    If DateTime.TryParse(StrNumero, DateValue) Then
+                                    Dim fechaLeida As DateTime
+                                    If DateTime.TryParse(StrNumero, fechaLeida) Then
                                         bIsTelefono = True
                                         Me.colFechas.Add(StrNumero)
                                     End If
@@ -1583,9 +1583,9 @@ L1:
                         Dim dbIvaFactura As Double = Math.Round(resdbImpIVASuperReducido + resdbImpIVAReducido + resdbImpIVAGeneral, 2)
                         Dim dbRetencionFactura As Double = resdbImporteRetencion
                         Dim dbTotalFactura As Double = resdbTotalFactura
-                        Dim dbBaseeEternta As Double = CalcularEncontrarBaseExenta(dbBaseFactura, dbIvaFactura, dbRetencionFactura, dbTotalFactura)
+                        Dim dbBaseExentaFactura As Double = CalcularEncontrarBaseExenta(dbBaseFactura, dbIvaFactura, dbRetencionFactura, dbTotalFactura)
                         resdbTotalFactura = dbTotalFactura
-                        resdbBaseExenta = dbBaseeEternta
+                        resdbBaseExenta = dbBaseExentaFactura
                     End If
                     Dim bExisteTotal As Boolean = False
                     Dim bExisteTotalSuper As Boolean = False
