@@ -137,7 +137,7 @@ namespace PririLia
         /// </summary>
         public virtual bool Remove(CItem item)
         {
-            bool D_Remove = false;
+            bool eliminado = false;
             if (m_ArrayItems != null)
             {
                 int n = 0;
@@ -148,7 +148,7 @@ namespace PririLia
                         if (Microsoft.VisualBasic.CompilerServices.Operators.CompareString(m.Texto, item.Texto, false) == 0 && Microsoft.VisualBasic.CompilerServices.Operators.ConditionalCompareObjectEqual(m.Valor, item.Valor, false))
                         {
                             m_ArrayItems[n] = null;
-                            D_Remove = true;
+                            eliminado = true;
                         }
                     }
                     catch (Exception ex)
@@ -170,7 +170,7 @@ namespace PririLia
                 m_ArrayItems = (CItem[])Microsoft.VisualBasic.CompilerServices.Utils.CopyArray(m_ArrayItems, new CItem[checked(n + 1)]);
             }
 
-            return D_Remove;
+            return eliminado;
         }
 
         /// <summary>
