@@ -142,8 +142,8 @@ Partial Public Class PdfNet
                     '******************************************
 
                     '******************************************
-                    ReDim ImgListBytes2(CType(longitud, Integer))
-                    Copy(data, ImgListBytes2, 0, CType(longitud, Integer))
+                    ReDim ImgListBytes2(longitud)
+                    Copy(data, ImgListBytes2, 0, longitud)
                     FreeImage.CloseMemory(memoriaImagen)
                     '******************************************
 
@@ -261,8 +261,8 @@ Partial Public Class PdfNet
                     '******************************************
 
                     '******************************************
-                    Dim ImgListByte(CType(longitud, Integer)) As Byte
-                    Copy(data, ImgListByte, 0, CType(longitud, Integer))
+                    Dim ImgListByte(longitud) As Byte
+                    Copy(data, ImgListByte, 0, longitud)
                     FreeImage.CloseMemory(memoriaImagen)
                     '******************************************
 
