@@ -51,7 +51,7 @@ namespace TorneTra
             generarListaFiltrosEstandar();
             generarListaFiltrosPagina();
             InstanciarInstanciaEstaticaMotorOcr();
-            instanciarMultipleTesserac();
+            instanciarMultipleTesseract();
         }
         public OCRMultiple(
             String tesseractDataPath)
@@ -62,7 +62,7 @@ namespace TorneTra
             generarListaFiltrosEstandar();
             generarListaFiltrosPagina();
             InstanciarInstanciaEstaticaMotorOcr();
-            instanciarMultipleTesserac();
+            instanciarMultipleTesseract();
         }
         public OCRMultiple(
             String tesseractDataPath,
@@ -74,7 +74,7 @@ namespace TorneTra
             generarListaFiltrosEstandar();
             generarListaFiltrosPagina();
             InstanciarInstanciaEstaticaMotorOcr();
-            instanciarMultipleTesserac();
+            instanciarMultipleTesseract();
         }
         public enum RelacionConjuntoFiltrosEstandar
         {
@@ -178,13 +178,13 @@ namespace TorneTra
                 foreach (KeyValuePair<RelacionConjuntoFiltrosEstandar, List<IFilterItem>> item in diccionarioConjuntosDeFiltrosEstandar)
                 {
                     var engineActual = InstanciaEstaticaMotorOcr;
-                    var imagenFiltraca = AplicarSecuenciaFiltros(grayImage, item.Value);
-                    var bitmapFiltrado = imagenFiltraca.ToManagedImage();
+                    var imagenFiltrada = AplicarSecuenciaFiltros(grayImage, item.Value);
+                    var bitmapFiltrado = imagenFiltrada.ToManagedImage();
                     ResultadoOcr resultado = DoOCRObtenerResultado(bitmapFiltrado, engineActual);
                     resultado.ConjuntoDeFiltrosUsado = item.Key;
                     resultados.Add(resultado);
                     bitmapFiltrado.Dispose();
-                    if (imagenFiltraca != grayImage) imagenFiltraca.Dispose();
+                    if (imagenFiltrada != grayImage) imagenFiltrada.Dispose();
                 }
                 grayImage.Dispose();
                 return resultados;
@@ -435,7 +435,7 @@ namespace TorneTra
             return str.Trim();
         }
 
-        private void instanciarMultipleTesserac()
+        private void instanciarMultipleTesseract()
         {
             _listaDeInstanciasTesseract = new List<TesseractEngine>();
             _indiceListaInstanciasTesseract = 0;

@@ -106,8 +106,8 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
                 // Frame 1 is the direct caller; when called through Log(Exception) the header
                 // names that overload, not the original caller.
                 System.Reflection.MethodBase caller = stackTrace.GetFrames()[1].GetMethod();
-                string strLognHeader = "[" + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(DateTime.Now) + "]";
-                strLognHeader = strLognHeader + "[" + caller.DeclaringType.Name + "." + caller.Name + "]";
+                string strLogHeader = "[" + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(DateTime.Now) + "]";
+                strLogHeader = strLogHeader + "[" + caller.DeclaringType.Name + "." + caller.Name + "]";
 
                 string strLogDir = Path.GetDirectoryName(_logFilePath);
 
@@ -127,7 +127,7 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
                 {
                     logFile = File.AppendText(_logFilePath);
                 }
-                string strLineToAdd = strLognHeader + " " + strMensaje;
+                string strLineToAdd = strLogHeader + " " + strMensaje;
                 logFile.WriteLine(strLineToAdd);
                 // Not in a finally block, so a failed write leaves the file open until the writer
                 // is collected.

@@ -9,7 +9,7 @@ namespace ObdeMex
     public interface IConvertPdfToTif
     {
         List<Bitmap> Convert(string pdfPath);
-        List<Bitmap> Convert(string pfdPath, float horizontalResolution, float verticalResolution);
-        List<Bitmap> Convert(byte[] pfdByte, float horizontalResolution, float verticalResolution, string password);
+        List<Bitmap> Convert(string pdfPath, float horizontalResolution, float verticalResolution);
+        List<Bitmap> Convert(byte[] pdfByte, float horizontalResolution, float verticalResolution, string password);
     }
 }

@@ -86,13 +86,13 @@ namespace Lorvivex.DigiFactIn.HotFolder.Config
             Utilidades.Serializer serializer = new Utilidades.Serializer();
 
             // Throws if the file is not valid XML for this type; the caller gets the exception.
-            HotFolderConfig ConfigConfigDeserializada = serializer.XMLDeSerialize<HotFolderConfig>(_RutaArchivo);
+            HotFolderConfig ConfigDeserializada = serializer.XMLDeSerialize<HotFolderConfig>(_RutaArchivo);
 
-            this.RutaCarpetaMonitorizar = ConfigConfigDeserializada.RutaCarpetaMonitorizar;
+            this.RutaCarpetaMonitorizar = ConfigDeserializada.RutaCarpetaMonitorizar;
             // A null value read from the file replaces the defaults set in the constructor.
-            this.Dispositivos = ConfigConfigDeserializada.Dispositivos;                        
-            this.DispositivoDefecto = ConfigConfigDeserializada.DispositivoDefecto;
-            this.NombreHotFolder = ConfigConfigDeserializada.NombreHotFolder;
+            this.Dispositivos = ConfigDeserializada.Dispositivos;                        
+            this.DispositivoDefecto = ConfigDeserializada.DispositivoDefecto;
+            this.NombreHotFolder = ConfigDeserializada.NombreHotFolder;
         }
 
         /// <summary>

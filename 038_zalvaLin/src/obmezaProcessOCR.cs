@@ -192,7 +192,7 @@ namespace zalvaLin
 
         private EnumResultOCRCognitive _ProcessStatus;
 
-        private string _SubcriptionKey;
+        private string _SubscriptionKey;
 
         private string _ExtremoURL = "https://vision-service.example/vision/v3.2";
 
@@ -202,7 +202,7 @@ namespace zalvaLin
 
         private int _MaxMegaFileSize = 10485760;
 
-        private int _MaxMegaImageZize = 3145728;
+        private int _MaxMegaImageSize = 3145728;
 
         /// <summary>
         /// Each read rebuilds the list from the last parsed response; a value set here is replaced
@@ -334,15 +334,15 @@ namespace zalvaLin
         /// <summary>
         /// A null or empty key is accepted here and only reported by doOCR as SinClave.
         /// </summary>
-        public obmezaProcessOCR(string SubcriptionKey, string ExtremoUrl)
+        public obmezaProcessOCR(string SubscriptionKey, string ExtremoUrl)
         {
-            _SubcriptionKey = SubcriptionKey;
+            _SubscriptionKey = SubscriptionKey;
             _ExtremoURL = ExtremoUrl;
         }
 
-        public obmezaProcessOCR(string SubcriptionKey)
+        public obmezaProcessOCR(string SubscriptionKey)
         {
-            _SubcriptionKey = SubcriptionKey;
+            _SubscriptionKey = SubscriptionKey;
         }
 
         public obmezaProcessOCR()
@@ -372,7 +372,7 @@ namespace zalvaLin
                 _ResultadoString = null;
                 _ResultadoXML = null;
                 // Checked before any network work, so a missing key never reaches the service.
-                if (string.IsNullOrEmpty(_SubcriptionKey))
+                if (string.IsNullOrEmpty(_SubscriptionKey))
                 {
                     _ResponseIsOcrOk = false;
                     _ResponseMensajeError = "No ha indicado la clave de la Subcripción al Servicio.";
@@ -386,7 +386,7 @@ namespace zalvaLin
                     // The bytes are sent as a multipart file part; the service reads the image
                     // from the request body.
                     RestRequest request = new RestRequest("/ocr?es&true", Method.Post);
-                    request.AddHeader("Ocp-Apim-Subscription-Key", _SubcriptionKey);
+                    request.AddHeader("Ocp-Apim-Subscription-Key", _SubscriptionKey);
                     request.AddFile("url", inputstream, "Image\\Jpeg");
                     // Set for the whole process, not only for this request, and before Execute so
                     // the connection uses TLS 1.2.

@@ -161,14 +161,14 @@ namespace TorneTra.ObmezaFilters
             foreach (Blob b in blobsFiltrados)
             {
                 byte* blobSrc = (byte*)b.Image.ImageData.ToPointer();
-                byte* desDst = ((byte*)destinationImage.ImageData.ToPointer()) +
+                byte* destDst = ((byte*)destinationImage.ImageData.ToPointer()) +
                                (b.Rectangle.Top * destinationImage.Stride) +
                                (b.Rectangle.Left * pixelSize);
 
                 for (int blobY = 0; blobY < b.Image.Height; blobY++)
                 {
                     byte* blobSrcTemp = blobSrc;
-                    byte* destDstTemp = desDst;
+                    byte* destDstTemp = destDst;
 
                     for (int blobX = 0; blobX < b.Image.Width; blobX++, blobSrcTemp++, destDstTemp += pixelSize)
                     {
@@ -200,7 +200,7 @@ namespace TorneTra.ObmezaFilters
                         }
                     }
                     blobSrc += b.Image.Stride;
-                    desDst += destinationImage.Stride;
+                    destDst += destinationImage.Stride;
                 }
             }
             invertImage.Dispose();

@@ -191,11 +191,11 @@ namespace CymeRix
                     }
                 }
 
-                if (document.Fields.TryGetValue("ServiceEndDate", out DocumentField serviceEndDelField))
+                if (document.Fields.TryGetValue("ServiceEndDate", out DocumentField serviceEndDateField))
                 {
-                    if (serviceEndDelField.FieldType == DocumentFieldType.Date)
+                    if (serviceEndDateField.FieldType == DocumentFieldType.Date)
                     {
-                        DateTimeOffset serviceDate = serviceEndDelField.Value.AsDate();
+                        DateTimeOffset serviceDate = serviceEndDateField.Value.AsDate();
 
                         model.ServiceEndDate = serviceDate.DateTime;
                        
@@ -280,11 +280,11 @@ namespace CymeRix
 
                     }
                 }
-                if (document.Fields.TryGetValue("ShippingAddressRecipient", out DocumentField ShippingAddressRecipientRecipientField))
+                if (document.Fields.TryGetValue("ShippingAddressRecipient", out DocumentField ShippingAddressRecipientField))
                 {
-                    if (ShippingAddressRecipientRecipientField.FieldType == DocumentFieldType.String)
+                    if (ShippingAddressRecipientField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = ShippingAddressRecipientRecipientField.Value.AsString();
+                        string paymentTerm = ShippingAddressRecipientField.Value.AsString();
                         model.ShippingAddressRecipient = paymentTerm;
 
                     }
