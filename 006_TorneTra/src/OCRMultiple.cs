@@ -324,10 +324,10 @@ namespace TorneTra
         /// The path overload scores by mean confidence alone, without the word-count bonus, so its
         /// scores cannot be ranked against the Bitmap overload.
         /// </summary>
-        public ResultadoOcr DoOCRObtenerResultado(string bitmap, TesseractEngine mtesseractengine)
+        public ResultadoOcr DoOCRObtenerResultado(string rutaImagen, TesseractEngine mtesseractengine)
         {
             ResultadoOcr mResultadoOcr = new ResultadoOcr();
-            using (Pix img = Pix.LoadFromFile(bitmap))
+            using (Pix img = Pix.LoadFromFile(rutaImagen))
             {
                 using (Page mPage = mtesseractengine.Process(img))
                 {

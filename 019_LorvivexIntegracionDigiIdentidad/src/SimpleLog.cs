@@ -109,9 +109,9 @@ namespace Lorvivex.Integracion.DigiIdentidad.EnlaceLorvivex
             {
                 // Frame 1 is the direct caller of this method. Entries written through
                 // Log(Exception) are therefore tagged SimpleLog.Log, not with the original caller.
-                var calledMethod = new System.Diagnostics.StackTrace().GetFrames()[1].GetMethod();
+                var callerMethod = new System.Diagnostics.StackTrace().GetFrames()[1].GetMethod();
                 string strAppendMensaje = "[" + DateTime.Now + "]";
-                strAppendMensaje += "[" + calledMethod.DeclaringType.Name + "." + calledMethod.Name + "]";
+                strAppendMensaje += "[" + callerMethod.DeclaringType.Name + "." + callerMethod.Name + "]";
                 string fileFolderPath = Path.GetDirectoryName(_logFilePath);
                 if (!Directory.Exists(fileFolderPath))
                 {

@@ -34,11 +34,11 @@ namespace Digifactin_RegistrarDllCom
 
             foreach (string file in arrayFile)
             {
-                string pathFile = Path.GetFileName(file);
+                string fileName = Path.GetFileName(file);
                 // File names are compared after lowering both sides, so a match ignores case; only
                 // files whose names are in the list are passed to the tool.
                 bool isException = exceptions.Any(x =>
-                    Operators.CompareString(x.ToLower(), pathFile.ToLower(), TextCompare: false) == 0);
+                    Operators.CompareString(x.ToLower(), fileName.ToLower(), TextCompare: false) == 0);
 
                 if (!isException)
                     continue;

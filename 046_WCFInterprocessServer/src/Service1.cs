@@ -30,7 +30,7 @@ namespace WCF_Interprocess_Server
                 Console.WriteLine("PROCESO DE 32 BITS");
             }
 
-            var tcpAdr = "net.pipe://localhost/lorvivex/digisigndocs"; //localhost en cada equipo
+            var pipeAdr = "net.pipe://localhost/lorvivex/digisigndocs"; //localhost en cada equipo
             var maxCons = Int32.MaxValue;
 
             var svrCore = new ServiceHost(typeof(TestServer));
@@ -41,7 +41,7 @@ namespace WCF_Interprocess_Server
                 MaxReceivedMessageSize = maxCons,
                 TransferMode = TransferMode.Buffered
             };
-            svrCore.AddServiceEndpoint(typeof(ITestServer), bind, tcpAdr);
+            svrCore.AddServiceEndpoint(typeof(ITestServer), bind, pipeAdr);
 
             svrCore.Open();
             hh.WaitOne();

@@ -172,14 +172,14 @@ namespace DalleNo
         /// <summary>
         /// Parse DocDigitizer Document to Digifactoin Ir model
         /// </summary>
-        public XMLFACTURA ParseToDigifactinXmlModel(Document DocDigitizerDocument)
+        public XMLFACTURA ParseToDigifactinXmlModel(Document document)
         {
             
             XMLFACTURA ir = new XMLFACTURA();
             
             ir.CABECERA = new XMLFACTURACABECERA();
-            ir.CABECERA.RECEPTOR = DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentRecipientTaxNumber;
-            ir.CABECERA.FECHA_DIGITALIZACION = DocDigitizerDocument.Created;
+            ir.CABECERA.RECEPTOR = document.Annotations.Data.DocumentFinancialDocumentRecipientTaxNumber;
+            ir.CABECERA.FECHA_DIGITALIZACION = document.Created;
             // The registration time and the PERIODO are taken from the local clock at the time of
             // parsing, not from the invoice.
             ir.CABECERA.FECHA_REGISTRO = DateTime.Now;
@@ -190,29 +190,29 @@ namespace DalleNo
 
             ir.FACTURA = new XMLFACTURAFACTURA();
             ir.FACTURA.NUMEROFACTURA = new XMLFACTURAFACTURANUMEROFACTURA();
-            ir.FACTURA.NUMEROFACTURA.Value = DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentDocumentIdentifier;
+            ir.FACTURA.NUMEROFACTURA.Value = document.Annotations.Data.DocumentFinancialDocumentDocumentIdentifier;
             ir.FACTURA.EMISOR = new XMLFACTURAFACTURAEMISOR();
             // The supplier tax number is also written as the issuer name.
-            ir.FACTURA.EMISOR.NOMBRE = DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentSupplierTaxNumber;
+            ir.FACTURA.EMISOR.NOMBRE = document.Annotations.Data.DocumentFinancialDocumentSupplierTaxNumber;
             // Dashes and backslashes are removed from the NIF, so "B-123\45" becomes "B12345".
-            ir.FACTURA.EMISOR.NIF = DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentSupplierTaxNumber.Replace("-","").Replace("\\","");
+            ir.FACTURA.EMISOR.NIF = document.Annotations.Data.DocumentFinancialDocumentSupplierTaxNumber.Replace("-","").Replace("\\","");
             ir.FACTURA.FECHA = new XMLFACTURAFACTURAFECHA();
-            ir.FACTURA.FECHA.Value = DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentIssueDate;
+            ir.FACTURA.FECHA.Value = document.Annotations.Data.DocumentFinancialDocumentIssueDate;
             ir.FACTURA.TOTAL = new XMLFACTURAFACTURATOTAL();
-            ir.FACTURA.TOTAL.Value = DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentAmountTotal;
+            ir.FACTURA.TOTAL.Value = document.Annotations.Data.DocumentFinancialDocumentAmountTotal;
             // Always a single VAT entry at a fixed 21 rate, holding the document-level base and
             // tax totals.
             ir.FACTURA.REGISTROIVA = new XMLFACTURAFACTURAREGISTROIVA[1];
             ir.FACTURA.REGISTROIVA[0] = new XMLFACTURAFACTURAREGISTROIVA();
             ir.FACTURA.REGISTROIVA[0].TIPOIVA = (21).ToString();
             ir.FACTURA.REGISTROIVA[0].BASEIMPONIBLE = new XMLFACTURAFACTURAREGISTROIVABASEIMPONIBLE();
-            ir.FACTURA.REGISTROIVA[0].BASEIMPONIBLE.Value = DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentAmountBaseTotal;
+            ir.FACTURA.REGISTROIVA[0].BASEIMPONIBLE.Value = document.Annotations.Data.DocumentFinancialDocumentAmountBaseTotal;
             ir.FACTURA.REGISTROIVA[0].IMPORTEIVA = new XMLFACTURAFACTURAREGISTROIVAIMPORTEIVA();
-            ir.FACTURA.REGISTROIVA[0].IMPORTEIVA.Value = DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentAmountTaxTotal;
-            ir.FACTURA.LINEADETALLE = new XMLFACTURAFACTURALINEADETALLE[DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentLineItems.Count];
+            ir.FACTURA.REGISTROIVA[0].IMPORTEIVA.Value = document.Annotations.Data.DocumentFinancialDocumentAmountTaxTotal;
+            ir.FACTURA.LINEADETALLE = new XMLFACTURAFACTURALINEADETALLE[document.Annotations.Data.DocumentFinancialDocumentLineItems.Count];
 
             int index = 0;
-            foreach (var item in DocDigitizerDocument.Annotations.Data.DocumentFinancialDocumentLineItems)
+            foreach (var item in document.Annotations.Data.DocumentFinancialDocumentLineItems)
             {
                 ir.FACTURA.LINEADETALLE[index] = new XMLFACTURAFACTURALINEADETALLE();
                 ir.FACTURA.LINEADETALLE[index].CODIGOPRODUCTO = item.ItemCode;

@@ -195,19 +195,19 @@ namespace CymeRix
                 {
                     if (serviceEndDateField.FieldType == DocumentFieldType.Date)
                     {
-                        DateTimeOffset serviceDate = serviceEndDateField.Value.AsDate();
+                        DateTimeOffset serviceEndDate = serviceEndDateField.Value.AsDate();
 
-                        model.ServiceEndDate = serviceDate.DateTime;
+                        model.ServiceEndDate = serviceEndDate.DateTime;
                        
                     }
                 }
 
-                if (document.Fields.TryGetValue("ServiceStartDate", out DocumentField serviceStartDate))
+                if (document.Fields.TryGetValue("ServiceStartDate", out DocumentField serviceStartDateField))
                 {
-                    if (serviceStartDate.FieldType == DocumentFieldType.Date)
+                    if (serviceStartDateField.FieldType == DocumentFieldType.Date)
                     {
-                        DateTimeOffset serviceDate = serviceStartDate.Value.AsDate();
-                        model.ServiceStartDate = serviceDate.DateTime;
+                        DateTimeOffset serviceStartDate = serviceStartDateField.Value.AsDate();
+                        model.ServiceStartDate = serviceStartDate.DateTime;
 
                     }
                 }
@@ -248,8 +248,8 @@ namespace CymeRix
                 {
                     if (RemittanceAddressRecipientField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = RemittanceAddressRecipientField.Value.AsString();
-                        model.RemittanceAddressRecipient = paymentTerm;
+                        string remittanceAddressRecipient = RemittanceAddressRecipientField.Value.AsString();
+                        model.RemittanceAddressRecipient = remittanceAddressRecipient;
 
                     }
                 }
@@ -257,8 +257,8 @@ namespace CymeRix
                 {
                     if (ServiceAddressField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = ServiceAddressField.Value.AsString();
-                        model.ServiceAddress = paymentTerm;
+                        string serviceAddress = ServiceAddressField.Value.AsString();
+                        model.ServiceAddress = serviceAddress;
 
                     }
                 }
@@ -266,8 +266,8 @@ namespace CymeRix
                 {
                     if (ServiceAddressRecipientField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = ServiceAddressRecipientField.Value.AsString();
-                        model.ServiceAddressRecipient = paymentTerm;
+                        string serviceAddressRecipient = ServiceAddressRecipientField.Value.AsString();
+                        model.ServiceAddressRecipient = serviceAddressRecipient;
 
                     }
                 }
@@ -275,8 +275,8 @@ namespace CymeRix
                 {
                     if (RemittanceAddressField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = RemittanceAddressField.Value.AsString();
-                        model.RemittanceAddress = paymentTerm;
+                        string remittanceAddress = RemittanceAddressField.Value.AsString();
+                        model.RemittanceAddress = remittanceAddress;
 
                     }
                 }
@@ -284,8 +284,8 @@ namespace CymeRix
                 {
                     if (ShippingAddressRecipientField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = ShippingAddressRecipientField.Value.AsString();
-                        model.ShippingAddressRecipient = paymentTerm;
+                        string shippingAddressRecipient = ShippingAddressRecipientField.Value.AsString();
+                        model.ShippingAddressRecipient = shippingAddressRecipient;
 
                     }
                 }
@@ -294,8 +294,8 @@ namespace CymeRix
                 {
                     if (ShippingAddressField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = ShippingAddressField.Value.AsString();
-                        model.ShippingAddress = paymentTerm;
+                        string shippingAddress = ShippingAddressField.Value.AsString();
+                        model.ShippingAddress = shippingAddress;
 
                     }
                 }
@@ -303,8 +303,8 @@ namespace CymeRix
                 {
                     if (BillingAddressRecipientField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = BillingAddressRecipientField.Value.AsString();
-                        model.BillingAddressRecipient = paymentTerm;
+                        string billingAddressRecipient = BillingAddressRecipientField.Value.AsString();
+                        model.BillingAddressRecipient = billingAddressRecipient;
 
                     }
                 }
@@ -312,8 +312,8 @@ namespace CymeRix
                 {
                     if (VendorAddressField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = VendorAddressField.Value.AsString();
-                        model.VendorAddress = paymentTerm;
+                        string vendorAddress = VendorAddressField.Value.AsString();
+                        model.VendorAddress = vendorAddress;
 
                     }
                 }
@@ -321,8 +321,8 @@ namespace CymeRix
                 {
                     if (VendorAddressRecipientField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = VendorAddressRecipientField.Value.AsString();
-                        model.VendorAddressRecipient = paymentTerm;
+                        string vendorAddressRecipient = VendorAddressRecipientField.Value.AsString();
+                        model.VendorAddressRecipient = vendorAddressRecipient;
 
                     }
                 }
@@ -330,8 +330,8 @@ namespace CymeRix
                 {
                     if (CustomerAddressField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = CustomerAddressField.Value.AsString();
-                        model.CustomerAddress = paymentTerm;
+                        string customerAddress = CustomerAddressField.Value.AsString();
+                        model.CustomerAddress = customerAddress;
 
                     }
                 }
@@ -339,8 +339,8 @@ namespace CymeRix
                 {
                     if (CustomerAddressRecipientField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = CustomerAddressRecipientField.Value.AsString();
-                        model.CustomerAddressRecipient = paymentTerm;
+                        string customerAddressRecipient = CustomerAddressRecipientField.Value.AsString();
+                        model.CustomerAddressRecipient = customerAddressRecipient;
 
                     }
                 }
@@ -348,8 +348,8 @@ namespace CymeRix
                 {
                     if (BillingAddressField.FieldType == DocumentFieldType.String)
                     {
-                        string paymentTerm = BillingAddressField.Value.AsString();
-                        model.BillingAddress = paymentTerm;
+                        string billingAddress = BillingAddressField.Value.AsString();
+                        model.BillingAddress = billingAddress;
 
                     }
                 }
@@ -442,17 +442,17 @@ namespace CymeRix
                                 {
                                     if (ProductDateField.FieldType == DocumentFieldType.Date)
                                     {
-                                        DateTimeOffset serviceDate = ProductDateField.Value.AsDate();
-                                        line.Fecha=serviceDate.DateTime;
+                                        DateTimeOffset productDate = ProductDateField.Value.AsDate();
+                                        line.Fecha=productDate.DateTime;
                                     }
                                 }
                                 if (fields.TryGetValue("Tax", out DocumentField taxField))
                                 {
                                     if (taxField.FieldType == DocumentFieldType.Currency)
                                     {
-                                        CurrencyValue unitPrice = taxField.Value.AsCurrency();
+                                        CurrencyValue tax = taxField.Value.AsCurrency();
                                         // Tax maps to ImporteIva as an amount, not a rate.
-                                        line.ImporteIva = unitPrice.Amount;
+                                        line.ImporteIva = tax.Amount;
                                     }
                                 }
                                 
