@@ -80,16 +80,16 @@ namespace Lorvivex.Digigen.Nexo
                 //sendero al servidor
                 string
                     carpetaraiz = this._confUtl.CarpetaArchivosAdicionales,
-                    s = string.Empty;
+                    rutaServidor = string.Empty;
 
                 // Without a root folder in the configuration the server path is empty rather than
                 // the product ID alone.
                 if (string.IsNullOrEmpty(carpetaraiz))
-                    s = string.Empty;
+                    rutaServidor = string.Empty;
                 else
-                    s = System.IO.Path.Combine(carpetaraiz, this.ProductID);
+                    rutaServidor = System.IO.Path.Combine(carpetaraiz, this.ProductID);
 
-                return s;
+                return rutaServidor;
             }
         }
 

@@ -51,16 +51,16 @@ namespace Lorvivex.Enlace.Actualizar
 		/// </summary>
 		private string GetServerBranch()
 		{
-			string empty = string.Empty;
+			string rama = string.Empty;
 			if (Directory.Exists(this._confUtl.CarpetaDatos))
 			{
-				string str = Path.Combine(this._confUtl.CarpetaDatos, "Configuraciongeneral.ini");
-				if (File.Exists(str))
+				string rutaIni = Path.Combine(this._confUtl.CarpetaDatos, "Configuraciongeneral.ini");
+				if (File.Exists(rutaIni))
 				{
-					empty = (new ClsIni(str)).ReadEntry("Configuracion", "rama-actualizaciones", string.Empty).Trim();
+					rama = (new ClsIni(rutaIni)).ReadEntry("Configuracion", "rama-actualizaciones", string.Empty).Trim();
 				}
 			}
-			return empty;
+			return rama;
 		}
 
 		public override string ProductFriendlyName
@@ -216,46 +216,46 @@ namespace Lorvivex.Enlace.Actualizar
 			try
 			{
 				string pathDirectorioServidor = this[updInfo];
-				string str = Path.Combine(pathDirectorioServidor, Path.GetFileName(updInfo.SetupUrl));
-				string str1 = Path.Combine(pathDirectorioServidor, updInfo.Version);
-				string str2 = Path.Combine(str1, Path.GetFileName(Path.GetFileName(updInfo.SetupUrl)));
+				string rutaSetup = Path.Combine(pathDirectorioServidor, Path.GetFileName(updInfo.SetupUrl));
+				string carpetaVersion = Path.Combine(pathDirectorioServidor, updInfo.Version);
+				string rutaSetupVersion = Path.Combine(carpetaVersion, Path.GetFileName(Path.GetFileName(updInfo.SetupUrl)));
 				DateTime date = DateAndTime.Today;
 				DateTime? installOnDate = updInfo.InstallOnDate;
 				// On or after the install date PathDirectorioServidor returns the plain
-				// download folder, so str is the final location and str1 the staging subfolder.
+				// download folder, so rutaSetup is the final location and carpetaVersion the staging subfolder.
 				if (installOnDate.HasValue && !(date < installOnDate.GetValueOrDefault()))
 				{
-					if (Directory.Exists(str1))
+					if (Directory.Exists(carpetaVersion))
 					{
-						if (File.Exists(str2))
+						if (File.Exists(rutaSetupVersion))
 						{
-							if (!File.Exists(str))
+							if (!File.Exists(rutaSetup))
 							{
 								// When no file is at the final location the staged file is moved
 								// without a hash check, and the staging folder is left in place.
-								File.Move(str2, str);
+								File.Move(rutaSetupVersion, rutaSetup);
 							}
-							else if (Operators.CompareString(this._hashUtl.ComputeSha1(str), updInfo.Hash, true) != 0)
+							else if (Operators.CompareString(this._hashUtl.ComputeSha1(rutaSetup), updInfo.Hash, true) != 0)
 							{
 								// The staged copy replaces the existing file only when it matches
 								// the hash; otherwise it is deleted and the existing file is left
 								// alone.
-								if (Operators.CompareString(this._hashUtl.ComputeSha1(str2), updInfo.Hash, true) == 0)
+								if (Operators.CompareString(this._hashUtl.ComputeSha1(rutaSetupVersion), updInfo.Hash, true) == 0)
 								{
-									File.Delete(str);
-									File.Move(str2, str);
-									this.BorrarDirectorioSiVacio(str1);
+									File.Delete(rutaSetup);
+									File.Move(rutaSetupVersion, rutaSetup);
+									this.BorrarDirectorioSiVacio(carpetaVersion);
 								}
 								else
 								{
-									File.Delete(str2);
-									this.BorrarDirectorioSiVacio(str1);
+									File.Delete(rutaSetupVersion);
+									this.BorrarDirectorioSiVacio(carpetaVersion);
 								}
 							}
 							else
 							{
-								File.Delete(str2);
-								this.BorrarDirectorioSiVacio(str1);
+								File.Delete(rutaSetupVersion);
+								this.BorrarDirectorioSiVacio(carpetaVersion);
 							}
 						}
 					}
@@ -303,10 +303,10 @@ namespace Lorvivex.Enlace.Actualizar
 
 		public override string GetVersionInstalada()
 		{
-			string str;
+			string versionInstalada;
 			if (!this.EstaInstalado())
 			{
-				str = string.Empty;
+				versionInstalada = string.Empty;
 			}
 			else
 			{
@@ -322,33 +322,33 @@ namespace Lorvivex.Enlace.Actualizar
 				};
 				// The configured workgroup file is always tried first; the Lorvivex.mdw in the
 				// security folder is added only if it exists.
-				List<string> strs = new List<string>()
+				List<string> gruposTrabajo = new List<string>()
 				{
 					this._confUtl.ArchivoMdw
 				};
 				if (Directory.Exists(this._confUtl.CarpetaSeguridad))
 				{
-					string str1 = Path.Combine(this._confUtl.CarpetaSeguridad, "Lorvivex.mdw");
-					if (File.Exists(str1))
+					string mdwSeguridad = Path.Combine(this._confUtl.CarpetaSeguridad, "Lorvivex.mdw");
+					if (File.Exists(mdwSeguridad))
 					{
-						strs.Add(str1);
+						gruposTrabajo.Add(mdwSeguridad);
 					}
 				}
 				List<EnlaceMain.ConnectionData> connectionDatas = new List<EnlaceMain.ConnectionData>();
-				string empty = string.Empty;
+				string versionLeida = string.Empty;
 				// Builds every provider × account × workgroup combination (2 × 2 × 1 or 2 = 4 or
 				// 8) in this order; the first one that returns a non-empty version is used.
 				foreach (string strsListProveedor in strsListProveedores)
 				{
 					foreach (KeyValuePair<string, string> keyValuePair in keyValuePairs)
 					{
-						foreach (string str2 in strs)
+						foreach (string grupoTrabajo in gruposTrabajo)
 						{
 							EnlaceMain.ConnectionData connectionDatum = new EnlaceMain.ConnectionData()
 							{
 								Proveedor = strsListProveedor,
 								Cuenta = keyValuePair,
-								GrupoTrabajo = str2
+								GrupoTrabajo = grupoTrabajo
 							};
 							connectionDatas.Add(connectionDatum);
 						}
@@ -356,8 +356,8 @@ namespace Lorvivex.Enlace.Actualizar
 				}
 				foreach (EnlaceMain.ConnectionData connectionDatum1 in connectionDatas)
 				{
-					empty = this.GetVersionData(connectionDatum1);
-					if (!string.IsNullOrEmpty(empty))
+					versionLeida = this.GetVersionData(connectionDatum1);
+					if (!string.IsNullOrEmpty(versionLeida))
 					{
 						break;
 					}
@@ -365,16 +365,16 @@ namespace Lorvivex.Enlace.Actualizar
 				// A 12-character value is treated as digits to be split 4.2.2.2.2, e.g.
 				// "202403150102" becomes "2024.03.15.01.02"; any other length, including empty, is
 				// returned as it is.
-				if (empty.Length != 12)
+				if (versionLeida.Length != 12)
 				{
-					str = empty;
+					versionInstalada = versionLeida;
 				}
 				else
 				{
-					str = string.Concat(Strings.Mid(empty, 1, 4), ".", Strings.Mid(empty, 5, 2), ".", Strings.Mid(empty, 7, 2), ".", Strings.Mid(empty, 9, 2), ".", Strings.Mid(empty, 11, 2));
+					versionInstalada = string.Concat(Strings.Mid(versionLeida, 1, 4), ".", Strings.Mid(versionLeida, 5, 2), ".", Strings.Mid(versionLeida, 7, 2), ".", Strings.Mid(versionLeida, 9, 2), ".", Strings.Mid(versionLeida, 11, 2));
 				}
 			}
-			return str;
+			return versionInstalada;
 		}
 
 		/// <summary>
@@ -384,29 +384,29 @@ namespace Lorvivex.Enlace.Actualizar
 		private string GetVersionData(EnlaceMain.ConnectionData conData)
 		{
 			string str;
-			string empty = string.Empty;
+			string version = string.Empty;
 			try
 			{
-				string str1 = string.Concat(new string[] { "Provider=", conData.Proveedor, ";Data Source=", this._confUtl.ArchivoNotarioMdb, ";User Id=", conData.Cuenta.Key, ";Password=", conData.Cuenta.Value, ";Jet OLEDB:System Database=", conData.GrupoTrabajo, ";Persist Security Info=False" });
+				string cadenaConexion = string.Concat(new string[] { "Provider=", conData.Proveedor, ";Data Source=", this._confUtl.ArchivoNotarioMdb, ";User Id=", conData.Cuenta.Key, ";Password=", conData.Cuenta.Value, ";Jet OLEDB:System Database=", conData.GrupoTrabajo, ";Persist Security Info=False" });
 				using (OleDbConnection oleDbConnection = new OleDbConnection())
 				{
-					oleDbConnection.ConnectionString = str1;
+					oleDbConnection.ConnectionString = cadenaConexion;
 					oleDbConnection.Open();
 					SimpleLog.Log(string.Concat("Conexión abierta. Recuperando datos de ", this._confUtl.ArchivoNotarioMdb, " ..."));
 					// Descending text sort; it picks the newest only while all values share the
 					// same fixed-width format.
-					string str2 = "SELECT TOP 1 Versiones_Historial.VersionFinal FROM Versiones_Historial ORDER BY Versiones_Historial.VersionFinal DESC;";
-					SimpleLog.Log(str2);
-					using (OleDbCommand oleDbCommand = new OleDbCommand(str2, oleDbConnection))
+					string consulta = "SELECT TOP 1 Versiones_Historial.VersionFinal FROM Versiones_Historial ORDER BY Versiones_Historial.VersionFinal DESC;";
+					SimpleLog.Log(consulta);
+					using (OleDbCommand oleDbCommand = new OleDbCommand(consulta, oleDbConnection))
 					{
 						using (OleDbDataReader oleDbDataReader = oleDbCommand.ExecuteReader())
 						{
 							if (oleDbDataReader.HasRows)
 							{
 								oleDbDataReader.Read();
-								empty = oleDbDataReader.GetString(0).Trim();
-								SimpleLog.Log(string.Concat("Datos recuperados. Versión Enlace Lorvivex = ", empty));
-								str = empty;
+								version = oleDbDataReader.GetString(0).Trim();
+								SimpleLog.Log(string.Concat("Datos recuperados. Versión Enlace Lorvivex = ", version));
+								str = version;
 								return str;
 							}
 						}

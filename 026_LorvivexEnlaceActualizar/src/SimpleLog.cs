@@ -39,13 +39,13 @@ namespace Lorvivex.Enlace.Actualizar
 				string[] files = Directory.GetFiles(SimpleLog.LogDirectoryPath, "*.log");
 				for (int i = 0; i < files.Length; i = checked(i + 1))
 				{
-					string text = files[i];
-					FileInfo fileInfo = new FileInfo(text);
+					string filePath = files[i];
+					FileInfo fileInfo = new FileInfo(filePath);
 					// Today is midnight, so a file last written at 10:00 eight days ago counts as
 					// 7.58 days and stays; it only goes once the difference exceeds 7 whole days.
 					if (DateAndTime.Today.Subtract(fileInfo.LastWriteTime).TotalDays > limiteDiasAntiguedad)
 					{
-						File.Delete(text);
+						File.Delete(filePath);
 					}
 				}
 			}
@@ -86,23 +86,23 @@ namespace Lorvivex.Enlace.Actualizar
 		{
 			if (!Directory.Exists(strDirPath))
 			{
-				Stack<string> strings = new Stack<string>();
+				Stack<string> dirStack = new Stack<string>();
 				while (true)
 				{
 					string directoryName = Path.GetDirectoryName(strDirPath);
 					if (!Directory.Exists(directoryName))
 					{
-						strings.Push(strDirPath);
+						dirStack.Push(strDirPath);
 						strDirPath = directoryName;
 					}
 					else
 					{
 						Directory.CreateDirectory(strDirPath);
-						if (strings.Count == 0)
+						if (dirStack.Count == 0)
 						{
 							break;
 						}
-						strDirPath = strings.Pop();
+						strDirPath = dirStack.Pop();
 					}
 				}
 			}
@@ -121,8 +121,8 @@ namespace Lorvivex.Enlace.Actualizar
 				// Frame 1 is the caller of Log; calls through Log(Exception) therefore show Log
 				// itself as the source.
 				MethodBase method = (new StackTrace()).GetFrames()[1].GetMethod();
-				string str = string.Concat("[", Conversions.ToString(DateAndTime.Now), "]");
-				str = string.Concat(str, "[", method.DeclaringType.Name, ".", method.Name, "]");
+				string header = string.Concat("[", Conversions.ToString(DateAndTime.Now), "]");
+				header = string.Concat(header, "[", method.DeclaringType.Name, ".", method.Name, "]");
 				string directoryName = Path.GetDirectoryName(SimpleLog._logFilePath);
 				if (!Directory.Exists(directoryName))
 				{
@@ -139,7 +139,7 @@ namespace Lorvivex.Enlace.Actualizar
 				{
 					streamWriter = File.AppendText(SimpleLog._logFilePath);
 				}
-				string str1 = string.Concat(str, " ", strMensaje);
+				string str1 = string.Concat(header, " ", strMensaje);
 				streamWriter.WriteLine(str1);
 				streamWriter.Close();
 			}

@@ -202,12 +202,12 @@ namespace Lorvivex.Enlace.gestion.Addins
 				}
 				else
 				{
-					string text = this._enlace.GetVersionInstalada();
-					if (string.IsNullOrWhiteSpace(text))
+					string versionInstalada = this._enlace.GetVersionInstalada();
+					if (string.IsNullOrWhiteSpace(versionInstalada))
 					{
 						result = "net4";
 					}
-					else if (new ClsVersionString().MayorIgualQue(text, "2016.09.01"))
+					else if (new ClsVersionString().MayorIgualQue(versionInstalada, "2016.09.01"))
 					{
 						result = "net4";
 					}
@@ -412,13 +412,13 @@ namespace Lorvivex.Enlace.gestion.Addins
 		/// </summary>
 		public bool Desinstalar()
 		{
-			string text = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall\\" + this.UninstallKey;
+			string uninstallKeyPath = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall\\" + this.UninstallKey;
 			// Tries the native uninstall view first, then the 32-bit view under Wow6432Node.
-			RegistryKey registryKey = Registry.LocalMachine.OpenSubKey(text, false);
+			RegistryKey registryKey = Registry.LocalMachine.OpenSubKey(uninstallKeyPath, false);
 			if (registryKey == null)
 			{
-				text = "SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall\\" + this.UninstallKey;
-				registryKey = Registry.LocalMachine.OpenSubKey(text, false);
+				uninstallKeyPath = "SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall\\" + this.UninstallKey;
+				registryKey = Registry.LocalMachine.OpenSubKey(uninstallKeyPath, false);
 			}
 			bool result;
 			if (registryKey == null)
@@ -428,11 +428,11 @@ namespace Lorvivex.Enlace.gestion.Addins
 			}
 			else
 			{
-				string text2 = Conversions.ToString(registryKey.GetValue("UninstallString", ""));
+				string uninstallString = Conversions.ToString(registryKey.GetValue("UninstallString", ""));
 				registryKey.Close();
 				// Runs the stored uninstall command hidden and waits without a time limit for it
 				// to finish.
-				Interaction.Shell(text2 + " /VERYSILENT", AppWinStyle.Hide, true, -1);
+				Interaction.Shell(uninstallString + " /VERYSILENT", AppWinStyle.Hide, true, -1);
 				result = true;
 			}
 			return result;

@@ -56,14 +56,14 @@ namespace Lorvivex.Enlace.gestion.Addins
 				{
 					for (int index = 0; index < files.Length; index++)
 					{
-						string text = files[index];
-						FileInfo fileInfo = new FileInfo(text);
+						string filePath = files[index];
+						FileInfo fileInfo = new FileInfo(filePath);
 						// Compares against midnight today, so a file last written yesterday at
 						// 23:00 is about 0.04 days old and kept; only files more than 7 whole days
 						// back are deleted.
 						if (DateTime.Today.Subtract(fileInfo.LastWriteTime).TotalDays > (double)limiteDiasAntiguedad)
 						{
-							File.Delete(text);
+							File.Delete(filePath);
 						}
 					}
 				}
@@ -89,8 +89,8 @@ namespace Lorvivex.Enlace.gestion.Addins
 				// Frame 1 is the caller of Log; when called through Log(Exception) it names Log
 				// itself rather than the original caller.
 				MethodBase method = new StackTrace().GetFrames()[1].GetMethod();
-				string text = "[" + Conversions.ToString(DateTime.Now) + "]";
-				text = text + "[" + method.DeclaringType.Name + "." + method.Name + "]";
+				string header = "[" + Conversions.ToString(DateTime.Now) + "]";
+				header = header + "[" + method.DeclaringType.Name + "." + method.Name + "]";
 				string directoryName = Path.GetDirectoryName(SimpleLog._logFilePath);
 				if (!Directory.Exists(directoryName))
 				{
@@ -106,7 +106,7 @@ namespace Lorvivex.Enlace.gestion.Addins
 				{
 					streamWriter = File.AppendText(SimpleLog._logFilePath);
 				}
-				string value = text + " " + strMensaje;
+				string value = header + " " + strMensaje;
 				streamWriter.WriteLine(value);
 				streamWriter.Close();
 			}
