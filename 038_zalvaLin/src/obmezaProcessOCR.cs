@@ -399,7 +399,7 @@ namespace zalvaLin
                     {
                         if (!string.IsNullOrEmpty(response.StatusDescription))
                         {
-                            _ResponseMensajeError = response.StatusDescription.ToString();
+                            _ResponseMensajeError = response.StatusDescription;
                         }
 
                         if (!string.IsNullOrEmpty(response.ErrorMessage))

@@ -245,9 +245,9 @@ namespace ObneRel
 				{
 					// The temporary name is the full original path plus "0.tif", so "a.tif"
 					// becomes "a.tif0.tif" in the same folder.
-					object rutaTemporal = strRutaImagen + "0.tif";
+					string rutaTemporal = strRutaImagen + "0.tif";
 					FIMULTIBITMAP origen = FreeImage.OpenMultiBitmapEx(strRutaImagen);
-					FIMULTIBITMAP destino = FreeImage.OpenMultiBitmap(FREE_IMAGE_FORMAT.FIF_TIFF, Conversions.ToString(rutaTemporal), true, false, true, FREE_IMAGE_LOAD_FLAGS.DEFAULT);
+					FIMULTIBITMAP destino = FreeImage.OpenMultiBitmap(FREE_IMAGE_FORMAT.FIF_TIFF, rutaTemporal, true, false, true, FREE_IMAGE_LOAD_FLAGS.DEFAULT);
 					if (origen.IsNull)
 					{
 						Error = "No se puede cargar la ruta seleccionada";
@@ -273,7 +273,7 @@ namespace ObneRel
 							// The original is deleted before the temporary file takes its name. If
 							// either step throws, the method returns false without setting Error.
 							FileSystem.Kill(strRutaImagen);
-							File.Move(Conversions.ToString(rutaTemporal), strRutaImagen);
+							File.Move(rutaTemporal, strRutaImagen);
 						}
 						catch (Exception ex)
 						{

@@ -74,7 +74,7 @@ namespace PrileZo
         /// <returns>True si tiene el SecureToken</returns>
         public bool IsSetSecureToken(string Pdf, string pass = "")
         {
-            return Convert.ToBoolean(Convert.ToString(IsSetSecureToken(File.ReadAllBytes(Pdf), pass)));
+            return IsSetSecureToken(File.ReadAllBytes(Pdf), pass);
         }
 
         #endregion

@@ -17,7 +17,7 @@ namespace TorneTra.Utilities
                 return bitmap;
             }
             // This changes the active frame of the caller's bitmap as a side effect.
-            bitmap.SelectActiveFrame(FrameDimension.Page, (int)pageNumber - 1);
+            bitmap.SelectActiveFrame(FrameDimension.Page, pageNumber - 1);
             // The copy holds only the selected frame, so it no longer depends on the source's
             // active frame.
             return new Bitmap(bitmap);

@@ -95,12 +95,12 @@ namespace Lorvivex.DigiFactIn.HotFolder.Config.Utilidades
 			{
 				if (!excludedProperties.Contains(Conversions.ToString(Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateGet(FromField, null, "Name", new object[] {}, null, null, null))))
 				{
-                    System.Reflection.PropertyInfo FromFieldValue =(System.Reflection.PropertyInfo)FromField;
+                    System.Reflection.PropertyInfo FromFieldValue =FromField;
 					foreach (var ToField in toFields.Where(p => p.PropertyType.IsPrimitive || MapeableTypes.Contains(p.PropertyType) || p.PropertyType.IsEnum))
 					{
 						if (!excludedProperties.Contains(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateGet(ToField, null, "Name", new object[] {}, null, null, null))))
 						{
-                            System.Reflection.PropertyInfo ToFieldProperty = (System.Reflection.PropertyInfo)ToField;
+                            System.Reflection.PropertyInfo ToFieldProperty = ToField;
 							if (FromFieldValue.Name.ToUpperInvariant() == ToFieldProperty.Name.ToUpperInvariant())
 							{
 								ToFieldProperty.SetValue(ToObject, FromFieldValue.GetValue(fromObject, null), null);
