@@ -135,8 +135,7 @@ namespace Lorvivex.VelraNo.Actualizar
                 {
                     sw = File.AppendText(_logFilePath);
                 }
-                string z = strHora + " " + strMensaje;
-                sw.WriteLine(z);
+                sw.WriteLine(strHora + " " + strMensaje);
                 sw.Close();
             }
             catch (Exception ex)

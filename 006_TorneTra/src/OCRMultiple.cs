@@ -177,10 +177,9 @@ namespace TorneTra
                 UnmanagedImage grayImage = ProcesarImagenParaSerFiltrada(bitmap1);
                 foreach (KeyValuePair<RelacionConjuntoFiltrosEstandar, List<IFilterItem>> item in diccionarioConjuntosDeFiltrosEstandar)
                 {
-                    var engineActual = InstanciaEstaticaMotorOcr;
                     var imagenFiltrada = AplicarSecuenciaFiltros(grayImage, item.Value);
                     var bitmapFiltrado = imagenFiltrada.ToManagedImage();
-                    ResultadoOcr resultado = DoOCRObtenerResultado(bitmapFiltrado, engineActual);
+                    ResultadoOcr resultado = DoOCRObtenerResultado(bitmapFiltrado, InstanciaEstaticaMotorOcr);
                     resultado.ConjuntoDeFiltrosUsado = item.Key;
                     resultados.Add(resultado);
                     bitmapFiltrado.Dispose();

@@ -127,8 +127,7 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
                 {
                     logFile = File.AppendText(_logFilePath);
                 }
-                string strLineToAdd = strLogHeader + " " + strMensaje;
-                logFile.WriteLine(strLineToAdd);
+                logFile.WriteLine(strLogHeader + " " + strMensaje);
                 // Not in a finally block, so a failed write leaves the file open until the writer
                 // is collected.
                 logFile.Close();

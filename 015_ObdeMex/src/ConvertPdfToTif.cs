@@ -39,8 +39,7 @@ namespace ObdeMex
             {
                 // CorrectFromDpi scales the page by the requested DPI, so rendering at 200 DPI
                 // gives about 2.78 times the pixel size of 72 DPI.
-                var temp = (Bitmap)doc.Render(i, horizontalResolution, verticalResolution, PdfRenderFlags.CorrectFromDpi);
-                lstPdfTif.Add(temp);
+                lstPdfTif.Add((Bitmap)doc.Render(i, horizontalResolution, verticalResolution, PdfRenderFlags.CorrectFromDpi));
             }
 
             // If Render throws, this line is never reached, so the document stays open and any
@@ -63,8 +62,7 @@ namespace ObdeMex
 
             for (int i = 0; i < doc.PageCount; i++)
             {
-                var temp = (Bitmap)doc.Render(i, horizontalResolution, verticalResolution, PdfRenderFlags.CorrectFromDpi);
-                lstPdfTif.Add(temp);
+                lstPdfTif.Add((Bitmap)doc.Render(i, horizontalResolution, verticalResolution, PdfRenderFlags.CorrectFromDpi));
             }
 
             doc.Dispose();

@@ -12,13 +12,11 @@ namespace ObdeMex
         /// </summary>
         public PdfData GetDataFromPDF(string filepath)
         {
-            var pdfData = ExtractImagesFromPDF(filepath);
-            return pdfData;
+            return ExtractImagesFromPDF(filepath);
         }
         public PdfData GetDataFromPDF(byte[] fileByte, string Pwd)
         {
-            var pdfData = ExtractImagesFromPDFByte(fileByte, Pwd);
-            return pdfData;
+            return ExtractImagesFromPDFByte(fileByte, Pwd);
         }
         public class PdfData
         {

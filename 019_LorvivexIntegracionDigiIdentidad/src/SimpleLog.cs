@@ -126,8 +126,7 @@ namespace Lorvivex.Integracion.DigiIdentidad.EnlaceLorvivex
                 {
                     sw = File.AppendText(_logFilePath);
                 }
-                string line = strAppendMensaje + " " + strMensaje;
-                sw.WriteLine(line);
+                sw.WriteLine(strAppendMensaje + " " + strMensaje);
                 sw.Close();
             }
             catch (System.Exception exc)

@@ -100,8 +100,7 @@ namespace Lorvivex.DigiIdentidad
 				{
 					log = File.AppendText(_logFilePath);
 				}
-				string linea = Cabecera + " " + strMensaje;
-				log.WriteLine(linea);
+				log.WriteLine(Cabecera + " " + strMensaje);
 				log.Close();
 			}
 			catch (Exception)

@@ -264,9 +264,8 @@ namespace Lorvivex.Enlace.Actualizar
 			catch (Exception exception1)
 			{
 				ProjectData.SetProjectError(exception1);
-				Exception exception = exception1;
-				SimpleLog.Log(exception.Message);
-				SimpleLog.Log(exception.ToString());
+				SimpleLog.Log(exception1.Message);
+				SimpleLog.Log(exception1.ToString());
 				ProjectData.ClearProjectError();
 			}
 		}
@@ -383,7 +382,6 @@ namespace Lorvivex.Enlace.Actualizar
 		/// </summary>
 		private string GetVersionData(EnlaceMain.ConnectionData conData)
 		{
-			string str;
 			string version = string.Empty;
 			try
 			{
@@ -406,8 +404,7 @@ namespace Lorvivex.Enlace.Actualizar
 								oleDbDataReader.Read();
 								version = oleDbDataReader.GetString(0).Trim();
 								SimpleLog.Log(string.Concat("Datos recuperados. Versión Enlace Lorvivex = ", version));
-								str = version;
-								return str;
+								return version;
 							}
 						}
 					}
@@ -416,12 +413,10 @@ namespace Lorvivex.Enlace.Actualizar
 			catch (Exception exception1)
 			{
 				ProjectData.SetProjectError(exception1);
-				Exception exception = exception1;
 				SimpleLog.Log("Conexión fallida");
 				ProjectData.ClearProjectError();
 			}
-			str = string.Empty;
-			return str;
+			return string.Empty;
 		}
 
 		/// <summary>

@@ -53,7 +53,6 @@ namespace Lorvivex.Enlace.Actualizar
 			{
 				// A missing log folder or a locked file just ends the cleanup without logging.
 				ProjectData.SetProjectError(exception1);
-				Exception exception = exception1;
 				ProjectData.ClearProjectError();
 			}
 		}
@@ -139,14 +138,12 @@ namespace Lorvivex.Enlace.Actualizar
 				{
 					streamWriter = File.AppendText(SimpleLog._logFilePath);
 				}
-				string str1 = string.Concat(header, " ", strMensaje);
-				streamWriter.WriteLine(str1);
+				streamWriter.WriteLine(string.Concat(header, " ", strMensaje));
 				streamWriter.Close();
 			}
 			catch (Exception exception1)
 			{
 				ProjectData.SetProjectError(exception1);
-				Exception exception = exception1;
 				ProjectData.ClearProjectError();
 			}
 		}

@@ -106,8 +106,7 @@ namespace Lorvivex.Enlace.gestion.Addins
 				{
 					streamWriter = File.AppendText(SimpleLog._logFilePath);
 				}
-				string value = header + " " + strMensaje;
-				streamWriter.WriteLine(value);
+				streamWriter.WriteLine(header + " " + strMensaje);
 				streamWriter.Close();
 			}
 			catch (Exception ex)

@@ -381,8 +381,7 @@ namespace zalvaLin
                 }
                 else
                 {
-                    string baseURL = _ExtremoURL;
-                    RestClient client = new RestClient(baseURL);
+                    RestClient client = new RestClient(_ExtremoURL);
                     // The bytes are sent as a multipart file part; the service reads the image
                     // from the request body.
                     RestRequest request = new RestRequest("/ocr?es&true", Method.Post);
@@ -445,12 +444,11 @@ namespace zalvaLin
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception e = ex;
                 // A modal box is shown on every exception, which blocks callers with no user
                 // interface.
-                MessageBox.Show(e.Message);
+                MessageBox.Show(ex.Message);
                 _ResponseIsOcrOk = false;
-                _ResponseMensajeError = "Excepción message: " + e.Message + ". " + (e.InnerException != null ? e.InnerException.Message : string.Empty);
+                _ResponseMensajeError = "Excepción message: " + ex.Message + ". " + (ex.InnerException != null ? ex.InnerException.Message : string.Empty);
                 _ProcessStatus = EnumResultOCRCognitive.ErrorExcepcion;
                 ProjectData.ClearProjectError();
             }
@@ -674,8 +672,7 @@ namespace zalvaLin
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception e = ex;
-                MessageBox.Show(e.Message);
+                MessageBox.Show(ex.Message);
                 ProjectData.ClearProjectError();
             }
 

@@ -69,10 +69,7 @@ namespace WCF_Interprocess_Server
                 {
                     SignPdf ClasePdffit = new SignPdf();
 
-                    string cert_f = cert;
-                    string txt_out_pdf = outputpath;
-
-                    bool Resultado_Fi = ClasePdffit.SignPDF(pdf_path, opcionesFV.pdf_pass, true, cert_f, opcionesFV.sha, txt_out_pdf, "", opcionesFV.textoPersonalizado, opcionesFV.txt_textoPersonalizado, opcionesFV.convertirPDFA, false, opcionesFV.encriptar, opcionesFV.encriptarAdministador, opcionesFV.encriptarUsuario, opcionesFV.firmavisible, opcionesFV.agnadirmetadatos, false, opcionesFV.pagFirmaVisible, opcionesFV.selladoTiempo, opcionesFV.url_selladoTiempo, opcionesFV.user_selladoTiempo, opcionesFV.password_selladoTiempo, opcionesFV.IncluirInfoVisibleTodasPags, opcionesFV.posicionFirmaVisible, opcionesFV.coordVFV, opcionesFV.coordHFV, opcionesFV.anchoFV, opcionesFV.altoFV, false, 0.0, opcionesFV.rutaImagenFV, opcionesFV.crearTIF, false, false, 0);
+                    bool Resultado_Fi = ClasePdffit.SignPDF(pdf_path, opcionesFV.pdf_pass, true, cert, opcionesFV.sha, outputpath, "", opcionesFV.textoPersonalizado, opcionesFV.txt_textoPersonalizado, opcionesFV.convertirPDFA, false, opcionesFV.encriptar, opcionesFV.encriptarAdministador, opcionesFV.encriptarUsuario, opcionesFV.firmavisible, opcionesFV.agnadirmetadatos, false, opcionesFV.pagFirmaVisible, opcionesFV.selladoTiempo, opcionesFV.url_selladoTiempo, opcionesFV.user_selladoTiempo, opcionesFV.password_selladoTiempo, opcionesFV.IncluirInfoVisibleTodasPags, opcionesFV.posicionFirmaVisible, opcionesFV.coordVFV, opcionesFV.coordHFV, opcionesFV.anchoFV, opcionesFV.altoFV, false, 0.0, opcionesFV.rutaImagenFV, opcionesFV.crearTIF, false, false, 0);
 
                     Console.WriteLine(Resultado_Fi);
                     Console.WriteLine(list.Count);
@@ -101,13 +98,12 @@ namespace WCF_Interprocess_Server
                 SignPdf ClasePdffit = new SignPdf();
 
                 string cert_f = cert.ToUpper();
-                string txt_out_pdf = outputPath;
 
                 if (pdf == null) pdf = ClasePdffit.CombinarPdfs(list, -1, -1);
 
                 Console.Write("Se van a firmar " + list.Count + " paginas.");
 
-                bool Resultado_Fi = ClasePdffit.SignPDF(pdf, opcionesFV.pdf_pass, true, cert_f, opcionesFV.sha, txt_out_pdf, "", opcionesFV.textoPersonalizado, opcionesFV.txt_textoPersonalizado, opcionesFV.convertirPDFA, false, opcionesFV.encriptar, opcionesFV.encriptarAdministador, opcionesFV.encriptarUsuario, opcionesFV.firmavisible, opcionesFV.agnadirmetadatos, false, opcionesFV.pagFirmaVisible, opcionesFV.selladoTiempo, opcionesFV.url_selladoTiempo, opcionesFV.user_selladoTiempo, opcionesFV.password_selladoTiempo, opcionesFV.IncluirInfoVisibleTodasPags, opcionesFV.posicionFirmaVisible, opcionesFV.coordVFV, opcionesFV.coordHFV, opcionesFV.anchoFV, opcionesFV.altoFV, false, 0.0, opcionesFV.rutaImagenFV, opcionesFV.crearTIF, false, false, 0);
+                bool Resultado_Fi = ClasePdffit.SignPDF(pdf, opcionesFV.pdf_pass, true, cert_f, opcionesFV.sha, outputPath, "", opcionesFV.textoPersonalizado, opcionesFV.txt_textoPersonalizado, opcionesFV.convertirPDFA, false, opcionesFV.encriptar, opcionesFV.encriptarAdministador, opcionesFV.encriptarUsuario, opcionesFV.firmavisible, opcionesFV.agnadirmetadatos, false, opcionesFV.pagFirmaVisible, opcionesFV.selladoTiempo, opcionesFV.url_selladoTiempo, opcionesFV.user_selladoTiempo, opcionesFV.password_selladoTiempo, opcionesFV.IncluirInfoVisibleTodasPags, opcionesFV.posicionFirmaVisible, opcionesFV.coordVFV, opcionesFV.coordHFV, opcionesFV.anchoFV, opcionesFV.altoFV, false, 0.0, opcionesFV.rutaImagenFV, opcionesFV.crearTIF, false, false, 0);
 
 
                 Console.Write(Resultado_Fi);

@@ -123,8 +123,7 @@ namespace Lorvivex.EscanIdentidad.Visor
             // Installation is refused while any Word main window is open; the message argument is
             // left unchanged, so callers get no reason text.
             var winCount = (new ClsVentanas()).GetWordMainWindows().Count;
-            var yesCan = (winCount == 0);
-            return yesCan;
+            return winCount == 0;
         }
 
         public override bool Actualizar(

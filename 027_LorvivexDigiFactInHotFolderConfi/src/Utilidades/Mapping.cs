@@ -95,15 +95,13 @@ namespace Lorvivex.DigiFactIn.HotFolder.Config.Utilidades
 			{
 				if (!excludedProperties.Contains(Conversions.ToString(Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateGet(FromField, null, "Name", new object[] {}, null, null, null))))
 				{
-                    System.Reflection.PropertyInfo FromFieldValue =FromField;
 					foreach (var ToField in toFields.Where(p => p.PropertyType.IsPrimitive || MapeableTypes.Contains(p.PropertyType) || p.PropertyType.IsEnum))
 					{
 						if (!excludedProperties.Contains(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateGet(ToField, null, "Name", new object[] {}, null, null, null))))
 						{
-                            System.Reflection.PropertyInfo ToFieldProperty = ToField;
-							if (FromFieldValue.Name.ToUpperInvariant() == ToFieldProperty.Name.ToUpperInvariant())
+							if (FromField.Name.ToUpperInvariant() == ToField.Name.ToUpperInvariant())
 							{
-								ToFieldProperty.SetValue(ToObject, FromFieldValue.GetValue(fromObject, null), null);
+								ToField.SetValue(ToObject, FromField.GetValue(fromObject, null), null);
 								// Stops at the first matching target, so only one target property
 								// receives each value.
 								break;
