@@ -13,7 +13,7 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
     /// ClassId, InterfaceId and EventsId are the COM identity; changing them breaks callers already
     /// registered against them.
     /// </summary>
-    [Guid("4F3A253A-26A6-491E-BE4B-3EE1DB9FD5D6"), ClassInterface(ClassInterfaceType.None), ComClass(IntegracionMain.ClassId, IntegracionMain.InterfaceId, IntegracionMain.EventsId)]
+    [Guid(IntegracionMain.ClassId), ClassInterface(ClassInterfaceType.None), ComClass(IntegracionMain.ClassId, IntegracionMain.InterfaceId, IntegracionMain.EventsId)]
     public class IntegracionMain: LibreriaBaseMain, IntegracionMain._IntegracionMain
     {
         public const string ClassId = "4F3A253A-26A6-491E-BE4B-3EE1DB9FD5D6";
@@ -301,7 +301,7 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
         /// DispIds are fixed per member, so late-bound callers depend on them; keep numbers when
         /// adding members.
         /// </summary>
-        [Guid("270C35EA-7196-46E3-8FFF-984C34D4026B"), ComVisible(true)]
+        [Guid(InterfaceId), ComVisible(true)]
         public interface _IntegracionMain
         {
 

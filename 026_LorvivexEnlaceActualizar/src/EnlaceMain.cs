@@ -464,7 +464,7 @@ namespace Lorvivex.Enlace.Actualizar
 		/// The DispIds are the COM contract of this class; renumbering or reordering them breaks
 		/// existing late-bound callers.
 		/// </summary>
-		[ComVisible(true), Guid("1169ce42-e6f6-41d6-8b2c-30888c2fce25")]
+		[ComVisible(true), Guid(InterfaceId)]
 		public interface _EnlaceMain
 		{
 			[DispId(1)]

@@ -8,9 +8,9 @@ namespace PririLia
     /// The class GUID, the ComClass arguments and the constants below must stay identical, or COM
     /// clients registered against one set will not find the other.
     /// </summary>
-    [Guid("57B10089-736F-4360-B46E-00842906EACA")]
+    [Guid(CItem.ClassId)]
     [ClassInterface(ClassInterfaceType.None)]
-    [ComClass("57B10089-736F-4360-B46E-00842906EACA", "874A96B1-8AAF-4e50-910C-2F3682ED74FE", "CA134F19-34C5-477c-BA26-82DD4C5CEF84")]
+    [ComClass(CItem.ClassId, CItem.InterfaceId, CItem.EventsId)]
     public class CItem : CItem._CItem
     {
         #region COM GUIDs
@@ -48,7 +48,7 @@ namespace PririLia
             return Texto;
         }
 
-        [Guid("874A96B1-8AAF-4e50-910C-2F3682ED74FE")]
+        [Guid(InterfaceId)]
         [ComVisible(true)]
         public interface _CItem
         {

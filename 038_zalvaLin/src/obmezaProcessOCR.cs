@@ -20,7 +20,7 @@ namespace zalvaLin
     /// COM clients create this class through ClassId, which must stay identical to this Guid;
     /// changing either breaks registered callers.
     /// </summary>
-    [Guid("FFC491E3-BF4F-4ead-8A0F-90766FE5EF52")]
+    [Guid(ClassId)]
     [ClassInterface(ClassInterfaceType.None)]
     [ComClass(ClassId, InterfaceId, EventsId)]
     public class obmezaProcessOCR : obmezaProcessOCR._obmezaProcessOCR
@@ -128,7 +128,7 @@ namespace zalvaLin
         /// their meaning; add new members with new ids.
         /// </summary>
         [ComVisible(true)]
-        [Guid("7B549F6F-ADFC-410A-9DA8-457BD000597C")]
+        [Guid(InterfaceId)]
         public interface _obmezaProcessOCR
         {
             [DispId(1)]

@@ -37,7 +37,7 @@ namespace ObneRel
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
 				// A value of -1 is FIF_UNKNOWN, meaning the extension matches no known format.
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -87,7 +87,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(archivoOriginal);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -157,7 +157,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -236,7 +236,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -309,7 +309,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -382,7 +382,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
