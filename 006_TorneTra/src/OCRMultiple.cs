@@ -51,7 +51,7 @@ namespace TorneTra
             generarListaFiltrosEstandar();
             generarListaFiltrosPagina();
             InstanciarInstanciaEstaticaMotorOcr();
-            instanciarMultipleTesserac();
+            instanciarMultipleTesseract();
         }
         public OCRMultiple(
             String tesseractDataPath)
@@ -62,7 +62,7 @@ namespace TorneTra
             generarListaFiltrosEstandar();
             generarListaFiltrosPagina();
             InstanciarInstanciaEstaticaMotorOcr();
-            instanciarMultipleTesserac();
+            instanciarMultipleTesseract();
         }
         public OCRMultiple(
             String tesseractDataPath,
@@ -74,7 +74,7 @@ namespace TorneTra
             generarListaFiltrosEstandar();
             generarListaFiltrosPagina();
             InstanciarInstanciaEstaticaMotorOcr();
-            instanciarMultipleTesserac();
+            instanciarMultipleTesseract();
         }
         public enum RelacionConjuntoFiltrosEstandar
         {
@@ -177,14 +177,13 @@ namespace TorneTra
                 UnmanagedImage grayImage = ProcesarImagenParaSerFiltrada(bitmap1);
                 foreach (KeyValuePair<RelacionConjuntoFiltrosEstandar, List<IFilterItem>> item in diccionarioConjuntosDeFiltrosEstandar)
                 {
-                    var engineActual = InstanciaEstaticaMotorOcr;
-                    var imagenFiltraca = AplicarSecuenciaFiltros(grayImage, item.Value);
-                    var bitmapFiltrado = imagenFiltraca.ToManagedImage();
-                    ResultadoOcr resultado = DoOCRObtenerResultado(bitmapFiltrado, engineActual);
+                    var imagenFiltrada = AplicarSecuenciaFiltros(grayImage, item.Value);
+                    var bitmapFiltrado = imagenFiltrada.ToManagedImage();
+                    ResultadoOcr resultado = DoOCRObtenerResultado(bitmapFiltrado, InstanciaEstaticaMotorOcr);
                     resultado.ConjuntoDeFiltrosUsado = item.Key;
                     resultados.Add(resultado);
                     bitmapFiltrado.Dispose();
-                    if (imagenFiltraca != grayImage) imagenFiltraca.Dispose();
+                    if (imagenFiltrada != grayImage) imagenFiltrada.Dispose();
                 }
                 grayImage.Dispose();
                 return resultados;
@@ -324,10 +323,10 @@ namespace TorneTra
         /// The path overload scores by mean confidence alone, without the word-count bonus, so its
         /// scores cannot be ranked against the Bitmap overload.
         /// </summary>
-        public ResultadoOcr DoOCRObtenerResultado(string bitmap, TesseractEngine mtesseractengine)
+        public ResultadoOcr DoOCRObtenerResultado(string rutaImagen, TesseractEngine mtesseractengine)
         {
             ResultadoOcr mResultadoOcr = new ResultadoOcr();
-            using (Pix img = Pix.LoadFromFile(bitmap))
+            using (Pix img = Pix.LoadFromFile(rutaImagen))
             {
                 using (Page mPage = mtesseractengine.Process(img))
                 {
@@ -435,7 +434,7 @@ namespace TorneTra
             return str.Trim();
         }
 
-        private void instanciarMultipleTesserac()
+        private void instanciarMultipleTesseract()
         {
             _listaDeInstanciasTesseract = new List<TesseractEngine>();
             _indiceListaInstanciasTesseract = 0;

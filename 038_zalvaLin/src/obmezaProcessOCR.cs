@@ -20,7 +20,7 @@ namespace zalvaLin
     /// COM clients create this class through ClassId, which must stay identical to this Guid;
     /// changing either breaks registered callers.
     /// </summary>
-    [Guid("FFC491E3-BF4F-4ead-8A0F-90766FE5EF52")]
+    [Guid(ClassId)]
     [ClassInterface(ClassInterfaceType.None)]
     [ComClass(ClassId, InterfaceId, EventsId)]
     public class obmezaProcessOCR : obmezaProcessOCR._obmezaProcessOCR
@@ -128,7 +128,7 @@ namespace zalvaLin
         /// their meaning; add new members with new ids.
         /// </summary>
         [ComVisible(true)]
-        [Guid("7B549F6F-ADFC-410A-9DA8-457BD000597C")]
+        [Guid(InterfaceId)]
         public interface _obmezaProcessOCR
         {
             [DispId(1)]
@@ -192,7 +192,7 @@ namespace zalvaLin
 
         private EnumResultOCRCognitive _ProcessStatus;
 
-        private string _SubcriptionKey;
+        private string _SubscriptionKey;
 
         private string _ExtremoURL = "https://vision-service.example/vision/v3.2";
 
@@ -202,7 +202,7 @@ namespace zalvaLin
 
         private int _MaxMegaFileSize = 10485760;
 
-        private int _MaxMegaImageZize = 3145728;
+        private int _MaxMegaImageSize = 3145728;
 
         /// <summary>
         /// Each read rebuilds the list from the last parsed response; a value set here is replaced
@@ -334,15 +334,15 @@ namespace zalvaLin
         /// <summary>
         /// A null or empty key is accepted here and only reported by doOCR as SinClave.
         /// </summary>
-        public obmezaProcessOCR(string SubcriptionKey, string ExtremoUrl)
+        public obmezaProcessOCR(string SubscriptionKey, string ExtremoUrl)
         {
-            _SubcriptionKey = SubcriptionKey;
+            _SubscriptionKey = SubscriptionKey;
             _ExtremoURL = ExtremoUrl;
         }
 
-        public obmezaProcessOCR(string SubcriptionKey)
+        public obmezaProcessOCR(string SubscriptionKey)
         {
-            _SubcriptionKey = SubcriptionKey;
+            _SubscriptionKey = SubscriptionKey;
         }
 
         public obmezaProcessOCR()
@@ -372,7 +372,7 @@ namespace zalvaLin
                 _ResultadoString = null;
                 _ResultadoXML = null;
                 // Checked before any network work, so a missing key never reaches the service.
-                if (string.IsNullOrEmpty(_SubcriptionKey))
+                if (string.IsNullOrEmpty(_SubscriptionKey))
                 {
                     _ResponseIsOcrOk = false;
                     _ResponseMensajeError = "No ha indicado la clave de la Subcripción al Servicio.";
@@ -381,12 +381,11 @@ namespace zalvaLin
                 }
                 else
                 {
-                    string baseURL = _ExtremoURL;
-                    RestClient client = new RestClient(baseURL);
+                    RestClient client = new RestClient(_ExtremoURL);
                     // The bytes are sent as a multipart file part; the service reads the image
                     // from the request body.
                     RestRequest request = new RestRequest("/ocr?es&true", Method.Post);
-                    request.AddHeader("Ocp-Apim-Subscription-Key", _SubcriptionKey);
+                    request.AddHeader("Ocp-Apim-Subscription-Key", _SubscriptionKey);
                     request.AddFile("url", inputstream, "Image\\Jpeg");
                     // Set for the whole process, not only for this request, and before Execute so
                     // the connection uses TLS 1.2.
@@ -399,7 +398,7 @@ namespace zalvaLin
                     {
                         if (!string.IsNullOrEmpty(response.StatusDescription))
                         {
-                            _ResponseMensajeError = response.StatusDescription.ToString();
+                            _ResponseMensajeError = response.StatusDescription;
                         }
 
                         if (!string.IsNullOrEmpty(response.ErrorMessage))
@@ -445,12 +444,11 @@ namespace zalvaLin
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception e = ex;
                 // A modal box is shown on every exception, which blocks callers with no user
                 // interface.
-                MessageBox.Show(e.Message);
+                MessageBox.Show(ex.Message);
                 _ResponseIsOcrOk = false;
-                _ResponseMensajeError = "Excepción message: " + e.Message + ". " + (e.InnerException != null ? e.InnerException.Message : string.Empty);
+                _ResponseMensajeError = "Excepción message: " + ex.Message + ". " + (ex.InnerException != null ? ex.InnerException.Message : string.Empty);
                 _ProcessStatus = EnumResultOCRCognitive.ErrorExcepcion;
                 ProjectData.ClearProjectError();
             }
@@ -674,8 +672,7 @@ namespace zalvaLin
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception e = ex;
-                MessageBox.Show(e.Message);
+                MessageBox.Show(ex.Message);
                 ProjectData.ClearProjectError();
             }
 

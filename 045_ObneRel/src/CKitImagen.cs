@@ -37,7 +37,7 @@ namespace ObneRel
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
 				// A value of -1 is FIF_UNKNOWN, meaning the extension matches no known format.
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -87,7 +87,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(archivoOriginal);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -157,7 +157,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -236,7 +236,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -245,9 +245,9 @@ namespace ObneRel
 				{
 					// The temporary name is the full original path plus "0.tif", so "a.tif"
 					// becomes "a.tif0.tif" in the same folder.
-					object rutaTemporal = strRutaImagen + "0.tif";
+					string rutaTemporal = strRutaImagen + "0.tif";
 					FIMULTIBITMAP origen = FreeImage.OpenMultiBitmapEx(strRutaImagen);
-					FIMULTIBITMAP destino = FreeImage.OpenMultiBitmap(FREE_IMAGE_FORMAT.FIF_TIFF, Conversions.ToString(rutaTemporal), true, false, true, FREE_IMAGE_LOAD_FLAGS.DEFAULT);
+					FIMULTIBITMAP destino = FreeImage.OpenMultiBitmap(FREE_IMAGE_FORMAT.FIF_TIFF, rutaTemporal, true, false, true, FREE_IMAGE_LOAD_FLAGS.DEFAULT);
 					if (origen.IsNull)
 					{
 						Error = "No se puede cargar la ruta seleccionada";
@@ -273,7 +273,7 @@ namespace ObneRel
 							// The original is deleted before the temporary file takes its name. If
 							// either step throws, the method returns false without setting Error.
 							FileSystem.Kill(strRutaImagen);
-							File.Move(Conversions.ToString(rutaTemporal), strRutaImagen);
+							File.Move(rutaTemporal, strRutaImagen);
 						}
 						catch (Exception ex)
 						{
@@ -309,7 +309,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
@@ -382,7 +382,7 @@ namespace ObneRel
 			try
 			{
 				FREE_IMAGE_FORMAT formato = FreeImage.GetFIFFromFilename(strRutaImagen);
-				if ((int)formato == -1)
+				if (formato == FREE_IMAGE_FORMAT.FIF_UNKNOWN)
 				{
 					Error = "Tipo de archivo desconocido";
 					resultado = false;
