@@ -513,10 +513,10 @@ Partial Friend Class FrmControlFacturasPro
         If Not bYaDesplazado1 Then
             ' 289 is the smallest width of the right panel. A click only shrinks it to 289 and
             ' never widens it; Left moves right by the excess, so its right edge stays put.
-            If pnDerecha.Width > 289 Then 'Colapsar panel
+            If pnDerecha.Width > C_MinimoTamañoPnDerecha Then 'Colapsar panel
 
-                pnDerecha.Left += pnDerecha.Width - 289
-                pnDerecha.Width = 289
+                pnDerecha.Left += pnDerecha.Width - C_MinimoTamañoPnDerecha
+                pnDerecha.Width = C_MinimoTamañoPnDerecha
 
                 Dim RstAncho As Integer = btnDesplazamiento1.Left
                 btnDesplazamiento1.Left = pnDerecha.Left - 7
@@ -538,8 +538,8 @@ Partial Friend Class FrmControlFacturasPro
             ' Three limits on a drag: more than 289 px between the cursor and the form's right
             ' edge, the right panel able to stay at least 289 wide, and pnDisplay kept over 200
             ' wide.
-            If Me.Width - (PosX - Me.Location.X) > 289 Then
-                If pnDerecha.Width + (Me.Width - (btnDesplazamiento1.Left + btnDesplazamiento1.Width)) >= 289 Then
+            If Me.Width - (PosX - Me.Location.X) > C_MinimoTamañoPnDerecha Then
+                If pnDerecha.Width + (Me.Width - (btnDesplazamiento1.Left + btnDesplazamiento1.Width)) >= C_MinimoTamañoPnDerecha Then
                     If PosX - Me.Location.X - pnDisplay.Left > 200 Then
                         btnDesplazamiento1.Left = PosX - Me.Location.X
                         pnDisplay.Width = btnDesplazamiento1.Left - pnDisplay.Left
