@@ -1,4 +1,4 @@
-// Stand-in for AForge.Imaging.Filters (not served by NuGet): the filters 006_TorneTra calls, working on 8 bpp grayscale.
+// Stand-in for AForge.Imaging.Filters (not served by NuGet): the filters TorneTra calls, working on 8 bpp grayscale.
 using System;
 using System.Drawing;
 using System.Drawing.Imaging;

@@ -1,4 +1,4 @@
-// Stand-in for the cloud Computer Vision OCR service (v3.2 "ocr" call) that 038_zalvaLin posts images to: it
+// Stand-in for the cloud Computer Vision OCR service (v3.2 "ocr" call) that zalvaLin posts images to: it
 // answers from the text Tesseract reads in the image. Start: mono ComputerVisionOcr.exe [port], default 5101;
 // the program's OCR endpoint setting then names http://127.0.0.1:5101/vision/v3.2.
 using System;

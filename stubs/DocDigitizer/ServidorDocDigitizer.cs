@@ -1,4 +1,4 @@
-// Stand-in for the DocDigitizer service that 009_DalleNo calls: a document sent for "financial-document"
+// Stand-in for the DocDigitizer service that DalleNo calls: a document sent for "financial-document"
 // annotation is read (ComputerVisionOcr.LectorOcr), annotated with what DatosFactura finds and kept in memory as
 // reviewed; its task answers 303 with the document's link, and the document list filters on created_after. The
 // original file is served back under the document. Start: mono DocDigitizer.exe [port], default 5103; the

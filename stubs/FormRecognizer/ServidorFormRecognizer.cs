@@ -1,4 +1,4 @@
-// Stand-in for the cloud Form Recognizer service ("prebuilt-invoice" analysis, API 2023-07-31) that 036_CymeRix
+// Stand-in for the cloud Form Recognizer service ("prebuilt-invoice" analysis, API 2023-07-31) that CymeRix
 // calls through Azure.AI.FormRecognizer: the posted image or PDF is read (ComputerVisionOcr.LectorOcr), the
 // analysis is kept under an id (202 + Operation-Location) and its result built from the text: pages, words, lines,
 // paragraphs, and the invoice fields that DatosFactura finds (vendor, tax ids, number, date, amounts); the rest empty.

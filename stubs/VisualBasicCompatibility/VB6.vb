@@ -1,5 +1,5 @@
 ' Stand-in for Microsoft.VisualBasic.Compatibility (the VB6 compatibility library, not to be had):
-' FixedLengthString, Format and the file, folder and drive list boxes that 040_BelraFen and 044_PriviTix use.
+' FixedLengthString, Format and the file, folder and drive list boxes that BelraFen and PriviTix use.
 Imports System.IO
 
 Namespace Microsoft.VisualBasic.Compatibility.VB6
