@@ -136,7 +136,7 @@ Friend Class CImportesFacturaTotales
     ''' </summary>
     Friend Sub New(ByVal BasesGeneral As CImportesFactura, _
                    ByVal BasesReducidas As CImportesFactura, _
-                   ByVal BasesSuperReducidad As CImportesFactura)
+                   ByVal BasesSuperReducidas As CImportesFactura)
         If BasesGeneral Is Nothing Then
             _ImportesBaseGeneral = New CImportesFactura
         Else
@@ -151,10 +151,10 @@ Friend Class CImportesFacturaTotales
             _ImportesBaseReducido.bExisteRegImporte = True
         End If
 
-        If BasesSuperReducidad Is Nothing Then
+        If BasesSuperReducidas Is Nothing Then
             _ImportesBaseSuperReducido = New CImportesFactura
         Else
-            _ImportesBaseSuperReducido = BasesSuperReducidad
+            _ImportesBaseSuperReducido = BasesSuperReducidas
             _ImportesBaseSuperReducido.bExisteRegImporte = True
         End If
         '30/01/2013: Solo BaseExenta y Total Factura

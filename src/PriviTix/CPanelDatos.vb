@@ -132,7 +132,7 @@ Partial Friend Class CPanelDatos
             Dim aZonasNoContables() As CZona = Nothing
             Dim aContables() As CZona = Nothing
 
-            Dim oFelchaFactura As CZona = Nothing
+            Dim oFechaFactura As CZona = Nothing
             Dim oFechaFacturaContable As CZona = Nothing
             Dim oNumFacturaContable As CZona = Nothing
             Dim oBastidor As CZona = Nothing
@@ -192,7 +192,7 @@ Partial Friend Class CPanelDatos
                             ' If several zones share one of the special types, the last one
                             ' wins. The earlier ones are placed nowhere.
                             If oZona.Dato.Tipo.idTipoDato = DLLCOM.CTipoDato.Tipos.Fecha Then
-                                oFelchaFactura = oZona
+                                oFechaFactura = oZona
                             ElseIf oZona.Dato.Tipo.idTipoDato = DLLCOM.CTipoDato.Tipos.FechaClave Then
                                 oFechaFacturaContable = oZona
                             ElseIf oZona.Dato.Tipo.idTipoDato = DLLCOM.CTipoDato.Tipos.NFactura Then
@@ -280,12 +280,12 @@ Partial Friend Class CPanelDatos
                     Next
                 End If
 
-                If oFelchaFactura IsNot Nothing Then
-                    oFelchaFactura.CntrlZona.Location = New Point(6, Y)
-                    oFelchaFactura.CntrlZona.TabIndex = TabCntr
+                If oFechaFactura IsNot Nothing Then
+                    oFechaFactura.CntrlZona.Location = New Point(6, Y)
+                    oFechaFactura.CntrlZona.TabIndex = TabCntr
                     Y += 27
 
-                    Me.Controls.Add(oFelchaFactura.CntrlZona)
+                    Me.Controls.Add(oFechaFactura.CntrlZona)
                     TabCntr += 1
                 End If
                 If oFechaFacturaContable IsNot Nothing Then

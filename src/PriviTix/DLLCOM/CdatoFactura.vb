@@ -1258,11 +1258,11 @@ Partial Public Class CDatoFactura
                             End If
                         End If
                     Else
-                        Dim broncentaje As Double
+                        Dim dPorcentaje As Double
                         ' Fixed percentage: amount = Total * percentage / 100, so 1000 at 15 gives
                         ' 150. The Total argument is used here, not the reference value.
-                        If Double.TryParse(Tipo.Porcentaje, broncentaje) Then
-                            Dim ValorCalculadoRef As Double = Total * broncentaje * 0.01
+                        If Double.TryParse(Tipo.Porcentaje, dPorcentaje) Then
+                            Dim ValorCalculadoRef As Double = Total * dPorcentaje * 0.01
                             If Math.Abs(ValorCalculadoRef - Valor) > 0.02 Then
                                 If ColDatos.bForzarCambios Then
                                     cambiarValor(ValorCalculadoRef, ETipoIntroduccion.Calculo)
