@@ -616,16 +616,16 @@ Friend Class CCajaControlesDato
                                 Else
                                     texto = ncontrol.Valor
                                 End If
-                                Dim ecx As Boolean = False
+                                Dim bExisteCentro As Boolean = False
                                 For Each centro As CCuentaExplotacion.CCentro In Cuenta.Centros
                                     ' An exact centre name needs no synonym. Only text that
                                     ' differs from every name reaches the prompt.
                                     If centro.NombreCentro = texto Then
-                                        ecx = True
+                                        bExisteCentro = True
                                         Exit For
                                     End If
                                 Next
-                                If ecx = False Then
+                                If bExisteCentro = False Then
                                     ' The default button is No, so pressing Enter does not add a
                                     ' synonym.
                                     Dim resp As DialogResult = MessageBox.Show("Desea añadir: " & texto & vbCrLf & vbCrLf &
@@ -718,7 +718,7 @@ Friend Class CCajaControlesDato
         ' The dialog returns either an Item holding the CTipoDato at Valor(0) and the CTipoIva at
         ' Valor(1), or a bare type, in which case iva stays Nothing.
         zona = Me.ZonaRef.Plantilla.ColDatos.Item(tipo, iva)
-        Dim eClesCalculada As Boolean
+        Dim bCalculadasEliminadas As Boolean
         ' When no datum of the chosen type exists yet and the zone is of type 0, 4, 23, 24 or 43,
         ' the current zone is turned into a manual one. A new OCR zone then takes over its OCR
         ' mark and page.
@@ -740,11 +740,11 @@ Friend Class CCajaControlesDato
                 ' True.
                 If (Not Me.ZonaRef.Dato.DatoReferencia Is Nothing AndAlso Me.ZonaRef.Dato.DatoReferencia.ZonaRef.Tipo = CZona.ETipoZona.ZonaCalculada) OrElse
                     (Not zona Is Nothing AndAlso zona.ZonaRef.Tipo = CZona.ETipoZona.ZonaCalculada) Then
-                    eClesCalculada = ZonaRef.Plantilla.EliminarZonasXTipo(CZona.ETipoZona.ZonaCalculada)
+                    bCalculadasEliminadas = ZonaRef.Plantilla.EliminarZonasXTipo(CZona.ETipoZona.ZonaCalculada)
                 End If
 
                 ZonaRef.cambiarDatoZona(f.TipoDatoSeleccionado)
-                If eClesCalculada Then
+                If bCalculadasEliminadas Then
                     ZonaRef.Plantilla.AddTodasZonasCalculadas()
                 End If
             Catch oE As Exception

@@ -1325,12 +1325,12 @@ Friend Class FrmBusquedaAvanzada
 
     Private Sub FrmBusquedaAvanzada_Load(sender As Object, e As EventArgs) Handles Me.Load
         Me.Text = CUserFact.m_Configuracion.NombrePrograma & " Búsqueda Documentos"
-        Dim DirPucha As String = M_Utilidades.PathDigiFactIn()
+        Dim rutaDigiFactIn As String = M_Utilidades.PathDigiFactIn()
         ' The icon and background come from configuration. If either fails the error is logged and
         ' InitializeComponent's values remain, though the icon may already be replaced when only
         ' the colour fails.
         Try
-            Dim pathIcon As String = System.IO.Path.Combine(DirPucha, CUserFact.m_Configuracion.Icono)
+            Dim pathIcon As String = System.IO.Path.Combine(rutaDigiFactIn, CUserFact.m_Configuracion.Icono)
             Dim icon As New System.Drawing.Icon(pathIcon)
             Me.Icon = icon
             Dim converter As New ColorConverter

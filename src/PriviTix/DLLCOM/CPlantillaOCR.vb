@@ -3394,8 +3394,8 @@ Friend Class CPlantillaOCR
         For Each zonaPla As PlantillaXmlV4 In CtrlEdImg.LZonasPlaV4Pagina
             If zonaPla.PaginaZonas = pag Then
                 For i = 0 To zonaPla.NumeroZonas - 1
-                    Dim zonana As CZona = obZona(i, pag)
-                    If zonana Is Nothing Then
+                    Dim zonaOrden As CZona = obZona(i, pag)
+                    If zonaOrden Is Nothing Then
                         Return i
                     End If
                 Next

@@ -1636,14 +1636,14 @@ Namespace DLLCOM
                     ' saved to the type list. "Ejercicio" is numeric, and every other type is a
                     ' string.
                     If Integer.Parse(nod.Attributes("titulo").Value) = CDatoFactura.ETipoDato.Otros Then
-                        Dim enx As String = nod.Attributes("otros").Value
+                        Dim nombreTipo As String = nod.Attributes("otros").Value
                         If CUserFact.m_TiposDatos Is Nothing Then CUserFact.m_TiposDatos = New ColTiposDatos
                         Dim tip As CTipoDato
-                        If Not CUserFact.m_TiposDatos.Contains(enx) Then
-                            If enx = "Ejercicio" Then
-                                tip = New CTipoDato(enx, enx, CTipoDato.ETipoValor.Numero, CTipoDato.ETipoComprobacion.NoInterfiere)
+                        If Not CUserFact.m_TiposDatos.Contains(nombreTipo) Then
+                            If nombreTipo = "Ejercicio" Then
+                                tip = New CTipoDato(nombreTipo, nombreTipo, CTipoDato.ETipoValor.Numero, CTipoDato.ETipoComprobacion.NoInterfiere)
                             Else
-                                tip = New CTipoDato(enx, enx, CTipoDato.ETipoValor.Cadena, CTipoDato.ETipoComprobacion.NoInterfiere)
+                                tip = New CTipoDato(nombreTipo, nombreTipo, CTipoDato.ETipoValor.Cadena, CTipoDato.ETipoComprobacion.NoInterfiere)
                             End If
 
                             CUserFact.m_TiposDatos.Add(tip)
@@ -1657,7 +1657,7 @@ Namespace DLLCOM
                             Next
                             CUserFact.m_TiposDatos.GuardarTiposDatos()
                         Else
-                            tip = CUserFact.m_TiposDatos.Item(enx)
+                            tip = CUserFact.m_TiposDatos.Item(nombreTipo)
                         End If
                         dato = Me.ColDatos.Item(tip)
                         If dato Is Nothing Then _

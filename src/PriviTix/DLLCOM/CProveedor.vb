@@ -562,19 +562,19 @@ Public Class CProveedor
 
                 'Cuentas:
                 If nod("CUENTAS") IsNot Nothing AndAlso nod("CUENTAS").HasChildNodes Then
-                    Dim ccccount As Integer = 0
+                    Dim numCuentas As Integer = 0
                     For Each nod2 As System.Xml.XmlNode In nod("CUENTAS").ChildNodes
                         If nod2.Attributes("ccc") IsNot Nothing Then
                             ' The array grows by one for each child with a ccc attribute. Children
                             ' without it are skipped and leave no gaps.
-                            ReDim Preserve m_Cuentas(ccccount)
+                            ReDim Preserve m_Cuentas(numCuentas)
                             Dim bFact As Boolean
                             ' A missing factoring attribute means False. Text that Boolean.Parse
                             ' rejects throws, and through the outer Catch this ends the account
                             ' loading.
                             If nod2.Attributes("factoring") IsNot Nothing Then bFact = Boolean.Parse(nod2.Attributes("factoring").Value)
-                            m_Cuentas(ccccount) = New CCodigoCuentaCliente(nod2.Attributes("ccc").Value, bFact)
-                            ccccount += 1
+                            m_Cuentas(numCuentas) = New CCodigoCuentaCliente(nod2.Attributes("ccc").Value, bFact)
+                            numCuentas += 1
                         End If
                     Next
                 End If

@@ -915,16 +915,16 @@ Namespace DLLCOM
                             If oDF.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda AndAlso _
                                 Not oDF.DatoReferencia Is Nothing AndAlso _
                                 oDF.DatoReferencia Is oDatoTotal Then
-                                Dim rCource As Integer
+                                Dim resCalculo As Integer
                                 Try
-                                    rCource = oDF.Calcular()
+                                    resCalculo = oDF.Calcular()
                                     ' Result codes 2 and 3 are reported only when AdvAutoCorregido
                                     ' is set, and then give 5. Any other positive result gives 6.
                                     ' A later field overwrites the code left by an earlier one.
-                                    If rCource > 0 AndAlso rCource <> 2 AndAlso rCource <> 3 _
-                                    OrElse ((rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido) Then
+                                    If resCalculo > 0 AndAlso resCalculo <> 2 AndAlso resCalculo <> 3 _
+                                    OrElse ((resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido) Then
                                         CUserFact.MensajesError = CUserFact.MensajesError & oDF.Tipo.TextoExtendido & vbTab & oDF.UltimaExcepcion & vbCrLf
-                                        If (rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido Then
+                                        If (resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido Then
                                             _Estado = 5
 
                                         Else
@@ -970,11 +970,11 @@ Namespace DLLCOM
                                         If oDatoTotal.TipoIntroduccion <> CDatoFactura.ETipoIntroduccion.Calculo _
                                         AndAlso oDatoTotal.TipoIntroduccion <> CDatoFactura.ETipoIntroduccion.Automatico AndAlso Not bSumatorio Then _oDT = oDatoTotal.Valor
                                     End If
-                                    Dim rCource As Integer = oDF.Calcular(_oDT, dTotal)
-                                    If rCource > 0 AndAlso rCource <> 2 AndAlso rCource <> 3 _
-                                    OrElse ((rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido) Then
+                                    Dim resCalculo As Integer = oDF.Calcular(_oDT, dTotal)
+                                    If resCalculo > 0 AndAlso resCalculo <> 2 AndAlso resCalculo <> 3 _
+                                    OrElse ((resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido) Then
                                         CUserFact.MensajesError = CUserFact.MensajesError & oDF.Tipo.TextoExtendido & vbTab & oDF.UltimaExcepcion & vbCrLf
-                                        If (rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido Then
+                                        If (resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido Then
                                             _Estado = 5
                                         Else
                                             _Estado = 6
@@ -1002,11 +1002,11 @@ Namespace DLLCOM
                                         If oDatoTotal.TipoIntroduccion <> CDatoFactura.ETipoIntroduccion.Calculo _
                                         AndAlso oDatoTotal.TipoIntroduccion <> CDatoFactura.ETipoIntroduccion.Automatico AndAlso Not bSumatorio Then _oDT = oDatoTotal.Valor
                                     End If
-                                    Dim rCource As Integer = oDF.Calcular(_oDT, dTotal)
-                                    If rCource > 0 AndAlso rCource <> 2 AndAlso rCource <> 3 _
-                                    OrElse ((rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido) Then
+                                    Dim resCalculo As Integer = oDF.Calcular(_oDT, dTotal)
+                                    If resCalculo > 0 AndAlso resCalculo <> 2 AndAlso resCalculo <> 3 _
+                                    OrElse ((resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido) Then
                                         CUserFact.MensajesError = CUserFact.MensajesError & oDF.Tipo.TextoExtendido & vbTab & oDF.UltimaExcepcion & vbCrLf
-                                        If (rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido Then
+                                        If (resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido Then
                                             _Estado = 5
                                         Else
                                             _Estado = 6
@@ -1036,11 +1036,11 @@ Namespace DLLCOM
                                 Try
                                     Dim _oDT As Object = Nothing
                                     If Not oDatoTotal Is Nothing Then _oDT = oDatoTotal.Valor
-                                    Dim rCource As Integer = oDF.Calcular(_oDT)
-                                    If rCource > 0 AndAlso rCource <> 2 AndAlso rCource <> 3 _
-                                    OrElse ((rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido) Then
+                                    Dim resCalculo As Integer = oDF.Calcular(_oDT)
+                                    If resCalculo > 0 AndAlso resCalculo <> 2 AndAlso resCalculo <> 3 _
+                                    OrElse ((resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido) Then
                                         CUserFact.MensajesError = CUserFact.MensajesError & oDF.Tipo.TextoExtendido & vbTab & oDF.UltimaExcepcion & vbCrLf
-                                        If (rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido Then
+                                        If (resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido Then
                                             _Estado = 5
                                         Else
                                             _Estado = 6
@@ -1083,11 +1083,11 @@ Namespace DLLCOM
                         ' recalculated from the total and the running sum. With two or more, none
                         ' is filled and the difference stays.
                         If nIvasBaseIndefinidas = 1 Then
-                            Dim rCource As Integer = oDFCambiar.Calcular(dOT, dSumatorio)
-                            If rCource > 0 AndAlso rCource <> 2 AndAlso rCource <> 3 _
-                            OrElse ((rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido) Then
+                            Dim resCalculo As Integer = oDFCambiar.Calcular(dOT, dSumatorio)
+                            If resCalculo > 0 AndAlso resCalculo <> 2 AndAlso resCalculo <> 3 _
+                            OrElse ((resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido) Then
                                 CUserFact.MensajesError = CUserFact.MensajesError & oDFCambiar.Tipo.TextoExtendido & vbTab & oDFCambiar.UltimaExcepcion & vbCrLf
-                                If (rCource = 2 OrElse rCource = 3) AndAlso AdvAutoCorregido Then
+                                If (resCalculo = 2 OrElse resCalculo = 3) AndAlso AdvAutoCorregido Then
                                     _Estado = 5
                                 Else
                                     _Estado = 6
@@ -1221,7 +1221,7 @@ RetornoSalida:
                             oDF.refDato <> -1 Then
                             If oDF.refDato = oDTotal.IdDato Then
                                 Try
-                                    Dim rCource As Integer = oDF.Calcular()
+                                    Dim resCalculo As Integer = oDF.Calcular()
                                 Catch
                                 End Try
                                 If oDF.Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.Suma Then

@@ -433,8 +433,8 @@ Namespace DLLCOM
                                 If String.IsNullOrEmpty(Carpeta) Then
                                     If Not String.IsNullOrEmpty(PdfFirmado) AndAlso File.Exists(PdfFirmado) Then
                                         Dim shapdf As String = CalcularValoresHash.HashArchivo_Str(PdfFirmado, CalcularValoresHash.Algorithm.SHA1)
-                                        Dim pathihashdd As String = Path.Combine(m_Configuracion.Procesadas, indx)
-                                        If Directory.Exists(pathihashdd) Then
+                                        Dim pathIndx As String = Path.Combine(m_Configuracion.Procesadas, indx)
+                                        If Directory.Exists(pathIndx) Then
                                             If Not File.Exists(Path.Combine(m_Configuracion.Procesadas, "indx") & "\indicePrincipal.xml") Then
                                                 CrearIndicePrincipal()
                                             End If
