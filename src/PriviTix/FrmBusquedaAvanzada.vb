@@ -490,7 +490,7 @@ Friend Class FrmBusquedaAvanzada
                             ' After the first part, iUltimoMatch points just past it. An empty
                             ' first part (a pattern starting with "*") gives 0, so middle parts
                             ' are searched from the start of the name.
-                            iUltimoMatch = CInt(prov.Nombre.ToUpper.IndexOf(cadena.ToUpper) + cadena.ToUpper.Length)
+                            iUltimoMatch = prov.Nombre.ToUpper.IndexOf(cadena.ToUpper) + cadena.ToUpper.Length
                         ElseIf partesPatron.Length = iParte + 1 Then
                             If Not String.IsNullOrEmpty(cadena) Then
                                 If Not prov.Nombre.ToUpper.EndsWith(cadena.ToUpper) Then
@@ -508,7 +508,7 @@ Friend Class FrmBusquedaAvanzada
                                     ' textoPendiente starts at iUltimoMatch, so the index found
                                     ' inside it is added on top of iUltimoMatch to stay relative
                                     ' to the full name.
-                                    iUltimoMatch += CInt(textoPendiente.ToUpper.IndexOf(cadena.ToUpper) + cadena.ToUpper.Length)
+                                    iUltimoMatch += textoPendiente.ToUpper.IndexOf(cadena.ToUpper) + cadena.ToUpper.Length
                                 End If
                             End If
                         End If

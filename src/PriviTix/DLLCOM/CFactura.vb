@@ -674,7 +674,7 @@ Namespace DLLCOM
                             End Try
                         Next
                     Next
-                    m_Datos.Add(CDatoFactura.ETipoDato.Numero, CDatoFactura.ETipoIntroduccion.Automatico, CType(numeroFactura, String))
+                    m_Datos.Add(CDatoFactura.ETipoDato.Numero, CDatoFactura.ETipoIntroduccion.Automatico, numeroFactura)
                     m_Datos.Add(CDatoFactura.ETipoDato.Fecha, CDatoFactura.ETipoIntroduccion.Automatico, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("fecha").Value)
                     m_Datos.Add(CDatoFactura.ETipoDato.Total, CDatoFactura.ETipoIntroduccion.Automatico, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("total").Value)
                     m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Base_Imponible), CDatoFactura.ETipoIntroduccion.Automatico, tipoIva, Nothing, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']/REGISTROSIVA/REGISTROIVA/@baseimponible").Value)

@@ -1668,7 +1668,7 @@ Friend Class CPlantillaOCR
                             End If
                             ' A negative value of data type 14 is stored as its absolute value.
                             If zOcr.Dato.Tipo.idTipoDato = 14 AndAlso zOcr.Dato.Valor < 0 Then
-                                Dim aux As Double = zOcr.Dato.Valor * (CInt(-1))
+                                Dim aux As Double = zOcr.Dato.Valor * (-1)
                                 If zOcr.Dato.cambiarValor(aux.ToString, CDatoFactura.ETipoIntroduccion.OCR) > 0 Then
                                     CUserFact.MensajesError = String.Concat(CUserFact.MensajesError, zOcr.Dato.Tipo.TextoExtendido, vbTab, zOcr.Dato.UltimaExcepcion, ControlChars.NewLine)
                                 End If
@@ -1752,7 +1752,7 @@ Friend Class CPlantillaOCR
                     M_Global.bRealizandoOCR = False
                 End If
                 If zOcr.Dato.Tipo.idTipoDato = 14 AndAlso zOcr.Dato.Valor < 0 Then
-                    Dim aux As Double = zOcr.Dato.Valor * (CInt(-1))
+                    Dim aux As Double = zOcr.Dato.Valor * (-1)
                     If zOcr.Dato.cambiarValor(aux.ToString, CDatoFactura.ETipoIntroduccion.OCR) > 0 Then
                         M_Global.bRealizandoOCR = False
                         CUserFact.MensajesError = CUserFact.MensajesError & zOcr.Dato.Tipo.TextoExtendido & vbTab & zOcr.Dato.UltimaExcepcion & ControlChars.NewLine

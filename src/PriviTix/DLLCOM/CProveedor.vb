@@ -845,7 +845,7 @@ Public Class CProveedor
         If If(m_Cuentas Is Nothing, False, m_Cuentas.Length > 0) Then
             Dim i As Integer = 0
             For Each ccdat As CCodigoCuentaCliente In m_Cuentas
-                If CType(ccdat, CCodigoCuentaCliente).Cuenta.Trim.ToUpper = sCuenta.Trim.ToUpper Then
+                If ccdat.Cuenta.Trim.ToUpper = sCuenta.Trim.ToUpper Then
                     m_Cuentas(i) = Nothing
                     ReDim Preserve m_Cuentas(GartaRia.M_Arrays.EliminarNulos(m_Cuentas))
                     Return True

@@ -44,7 +44,7 @@ Partial Public Class ColCentrosAdm
 
     Public Function Contains(ByVal item As CCuentaExplotacion.CCentro) As Boolean Implements System.Collections.Generic.ICollection(Of CCuentaExplotacion.CCentro).Contains
         If Me.m_ArrayCentros IsNot Nothing Then
-            Return CInt(Array.IndexOf(Me.m_ArrayCentros, item)) > -1
+            Return Array.IndexOf(Me.m_ArrayCentros, item) > -1
         Else
             ' Nothing converted to Boolean is False, so an empty collection contains nothing.
             Return Nothing

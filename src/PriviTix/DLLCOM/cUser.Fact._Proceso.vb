@@ -69,7 +69,7 @@ Namespace DLLCOM
                     Dim fstemp As Stream = New FileStream(ArchivoXML, FileMode.Open)
                     Dim temp As Byte() = New Byte(CInt(fstemp.Length)) {}
                     Try
-                        fstemp.Read(temp, 0, CInt(temp.Length))
+                        fstemp.Read(temp, 0, temp.Length)
                         If temp.Length > 0 Then
                             auxStr = Encoding.Default.GetString(temp)
                             auxStr = auxStr.Replace("&", "_")
