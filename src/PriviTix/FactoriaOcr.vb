@@ -92,7 +92,6 @@ Friend Class FactoriaOcr
         ' list per image, in the same order.
         For i = 0 To BMPimages.Count - 1
             resOtros = New List(Of ResultadoOcr)()
-            Dim nowestring = Now.ToLongTimeString()
             ' The indexed item is passed ByRef, so VB writes the filter set actually used back
             ' into listaZonaFiltros(i).
             resultados.Add(doOcr(BMPimages.Item(i), Nothing, , listaZonaFiltros(i), resOtros))
