@@ -135,13 +135,11 @@ Public Class ControlCopiasSeguridad
         ' depend on.
         Dim Fecha As String = Date.Now.ToString("yyyy-MM-dd")
         Nombre = Nombre.Replace("%", Fecha)
-        Dim Destino As String = Path.Combine(CalcularCarpetaCopiaSeguridad(), Nombre)
-        Return Destino
+        Return Path.Combine(CalcularCarpetaCopiaSeguridad(), Nombre)
     End Function
 
     Private Function CalcularCarpetaCopiaSeguridad() As String
-        Dim Carpeta As String = Path.Combine(DirectorioConfiguracionUsuario(), _BackUpSubFolder)
-        Return Carpeta
+        Return Path.Combine(DirectorioConfiguracionUsuario(), _BackUpSubFolder)
     End Function
 
     Private Function TryCopy(Fuente As String, Destino As String) As Boolean

@@ -103,18 +103,15 @@ Friend Class FactoriaOcr
 
 
     Public Shared Function PorcesarOcrBMPConFiltro(BMPimage As Bitmap, ByRef conjuntoFiltros As OCRMultiple.RelacionConjuntoFiltrosEstandar, ByRef OtrosRes As List(Of ResultadoOcr), Optional HacerRestoFiltros As Boolean = False) As ResultadoOcr
-        Dim resultados As ResultadoOcr = doOcrPag(BMPimage, conjuntoFiltros, OtrosRes, HacerRestoFiltros)
-        Return resultados
+        Return doOcrPag(BMPimage, conjuntoFiltros, OtrosRes, HacerRestoFiltros)
     End Function
 
     Public Shared Function ProcesarOcrMultiplePaginaDescartarHecho(img As Bitmap, descartarFiltro As OCRMultiple.RelacionConjuntoFiltrosEstandar) As List(Of ResultadoOcr)
-        Dim resAsignado = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, descartarFiltro)
-        Return resAsignado
+        Return _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, descartarFiltro)
     End Function
 
     Public Shared Function ProcesarOcrMultiple(img As Bitmap) As List(Of ResultadoOcr)
-        Dim resAsignados = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
-        Return resAsignados
+        Return _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
     End Function
 
     Public Shared Function ProcesarOcrConjuntoDeFiltrosEspecifico(img As Bitmap, roi As Rectangle?, conjuntoFiltros As OCRMultiple.RelacionConjuntoFiltrosEstandar, Optional numPagina As Integer = 1) As ResultadoOcr
