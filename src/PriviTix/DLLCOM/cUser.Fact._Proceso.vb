@@ -175,7 +175,7 @@ Namespace DLLCOM
                     ' Fin proceso eliminar
                     Dim guardarCuentasExplotadas As Boolean = False
                     Dim guardarproveedores As Boolean = False
-                    If m_Configuracion.ControlDuplicados = 1 Then
+                    If m_Configuracion.ControlDuplicados = M_Constantes.e_Todos Then
                         Dim i As Integer = 0
                         Dim PdfFirmados As New List(Of String)
                         For i = 0 To nodosFactura.Count - 1
