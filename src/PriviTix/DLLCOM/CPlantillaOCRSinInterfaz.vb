@@ -1720,7 +1720,7 @@ Namespace DLLCOM
             If tipo = CZona.ETipoZona.ZonaCalculada OrElse
             tipo = CZona.ETipoZona.ZonaManual Then
                 If tipoDato IsNot Nothing Then
-                    If tipoDato.tipoComprobacion <> 0 OrElse tipoDato.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion Then
+                    If tipoDato.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse tipoDato.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion Then
                         Me.EliminarZonasAutomaticas()
                     End If
                 End If

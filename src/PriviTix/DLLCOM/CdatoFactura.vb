@@ -410,7 +410,7 @@ Partial Public Class CDatoFactura
             m_IdDato = collectDatos.Count - 1
         End If
         If Not oTipoDato Is Nothing Then m_Tipo = oTipoDato
-        If oTipoIntroduccion <> 0 Then m_TipoIntroduccion = oTipoIntroduccion
+        If oTipoIntroduccion <> ETipoIntroduccion.NoAsignado Then m_TipoIntroduccion = oTipoIntroduccion
         If Not oTipoIva Is Nothing Then m_TipoIva = oTipoIva
         If Not oRefDato Is Nothing Then
             m_refDato = oRefDato.IdDato
@@ -505,7 +505,7 @@ Partial Public Class CDatoFactura
 
         If Not oTipoDato Is Nothing Then m_Tipo = oTipoDato
 
-        If oTipoIntroduccion <> 0 Then m_TipoIntroduccion = oTipoIntroduccion
+        If oTipoIntroduccion <> ETipoIntroduccion.NoAsignado Then m_TipoIntroduccion = oTipoIntroduccion
 
         If Not oTipoIva Is Nothing Then m_TipoIva = oTipoIva
 

@@ -116,7 +116,7 @@ Namespace DLLCOM
                 ' HaCambiadoValor, otherwise type 4 goes to CambiarFecha, otherwise type 15 goes
                 ' to HaCambiadoTotal. A total with a non-zero check type therefore only triggers
                 ' HaCambiadoValor.
-                If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = 0 Then
+                If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                     AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf HaCambiadoValor
                 ElseIf m_ArrayDatosFactura(RedimN).Tipo.idTipoDato = 4 Then
                     AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf CambiarFecha
@@ -474,7 +474,7 @@ Namespace DLLCOM
             If Not m_ArrayDatosFactura Is Nothing Then RedimN = m_ArrayDatosFactura.Length
             ReDim Preserve m_ArrayDatosFactura(RedimN)
             m_ArrayDatosFactura(RedimN) = New CDatoFactura(Me, oTipoDato, eTipoIntroduccion, oTipoIVA)
-            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = 0 Then
+            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf HaCambiadoValor
             ElseIf m_ArrayDatosFactura(RedimN).Tipo.idTipoDato = 4 Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf CambiarFecha
@@ -522,7 +522,7 @@ Namespace DLLCOM
             If Not m_ArrayDatosFactura Is Nothing Then RedimN = m_ArrayDatosFactura.Length
             ReDim Preserve m_ArrayDatosFactura(RedimN)
             m_ArrayDatosFactura(RedimN) = New DLLCOM.CDatoFactura(Me, oTipoDato, eTipoIntroduccion, oTipoIVA)
-            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = 0 Then
+            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf HaCambiadoValor
             ElseIf m_ArrayDatosFactura(RedimN).Tipo.idTipoDato = 4 Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf CambiarFecha
@@ -545,7 +545,7 @@ Namespace DLLCOM
             If Not m_ArrayDatosFactura Is Nothing Then RedimN = m_ArrayDatosFactura.Length
             ReDim Preserve m_ArrayDatosFactura(RedimN)
             m_ArrayDatosFactura(RedimN) = New DLLCOM.CDatoFactura(Me, oTipoDato, eTipoIntroduccion, Nothing, Nothing, oValor)
-            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = 0 Then
+            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf HaCambiadoValor
             ElseIf m_ArrayDatosFactura(RedimN).Tipo.idTipoDato = 4 Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf CambiarFecha
@@ -565,7 +565,7 @@ Namespace DLLCOM
             If Not m_ArrayDatosFactura Is Nothing Then RedimN = m_ArrayDatosFactura.Length
             ReDim Preserve m_ArrayDatosFactura(RedimN)
             m_ArrayDatosFactura(RedimN) = New DLLCOM.CDatoFactura(Me, xml)
-            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = 0 Then
+            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf HaCambiadoValor
             ElseIf m_ArrayDatosFactura(RedimN).Tipo.idTipoDato = 4 Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf CambiarFecha
@@ -580,7 +580,7 @@ Namespace DLLCOM
             If Not m_ArrayDatosFactura Is Nothing Then RedimN = m_ArrayDatosFactura.Length
             ReDim Preserve m_ArrayDatosFactura(RedimN)
             m_ArrayDatosFactura(RedimN) = New DLLCOM.CDatoFactura(Me, oTipoDato, eTipoIntroduccion, oTipoIva, oRefDato, oValor)
-            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = 0 Then
+            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf HaCambiadoValor
             ElseIf m_ArrayDatosFactura(RedimN).Tipo.idTipoDato = 4 Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf CambiarFecha
@@ -594,7 +594,7 @@ Namespace DLLCOM
             If Not m_ArrayDatosFactura Is Nothing Then RedimN = m_ArrayDatosFactura.Length
             ReDim Preserve m_ArrayDatosFactura(RedimN)
             m_ArrayDatosFactura(RedimN) = New DLLCOM.CDatoFactura(Me, oTipoDato, CDatoFactura.ETipoIntroduccion.Manual, oTipoIva, CType(oRefDato, CDatoFactura), oValor)
-            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = 0 Then
+            If Not m_ArrayDatosFactura(RedimN).Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf HaCambiadoValor
             ElseIf m_ArrayDatosFactura(RedimN).Tipo.idTipoDato = 4 Then
                 AddHandler m_ArrayDatosFactura(RedimN).HaCambiadoValor, AddressOf CambiarFecha
@@ -663,7 +663,7 @@ Namespace DLLCOM
                         ' With LeerImporte 0, any checked field asks for a check. With 1, it asks
                         ' only when the date's year differs from AnyoCurso. Any other value never
                         ' asks.
-                        If oDF.Tipo.tipoComprobacion = 0 Then
+                        If oDF.Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                             Bifechas = False
                         ElseIf CUserFact.m_Configuracion.LeerImporte = 0 Then
                             Bifechas = True
@@ -752,7 +752,7 @@ Namespace DLLCOM
                     strBasesTotales += (oDF.TipoIva.Valor(dFechaFactura) + 100)
                     bHayBase = True
                 ElseIf (oDF.Tipo.idTipoDato = 36 AndAlso oDF.TipoIntroduccion = CDatoFactura.ETipoIntroduccion.Manual) _
-                OrElse (oDF.Tipo.tipoComprobacion <> 0 AndAlso oDF.TipoIva Is Nothing) Then
+                OrElse (oDF.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere AndAlso oDF.TipoIva Is Nothing) Then
                     ' A tax typed by hand, or any checked amount without a rate, leaves every base
                     ' as it is.
                     bBasesManuales = True
@@ -865,7 +865,7 @@ Namespace DLLCOM
                     Dim nIvasBaseIndefinidas As Integer = 0
                     For Each oDF As CDatoFactura In m_ArrayDatosFactura
                         'Aumentar el sumatorio en caso de que sea un Contador de importe Normal
-                        If oDF.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda AndAlso oDF.refDato = -1 AndAlso Not oDF.Tipo.tipoComprobacion = 0 Then
+                        If oDF.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda AndAlso oDF.refDato = -1 AndAlso Not oDF.Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                             ' An empty or zero amount in a manual zone counts as undefined. The
                             ' last one found is kept in oDFCambiar.
                             If oDF.Valor Is Nothing OrElse oDF.Valor = 0 Then
@@ -1273,7 +1273,7 @@ RetornoSalida:
                 ' AndAlso binds before OrElse: this counts bases plus every checked amount field,
                 ' each field once.
                 If oDTFact.Tipo.idTipoDato = 35 _
-OrElse oDTFact.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda AndAlso Not oDTFact.Tipo.tipoComprobacion = 0 Then
+OrElse oDTFact.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda AndAlso Not oDTFact.Tipo.tipoComprobacion = CTipoDato.ETipoComprobacion.NoInterfiere Then
                     n += 1
                 End If
 
