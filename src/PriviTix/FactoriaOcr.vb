@@ -130,11 +130,11 @@ Friend Class FactoriaOcr
 
 
         If filtro = OCRMultiple.RelacionConjuntoFiltrosEstandar.Desconocido Then
-            Dim resultadosMultiplesPorcesamiento = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
+            Dim resultadosMultiplesProcesamiento = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
 
             ' Empty-text results are dropped before ranking, so a confident empty read can never
             ' win.
-            Dim resultadosFiltrados = resultadosMultiplesPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+            Dim resultadosFiltrados = resultadosMultiplesProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
             If resultadosFiltrados.Count = 0 Then
                 ' Nothing produced text, so this returns a default ResultadoOcr and leaves filtro
                 ' unchanged.
@@ -160,8 +160,8 @@ Friend Class FactoriaOcr
 
                 Try
                     ' Passing filtro excludes the set already tried.
-                    Dim resultadosRestoPorcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, filtro)
-                    resultadosFiltrados = resultadosRestoPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+                    Dim resultadosRestoProcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, filtro)
+                    resultadosFiltrados = resultadosRestoProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
                 Catch ex As Exception
                     Log(ex)
                 End Try
@@ -196,9 +196,9 @@ Friend Class FactoriaOcr
         Try
             Select Case filtro
                 Case OCRMultiple.RelacionConjuntoFiltrosEstandar.Desconocido
-                    Dim resultadosMultiplesPorcesamiento = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
+                    Dim resultadosMultiplesProcesamiento = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
 
-                    Dim resultadosFiltrados = resultadosMultiplesPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+                    Dim resultadosFiltrados = resultadosMultiplesProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
                     If resultadosFiltrados.Count = 0 Then
                         resultado.ConjuntoDeFiltrosUsado = OCRMultiple.RelacionConjuntoFiltrosEstandar.NoTexto
                         ' filtro is written back so the caller sees NoTexto too.
@@ -219,9 +219,9 @@ Friend Class FactoriaOcr
 
                     If resultado Is Nothing OrElse resultado.Texto = String.Empty Then
                         ' Retries with every set except FiltroSencilloCeo, the one just run.
-                        Dim resultadosRestoPorcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, OCRMultiple.RelacionConjuntoFiltrosEstandar.FiltroSencilloCeo)
+                        Dim resultadosRestoProcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, OCRMultiple.RelacionConjuntoFiltrosEstandar.FiltroSencilloCeo)
 
-                        Dim resultadosFiltrados = resultadosRestoPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+                        Dim resultadosFiltrados = resultadosRestoProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
                         If resultadosFiltrados.Count = 0 Then
                             resultado.ConjuntoDeFiltrosUsado = OCRMultiple.RelacionConjuntoFiltrosEstandar.NoTexto
                             Return resultado
@@ -242,8 +242,8 @@ Friend Class FactoriaOcr
                     resultado = _ocrMultiple.RealizarOcrEstandarFiltroSeleccionado(img, filtro)
 
                     If resultado Is Nothing OrElse resultado.Texto = String.Empty Then
-                        Dim resultadosRestoPorcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, filtro)
-                        Dim resultadosFiltrados = resultadosRestoPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+                        Dim resultadosRestoProcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, filtro)
+                        Dim resultadosFiltrados = resultadosRestoProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
                         If resultadosFiltrados.Count = 0 Then
                             resultado.ConjuntoDeFiltrosUsado = OCRMultiple.RelacionConjuntoFiltrosEstandar.NoTexto
                             Return resultado

@@ -2610,34 +2610,34 @@ Friend Class CPlantillaOCR
     Private Sub CtrlEdImg_EliminadaUltimaZona() Handles CtrlEdImg.EliminadaUltimaZona
         If (Me.m_AnotacionesImagen Is Me.CtrlEdImg.Anotaciones) Then
             Dim ordmayor As Integer = -1 'La primera vez que entra dentro de la página la ordmayor va a ser -1, de esta manera entra en el if.
-            Dim zonaamayor As CZona
+            Dim zonaMayor As CZona
             ' Finds the OCR zone with the highest order on the current page. Marks past that order
             ' are erased one at a time before the zone itself is removed.
             For Each zona As CZona In Me.m_Zonas
                 If zona.Tipo = CZona.ETipoZona.ZonaOCR Then
                     If zona.Pagina = Me.CtrlEdImg.PaginaActual AndAlso zona.OrdOCR > ordmayor Then
                         ordmayor = zona.OrdOCR
-                        zonaamayor = zona
+                        zonaMayor = zona
                     End If
                 End If
             Next
-            If zonaamayor IsNot Nothing Then
-                If zonaamayor.Dato.Tipo.Texto = "Conceptos" Then
+            If zonaMayor IsNot Nothing Then
+                If zonaMayor.Dato.Tipo.Texto = "Conceptos" Then
                     ' With Conceptos at order 2 and 4 marks, mark 3 is erased first. On multi-page
                     ' documents EliminarZona saves the template itself.
-                    If Me.CtrlEdImg.EditImageWpf.NumeroZonas - 1 > zonaamayor.OrdOCR Then
+                    If Me.CtrlEdImg.EditImageWpf.NumeroZonas - 1 > zonaMayor.OrdOCR Then
                         Me.CtrlEdImg.BorrarMarcaOCR(Me.CtrlEdImg.EditImageWpf.NumeroZonas - 1)
                         Me.Guardada = False
-                    ElseIf Not (Me.CtrlEdImg.UltimaMarcaOCR - 1 > zonaamayor.OrdOCR) Then
-                        Me.EliminarZona(zonaamayor)
+                    ElseIf Not (Me.CtrlEdImg.UltimaMarcaOCR - 1 > zonaMayor.OrdOCR) Then
+                        Me.EliminarZona(zonaMayor)
                         Me.Guardada = True
                     End If
                 Else
-                    If Me.CtrlEdImg.UltimaMarcaOCR > (zonaamayor.OrdOCR + 1) Then
+                    If Me.CtrlEdImg.UltimaMarcaOCR > (zonaMayor.OrdOCR + 1) Then
                         Me.CtrlEdImg.EditImageWpf.BorrarZonaIndex(Me.CtrlEdImg.EditImageWpf.NumeroZonas - 1)
                         Me.Guardada = False
-                    ElseIf Not (Me.CtrlEdImg.UltimaMarcaOCR - 1 > zonaamayor.OrdOCR) Then
-                        Me.EliminarZona(zonaamayor)
+                    ElseIf Not (Me.CtrlEdImg.UltimaMarcaOCR - 1 > zonaMayor.OrdOCR) Then
+                        Me.EliminarZona(zonaMayor)
                         Me.Guardada = False
                     End If
                 End If
