@@ -609,29 +609,29 @@ Namespace DLLCOM
                     CUserFact.m_CuentasExplotacion.Add(plantAnt)
                     M_Utilidades.GuardarCuentasExplotacion(CUserFact.m_CuentasExplotacion)
                 Else
-                    Dim nuevascmpfac As ColCuentasExplotacion
+                    Dim nuevasCuentas As ColCuentasExplotacion
                     If CUserFact.m_CuentasExplotacion IsNot Nothing Then
-                        nuevascmpfac = CUserFact.m_CuentasExplotacion
+                        nuevasCuentas = CUserFact.m_CuentasExplotacion
                         Dim cmps = M_Utilidades.ObtenerCuentasExplotacion
                         For Each pl In cmps
-                            If Not nuevascmpfac.Contains(pl.NIF) AndAlso Not M_Utilidades.ColeccionContieneCuentaExplotacionConNombre(nuevascmpfac, pl.Nombre) Then
-                                nuevascmpfac.Add(pl)
+                            If Not nuevasCuentas.Contains(pl.NIF) AndAlso Not M_Utilidades.ColeccionContieneCuentaExplotacionConNombre(nuevasCuentas, pl.Nombre) Then
+                                nuevasCuentas.Add(pl)
                             End If
                         Next
                     Else
-                        nuevascmpfac = M_Utilidades.ObtenerCuentasExplotacion
+                        nuevasCuentas = M_Utilidades.ObtenerCuentasExplotacion
                     End If
 
                     ' Only this account may carry the new NIF. Entries with that NIF but a
                     ' different name are dropped before saving.
-                    For Each cta As CCuentaExplotacion In nuevascmpfac
+                    For Each cta As CCuentaExplotacion In nuevasCuentas
                         If cta.NIF = Me.m_NIF AndAlso cta.Nombre <> Me.Nombre Then
-                            nuevascmpfac.Remove(cta)
+                            nuevasCuentas.Remove(cta)
                         End If
                     Next
-                    M_Utilidades.GuardarCuentasExplotacion(nuevascmpfac)
+                    M_Utilidades.GuardarCuentasExplotacion(nuevasCuentas)
 
-                    ' When a list was already in memory, nuevascmpfac is that same object. It is
+                    ' When a list was already in memory, nuevasCuentas is that same object. It is
                     ' reloaded from storage after saving so it matches what was written.
                     If CUserFact.m_CuentasExplotacion IsNot Nothing Then
                         CUserFact.m_CuentasExplotacion = M_Utilidades.ObtenerCuentasExplotacion
