@@ -83,7 +83,7 @@ Friend Class FrmAgrFechaIVA
             btnEliminar(ipos).Left = Pct(ipos).Left + Pct(ipos).Width + 7
             btnEliminar(ipos).Width = 30
             btnEliminar(ipos).Tag = AgrFechaIva
-            AddHandler btnEliminar(ipos).Click, AddressOf EliminarAgrFechaInva
+            AddHandler btnEliminar(ipos).Click, AddressOf EliminarAgrFechaIVA
             pnFechas.Controls.AddRange({dtpInicio(ipos), dtpFin(ipos), Valor(ipos), Pct(ipos), btnEliminar(ipos)})
             ipos += 1
         Next
@@ -207,7 +207,7 @@ Friend Class FrmAgrFechaIVA
             Advertencia("Debe introducir un valor tipo decimal en el valor del Tipo de Impuesto")
         End If
     End Sub
-    Private Sub EliminarAgrFechaInva(sender As Object, e As EventArgs)
+    Private Sub EliminarAgrFechaIVA(sender As Object, e As EventArgs)
         ' With no tax type loaded, a click does nothing.
         If TipoIva Is Nothing Then
         Else

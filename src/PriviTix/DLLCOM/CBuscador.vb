@@ -447,11 +447,11 @@ Public Class CBuscador
             If Not String.IsNullOrEmpty(TipoDocumento) Then
                 Dim sDirDondeBuscar As String = Path.Combine(sdirProveedor, TipoDocumento)
                 If Directory.Exists(sDirDondeBuscar) Then
-                    busquedaAdiccionArchivos(sDirDondeBuscar, NumeroDocumento, ColResultados, funcionQueAnnadeALista)
+                    busquedaAdicionArchivos(sDirDondeBuscar, NumeroDocumento, ColResultados, funcionQueAnnadeALista)
                 End If
             Else
                 For Each sDirDondeBuscar As String In Directory.GetDirectories(sdirProveedor)
-                    busquedaAdiccionArchivos(sDirDondeBuscar, NumeroDocumento, ColResultados, funcionQueAnnadeALista)
+                    busquedaAdicionArchivos(sDirDondeBuscar, NumeroDocumento, ColResultados, funcionQueAnnadeALista)
                     If DetenBusqueda Then Exit For
                 Next
             End If
@@ -464,7 +464,7 @@ Public Class CBuscador
     ''' when no number is given. Directory.GetFiles treats a three-letter extension pattern as a
     ''' prefix, so ".tiff" files match too.
     ''' </summary>
-    Private Sub busquedaAdiccionArchivos(ByVal sDirDondeBuscar As String, _
+    Private Sub busquedaAdicionArchivos(ByVal sDirDondeBuscar As String, _
                                          ByVal NumeroDocumento As String, _
                                          ByRef ColResultados As ColResultados, _
                                          ByVal funcionQueAnnadeALista As _AnnadirAControl)
@@ -634,11 +634,11 @@ Public Class CBuscador
             If Not String.IsNullOrEmpty(periodoTributario) Then
                 Dim sdirPeriodo As String = Path.Combine(sdirCuentaEx, periodoTributario)
                 If Directory.Exists(sdirPeriodo) Then
-                    busquedaAdiccionArchivos(sdirPeriodo, NumeroDocumento, proveedor, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo)
+                    busquedaAdicionArchivos(sdirPeriodo, NumeroDocumento, proveedor, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo)
                 End If
             Else
                 For Each sdirPeriodo As String In Directory.GetDirectories(sdirCuentaEx)
-                    busquedaAdiccionArchivos(sdirPeriodo, NumeroDocumento, proveedor, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo)
+                    busquedaAdicionArchivos(sdirPeriodo, NumeroDocumento, proveedor, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo)
                     If DetenBusqueda Then Exit For
                 Next
 
@@ -674,11 +674,11 @@ Public Class CBuscador
             If Not String.IsNullOrEmpty(periodoTributario) Then
                 Dim sdirPeriodo As String = Path.Combine(sdirCuentaEx, periodoTributario)
                 If Directory.Exists(sdirPeriodo) Then
-                    busquedaAdiccionArchivos(sdirPeriodo, NumeroDocumento, proveedores, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo)
+                    busquedaAdicionArchivos(sdirPeriodo, NumeroDocumento, proveedores, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo)
                 End If
             Else
                 For Each sdirPeriodo As String In Directory.GetDirectories(sdirCuentaEx)
-                    busquedaAdiccionArchivos(sdirPeriodo, NumeroDocumento, proveedores, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo)
+                    busquedaAdicionArchivos(sdirPeriodo, NumeroDocumento, proveedores, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo)
                     If DetenBusqueda Then Exit For
                 Next
             End If
@@ -690,7 +690,7 @@ Public Class CBuscador
     ''' Queries indFacturas.xml in one period folder with a predicate built from the filters. A
     ''' folder without that file yields nothing.
     ''' </summary>
-    Private Sub busquedaAdiccionArchivos(ByVal sDirDondeBuscar As String, _
+    Private Sub busquedaAdicionArchivos(ByVal sDirDondeBuscar As String, _
                                   ByVal NumeroDocumento As String, _
                                   ByVal proveedor As String, _
                                   ByVal TipoIva As String, _
@@ -1155,7 +1155,7 @@ Public Class CBuscador
     ''' <summary>
     ''' Builds only the predicate part, starting with "[", to be appended to "//FACTURAS/FACTURA".
     ''' With no filters it returns Nothing, and appending Nothing leaves the path unchanged. The
-    ''' filter rules match the inline builder in busquedaAdiccionArchivos.
+    ''' filter rules match the inline builder in busquedaAdicionArchivos.
     ''' </summary>
     Private Function ConfigureXpath(ByVal proveedor As String,
                                     ByVal tipodocumento As String,
@@ -1894,7 +1894,7 @@ Public Class CBuscador
     ''' <summary>
     ''' Same query as the single-supplier index search, with the suppliers joined by "or".
     ''' </summary>
-    Private Sub busquedaAdiccionArchivos(ByVal sDirDondeBuscar As String, _
+    Private Sub busquedaAdicionArchivos(ByVal sDirDondeBuscar As String, _
                                          ByVal NumeroDocumento As String, _
                                          ByVal proveedores As ColProveedores, _
                                          ByVal TipoIva As String, _
@@ -2953,7 +2953,7 @@ Public Class CBuscador
 
                     If CUserFact.m_Configuracion.GestionPeriodosCerrados = 0 Then
                         'Gestión de Períodos Cerrados Desactivada
-                        busquedaAdiccionArchivos(sdirAbuscar, NumeroDocumento, proveedor, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo, tipoDoc)
+                        busquedaAdicionArchivos(sdirAbuscar, NumeroDocumento, proveedor, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo, tipoDoc)
 
 
                     Else
@@ -2999,11 +2999,11 @@ Public Class CBuscador
             If Not String.IsNullOrEmpty(periodoTributario) Then
                 Dim sdirPeriodo As String = Path.Combine(sdirCuentaEx, periodoTributario)
                 If Directory.Exists(sdirPeriodo) Then
-                    busquedaAdiccionArchivos(sdirPeriodo, NumeroDocumento, proveedores, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo, TipoDocumento)
+                    busquedaAdicionArchivos(sdirPeriodo, NumeroDocumento, proveedores, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo, TipoDocumento)
                 End If
             Else
                 For Each sdirPeriodo As String In Directory.GetDirectories(sdirCuentaEx)
-                    busquedaAdiccionArchivos(sdirPeriodo, NumeroDocumento, proveedores, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo, TipoDocumento)
+                    busquedaAdicionArchivos(sdirPeriodo, NumeroDocumento, proveedores, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, funcionQueAnnadeALaLista, CentroAdministrativo, TipoDocumento)
                     If DetenBusqueda Then Exit For
                 Next
             End If
@@ -3016,7 +3016,7 @@ Public Class CBuscador
     ''' Chooses the index file by type: indFacturas.xml, indNotas.xml or indElectronica.xml. Any
     ''' other type, or a missing file, returns without results.
     ''' </summary>
-    Private Sub busquedaAdiccionArchivos(ByVal sDirDondeBuscar As String, _
+    Private Sub busquedaAdicionArchivos(ByVal sDirDondeBuscar As String, _
                                          ByVal NumeroDocumento As String, _
                                          ByVal proveedor As String, _
                                          ByVal TipoIva As String, _
@@ -3091,7 +3091,7 @@ Public Class CBuscador
     ''' Supplier-list version of the type-aware index search, using the inline builder with the
     ''' suppliers joined by "or".
     ''' </summary>
-    Private Sub busquedaAdiccionArchivos(ByVal sDirDondeBuscar As String, _
+    Private Sub busquedaAdicionArchivos(ByVal sDirDondeBuscar As String, _
                                          ByVal NumeroDocumento As String, _
                                          ByVal proveedores As ColProveedores, _
                                          ByVal TipoIva As String, _

@@ -514,7 +514,7 @@ Friend Class CPlantillaOCR
     ''' "True"/"False" text cargarConfiguracion writes; any other text throws, and the Catch leaves
     ''' the zones unread.
     ''' </summary>
-    Private Sub CarGarConfiguracionArchivoPla()
+    Private Sub CargarConfiguracionArchivoPla()
         ' 3.Cargarlo en la plantilla
         Try
             Me.ConfiguracionXML = New Xml.XmlDocument
@@ -623,7 +623,7 @@ Friend Class CPlantillaOCR
                 Return Nothing
             End If
             bCargandoPlantilla = True
-            CarGarConfiguracionArchivoPla()
+            CargarConfiguracionArchivoPla()
             CargarZonasXmlPla()
             Me.CtrlEdImg.AsignarArchivoAnotaciones(Me.AnotacionesImagen)
             Try

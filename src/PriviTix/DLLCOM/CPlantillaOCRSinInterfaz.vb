@@ -449,7 +449,7 @@ Namespace DLLCOM
             bCargandoPlantilla = True
 
             Try
-                CarGarConfiguracionArchivoPla()
+                CargarConfiguracionArchivoPla()
                 CargarZonasXmlPla()
 
                 Try
@@ -2113,7 +2113,7 @@ Namespace DLLCOM
         End Try
     End Sub
 
-    Private Sub CarGarConfiguracionArchivoPla()
+    Private Sub CargarConfiguracionArchivoPla()
         Try
             Me.ConfiguracionXML = New System.Xml.XmlDocument
             Me.ConfiguracionXML.Load(Me.m_DireccionEnDisco)
