@@ -92,7 +92,6 @@ Friend Class FactoriaOcr
         ' list per image, in the same order.
         For i = 0 To BMPimages.Count - 1
             resOtros = New List(Of ResultadoOcr)()
-            Dim nowestring = Now.ToLongTimeString()
             ' The indexed item is passed ByRef, so VB writes the filter set actually used back
             ' into listaZonaFiltros(i).
             resultados.Add(doOcr(BMPimages.Item(i), Nothing, , listaZonaFiltros(i), resOtros))
@@ -104,18 +103,15 @@ Friend Class FactoriaOcr
 
 
     Public Shared Function PorcesarOcrBMPConFiltro(BMPimage As Bitmap, ByRef conjuntoFiltros As OCRMultiple.RelacionConjuntoFiltrosEstandar, ByRef OtrosRes As List(Of ResultadoOcr), Optional HacerRestoFiltros As Boolean = False) As ResultadoOcr
-        Dim resultados As ResultadoOcr = doOcrPag(BMPimage, conjuntoFiltros, OtrosRes, HacerRestoFiltros)
-        Return resultados
+        Return doOcrPag(BMPimage, conjuntoFiltros, OtrosRes, HacerRestoFiltros)
     End Function
 
     Public Shared Function ProcesarOcrMultiplePaginaDescartarHecho(img As Bitmap, descartarFiltro As OCRMultiple.RelacionConjuntoFiltrosEstandar) As List(Of ResultadoOcr)
-        Dim resAsignado = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, descartarFiltro)
-        Return resAsignado
+        Return _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, descartarFiltro)
     End Function
 
     Public Shared Function ProcesarOcrMultiple(img As Bitmap) As List(Of ResultadoOcr)
-        Dim resAsignados = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
-        Return resAsignados
+        Return _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
     End Function
 
     Public Shared Function ProcesarOcrConjuntoDeFiltrosEspecifico(img As Bitmap, roi As Rectangle?, conjuntoFiltros As OCRMultiple.RelacionConjuntoFiltrosEstandar, Optional numPagina As Integer = 1) As ResultadoOcr
@@ -134,11 +130,11 @@ Friend Class FactoriaOcr
 
 
         If filtro = OCRMultiple.RelacionConjuntoFiltrosEstandar.Desconocido Then
-            Dim resultadosMultiplesPorcesamiento = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
+            Dim resultadosMultiplesProcesamiento = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
 
             ' Empty-text results are dropped before ranking, so a confident empty read can never
             ' win.
-            Dim resultadosFiltrados = resultadosMultiplesPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+            Dim resultadosFiltrados = resultadosMultiplesProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
             If resultadosFiltrados.Count = 0 Then
                 ' Nothing produced text, so this returns a default ResultadoOcr and leaves filtro
                 ' unchanged.
@@ -164,8 +160,8 @@ Friend Class FactoriaOcr
 
                 Try
                     ' Passing filtro excludes the set already tried.
-                    Dim resultadosRestoPorcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, filtro)
-                    resultadosFiltrados = resultadosRestoPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+                    Dim resultadosRestoProcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, filtro)
+                    resultadosFiltrados = resultadosRestoProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
                 Catch ex As Exception
                     Log(ex)
                 End Try
@@ -200,9 +196,9 @@ Friend Class FactoriaOcr
         Try
             Select Case filtro
                 Case OCRMultiple.RelacionConjuntoFiltrosEstandar.Desconocido
-                    Dim resultadosMultiplesPorcesamiento = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
+                    Dim resultadosMultiplesProcesamiento = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
 
-                    Dim resultadosFiltrados = resultadosMultiplesPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+                    Dim resultadosFiltrados = resultadosMultiplesProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
                     If resultadosFiltrados.Count = 0 Then
                         resultado.ConjuntoDeFiltrosUsado = OCRMultiple.RelacionConjuntoFiltrosEstandar.NoTexto
                         ' filtro is written back so the caller sees NoTexto too.
@@ -223,9 +219,9 @@ Friend Class FactoriaOcr
 
                     If resultado Is Nothing OrElse resultado.Texto = String.Empty Then
                         ' Retries with every set except FiltroSencilloCeo, the one just run.
-                        Dim resultadosRestoPorcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, OCRMultiple.RelacionConjuntoFiltrosEstandar.FiltroSencilloCeo)
+                        Dim resultadosRestoProcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, OCRMultiple.RelacionConjuntoFiltrosEstandar.FiltroSencilloCeo)
 
-                        Dim resultadosFiltrados = resultadosRestoPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+                        Dim resultadosFiltrados = resultadosRestoProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
                         If resultadosFiltrados.Count = 0 Then
                             resultado.ConjuntoDeFiltrosUsado = OCRMultiple.RelacionConjuntoFiltrosEstandar.NoTexto
                             Return resultado
@@ -246,8 +242,8 @@ Friend Class FactoriaOcr
                     resultado = _ocrMultiple.RealizarOcrEstandarFiltroSeleccionado(img, filtro)
 
                     If resultado Is Nothing OrElse resultado.Texto = String.Empty Then
-                        Dim resultadosRestoPorcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, filtro)
-                        Dim resultadosFiltrados = resultadosRestoPorcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
+                        Dim resultadosRestoProcesamiento = _ocrMultiple.RealizarOcrEstandarDescartarFiltroAsync(img, filtro)
+                        Dim resultadosFiltrados = resultadosRestoProcesamiento.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
                         If resultadosFiltrados.Count = 0 Then
                             resultado.ConjuntoDeFiltrosUsado = OCRMultiple.RelacionConjuntoFiltrosEstandar.NoTexto
                             Return resultado

@@ -490,7 +490,7 @@ Friend Class FrmBusquedaAvanzada
                             ' After the first part, iUltimoMatch points just past it. An empty
                             ' first part (a pattern starting with "*") gives 0, so middle parts
                             ' are searched from the start of the name.
-                            iUltimoMatch = CInt(prov.Nombre.ToUpper.IndexOf(cadena.ToUpper) + cadena.ToUpper.Length)
+                            iUltimoMatch = prov.Nombre.ToUpper.IndexOf(cadena.ToUpper) + cadena.ToUpper.Length
                         ElseIf partesPatron.Length = iParte + 1 Then
                             If Not String.IsNullOrEmpty(cadena) Then
                                 If Not prov.Nombre.ToUpper.EndsWith(cadena.ToUpper) Then
@@ -508,7 +508,7 @@ Friend Class FrmBusquedaAvanzada
                                     ' textoPendiente starts at iUltimoMatch, so the index found
                                     ' inside it is added on top of iUltimoMatch to stay relative
                                     ' to the full name.
-                                    iUltimoMatch += CInt(textoPendiente.ToUpper.IndexOf(cadena.ToUpper) + cadena.ToUpper.Length)
+                                    iUltimoMatch += textoPendiente.ToUpper.IndexOf(cadena.ToUpper) + cadena.ToUpper.Length
                                 End If
                             End If
                         End If
@@ -1325,12 +1325,12 @@ Friend Class FrmBusquedaAvanzada
 
     Private Sub FrmBusquedaAvanzada_Load(sender As Object, e As EventArgs) Handles Me.Load
         Me.Text = CUserFact.m_Configuracion.NombrePrograma & " Búsqueda Documentos"
-        Dim DirPucha As String = M_Utilidades.PathDigiFactIn()
+        Dim rutaDigiFactIn As String = M_Utilidades.PathDigiFactIn()
         ' The icon and background come from configuration. If either fails the error is logged and
         ' InitializeComponent's values remain, though the icon may already be replaced when only
         ' the colour fails.
         Try
-            Dim pathIcon As String = System.IO.Path.Combine(DirPucha, CUserFact.m_Configuracion.Icono)
+            Dim pathIcon As String = System.IO.Path.Combine(rutaDigiFactIn, CUserFact.m_Configuracion.Icono)
             Dim icon As New System.Drawing.Icon(pathIcon)
             Me.Icon = icon
             Dim converter As New ColorConverter

@@ -514,7 +514,7 @@ Friend Class CPlantillaOCR
     ''' "True"/"False" text cargarConfiguracion writes; any other text throws, and the Catch leaves
     ''' the zones unread.
     ''' </summary>
-    Private Sub CarGarConfiguracionArchivoPla()
+    Private Sub CargarConfiguracionArchivoPla()
         ' 3.Cargarlo en la plantilla
         Try
             Me.ConfiguracionXML = New Xml.XmlDocument
@@ -623,7 +623,7 @@ Friend Class CPlantillaOCR
                 Return Nothing
             End If
             bCargandoPlantilla = True
-            CarGarConfiguracionArchivoPla()
+            CargarConfiguracionArchivoPla()
             CargarZonasXmlPla()
             Me.CtrlEdImg.AsignarArchivoAnotaciones(Me.AnotacionesImagen)
             Try
@@ -1668,7 +1668,7 @@ Friend Class CPlantillaOCR
                             End If
                             ' A negative value of data type 14 is stored as its absolute value.
                             If zOcr.Dato.Tipo.idTipoDato = 14 AndAlso zOcr.Dato.Valor < 0 Then
-                                Dim aux As Double = zOcr.Dato.Valor * (CInt(-1))
+                                Dim aux As Double = zOcr.Dato.Valor * (-1)
                                 If zOcr.Dato.cambiarValor(aux.ToString, CDatoFactura.ETipoIntroduccion.OCR) > 0 Then
                                     CUserFact.MensajesError = String.Concat(CUserFact.MensajesError, zOcr.Dato.Tipo.TextoExtendido, vbTab, zOcr.Dato.UltimaExcepcion, ControlChars.NewLine)
                                 End If
@@ -1752,7 +1752,7 @@ Friend Class CPlantillaOCR
                     M_Global.bRealizandoOCR = False
                 End If
                 If zOcr.Dato.Tipo.idTipoDato = 14 AndAlso zOcr.Dato.Valor < 0 Then
-                    Dim aux As Double = zOcr.Dato.Valor * (CInt(-1))
+                    Dim aux As Double = zOcr.Dato.Valor * (-1)
                     If zOcr.Dato.cambiarValor(aux.ToString, CDatoFactura.ETipoIntroduccion.OCR) > 0 Then
                         M_Global.bRealizandoOCR = False
                         CUserFact.MensajesError = CUserFact.MensajesError & zOcr.Dato.Tipo.TextoExtendido & vbTab & zOcr.Dato.UltimaExcepcion & ControlChars.NewLine
@@ -2610,34 +2610,34 @@ Friend Class CPlantillaOCR
     Private Sub CtrlEdImg_EliminadaUltimaZona() Handles CtrlEdImg.EliminadaUltimaZona
         If (Me.m_AnotacionesImagen Is Me.CtrlEdImg.Anotaciones) Then
             Dim ordmayor As Integer = -1 'La primera vez que entra dentro de la página la ordmayor va a ser -1, de esta manera entra en el if.
-            Dim zonaamayor As CZona
+            Dim zonaMayor As CZona
             ' Finds the OCR zone with the highest order on the current page. Marks past that order
             ' are erased one at a time before the zone itself is removed.
             For Each zona As CZona In Me.m_Zonas
                 If zona.Tipo = CZona.ETipoZona.ZonaOCR Then
                     If zona.Pagina = Me.CtrlEdImg.PaginaActual AndAlso zona.OrdOCR > ordmayor Then
                         ordmayor = zona.OrdOCR
-                        zonaamayor = zona
+                        zonaMayor = zona
                     End If
                 End If
             Next
-            If zonaamayor IsNot Nothing Then
-                If zonaamayor.Dato.Tipo.Texto = "Conceptos" Then
+            If zonaMayor IsNot Nothing Then
+                If zonaMayor.Dato.Tipo.Texto = "Conceptos" Then
                     ' With Conceptos at order 2 and 4 marks, mark 3 is erased first. On multi-page
                     ' documents EliminarZona saves the template itself.
-                    If Me.CtrlEdImg.EditImageWpf.NumeroZonas - 1 > zonaamayor.OrdOCR Then
+                    If Me.CtrlEdImg.EditImageWpf.NumeroZonas - 1 > zonaMayor.OrdOCR Then
                         Me.CtrlEdImg.BorrarMarcaOCR(Me.CtrlEdImg.EditImageWpf.NumeroZonas - 1)
                         Me.Guardada = False
-                    ElseIf Not (Me.CtrlEdImg.UltimaMarcaOCR - 1 > zonaamayor.OrdOCR) Then
-                        Me.EliminarZona(zonaamayor)
+                    ElseIf Not (Me.CtrlEdImg.UltimaMarcaOCR - 1 > zonaMayor.OrdOCR) Then
+                        Me.EliminarZona(zonaMayor)
                         Me.Guardada = True
                     End If
                 Else
-                    If Me.CtrlEdImg.UltimaMarcaOCR > (zonaamayor.OrdOCR + 1) Then
+                    If Me.CtrlEdImg.UltimaMarcaOCR > (zonaMayor.OrdOCR + 1) Then
                         Me.CtrlEdImg.EditImageWpf.BorrarZonaIndex(Me.CtrlEdImg.EditImageWpf.NumeroZonas - 1)
                         Me.Guardada = False
-                    ElseIf Not (Me.CtrlEdImg.UltimaMarcaOCR - 1 > zonaamayor.OrdOCR) Then
-                        Me.EliminarZona(zonaamayor)
+                    ElseIf Not (Me.CtrlEdImg.UltimaMarcaOCR - 1 > zonaMayor.OrdOCR) Then
+                        Me.EliminarZona(zonaMayor)
                         Me.Guardada = False
                     End If
                 End If
@@ -3394,8 +3394,8 @@ Friend Class CPlantillaOCR
         For Each zonaPla As PlantillaXmlV4 In CtrlEdImg.LZonasPlaV4Pagina
             If zonaPla.PaginaZonas = pag Then
                 For i = 0 To zonaPla.NumeroZonas - 1
-                    Dim zonana As CZona = obZona(i, pag)
-                    If zonana Is Nothing Then
+                    Dim zonaOrden As CZona = obZona(i, pag)
+                    If zonaOrden Is Nothing Then
                         Return i
                     End If
                 Next

@@ -449,7 +449,7 @@ Namespace DLLCOM
             bCargandoPlantilla = True
 
             Try
-                CarGarConfiguracionArchivoPla()
+                CargarConfiguracionArchivoPla()
                 CargarZonasXmlPla()
 
                 Try
@@ -1636,14 +1636,14 @@ Namespace DLLCOM
                     ' saved to the type list. "Ejercicio" is numeric, and every other type is a
                     ' string.
                     If Integer.Parse(nod.Attributes("titulo").Value) = CDatoFactura.ETipoDato.Otros Then
-                        Dim enx As String = nod.Attributes("otros").Value
+                        Dim nombreTipo As String = nod.Attributes("otros").Value
                         If CUserFact.m_TiposDatos Is Nothing Then CUserFact.m_TiposDatos = New ColTiposDatos
                         Dim tip As CTipoDato
-                        If Not CUserFact.m_TiposDatos.Contains(enx) Then
-                            If enx = "Ejercicio" Then
-                                tip = New CTipoDato(enx, enx, CTipoDato.ETipoValor.Numero, CTipoDato.ETipoComprobacion.NoInterfiere)
+                        If Not CUserFact.m_TiposDatos.Contains(nombreTipo) Then
+                            If nombreTipo = "Ejercicio" Then
+                                tip = New CTipoDato(nombreTipo, nombreTipo, CTipoDato.ETipoValor.Numero, CTipoDato.ETipoComprobacion.NoInterfiere)
                             Else
-                                tip = New CTipoDato(enx, enx, CTipoDato.ETipoValor.Cadena, CTipoDato.ETipoComprobacion.NoInterfiere)
+                                tip = New CTipoDato(nombreTipo, nombreTipo, CTipoDato.ETipoValor.Cadena, CTipoDato.ETipoComprobacion.NoInterfiere)
                             End If
 
                             CUserFact.m_TiposDatos.Add(tip)
@@ -1657,7 +1657,7 @@ Namespace DLLCOM
                             Next
                             CUserFact.m_TiposDatos.GuardarTiposDatos()
                         Else
-                            tip = CUserFact.m_TiposDatos.Item(enx)
+                            tip = CUserFact.m_TiposDatos.Item(nombreTipo)
                         End If
                         dato = Me.ColDatos.Item(tip)
                         If dato Is Nothing Then _
@@ -1720,7 +1720,7 @@ Namespace DLLCOM
             If tipo = CZona.ETipoZona.ZonaCalculada OrElse
             tipo = CZona.ETipoZona.ZonaManual Then
                 If tipoDato IsNot Nothing Then
-                    If tipoDato.tipoComprobacion <> 0 OrElse tipoDato.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion Then
+                    If tipoDato.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse tipoDato.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion Then
                         Me.EliminarZonasAutomaticas()
                     End If
                 End If
@@ -2113,7 +2113,7 @@ Namespace DLLCOM
         End Try
     End Sub
 
-    Private Sub CarGarConfiguracionArchivoPla()
+    Private Sub CargarConfiguracionArchivoPla()
         Try
             Me.ConfiguracionXML = New System.Xml.XmlDocument
             Me.ConfiguracionXML.Load(Me.m_DireccionEnDisco)

@@ -410,7 +410,7 @@ Partial Public Class CDatoFactura
             m_IdDato = collectDatos.Count - 1
         End If
         If Not oTipoDato Is Nothing Then m_Tipo = oTipoDato
-        If oTipoIntroduccion <> 0 Then m_TipoIntroduccion = oTipoIntroduccion
+        If oTipoIntroduccion <> ETipoIntroduccion.NoAsignado Then m_TipoIntroduccion = oTipoIntroduccion
         If Not oTipoIva Is Nothing Then m_TipoIva = oTipoIva
         If Not oRefDato Is Nothing Then
             m_refDato = oRefDato.IdDato
@@ -505,7 +505,7 @@ Partial Public Class CDatoFactura
 
         If Not oTipoDato Is Nothing Then m_Tipo = oTipoDato
 
-        If oTipoIntroduccion <> 0 Then m_TipoIntroduccion = oTipoIntroduccion
+        If oTipoIntroduccion <> ETipoIntroduccion.NoAsignado Then m_TipoIntroduccion = oTipoIntroduccion
 
         If Not oTipoIva Is Nothing Then m_TipoIva = oTipoIva
 
@@ -1258,11 +1258,11 @@ Partial Public Class CDatoFactura
                             End If
                         End If
                     Else
-                        Dim broncentaje As Double
+                        Dim dPorcentaje As Double
                         ' Fixed percentage: amount = Total * percentage / 100, so 1000 at 15 gives
                         ' 150. The Total argument is used here, not the reference value.
-                        If Double.TryParse(Tipo.Porcentaje, broncentaje) Then
-                            Dim ValorCalculadoRef As Double = Total * broncentaje * 0.01
+                        If Double.TryParse(Tipo.Porcentaje, dPorcentaje) Then
+                            Dim ValorCalculadoRef As Double = Total * dPorcentaje * 0.01
                             If Math.Abs(ValorCalculadoRef - Valor) > 0.02 Then
                                 If ColDatos.bForzarCambios Then
                                     cambiarValor(ValorCalculadoRef, ETipoIntroduccion.Calculo)

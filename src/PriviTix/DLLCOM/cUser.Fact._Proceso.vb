@@ -69,7 +69,7 @@ Namespace DLLCOM
                     Dim fstemp As Stream = New FileStream(ArchivoXML, FileMode.Open)
                     Dim temp As Byte() = New Byte(CInt(fstemp.Length)) {}
                     Try
-                        fstemp.Read(temp, 0, CInt(temp.Length))
+                        fstemp.Read(temp, 0, temp.Length)
                         If temp.Length > 0 Then
                             auxStr = Encoding.Default.GetString(temp)
                             auxStr = auxStr.Replace("&", "_")
@@ -175,7 +175,7 @@ Namespace DLLCOM
                     ' Fin proceso eliminar
                     Dim guardarCuentasExplotadas As Boolean = False
                     Dim guardarproveedores As Boolean = False
-                    If m_Configuracion.ControlDuplicados = 1 Then
+                    If m_Configuracion.ControlDuplicados = M_Constantes.e_Todos Then
                         Dim i As Integer = 0
                         Dim PdfFirmados As New List(Of String)
                         For i = 0 To nodosFactura.Count - 1
@@ -433,8 +433,8 @@ Namespace DLLCOM
                                 If String.IsNullOrEmpty(Carpeta) Then
                                     If Not String.IsNullOrEmpty(PdfFirmado) AndAlso File.Exists(PdfFirmado) Then
                                         Dim shapdf As String = CalcularValoresHash.HashArchivo_Str(PdfFirmado, CalcularValoresHash.Algorithm.SHA1)
-                                        Dim pathihashdd As String = Path.Combine(m_Configuracion.Procesadas, indx)
-                                        If Directory.Exists(pathihashdd) Then
+                                        Dim pathIndx As String = Path.Combine(m_Configuracion.Procesadas, indx)
+                                        If Directory.Exists(pathIndx) Then
                                             If Not File.Exists(Path.Combine(m_Configuracion.Procesadas, "indx") & "\indicePrincipal.xml") Then
                                                 CrearIndicePrincipal()
                                             End If
