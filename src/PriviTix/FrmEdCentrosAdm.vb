@@ -81,7 +81,7 @@ Friend Class FrmEdCentrosAdm
 
                     For Each cn As CCuentaExplotacion.CCentro In cex.Centros
                         If cn.Codigo = centro.Codigo Then
-                            If CStr(cn.NombreCentro) <> CStr(centro.NombreCentro) Then
+                            If cn.NombreCentro <> centro.NombreCentro Then
                                 bMismoCex = True
                                 Exit For
                             End If

@@ -1408,7 +1408,7 @@ Partial Friend Class FrmVisorPDF
                             For Each tiD As DLLCOM.CTipoDato In colTiposDatos
                                 ' New types are those a fresh ColTiposDatos reports as DatoCreado
                                 ' and that are not yet in m_TiposDatos under their enXML key.
-                                If tiD.DatoCreado AndAlso CType(DLLCOM.CUserFact.m_TiposDatos.Item(tiD.enXML), DLLCOM.CTipoDato) Is Nothing Then
+                                If tiD.DatoCreado AndAlso DLLCOM.CUserFact.m_TiposDatos.Item(tiD.enXML) Is Nothing Then
                                     'Hemos incorporado un nuevo TipoDato
                                     DLLCOM.CUserFact.m_TiposDatos.Add(tiD)
                                 End If
@@ -1732,7 +1732,7 @@ Partial Friend Class FrmVisorPDF
                                 If tGuardarTiposDatos Then
                                     Dim colTiposDatos As New DLLCOM.ColTiposDatos
                                     For Each tiD As DLLCOM.CTipoDato In colTiposDatos
-                                        If tiD.DatoCreado AndAlso CType(DLLCOM.CUserFact.m_TiposDatos.Item(tiD.enXML), DLLCOM.CTipoDato) Is Nothing Then
+                                        If tiD.DatoCreado AndAlso DLLCOM.CUserFact.m_TiposDatos.Item(tiD.enXML) Is Nothing Then
                                             'Hemos incorporado un nuevo TipoDato
                                             DLLCOM.CUserFact.m_TiposDatos.Add(tiD)
                                         End If

@@ -96,10 +96,10 @@ Public Module Mapping
         ' Integer to String, makes SetValue throw.
         For Each item In fromFields.Where(Function(p) p.PropertyType.IsPrimitive OrElse MapeableTypes.Contains(p.PropertyType) OrElse p.PropertyType.IsEnum)
             If excludedProperties.Contains(item.Name) Then Continue For
-            fromField = CType(item, PropertyInfo)
+            fromField = item
             For Each item2 In toFields.Where(Function(p) p.PropertyType.IsPrimitive OrElse MapeableTypes.Contains(p.PropertyType) OrElse p.PropertyType.IsEnum)
                 If excludedProperties.Contains(item2.Name) Then Continue For
-                toField = CType(item2, PropertyInfo)
+                toField = item2
 
                 ' The first target with a matching name wins. A read-only target property throws.
                 If fromField.Name.ToUpperInvariant() = toField.Name.ToUpperInvariant() Then
