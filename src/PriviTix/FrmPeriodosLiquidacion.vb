@@ -1465,7 +1465,7 @@ Friend Class FrmPeriodosLiquidacion
             ' btnConfImp_Click. The stored value is that state inverted: a checked item saves 0
             ' and an unchecked one saves 1.
             CUserFact.m_Configuracion.ControlDuplicados = _
-                CType(IIf(tsmnControlDuplicados.Checked, 0, 1), Integer)
+                CType(IIf(tsmnControlDuplicados.Checked, M_Constantes.e_Ninguna, M_Constantes.e_Todos), Integer)
             If tsmnControlDuplicados.Checked Then
                 tsmnControlDuplicados.Checked = False
             End If
