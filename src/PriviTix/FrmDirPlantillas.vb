@@ -177,15 +177,15 @@ Friend Class FrmDirPlantillas
     Private Sub lstBPlantillas_MouseMove(sender As Object, e As MouseEventArgs) Handles lstBPlantillas.MouseMove
         ' Almacena en el punto sobre el que se encuentra el mouse en el eje ''y''
 
-        Dim Ymm As Integer = e.Location.Y
+        Dim yMouse As Integer = e.Location.Y
         ' Almacena en el For el total de items en el listbox
         ' Y es necesario el total de items para utilizar la propiedad Listbox.GetItemRectangle que devuelve los limites del rectangulo del elemento "y".
 
         For index As Integer = 0 To lstBPlantillas.Items.Count - 1
             ' Si el valor de ''y'' de la posición del mouse es mayor o igual que el valor mínimo del rectángulo para un elemento
-            If Ymm >= lstBPlantillas.GetItemRectangle(index).Y Then
+            If yMouse >= lstBPlantillas.GetItemRectangle(index).Y Then
                 ' Y si es menor que el máximo
-                If Ymm <= (lstBPlantillas.GetItemRectangle(index).Y + lstBPlantillas.GetItemHeight(index)) Then
+                If yMouse <= (lstBPlantillas.GetItemRectangle(index).Y + lstBPlantillas.GetItemHeight(index)) Then
                     ' Mensaje que contiene el elemento del Listbox
                     If CType(lstBPlantillas.Items(index), CRuta).EnRutaCorta Then
                         MiniAyuda.SetToolTip(lstBPlantillas, CType(lstBPlantillas.Items(index), CRuta).ruta)

@@ -73,12 +73,12 @@ Public Class FrmDocDigitizer
     ''' </summary>
     Private Function GetDateUltimoDescargado() As DateTime
         Dim ultimoDescargado = _localSqliteDB.GetLastDocumentDownloaded()
-        Dim date_Renamed As DateTime = Now
+        Dim fecha As DateTime = Now
         If Not IsNothing(ultimoDescargado.DateCreated) Then
-            date_Renamed = ultimoDescargado.DateCreated
+            fecha = ultimoDescargado.DateCreated
         End If
-        FechaDesde.Value = date_Renamed
-        Return date_Renamed
+        FechaDesde.Value = fecha
+        Return fecha
     End Function
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
@@ -176,9 +176,9 @@ Public Class FrmDocDigitizer
             DataGridView1.Rows(e.RowIndex).DefaultCellStyle.BackColor = Color.LightGreen
             DataGridView1.Rows(e.RowIndex).DefaultCellStyle.ForeColor = Color.Black
         End If
-        Dim xxx = _localSqliteDB.FindDocument(doc.Id)
+        Dim docLocal = _localSqliteDB.FindDocument(doc.Id)
         ' Checked after Reviewed, so gray overrides green.
-        If xxx.Descargado Then
+        If docLocal.Descargado Then
             DataGridView1.Rows(e.RowIndex).DefaultCellStyle.BackColor = Color.Gainsboro
             DataGridView1.Rows(e.RowIndex).DefaultCellStyle.ForeColor = Color.Black
         End If

@@ -372,7 +372,7 @@ Friend Class FrmEdProveedores
             'Primero, cargar los proveedores fijos en /documents/congifuser/proveeodres.xml
             CUserFact.m_Proveedores = ObtenerProveedores()
             'Segundo, Sustituir los proveedores cargados en el archivo .NFE por los pasados a sesion
-            Dim INFICIA(CUserFact.ProveedoresSesion.Count - 1) As Boolean
+            Dim encontrados(CUserFact.ProveedoresSesion.Count - 1) As Boolean
             Dim indice As Integer = 0
             Dim bCambios As Boolean
             For Each provSesion As CProveedor In CUserFact.ProveedoresSesion
@@ -383,12 +383,12 @@ Friend Class FrmEdProveedores
                     ' when something was appended.
                     If provSesion Is prove Then
                         CUserFact.m_Proveedores.Replace(i, provSesion)
-                        INFICIA(indice) = True
+                        encontrados(indice) = True
                     End If
                     i += 1
                 Next
 
-                If Not INFICIA(indice) Then
+                If Not encontrados(indice) Then
                     CUserFact.m_Proveedores.Add(provSesion)
                     bCambios = True
                 End If
@@ -2270,8 +2270,8 @@ FinDeMismoNombre:
                 Me.Size = tamano
                 lbNombre.Location = New Point(lbNombre.Location.X, lbNombre.Location.Y - 48)
                 txtNombre.Location = New Point(txtNombre.Location.X - 40, txtNombre.Location.Y - 48)
-                Dim tamañotexbooxnombre As New Size(txtNombre.Width + 40, txtNombre.Height)
-                txtNombre.Size = tamañotexbooxnombre
+                Dim tamañoTxtNombre As New Size(txtNombre.Width + 40, txtNombre.Height)
+                txtNombre.Size = tamañoTxtNombre
 
             End If
         Catch ex As Exception
@@ -2285,19 +2285,19 @@ FinDeMismoNombre:
     ''' registration.
     ''' </summary>
     Private Sub btnAsignarFormatoNumero_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAsignarFormatoNumero.Click
-        Dim eventrFmtNum As FrmFormatoNumero
+        Dim frmFmtNum As FrmFormatoNumero
         If Not IsNothing(prov) Then
-            eventrFmtNum = New FrmFormatoNumero(prov.FactFormatoNumero)
+            frmFmtNum = New FrmFormatoNumero(prov.FactFormatoNumero)
         Else
-            eventrFmtNum = New FrmFormatoNumero(FormatoNumero)
+            frmFmtNum = New FrmFormatoNumero(FormatoNumero)
         End If
-        If eventrFmtNum.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
-            Me.FormatoNumero = eventrFmtNum.formatoNumero
+        If frmFmtNum.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
+            Me.FormatoNumero = frmFmtNum.formatoNumero
             If Not Me.prov Is Nothing Then
 
 
 
-                Me.prov.FactFormatoNumero = eventrFmtNum.formatoNumero
+                Me.prov.FactFormatoNumero = frmFmtNum.formatoNumero
                 If Me.bAddUnItem = False Then
                     Me.bCambiosProvSelec = True
                     If Not Me.bCargandoProveedores Then

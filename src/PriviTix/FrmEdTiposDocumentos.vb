@@ -142,19 +142,19 @@ Class FrmEdTiposDocumentos
                 ' entry at the same position, or is appended when none matches.
                 If Not CUserFact.TiposDocumentosSesion.Contains(docs) Then
                     CUserFact.TiposDocumentosSesion.Add(docs)
-                    Dim FUEEncontrado As Boolean = False
+                    Dim encontrado As Boolean = False
                     ' pos counts the entries already passed, giving Replace the index of the
                     ' match.
                     Dim pos As Integer = 0
                     For Each TipoAlmac In CUserFact.m_TiposDocumentos
                         If docs = TipoAlmac Then
                             CUserFact.m_TiposDocumentos.Replace(pos, docs)
-                            FUEEncontrado = True
+                            encontrado = True
                             Exit For
                         End If
                         pos = pos + 1
                     Next
-                    If Not FUEEncontrado Then
+                    If Not encontrado Then
                         CUserFact.m_TiposDocumentos.Add(docs)
                     End If
                 End If

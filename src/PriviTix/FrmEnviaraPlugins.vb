@@ -154,7 +154,7 @@ Public Class FrmEnviaraPlugins
         posicion = 0
         Acciones(New Object() {Opciones.iniciarImagenes})
         For Each Fact In Facturas
-            Dim connectoresFallidos() As String = Nothing
+            Dim conectoresFallidos() As String = Nothing
 
             If bEnviarTodos = False Then
                 Dim FicheroSinExt As String = IO.Path.GetFileName(Fact.RutaDocumento)
@@ -174,13 +174,13 @@ Public Class FrmEnviaraPlugins
                                     Dim nombreconector As String = conectorF.Attributes("nombre").Value
                                     ' Each failed connector name is retried at most once per
                                     ' invoice, even if several records list it as failed.
-                                    If If(Not connectoresFallidos Is Nothing, Array.IndexOf(connectoresFallidos, nombreconector) > -1, False) Then Continue For
+                                    If If(Not conectoresFallidos Is Nothing, Array.IndexOf(conectoresFallidos, nombreconector) > -1, False) Then Continue For
                                     ' The array grows by one slot. On first use the upper bound 0
                                     ' gives length 1.
-                                    ReDim Preserve connectoresFallidos(If(connectoresFallidos Is Nothing, 0, connectoresFallidos.Length))
+                                    ReDim Preserve conectoresFallidos(If(conectoresFallidos Is Nothing, 0, conectoresFallidos.Length))
                                     ' After the ReDim the array is never Nothing, so this always
                                     ' writes the newly added last slot.
-                                    connectoresFallidos(If(connectoresFallidos Is Nothing, 0, connectoresFallidos.Length - 1)) = nombreconector
+                                    conectoresFallidos(If(conectoresFallidos Is Nothing, 0, conectoresFallidos.Length - 1)) = nombreconector
 
                                     ' No retry if any record of this same document shows the
                                     ' connector succeeded.
@@ -279,7 +279,7 @@ Public Class FrmEnviaraPlugins
             ' Only used in the label text that identifies the period.
             Dim nCierres As Integer = NumeroCierres(Periodo)
 
-            Dim connectoresFallidos() As String = Nothing
+            Dim conectoresFallidos() As String = Nothing
 
             If bEnviarTodos = False Then
                 ' starts-with matches every record whose DirFichero lies under the period
@@ -292,9 +292,9 @@ Public Class FrmEnviaraPlugins
                             For Each conectorF As XmlNode In conectoresF
                                 If Not conectorF.Attributes("nombre") Is Nothing Then
                                     Dim nombreconector As String = conectorF.Attributes("nombre").Value
-                                    If If(Not connectoresFallidos Is Nothing, Array.IndexOf(connectoresFallidos, nombreconector) > -1, False) Then Continue For
-                                    ReDim Preserve connectoresFallidos(If(connectoresFallidos Is Nothing, 0, connectoresFallidos.Length))
-                                    connectoresFallidos(If(connectoresFallidos Is Nothing, 0, connectoresFallidos.Length - 1)) = nombreconector
+                                    If If(Not conectoresFallidos Is Nothing, Array.IndexOf(conectoresFallidos, nombreconector) > -1, False) Then Continue For
+                                    ReDim Preserve conectoresFallidos(If(conectoresFallidos Is Nothing, 0, conectoresFallidos.Length))
+                                    conectoresFallidos(If(conectoresFallidos Is Nothing, 0, conectoresFallidos.Length - 1)) = nombreconector
 
                                     Dim BEnviadoconOtroDoc As Boolean = False
                                     For Each nodoDoc1 As XmlNode In NodosDoc

@@ -274,7 +274,7 @@ Public Class FrmGestionPeriodosCerrados
                 ' reaches only the entry reopened below. actualizarPeriodo changes only entries in
                 ' state 0 or 1, so a closed entry left at 1 would also be turned to 99.
                 actualizarPeriodo(periodo, cuentaEx.NIF, 98)
-                Dim rutaPerAbiertoAberto As String = ""
+                Dim rutaPerReabierto As String = ""
                 ' reabrirPeriodo needs an entry in state 99 with this fecha. It returns that
                 ' entry's fecha, so periodo keeps the same value.
                 periodo = reabrirPeriodo(periodo, cuentaEx.NIF)
@@ -285,14 +285,14 @@ Public Class FrmGestionPeriodosCerrados
                     Dim comparacion = String.Compare(periodoA, periodo)
                     If comparacion = 0 Then
                         isPeriodoAbierto = True
-                        rutaPerAbiertoAberto = PeriodoAbierto.RutaXML
+                        rutaPerReabierto = PeriodoAbierto.RutaXML
                     End If
                 Next
 
 
                 ' If the reopened entry is not found among the open periods, isPeriodoAbierto
-                ' keeps its earlier value and rutaPerAbiertoAberto stays empty.
-                Dim rutaPeriodo As String = Importar(periodo, rutaPerAbiertoAberto, isPeriodoAbierto, indFacturas, cuentaEx)
+                ' keeps its earlier value and rutaPerReabierto stays empty.
+                Dim rutaPeriodo As String = Importar(periodo, rutaPerReabierto, isPeriodoAbierto, indFacturas, cuentaEx)
 
                 If Not String.IsNullOrEmpty(rutaPeriodo) Then
                     actualizarPeriodo(periodo, cuentaEx.NIF, 99)
@@ -866,19 +866,19 @@ Public Class FrmGestionPeriodosCerrados
             Next
             cmbCuentasExplotacion.Enabled = False
         Else
-            Dim Defid As Boolean = False
+            Dim cuentaPorDefectoEncontrada As Boolean = False
             If Not (CUserFact.m_Configuracion.CuentaPorDefecto Is Nothing) Then
                 If Not cmbCuentasExplotacion.Items Is Nothing AndAlso cmbCuentasExplotacion.Items.Count > 1 Then
                     For Each Elemento As ItemEmpresa In cmbCuentasExplotacion.Items
                         If Elemento.Empresa.NIF = CUserFact.m_Configuracion.CuentaPorDefecto Then
                             cmbCuentasExplotacion.SelectedItem = Elemento
-                            Defid = True
+                            cuentaPorDefectoEncontrada = True
                             Exit For
                         End If
                     Next
                 End If
             End If
-            If Not Defid Then cmbCuentasExplotacion.SelectedIndex = 0
+            If Not cuentaPorDefectoEncontrada Then cmbCuentasExplotacion.SelectedIndex = 0
             If CUserFact.m_Configuracion.TipoGestion = M_Constantes.e_Ninguna Then cmbCuentasExplotacion.Enabled = False
         End If
         cmbCuentasExplotacion.SelectionLength = 0
@@ -1253,17 +1253,17 @@ Public Class FrmGestionPeriodosCerrados
 
         Dim InfoReceptor As XmlNode = xmlDoc.DocumentElement.SelectSingleNode("//RECEPTOR")
 
-        Dim ensayo As New ColResultados
+        Dim resultados As New ColResultados
         For Each nodofactura As XmlNode In xmlDoc.DocumentElement.SelectNodes("//FACTURAS/FACTURA")
-            ensayo.Add(New CResultado(InfoReceptor, periodo, TipoCertificado, nodofactura, ""))
+            resultados.Add(New CResultado(InfoReceptor, periodo, TipoCertificado, nodofactura, ""))
         Next
 
-        With ensayo
+        With resultados
             Try
-                If Not ensayo Is Nothing Then
+                If Not resultados Is Nothing Then
 
 
-                    For Each resultadoBusqueda As CResultado In ensayo
+                    For Each resultadoBusqueda As CResultado In resultados
                         If CUserFact.m_CuentasExplotacion.Item(resultadoBusqueda.CuentaExplotacion) Is Nothing Then buffer &= resultadoBusqueda.CuentaExplotacion & ";" Else buffer &= CUserFact.m_CuentasExplotacion.Item(resultadoBusqueda.CuentaExplotacion).Nombre & ";"
                         If Not String.IsNullOrEmpty(resultadoBusqueda.Fecha) Then buffer &= resultadoBusqueda.Fecha & ";" Else buffer &= "Fecha No Registrada;"
 

@@ -15,10 +15,10 @@ Public Class GestionProveedoresFormRecognition
         End Set
     End Property
 
-    Sub New(ByVal ResulOcrJsonActual As ObmezaFormRecognizerModel, ByVal CuentaEplotacion As DLLCOM.CCuentaExplotacion)
+    Sub New(ByVal ResulOcrJsonActual As ObmezaFormRecognizerModel, ByVal CuentaExplotacion As DLLCOM.CCuentaExplotacion)
 
         _ResultadoDatos = ResulOcrJsonActual
-        _CuentaExplotacion = CuentaEplotacion
+        _CuentaExplotacion = CuentaExplotacion
     End Sub
     Private Sub RellenarDatosProveedorConDatosClienteVendedor()
        

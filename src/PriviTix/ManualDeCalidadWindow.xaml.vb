@@ -179,8 +179,8 @@ Public Class ManualDeCalidadWindow
         ' This lets the PDF viewer come above this window. It is not set back to True.
         Me.Topmost = False
         Dim pdfStream As Stream = ExtraerManualDeCalidad()
-        Dim defaulPDFFilepath As String = guardarStreamEnDirectorioTemporal(pdfStream)
-        System.Diagnostics.Process.Start(defaulPDFFilepath)
+        Dim defaultPDFFilepath As String = guardarStreamEnDirectorioTemporal(pdfStream)
+        System.Diagnostics.Process.Start(defaultPDFFilepath)
     End Sub
 
     Private Sub ButtonOmitirFirma(sender As Object, e As RoutedEventArgs)

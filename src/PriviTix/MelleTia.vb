@@ -21,8 +21,8 @@ Friend Class usezalvaLin
     ''' Key and endpoint are read from configuration only once, when the instance is created, so
     ''' later configuration changes are not seen.
     ''' </summary>
-    Private _SubcriptionKey As String = PriviTix.DLLCOM.CUserFact.m_Configuracion.OcrCognitivoKey
-    Private _SubcriptionExtremo As String = PriviTix.DLLCOM.CUserFact.m_Configuracion.OcrCognitivoExtremo
+    Private _SubscriptionKey As String = PriviTix.DLLCOM.CUserFact.m_Configuracion.OcrCognitivoKey
+    Private _SubscriptionExtremo As String = PriviTix.DLLCOM.CUserFact.m_Configuracion.OcrCognitivoExtremo
     Private _ResultadoTxt As String
     Private _ProcesarOCr As zalvaLin.obmezaProcessOCR
     Private _JsonOcrCompleto As zalvaLin.obmezaProcessOCR.OCRcognitive
@@ -142,8 +142,8 @@ Friend Class usezalvaLin
     Public Function HacerOCR(ByVal img As System.Drawing.Bitmap) As Boolean
         Dim vok As Boolean = False
         Try
-            Dim Key As String = M_Encriptar.Decriptar(Me._SubcriptionKey, "")
-            _ProcesarOCr = New obmezaProcessOCR(Key, Me._SubcriptionExtremo)
+            Dim Key As String = M_Encriptar.Decriptar(Me._SubscriptionKey, "")
+            _ProcesarOCr = New obmezaProcessOCR(Key, Me._SubscriptionExtremo)
             If Key.Equals(Demo.Key) Then
                 PriviTix.DLLCOM.CUserFact.MensajesError = "Está usando una clave de Demo. NO puede usarla en producción y está limitada a 500 transacciones al mes."
                 M_Global.MostrarErrores()

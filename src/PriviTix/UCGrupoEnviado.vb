@@ -8,7 +8,7 @@ Public Class UCGrupoEnviado
 
 
     Private NodoDocEnviado As System.Xml.XmlNode
-    Private bNombreDocuemnto As Boolean
+    Private bNombreDocumento As Boolean
     Private NombreDocumento As String = ""
     Private Factura As CFactura
     Private PeriodoLiq As CPeriodoLiquidacion
@@ -22,7 +22,7 @@ Public Class UCGrupoEnviado
 
         ' Agregue cualquier inicialización después de la llamada a InitializeComponent().
         NodoDocEnviado = NodoDocumento
-        bNombreDocuemnto = bNombreDoc
+        bNombreDocumento = bNombreDoc
         Factura = fact
         IniciarGrupo()
     End Sub
@@ -38,7 +38,7 @@ Public Class UCGrupoEnviado
 
         ' Agregue cualquier inicialización después de la llamada a InitializeComponent().
         NodoDocEnviado = NodoDocumento
-        bNombreDocuemnto = True
+        bNombreDocumento = True
         NombreDocumento = NombreDoc
         Factura = fact
         IniciarGrupo()
@@ -54,7 +54,7 @@ Public Class UCGrupoEnviado
 
         ' Agregue cualquier inicialización después de la llamada a InitializeComponent().
         NodoDocEnviado = NodoDocumento
-        bNombreDocuemnto = bNombreDoc
+        bNombreDocumento = bNombreDoc
         PeriodoLiq = periodo
         IniciarGrupoPeriodos()
     End Sub
@@ -66,7 +66,7 @@ Public Class UCGrupoEnviado
 
         ' Agregue cualquier inicialización después de la llamada a InitializeComponent().
         NodoDocEnviado = NodoDocumento
-        bNombreDocuemnto = True
+        bNombreDocumento = True
         NombreDocumento = NombreDoc
         PeriodoLiq = periodo
         IniciarGrupoPeriodos()
@@ -80,7 +80,7 @@ Public Class UCGrupoEnviado
         Dim UCEnviado As UCEnviadosPlugin
 
         ' The name part appears only when DirFichero exists, even if an explicit name was given.
-        If bNombreDocuemnto AndAlso NodoDocEnviado.Attributes("DirFichero") IsNot Nothing Then
+        If bNombreDocumento AndAlso NodoDocEnviado.Attributes("DirFichero") IsNot Nothing Then
             If String.IsNullOrEmpty(NombreDocumento) Then
                 sTitulo = sTitulo & NodoDocEnviado.Attributes("DirFichero").Value & " - "
             Else
@@ -113,7 +113,7 @@ Public Class UCGrupoEnviado
         Dim iXTop As Integer = 0
         Dim sTitulo As String = ""
         Dim UCEnviado As UCEnviadosPlugin
-        If bNombreDocuemnto AndAlso NodoDocEnviado.Attributes("DirFichero") IsNot Nothing Then
+        If bNombreDocumento AndAlso NodoDocEnviado.Attributes("DirFichero") IsNot Nothing Then
             If String.IsNullOrEmpty(NombreDocumento) Then
                 sTitulo &= NodoDocEnviado.Attributes("DirFichero").Value & " - "
             Else
