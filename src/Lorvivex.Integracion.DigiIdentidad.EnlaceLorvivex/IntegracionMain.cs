@@ -81,9 +81,7 @@ namespace Lorvivex.Integracion.DigiIdentidad.EnlaceLorvivex
             
             if (this._versionComparer.MenorIgualQue(this.GetVersionInstalada(), "3.0.0.4"))
             {
-                string strVersion = this._digiIdentidad.GetVersionInstalada().Split('.')[0];
-                int intMayor;
-                if (int.TryParse(strVersion, out intMayor) ? intMayor < 3 : string.Compare(strVersion, "3", true) < 0)
+                if (this._versionComparer.MenorQue(this._digiIdentidad.GetVersionInstalada().Split('.')[0], "3"))
                 {
                     return "1x-2x";
                 }

@@ -63,10 +63,9 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
                     // Only the major part is compared, as a number when it parses, otherwise as
                     // text.
                     string strVersion = this._digiIdentidad.GetVersionInstalada().Split('.')[0];
-                    int intMayor;
                     // Text comparison ignores case; an empty version string also sorts below "3"
                     // and gives "1x-2x".
-                    if (int.TryParse(strVersion, out intMayor) ? intMayor < 3 : Strings.StrComp(strVersion, "3", Microsoft.VisualBasic.CompareMethod.Text) < 0)
+                    if (this._versionComparer.MenorQue(strVersion, "3"))
                         strRet = "1x-2x";
                     else
                         strRet = "3x";
