@@ -355,7 +355,7 @@ Public Module M_UtlConfiguracion
                                             miAnyo += myAnyo
                                         End If
                                     Next
-                                    If (miAnyo.Length = 4 AndAlso (CType(miAnyo.Substring(0, 2), Integer) <> 19 OrElse
+                                    If (miAnyo.Length = 4 AndAlso (CType(miAnyo.Substring(0, 2), Integer) <> 19 AndAlso
                                     CType(miAnyo.Substring(0, 2), Integer) <> 20)) OrElse miAnyo.Length = 3 Then
                                         'Si el año tiene cuatro digitos y no es 19 o 20, me quedo con los dos ultimos numeros
                                         miAnyo = miAnyo.Substring(2, miAnyo.Length - 2)
@@ -459,7 +459,7 @@ Public Module M_UtlConfiguracion
                             miAnyo += miDato(i)
                         End If
                     Next
-                    If (miAnyo.Length = 4 AndAlso (CType(miAnyo.Substring(0, 2), Integer) <> 19 OrElse
+                    If (miAnyo.Length = 4 AndAlso (CType(miAnyo.Substring(0, 2), Integer) <> 19 AndAlso
                     CType(miAnyo.Substring(0, 2), Integer) <> 20)) OrElse miAnyo.Length = 3 Then
                         'Si el año tiene cuatro digitos y no es 19 o 20, me quedo con los dos ultimos numeros
                         miAnyo = miAnyo.Substring(2, miAnyo.Length - 2)
