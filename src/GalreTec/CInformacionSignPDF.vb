@@ -183,9 +183,10 @@ Module Funciones
                                         End If
                                     Next
 
-                                    ' A four- or three-character year loses its first two
-                                    ' characters: "2023" becomes "23" and "023" becomes "3".
-                                    If (salida3.Length = 4) AndAlso (CInt(salida3.Substring(0, 2)) <> 19 OrElse CInt(salida3.Substring(0, 2)) <> 20) OrElse (salida3.Length = 3) Then
+                                    ' A three-character year, or a four-character one not starting
+                                    ' with 19 or 20, loses its first two characters: "2023" is
+                                    ' kept and "023" becomes "3".
+                                    If (salida3.Length = 4) AndAlso (CInt(salida3.Substring(0, 2)) <> 19 AndAlso CInt(salida3.Substring(0, 2)) <> 20) OrElse (salida3.Length = 3) Then
                                         salida3 = salida3.Substring(2, salida3.Length - 2)
                                     End If
 
@@ -294,7 +295,7 @@ Module Funciones
                             End If
                         Next
 
-                        If (salida3.Length = 4) AndAlso (CInt(salida3.Substring(0, 2)) <> 19 OrElse CInt(salida3.Substring(0, 2)) <> 20) OrElse (salida3.Length = 3) Then
+                        If (salida3.Length = 4) AndAlso (CInt(salida3.Substring(0, 2)) <> 19 AndAlso CInt(salida3.Substring(0, 2)) <> 20) OrElse (salida3.Length = 3) Then
                             salida3 = salida3.Substring(2, salida3.Length - 2)
                         End If
 
