@@ -169,7 +169,7 @@ Public Class CResultado
                 m_TipoDocumento = tipoDocumento
             End If
 
-            m_Verificada = True
+            m_Verificada = IsNothing(nodFactura) OrElse Not IsNothing(nodFactura("REGISTROSIVA"))
             ' Reached only when every read above succeeded.
             bResultadoObtenido = True
         Catch ex As Exception
