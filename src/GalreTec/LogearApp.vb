@@ -61,6 +61,8 @@ Module LogearApp
         Catch Ex As Exception
 
             Return False
+        Finally
+            objEventLog.Dispose()
         End Try
     End Function
 
@@ -69,6 +71,7 @@ Module LogearApp
     ''' </summary>
     Public Sub AñadirConfig(ByVal strcad As String)
         Try
+            SNumCertificado = ""
             Dim rutaFic As String = ""
             rutaFic = RutaLog()
             If File.Exists(rutaFic) Then
@@ -128,6 +131,7 @@ Module LogearApp
     ''' </summary>
     Public Sub AñadirConfigFirmaVisible(ByVal BoolValor As Boolean)
         Try
+            bFirmaVisible = False
             Dim contenido As String = "0"""
             Dim rutaFic As String = ""
             If BoolValor Then
