@@ -49,12 +49,12 @@ Public Class SplitterPDFHelper
                 hayPdf = False
                 docremoto = New Document(reader.GetPageSizeWithRotation(i))
                 ' With a folder given, the start page is appended to the source name without a
-                ' separator, giving report1.pdf and report5.pdf. Otherwise ".pdf" in the source
+                ' separator, giving report1.pdf and report5.pdf. Otherwise the extension of the source
                 ' path is replaced, giving report_1.pdf and report_5.pdf.
                 If Not String.IsNullOrEmpty(CareptaSalida) Then
                     RutaPdfSalida = Path.Combine(CareptaSalida, String.Format("{0}.pdf", Path.GetFileNameWithoutExtension(RutaPDFOrigen) & i))
                 Else
-                    RutaPdfSalida = RutaPDFOrigen.Replace(".pdf", "_" & i & ".pdf")
+                    RutaPdfSalida = Path.ChangeExtension(RutaPDFOrigen, Nothing) & "_" & i & ".pdf"
                 End If
 
                 streamRemota = New FileStream(RutaPdfSalida, FileMode.Create)
@@ -157,8 +157,10 @@ Public Class SplitterPDFHelper
 
             inputDocument.Close()
             reader.Close()
+            outputDocument = ToByteArray(outputPdfPath)
             Return outputDocument
         Catch ex As Exception
+            output.Close()
             Throw ex
         End Try
     End Function
@@ -304,6 +306,9 @@ Public Class SplitterPDFHelper
                         ListPDFPath.Add(RutaPdfSalida)
                     End If
 
+                Else
+                    streamRemota.Close()
+                    File.Delete(RutaPdfSalida)
                 End If
 
             Next
