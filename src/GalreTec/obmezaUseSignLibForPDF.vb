@@ -162,6 +162,7 @@ Public Module obmezaUseSignLibForPDF
         Catch ex As Exception
         Finally
             If Not IsNothing(g) Then g.Dispose()
+            If Not IsNothing(bm) Then bm.Dispose()
         End Try
 
     End Function
@@ -203,7 +204,9 @@ Public Module obmezaUseSignLibForPDF
                 pagina = FreeImage.LockPage(multimapa, 0)
             End If
             hr = FreeImage.GetResolutionX(pagina)
-            Dim vr As Uint32 = FreeImage.GetResolutionX(pagina)
+            Dim vr As Uint32 = FreeImage.GetResolutionY(pagina)
+            If Not pagina.IsNull Then FreeImage.UnlockPage(multimapa, pagina, False)
+            If Not multimapa.IsNull Then FreeImage.CloseMultiBitmap(multimapa, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
             ' Values below 200 fail; exactly 200 passes.
             If hr < 200 Or vr < 200 Then Return False
             Return True
@@ -292,9 +295,9 @@ Public Module obmezaUseSignLibForPDF
 
                     End If
                     ' Runs after either branch, so it replaces any MarcaHora taken from the
-                    ' integrador file. H and m are not zero-padded, and +01:00 is literal text
-                    ' rather than the local offset: 9:05 gives "T9:5+01:00".
-                    writer.Info.Put(New PdfName("MarcaHora"), New PdfString(Format(Now(), "yyyy-MM-ddTH:m+01:00")))
+                    ' integrador file. Hours and minutes are zero-padded and the offset is the
+                    ' local one: 9:05 gives "T09:05" followed by the local offset.
+                    writer.Info.Put(New PdfName("MarcaHora"), New PdfString(Now().ToString("yyyy-MM-dd'T'HH:mmzzz")))
 
                 End If
 
@@ -385,10 +388,10 @@ Public Module obmezaUseSignLibForPDF
 
                     Dim oMetaD As New CMetaDatos
                     For Each mStr As String In masMetadatos
-                        ' Only the text up to the second "=" is kept: "Clave=a=b" yields key
-                        ' "Clave" and value "a". An entry with no "=" throws, and SetMetadata then
+                        ' The text is split at the first "=" only: "Clave=a=b" yields key
+                        ' "Clave" and value "a=b". An entry with no "=" throws, and SetMetadata then
                         ' returns Nothing.
-                        oMetaD.AnnadirMetaDato(mStr.Split("=")(0), mStr.Split("=")(1))
+                        oMetaD.AnnadirMetaDato(mStr.Split(New Char() {"="c}, 2)(0), mStr.Split(New Char() {"="c}, 2)(1))
                     Next
                     ' This replaces the ini section loaded just above, so only masMetadatos pairs
                     ' are written. This object stays in propRalraNix after return.
@@ -413,6 +416,7 @@ Public Module obmezaUseSignLibForPDF
         Catch ex As Exception
 
             ' Any failure yields Nothing instead of an exception.
+            LogearApp.AñadirLog(ex.Message, "")
             Return Nothing
         End Try
     End Function
@@ -516,12 +520,13 @@ Public Module obmezaUseSignLibForPDF
                 ' Metadata is rewritten before signing, since changing the file afterwards would
                 ' break the signature. Only the Metadatos and ENI sections apply on this path.
                 bytesDelPdf = SetMetadata(bytesDelPdf, pass, agnadirMetadatos, agnadirMetadatosENI)
+                If IsNothing(bytesDelPdf) Then Return False
 
                 ntnUsePdfNet.annadirPropiedadesFirmaMetadatosIni(ntnUsePdfNet.rutaIniMetadatos)
 
                 propGalreTec.ps_location = ntnUsePdfNet.propRalraNix.Localizacion
                 propGalreTec.ps_reason = ntnUsePdfNet.propRalraNix.RazondeFirma
-                propGalreTec.SignPDF(bytesDelPdf, pass, firmar, strnumseriecert, shaalgorithm, strRutaPdf, ext, textoPersonalizadoEnFirmaVisible, sTxtPersonalizadoVisible, saveAsPDFA, encriptar, passwordAdmin, passwordUser, firmavisible, agnadirMetadatos, agnadirMetadatosENI, paginaFirma, selladotiempo, urlSelladoTiempo, userSelladoTiempo, passwordUser, incluirInformacionVisibleFirmaTodasPaginas, posicionTamannoPersonalizadoFirmaVisible, coordHorizontalFirmaVisible, coordVerticalFirmaVisible, anchoFirmaVisible, altoFirmaVisible, rotarFirmaVisible, anguloRotacionFV, rutaImagen, crearTif, requisitos, CertifySignature, False, 0, Nothing)
+                propGalreTec.SignPDF(bytesDelPdf, pass, firmar, strnumseriecert, shaalgorithm, strRutaPdf, ext, textoPersonalizadoEnFirmaVisible, sTxtPersonalizadoVisible, saveAsPDFA, encriptar, passwordAdmin, passwordUser, firmavisible, agnadirMetadatos, agnadirMetadatosENI, paginaFirma, selladotiempo, urlSelladoTiempo, userSelladoTiempo, passwordSelladoTiempo, incluirInformacionVisibleFirmaTodasPaginas, posicionTamannoPersonalizadoFirmaVisible, coordHorizontalFirmaVisible, coordVerticalFirmaVisible, anchoFirmaVisible, altoFirmaVisible, rotarFirmaVisible, anguloRotacionFV, rutaImagen, crearTif, requisitos, CertifySignature, False, 0, Nothing)
             End If
 
         Catch ex As Exception
@@ -530,6 +535,7 @@ Public Module obmezaUseSignLibForPDF
 
         End Try
 
+        If IsNothing(bytesDelPdf) Then Return False
         Dim reader As New PdfReader(bytesDelPdf)
 
         Return True
