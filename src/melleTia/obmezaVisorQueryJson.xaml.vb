@@ -73,7 +73,7 @@ Public Class obmezaVisorQueryJson
     Private Sub CargarHtml(p As Object)
         Dim html As New Text.StringBuilder()
         html.AppendLine("<html>")
-        html.AppendLine("<head><meta charset=""UTF-8""</head>")
+        html.AppendLine("<head><meta charset=""UTF-8""></head>")
         html.AppendLine(String.Format("{0}<body>", vbTab))
         ' Late-bound: p needs regions, each with lines, each with words carrying boundingBox and
         ' text.
