@@ -101,13 +101,19 @@ Public Class obmezaVisorQueryJsonFlowDocument
         If result.GetValueOrDefault Then
             ' Loading into a range that spans the whole document replaces all existing content.
             Dim range As New TextRange(richTextBox.Document.ContentStart, richTextBox.Document.ContentEnd)
-            Using stream = IO.File.Open(saveFileDialog.FileName, IO.FileMode.Open)
+            Using stream = IO.File.Open(saveFileDialog.FileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
                 ' The extension check ignores case. Every other extension, including files picked
-                ' under All Files, is parsed as XAML.
+                ' under All Files, is parsed as XAML, as the save writes it; content that is not
+                ' XAML is loaded as plain text.
                 If IO.Path.GetExtension(saveFileDialog.FileName).ToLower() = ".rtf" Then
                     range.Load(stream, DataFormats.Rtf)
                 Else
-                    range.Load(stream, DataFormats.Xaml)
+                    Try
+                        range.Load(stream, DataFormats.Xaml)
+                    Catch ex As Exception
+                        stream.Position = 0
+                        range.Load(stream, DataFormats.Text)
+                    End Try
                 End If
             End Using
         End If
@@ -132,12 +138,12 @@ Public Class obmezaVisorQueryJsonFlowDocument
                 Else
                     range.Save(stream, DataFormats.Xaml)
                 End If
-                ' Opens the saved file in the application the shell associates with its extension.
-                If abrirappdoc Then
-                    System.Diagnostics.Process.Start(saveFileDialog.FileName)
-                End If
 
             End Using
+            ' Opens the saved file in the application the shell associates with its extension.
+            If abrirappdoc Then
+                System.Diagnostics.Process.Start(saveFileDialog.FileName)
+            End If
         End If
     End Sub
 
@@ -160,7 +166,7 @@ Public Class obmezaVisorQueryJsonFlowDocument
 
         ' Words of all regions and lines are flattened, so the OCR's own grouping plays no part in
         ' the layout.
-        Dim words = p.regions.SelectMany(Of zalvaLin.obmezaProcessOCR.Line)(Function(x) x.lines).SelectMany(Of zalvaLin.obmezaProcessOCR.Word)(Function(x) x.words)
+        Dim words = DirectCast(p, zalvaLin.obmezaProcessOCR.OCRcognitive).regions.SelectMany(Of zalvaLin.obmezaProcessOCR.Line)(Function(x) x.lines).SelectMany(Of zalvaLin.obmezaProcessOCR.Word)(Function(x) x.words)
 
         ' Count runs the query once, and the sort below runs it again.
         If words.Count > 0 Then
