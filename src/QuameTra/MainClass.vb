@@ -9,6 +9,10 @@ Public Class MainClass
 	Public Property Productos As ProductosClass
 	Public Property UpdatesInfo As UpdatesInfo Implements IHashUpdateInfo.UpdatesInfo
 
+	' Kept open for the life of the process so the named mutexes stay in place.
+	Private Shared mtxRequiredHeld As Mutex
+	Private Shared mtxOptionalHeld As Mutex
+
 	Public Sub New()
 		Config = QuameTraConfig.LoadOrDefault()
 		Productos = New ProductosClass(Me)
@@ -24,18 +28,18 @@ Public Class MainClass
 			SimpleLog.Log("Obteniendo mutexes ...")
 			Dim createdNew As Boolean = False
 
-			Using mtxRequired As New Mutex(True, mutexNameRequired, createdNew)
+			Dim mtxRequired As New Mutex(True, mutexNameRequired, createdNew)
+			mtxRequiredHeld = mtxRequired
 				If Not createdNew Then
 					If Not mtxRequired.WaitOne(5000) Then Return False
 				End If
-			End Using
 
 			' createdNew is overwritten by this call.
-			Using mtxOptional As New Mutex(True, mutexNameOptional, createdNew)
+			Dim mtxOptional As New Mutex(True, mutexNameOptional, createdNew)
+			mtxOptionalHeld = mtxOptional
 				If Not createdNew Then
 					If Not mtxOptional.WaitOne(5000) Then Return False
 				End If
-			End Using
 
 		Catch ex As Exception
 			SimpleLog.Log(ex.Message)
