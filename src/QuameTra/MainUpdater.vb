@@ -327,9 +327,9 @@ Public Class MainUpdater
     Private Shared Function GetMensajeErrorActualizacionPreviaFallida(ByVal item As IActualizarLibLorvivex) As String
         Dim msg As String
         msg = "Se ha detectado que una actualización previa de " & item.ProductID & " " & item.VersionDisponible & " falló." _
-              & New String(vbCrLf, 2) _
+              & vbCrLf & vbCrLf _
               & "Inicie la actualización manualmente o borre el estado de actualizaciones previas." _
-              & New String(vbCrLf, 2) _
+              & vbCrLf & vbCrLf _
               & "Si el problema persiste contecte con Lorvivex S.L."
         Return msg
     End Function
@@ -478,6 +478,12 @@ Public Class MainUpdater
                 End If
             Next
         Catch ex As Exception
+            SimpleLog.Log(ex.Message)
+            SimpleLog.Log(ex.ToString)
+            If Not Me.Visible Then
+                Me.Visible = True
+            End If
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -577,19 +583,23 @@ Public Class MainUpdater
                 ' before any required product is touched, and the next process starts over.
                 ret = DescargarInstalarQuameTra(optQuameTra)
                 If ret.ErrorCode <> CheckDownloadinstallResultEnum.NoError Then
+                    mutexRequeridos.ReleaseMutex()
                     Return ret
                 End If
                 If ret.MustQuit Then
                     SimpleLog.Log("MustQuit = " & ret.MustQuit.ToString)
+                    mutexRequeridos.ReleaseMutex()
                     Return ret
                 End If
                 SimpleLog.Log("Procesando productos requeridos")
                 ret = DescargarInstalarProductos(listaRequeridos)
                 If ret.ErrorCode <> CheckDownloadinstallResultEnum.NoError Then
+                    mutexRequeridos.ReleaseMutex()
                     Return ret
                 End If
                 If ret.MustQuit Then
                     SimpleLog.Log("MustQuit = " & ret.MustQuit.ToString)
+                    mutexRequeridos.ReleaseMutex()
                     Return ret
                 End If
                 ' ReleaseMutex must run on the thread that acquired the mutex. Here that is the
@@ -694,10 +704,19 @@ Public Class MainUpdater
                     ' Sleep blocks the calling thread. When called from the UI thread, the window
                     ' does not respond until the wait ends.
                     System.Threading.Thread.Sleep(ms)
-                ' EnCursoEnOtroEquipo neither waits nor counts toward MaxTries. The loop ends only
-                ' on Descargado or once the Error limit is passed.
+                ' EnCursoEnOtroEquipo waits and counts toward MaxTries like Error. The loop ends
+                ' on Descargado or once the retry limit is passed.
                 Case ResultDescargarEnum.EnCursoEnOtroEquipo
                     SimpleLog.Log("ResultDescargarEnum.EnCursoEnOtroEquipo")
+                    If (numRetries > _config.Download.MaxTries) Then
+                        Return updResult
+                    End If
+                    Dim msEnCurso As Integer = rnd.Next(_config.Download.MinMiliSecondsToWait, _config.Download.MaxMiliSecondsToWait)
+                    If Debugger.IsAttached Then
+                        msEnCurso = msEnCurso \ 10000
+                    End If
+                    numRetries += 1
+                    System.Threading.Thread.Sleep(msEnCurso)
                 Case ResultDescargarEnum.Descargado
                     updResult.DownloadResult = ResultDescargarEnum.Descargado
                     SimpleLog.Log("Descarga OK. Saliendo de bucle")
