@@ -79,6 +79,7 @@ Partial Public Class PdfNet
                                 img = Image.GetInstance(strLoc.ToArray())
                                 ' Page size in points is pixels × 72 / dpi, as in the TIFF case.
                                 documento.SetPageSize(New Rectangle(72 * bmp.Width / bmp.HorizontalResolution, 72 * bmp.Height / bmp.VerticalResolution))
+                                documento.NewPage()
                                 img.ScalePercent(((72 / bmp.HorizontalResolution) * 100))
                                 img.SetAbsolutePosition(0, 0)
                                 cb.AddImage(img)
@@ -103,6 +104,7 @@ Partial Public Class PdfNet
                                     img = iTextSharp.text.Image.GetInstance(pic.ToArray)
                                     pic.Close()
                                     documento.SetPageSize(New Rectangle(72 * bmp.Width / bmp.HorizontalResolution, 72 * bmp.Height / bmp.VerticalResolution))
+                                    documento.NewPage()
                                     img.ScalePercent(((72 / bmp.HorizontalResolution) * 100))
                                     img.SetAbsolutePosition(0, 0)
                                     cb.AddImage(img)
@@ -216,10 +218,10 @@ Partial Public Class PdfNet
                         Marshal.Copy(buf, myImageData, 0, sz)
                         FreeImage.CloseMemory(streamTif)
                         Dim iTextSharpImg = Image.GetInstance(myImageData)
-                        ' One scale factor is used for both axes, taken from the X resolution. At
+                        ' Each axis is scaled by its own resolution. At
                         ' 300 dpi this is 24%, so 2480 px become 595.2 pt, the page width set
                         ' above.
-                        iTextSharpImg.ScalePercent(((72.0! / resolucionX) * 100))
+                        iTextSharpImg.ScalePercent(((72.0! / resolucionX) * 100), ((72.0! / FreeImage.GetResolutionY(dib)) * 100))
                         iTextSharpImg.SetAbsolutePosition(0, 0)
                         cb.AddImage(iTextSharpImg, True)
                         ' A dib from LoadEx is freed here. A locked page is unlocked with changed
@@ -229,10 +231,12 @@ Partial Public Class PdfNet
                         Else
                             FreeImage.UnlockPage(multibitmap, dib, False)
                         End If
+                        dib = Nothing
                     End If
                 Next
                 If multibitmap.IsNull = False Then
                     FreeImage.CloseMultiBitmap(multibitmap, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+                    multibitmap = Nothing
                 End If
             Else
                 ' Exit Function still runs the Finally block. document is still Nothing here, and
@@ -245,6 +249,12 @@ Partial Public Class PdfNet
             error500 = True
         Finally
             Try
+                If multibitmap.IsNull = False Then
+                    If dib.IsNull = False Then
+                        FreeImage.UnlockPage(multibitmap, dib, False)
+                    End If
+                    FreeImage.CloseMultiBitmap(multibitmap, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+                End If
                 Try
                     If document IsNot Nothing Then
                         document.Close()
@@ -288,9 +298,9 @@ Partial Public Class PdfNet
         ' to.
         codError = ResolverRuta(rutaPDF)
         Dim document As Document
+        Dim multibitmap As FIMULTIBITMAP
+        Dim dib As FIBITMAP
         Try
-            Dim multibitmap As FIMULTIBITMAP
-            Dim dib As FIBITMAP
 
             If Path.GetExtension(imagentif).ToLower().Contains("tif") Then
                 multibitmap = FreeImage.OpenMultiBitmap(FreeImage.GetFIFFromFilename(imagentif), imagentif, False, True, True, FREE_IMAGE_LOAD_FLAGS.DEFAULT)
@@ -315,15 +325,20 @@ Partial Public Class PdfNet
                 Dim txtTemp As String
                 ' texto is either a path to a .txt file (matched case-sensitively) or the text
                 ' itself. The buffer has Length + 1 bytes, so a trailing zero byte is decoded
-                ' along with the file, as UTF-7.
+                ' along with the file, as UTF-8, or as the system ANSI code page when the bytes
+                ' are not valid UTF-8.
                 If texto.EndsWith(".txt") AndAlso File.Exists(texto) Then
                     Dim Lector As IO.Stream
-                    Lector = New FileStream(texto, FileMode.Open)
+                    Lector = New FileStream(texto, FileMode.Open, FileAccess.Read)
                     Dim buffer(CType(Lector.Length, Integer)) As Byte
                     Try
                         Lector.Read(buffer, 0, buffer.Length)
                         If buffer.Length > 0 Then
-                            txtTemp = System.Text.Encoding.UTF7.GetString(buffer)
+                            Try
+                                txtTemp = New System.Text.UTF8Encoding(False, True).GetString(buffer)
+                            Catch exDecodificar As System.Text.DecoderFallbackException
+                                txtTemp = System.Text.Encoding.Default.GetString(buffer)
+                            End Try
                         End If
                     Finally
                         Lector.Close()
@@ -349,9 +364,9 @@ Partial Public Class PdfNet
                 End If
                 document.Open()
 
-                ' This splits on CR only. In CRLF text each segment keeps a leading LF, which
-                ' quitarBasura keeps as whitespace and Trim then removes.
-                Dim OTemp As String() = txtTemp.Split(ControlChars.Cr)
+                ' CRLF and lone LF line endings are turned into CR first, so every line ending
+                ' gives one segment.
+                Dim OTemp As String() = txtTemp.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr).Split(ControlChars.Cr)
                 Dim LineasArray As Integer = 0
                 Dim TextoTemp As String()
 
@@ -448,10 +463,12 @@ Partial Public Class PdfNet
                         Else
                             FreeImage.UnlockPage(multibitmap, dib, False)
                         End If
+                        dib = Nothing
                     End If
                 Next
                 If multibitmap.IsNull = False Then
                     FreeImage.CloseMultiBitmap(multibitmap, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+                    multibitmap = Nothing
                 End If
             Else
                 ' Code 3 means the first image could not be loaded.
@@ -464,12 +481,23 @@ Partial Public Class PdfNet
             codError = 500
         Finally
             Try
-                ' The empty Catch also covers the case where the exception came before document
-                ' was assigned.
-                document.Close()
+                If multibitmap.IsNull = False Then
+                    If dib.IsNull = False Then
+                        FreeImage.UnlockPage(multibitmap, dib, False)
+                    End If
+                    FreeImage.CloseMultiBitmap(multibitmap, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+                End If
+                ' document is still Nothing when the exception came before it was assigned.
+                If document IsNot Nothing Then
+                    document.Close()
+                End If
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
-            Catch
+            Catch exCerrar As Exception
+                If codError <> 500 Then
+                    m_UltimaExcepcion = exCerrar.Message
+                    codError = 500
+                End If
             End Try
         End Try
         If codError <> 500 Then
