@@ -223,7 +223,7 @@ Public Class ClsConfigUtl
     ''' </summary>
     Public ReadOnly Property ArchivoPelleVanMdb() As String
         Get
-            Dim sRes As String = System.IO.Path.Combine(Me.CarpetaDatos, "PelleVanMdb")
+            Dim sRes As String = System.IO.Path.Combine(Me.CarpetaDatos, "PelleVan.mdb")
             If _elevatedPrivileges Then
                 Return _netUtl.TransformToUnc(sRes)
             Else
