@@ -222,8 +222,8 @@ Public Class ClsIni
         If String.IsNullOrEmpty(str) Then
             fechaPorDefecto = True
         Else
-            ' Parsing uses the current culture, while writes always use dd/MM/yyyy.
-            If (Not DateTime.TryParse(str, fecha)) Then
+            ' Parsing tries the dd/MM/yyyy format used by writes first, then the current culture.
+            If (Not DateTime.TryParseExact(str, "dd/MM/yyyy", Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None, fecha) AndAlso Not DateTime.TryParse(str, fecha)) Then
                 fechaPorDefecto = True
             End If
         End If
@@ -231,7 +231,7 @@ Public Class ClsIni
         If fechaPorDefecto Then
             fecha = defaultValue
             ' Solo escribo en el ini en el caso de que no exista la entrada
-            If (Not Me.ExisteEntrada(sSection, sKeyName)) Then
+            If (Not Me.Exists OrElse Not Me.ExisteEntrada(sSection, sKeyName)) Then
                 str = fecha.ToString("dd/MM/yyyy")
                 Me.WriteEntry(sSection, sKeyName, str)
             End If
