@@ -61,14 +61,14 @@ Public Class ClsPath
         strRta = Combinar2(strCarpeta, strArchivo)
 
         ' A dot is written once whether it ends the file name, starts the extension or neither,
-        ' e.g. "f." with ".txt" gives "f.txt".
+        ' e.g. "f." with ".txt" gives "f.txt". An empty extension adds no dot.
         If strArchivo.EndsWith(".") And strExtension.StartsWith(".") Then
             strRta = strRta & strExtension.Substring(1)
         ElseIf strArchivo.EndsWith(".") And Not strExtension.StartsWith(".") Then
             strRta = strRta & strExtension
         ElseIf Not strArchivo.EndsWith(".") And strExtension.StartsWith(".") Then
             strRta = strRta & strExtension
-        Else
+        ElseIf strExtension <> "" Then
             strRta = strRta & "." & strExtension
         End If
 
@@ -89,7 +89,7 @@ Public Class ClsPath
             strRta = strRta & strExtension
         ElseIf Not strArchivo.EndsWith(".") And strExtension.StartsWith(".") Then
             strRta = strRta & strExtension
-        Else
+        ElseIf strExtension <> "" Then
             strRta = strRta & "." & strExtension
         End If
 
@@ -212,10 +212,10 @@ Public Class ClsPath
         Dim strAux As String
         strAux = FullPath
         ' "C:\a\b\f.txt" has length 12, minus "f.txt" (5) and its separator gives "C:\a\b", then
-        ' dropping the root "C:\" leaves Directory "a\b". The file must sit at least one folder
-        ' below the root: "C:\f.txt" or "f.txt" throws ArgumentOutOfRangeException.
-        strAux = strAux.Substring(0, strAux.Length - System.IO.Path.GetFileName(FullPath).Length - 1)
-        strAux = strAux.Substring(System.IO.Path.GetPathRoot(FullPath).Length)
+        ' dropping the root "C:\" leaves Directory "a\b". A file directly in the root, such as
+        ' "C:\f.txt", or a bare "f.txt" gives an empty Directory.
+        strAux = strAux.Substring(0, Math.Max(0, strAux.Length - System.IO.Path.GetFileName(FullPath).Length - 1))
+        strAux = strAux.Substring(Math.Min(strAux.Length, System.IO.Path.GetPathRoot(FullPath).Length))
         objRta.Directory = strAux
 
         objRta.FileName = System.IO.Path.GetFileNameWithoutExtension(FullPath)
