@@ -39,7 +39,7 @@ Public Class ConnectivityOperations
             wreq.Timeout = _config.ConnectivityCheck.HttpMiliSecondsTimeOut
             ' Error statuses such as 404 or 500 throw WebException and land in the Catch. The Else
             ' branch sees only other non-200 answers.
-            Dim wresp = DirectCast(wreq.GetResponse(), HttpWebResponse)
+            Using wresp = DirectCast(wreq.GetResponse(), HttpWebResponse)
             If wresp.StatusCode = HttpStatusCode.OK Then
                 SimpleLog.Log("Acceso con éxito")
                 Return True
@@ -47,6 +47,7 @@ Public Class ConnectivityOperations
                 SimpleLog.Log("Error en el acceso: " + wresp.StatusDescription)
                 Return False
             End If
+            End Using
         Catch ex As Exception
             SimpleLog.Log("Se ha producido una excepción: " + ex.Message)
             Return False
