@@ -32,6 +32,8 @@ Public Class FileLock
             _fileStream.Lock(0, 100)
             _lockAdquired = True
         Catch ex As Exception
+            _fileStream.Close()
+            _fileStream = Nothing
         End Try
     End Sub
 
