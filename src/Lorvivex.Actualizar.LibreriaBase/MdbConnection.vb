@@ -32,10 +32,11 @@ Public Class MdbConnection
 
         For Each provider In listaProviders
             For Each usPass In listaUsuariosPassword
+                Dim dbConnection As OleDbConnection = Nothing
                 Try
                     Dim connectionString As String = "Provider=" & provider & ";Data Source=" & mdbPath & ";User Id=" & usPass.Key &
                             ";Password=" & usPass.Value & ";Jet OLEDB:System Database=" & _confUtl.ArchivoMdw & ";" & "Persist Security Info=False"
-                    Dim dbConnection = New OleDbConnection With {
+                    dbConnection = New OleDbConnection With {
                         .ConnectionString = connectionString
                     }
                     dbConnection.Open()
@@ -53,6 +54,7 @@ Public Class MdbConnection
                     Next
                     Return dbConnection
                 Catch ex As Exception
+                    If dbConnection IsNot Nothing Then dbConnection.Dispose()
                     '' probamos la siguiente combinacion
                 End Try
             Next
