@@ -28,9 +28,9 @@ Public Class UpdatesInfo
     End Function
 
     Public Shared Function DownloadXml(ByVal localPath As String, ByVal timeOut As Integer) As Boolean
+        Dim tempPath As String = String.Empty
         Try
             Dim ftp As New ClsFtp, mensaje As String = String.Empty, username As String = String.Empty
-            Dim tempPath As String = String.Empty
             Do
                 tempPath = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString & ".xml")
             Loop While File.Exists(tempPath)
@@ -70,6 +70,13 @@ Public Class UpdatesInfo
             SimpleLog.Log(ex.Message)
             SimpleLog.Log(ex.ToString)
             Return False
+        Finally
+            Try
+                If Not String.IsNullOrEmpty(tempPath) AndAlso File.Exists(tempPath) Then
+                    File.Delete(tempPath)
+                End If
+            Catch
+            End Try
         End Try
     End Function
 
@@ -126,6 +133,7 @@ Public Class UpdatesInfo
                         itemExistente.Version = updFromOverride.Version
                         itemExistente.SetupUrl = updFromOverride.SetupUrl
                         itemExistente.Hash = updFromOverride.Hash
+                        itemExistente.Sha256 = updFromOverride.Sha256
                         itemExistente.InstallOnDate = updFromOverride.InstallOnDate
                         itemExistente.Priority = updFromOverride.Priority
                     End If
@@ -143,6 +151,7 @@ Public Class UpdatesInfo
                     itemExistente.Version = updFromLegacy.Version
                     itemExistente.SetupUrl = updFromLegacy.SetupUrl
                     itemExistente.Hash = updFromLegacy.Hash
+                    itemExistente.Sha256 = updFromLegacy.Sha256
                     itemExistente.InstallOnDate = updFromLegacy.InstallOnDate
                     itemExistente.Priority = updFromLegacy.Priority
                 End If
