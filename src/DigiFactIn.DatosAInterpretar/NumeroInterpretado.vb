@@ -130,11 +130,11 @@ Public Class NumeroInterpretado
                 .Replace("No .", "").Replace("N. ", "").Replace("i N0 ", "").Replace("TMN0 ", "").Replace("i ij ", "").Replace(": ij ", "").Replace("j N5", "").Replace(", N5", "").Replace("i No ", "").Replace("I No ", "").Replace(";- NO ", "") _
                 .Replace(",, Na ", "").Replace(", NO", "").Replace(", N", "") _
                 .Replace("I N5", "").Replace("1N5 ", "").Replace("No. ", "").Replace("No ", "").Replace("No", "").Replace("N ", "").Replace("N.- ", "") _
-                .Replace("N0 ", "").Replace("NS ", "").Replace("N9 ", "") _
+                .Replace(".N0 ", "").Replace(",N0 ", "").Replace("N0 ", "").Replace("NS ", "").Replace("N9 ", "") _
                 .Replace("N.0 ", "").Replace("Nu ", "").Replace(" NO ", "") _
                 .Replace("NO ", "").Replace("NQ ", "").Replace("of,", "").Replace("ht,", "").Replace("mo", "").Replace("Num ", "").Replace("m ", "").Replace("DO ", "").Replace("HO ", "") _
                 .Replace("NB ", "").Replace("Num. ", "").Replace("rio", "").Replace("rIo ", "") _
-                .Replace("m0 ", "").Replace("u9 ", "").Replace("mim,", "").Replace("mim.", "").Replace(",. ", "").Replace(".N0 ", "").Replace(",N0 ", "") _
+                .Replace("m0 ", "").Replace("u9 ", "").Replace("mim,", "").Replace("mim.", "").Replace(",. ", "") _
                 .Replace("mm. ", "").Replace("r1o ", "") _
                 .Replace("NP ", "").Replace("f31j ", "").Replace("N0", "").Replace("m0. ", "").Replace("uo. ", "").Replace("ND ", "").Replace("N5 ", "").Replace("N67", "").Replace("NFL", "") _
                 .Replace("Nb ", "").Replace("ENO", "").Replace("NWo ", "").Replace("uo ", "").Replace("ao ", "").Replace("uu ", "").Replace("TNF ", "").Replace("ING ", "").Replace("r19 ", "").Replace("rP ", "").Replace("Ho ", "").Replace("HS ", "").Replace("N2 ", "").Replace("Receptor Factura", "").Replace("Data Factura", "").Trim(" "c)
@@ -142,7 +142,7 @@ Public Class NumeroInterpretado
             ' Short forms are expanded only when no label exists yet; expanding "Fact" inside
             ' an existing "Factura" would give "Facturaura".
             If cadena.Contains("Factura") = False Then
-                cadena = cadena.Replace("Fra ", "Factura").Replace("Fact", "Factura").Replace("fra.", "Factura").Trim(" "c)
+                cadena = cadena.Replace("Fact", "Factura").Replace("Fra ", "Factura").Replace("fra.", "Factura").Trim(" "c)
 
             End If
             'Separamos los diferentes datos que hay en la linea con el numero de factura (por ejemplo Factura habitual 201955)
@@ -368,13 +368,14 @@ Public Class NumeroInterpretado
     Private Sub comprobarFormatoNumero(ByRef facturaHallada As Boolean, ByVal PalabraSinEspacio() As String, ByVal formato As String, ByVal palabraFactura As Boolean)
         Dim SoloPalabras() As String
         Dim caracteresEspacioburbujas As Integer = 0
+        Dim facturaPrevia As Boolean = facturaHallada
         For Each palabra As String In PalabraSinEspacio
             'Esta parte solo buscará dinámicamente si la anterior no ha llegado a la longitud buscada 
             Dim j As Integer = 1
             ' A piece shorter than the pattern is extended by appending the entries that
             ' follow it in the array, without spaces, until it reaches the pattern length or
             ' the entries run out.
-            While palabra.Length < formato.Length And caracteresEspacioburbujas + j < PalabraSinEspacio.Length - 1
+            While palabra.Length < formato.Length And caracteresEspacioburbujas + j < PalabraSinEspacio.Length
                 palabra = palabra & PalabraSinEspacio(caracteresEspacioburbujas + j)
                 j = j + 1
             End While
@@ -393,6 +394,8 @@ Public Class NumeroInterpretado
             Dim integer2 As String = ""
             'En este bucle comprobamos el formato dl número
             For Each sinEspacio In SoloPalabras
+                contadorForm = 0
+                contadorForm2 = 0
                 Dim minuscula As String = sinEspacio.ToLower
                 ' This is checked before the corrections, and the flag lasts across the pieces
                 ' of one entry. With pattern "!!!!", "Factura:Ref1234" records "1234" with
@@ -426,6 +429,7 @@ Public Class NumeroInterpretado
                 ' with a numeric piece marks the invoice found.
                 If formato.Contains("*") Then
                     facturaHallada = False
+                    integer2 = sinEspacio
                     If formato = "!*" AndAlso IsNumeric(sinEspacio) Then
                         facturaHallada = True
                     End If
@@ -489,6 +493,7 @@ Public Class NumeroInterpretado
                     integer2 = ""
                     For Each caracter As Char In sinEspacio
                         recomponerPalabraConFormatoNumeroIndice(formato, sinEspacio, "0"c, "O"c, contadorFormIgual, contadorSinEspacio)
+                        caracter = sinEspacio(contadorSinEspacio)
                         If formatoNumero.Length <= contadorFormIgual Then
                             Exit For
                         End If
@@ -539,6 +544,7 @@ Public Class NumeroInterpretado
             End If
             caracteresEspacioburbujas = caracteresEspacioburbujas + 1
         Next
+        If facturaPrevia Then facturaHallada = True
     End Sub
 
     ''' <summary>
@@ -586,10 +592,10 @@ Public Class NumeroInterpretado
     Private Sub recomponerPalabraConFormatoNumeroIndice(ByVal formato As String, ByRef palabra As String, ByVal caracter As Char, ByVal caracterError As Char, ByVal indiceFormato As Integer, ByVal indicePalabra As Integer)
 
         If formato.Length > indiceFormato AndAlso formato(indiceFormato) = "!" And Char.IsDigit(caracter) And palabra.Length > indicePalabra AndAlso palabra(indicePalabra) = caracterError Then
-            palabra = palabra.Remove(indicePalabra)
+            palabra = palabra.Remove(indicePalabra, 1)
             palabra = palabra.Insert(indicePalabra, caracter)
         ElseIf formato.Length > indiceFormato AndAlso formato(indiceFormato) = "?" And Char.IsLetter(caracter) And palabra.Length > indicePalabra AndAlso palabra(indicePalabra) = caracterError Then
-            palabra = palabra.Remove(indicePalabra)
+            palabra = palabra.Remove(indicePalabra, 1)
             palabra = palabra.Insert(indicePalabra, caracter)
         End If
     End Sub
