@@ -30,7 +30,7 @@ Public Class POCOClientdatavalues
     Public Class POCOClientdatavaluesMetaData
         Public Property Id As Integer
         Public Property IdLicenseClientConfig As Integer
-        Public Property IConfigDataTag As Integer
+        Public Property IdConfigDataTag As Integer
         Public Property Value As String
     End Class
 
