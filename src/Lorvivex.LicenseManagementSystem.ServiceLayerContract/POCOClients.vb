@@ -230,7 +230,7 @@ Public Class POCOClients
         ''' </summary>
         <Required(ErrorMessage:="El CIF es obligatorio")>
         <StringLength(9, MinimumLength:=9, ErrorMessage:="El CIF debe tener 9 dígitos exactamente")>
-        <Remote("CifExists", "Clients", "Nombre de usuario no disponible", HttpMethod:="POST", AdditionalFields:="Id")>
+        <Remote("CifExists", "Clients", HttpMethod:="POST", AdditionalFields:="Id", ErrorMessage:="Nombre de usuario no disponible")>
         Public Property CIF As String
             Get
                 Return _CIF
@@ -320,7 +320,7 @@ Public Class POCOClients
         ''' client-side. A direct service call skips it.
         ''' </summary>
         <Required(ErrorMessage:="El nombre de usuario es obligatorio")> _
-        <Remote("UserNameExists", "Clients", "Nombre de usuario no disponible", HttpMethod:="POST", AdditionalFields:="Id")>
+        <Remote("UserNameExists", "Clients", HttpMethod:="POST", AdditionalFields:="Id", ErrorMessage:="Nombre de usuario no disponible")>
         Public Property UserName As String
             Get
                 Return _UserName
