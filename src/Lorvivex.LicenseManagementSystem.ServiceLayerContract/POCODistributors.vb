@@ -309,7 +309,7 @@ Public Class POCODistributors
         ''' </summary>
         <Required(ErrorMessage:="El NIF/CIF es obligatorio"),
         StringLength(9, MinimumLength:=9, ErrorMessage:="El NIF/CIF debe tener 9 dígitos exactamente"),
-        Remote("CifExists", "Distributors", "CIF ya existente", HTTPMethod:="POST", AdditionalFields:="Id")>
+        Remote("CifExists", "Distributors", ErrorMessage:="CIF ya existente", HTTPMethod:="POST", AdditionalFields:="Id")>
         Public Property CIF() As String
         <Required(ErrorMessage:="El nombre es obligatorio")>
         Public Property Name() As String
@@ -338,7 +338,7 @@ Public Class POCODistributors
         ''' client-side validation enforces it.
         ''' </summary>
         <Required(ErrorMessage:="El nombre de usuario es obligatorio"),
-        Remote("UserNameExists", "Distributors", "Nombre de usuario no disponible", HTTPMethod:="POST", AdditionalFields:="Id")>
+        Remote("UserNameExists", "Distributors", ErrorMessage:="Nombre de usuario no disponible", HTTPMethod:="POST", AdditionalFields:="Id")>
         Public Property UserName() As String
         Public Property Password() As String
         Public Property Fax() As String
