@@ -157,6 +157,7 @@ Public Class CSystemLog
             NodoLog.Attributes("nivel").Value = Configuracion.NivelARegistrar
             ' Date and time are stored as culture-dependent short strings.
             NodoLog.Attributes("fecha").Value = Date.Today.ToShortDateString
+            NodoDLLLog = Nothing
             If Not String.IsNullOrEmpty(NombreDLL) Then
                 NodoDLLLog = NodoLog.AppendChild(xmlConfiguracion.CreateElement("DLL"))
                 NodoDLLLog.Attributes.Append(xmlConfiguracion.CreateAttribute("nombre"))
@@ -206,6 +207,8 @@ Public Class CSystemLog
                     NodoDLLLog.Attributes.Append(xmlConfiguracion.CreateAttribute("hora"))
                     NodoDLLLog.Attributes("nombre").Value = nombreDLL
                     NodoDLLLog.Attributes("hora").Value = Now.ToShortTimeString
+                Else
+                    NodoDLLLog = Nothing
                 End If
             End If
 
@@ -266,11 +269,13 @@ Public Class CSystemLog
         Try
             ' If the processor name already includes a clock speed it is used as is; otherwise the
             ' ~MHz value is appended.
-            If My.Computer.Registry.LocalMachine.OpenSubKey("HARDWARE").OpenSubKey("DESCRIPTION").OpenSubKey("System").OpenSubKey("CentralProcessor").OpenSubKey("0").GetValue("ProcessorNameString").ToString.Trim.ToUpper.Contains("HZ") Then
-                strCPUModel = My.Computer.Registry.LocalMachine.OpenSubKey("HARDWARE").OpenSubKey("DESCRIPTION").OpenSubKey("System").OpenSubKey("CentralProcessor").OpenSubKey("0").GetValue("ProcessorNameString").ToString.Trim
-            Else
-                strCPUModel = My.Computer.Registry.LocalMachine.OpenSubKey("HARDWARE").OpenSubKey("DESCRIPTION").OpenSubKey("System").OpenSubKey("CentralProcessor").OpenSubKey("0").GetValue("ProcessorNameString").ToString.Trim & " " & Val(My.Computer.Registry.LocalMachine.OpenSubKey("HARDWARE").OpenSubKey("DESCRIPTION").OpenSubKey("System").OpenSubKey("CentralProcessor").OpenSubKey("0").GetValue("~MHz")) & " MHZ"
-            End If
+            Using oClaveCPU As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("HARDWARE\DESCRIPTION\System\CentralProcessor\0")
+                If oClaveCPU.GetValue("ProcessorNameString").ToString.Trim.ToUpper.Contains("HZ") Then
+                    strCPUModel = oClaveCPU.GetValue("ProcessorNameString").ToString.Trim
+                Else
+                    strCPUModel = oClaveCPU.GetValue("ProcessorNameString").ToString.Trim & " " & Val(oClaveCPU.GetValue("~MHz")) & " MHZ"
+                End If
+            End Using
 
         Catch : End Try
         Try : strDescripcionSO = My.Computer.Info.OSFullName & " " & Environment.OSVersion.ServicePack
@@ -358,10 +363,11 @@ Public Class CSystemLog
             smSmtp.Send(mmMensaje)
             Return 0
         Catch ex As Exception
+            Dim myZipFile As ICSharpCode.SharpZipLib.Zip.ZipFile = Nothing
             Try
                 Dim strArchivoZip As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "envia a info@empresa.example .zip")
                 Dim arrStrArchivos(1) As String
-                Dim myZipFile As ICSharpCode.SharpZipLib.Zip.ZipFile = ICSharpCode.SharpZipLib.Zip.ZipFile.Create(strArchivoZip)
+                myZipFile = ICSharpCode.SharpZipLib.Zip.ZipFile.Create(strArchivoZip)
                 myZipFile.Password = "<ZIP_PASSWORD>"
                 myZipFile.BeginUpdate()
 
@@ -390,7 +396,12 @@ Public Class CSystemLog
                 ' Stored so the caller can read it through code 500.
                 m_UltimaExcepcion = ex2.Message
                 Return 500
+            Finally
+                If myZipFile IsNot Nothing Then myZipFile.Close()
             End Try
+        Finally
+            mmMensaje.Dispose()
+            smSmtp.Dispose()
         End Try
 
     End Function
