@@ -71,21 +71,10 @@ Partial Public Class ColParametros
         Dim i As Integer
 
         If (Me.m_ArrayParametros IsNot Nothing) Then
-            If (Me.m_ArrayParametros.Length > arrayIndex) Then
-                ReDim Preserve m_ArrayParametros(arrayIndex)
-                i = arrayIndex
-            Else
-                i = Me.m_ArrayParametros.Length
-            End If
-        Else
-            i = 0
+            For i = 0 To Me.m_ArrayParametros.Length - 1
+                array(arrayIndex + i) = Me.m_ArrayParametros(i)
+            Next
         End If
-
-        For Each P As CParametro In array
-            ReDim Preserve m_ArrayParametros(i)
-            Me.m_ArrayParametros(i) = P
-            i += 1
-        Next
     End Sub
 
     Public ReadOnly Property Count As Integer Implements System.Collections.Generic.ICollection(Of CParametro).Count
