@@ -225,6 +225,7 @@ Public Module M_Arrays
         For Each DirectorioHijo As String In IO.Directory.GetDirectories(rutaRaiz)
             CopiarDirectorio(DirectorioHijo, IO.Path.Combine(rutaDestino, DirectorioHijo.Substring(DirectorioHijo.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)))
         Next
+        Return True
     End Function
 
 
