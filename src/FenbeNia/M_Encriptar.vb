@@ -50,7 +50,7 @@ Public Module M_Encriptar
 
         ' Creando los streams de entrada y salida
         Dim fsin As FileStream = New FileStream(fileIn, FileMode.Open, FileAccess.Read)
-        Dim fsout As FileStream = New FileStream(fileOut, FileMode.OpenOrCreate, FileAccess.Write)
+        Dim fsout As FileStream = New FileStream(fileOut, FileMode.Create, FileAccess.Write)
 
         ' Password de encriptación
         ' Creando el objeto de encriptación
@@ -126,7 +126,7 @@ Public Module M_Encriptar
 
         ' Creando el stream de entrada y salida
         Dim fsin As FileStream = New FileStream(fileIn, FileMode.Open, FileAccess.Read)
-        Dim fsout As FileStream = New FileStream(fileOut, FileMode.OpenOrCreate, FileAccess.Write)
+        Dim fsout As FileStream = New FileStream(fileOut, FileMode.Create, FileAccess.Write)
 
         'Desencriptando
         Dim pdb As PasswordDeriveBytes = New PasswordDeriveBytes(Password, Encoding.ASCII.GetBytes("SALT_PLACEHOLDER"))
@@ -143,15 +143,19 @@ Public Module M_Encriptar
         Dim buffer(bufferLen - 1) As Byte
         Dim bytesRead As Integer
 
-        Do
-            ' Leamos los datos del input file y desencriptamos y escribimos al output file
-            bytesRead = fsin.Read(buffer, 0, bufferLen)
-            cs.Write(buffer, 0, bytesRead)
-        Loop While Not bytesRead = 0
+        Try
+            Do
+                ' Leamos los datos del input file y desencriptamos y escribimos al output file
+                bytesRead = fsin.Read(buffer, 0, bufferLen)
+                cs.Write(buffer, 0, bytesRead)
+            Loop While Not bytesRead = 0
 
-        ' Cerramos el input y el output files
-        cs.Close()
-        fsin.Close()
+            ' Cerramos el input y el output files
+            cs.Close()
+        Finally
+            fsin.Close()
+            fsout.Close()
+        End Try
 
     End Sub
 
