@@ -274,10 +274,12 @@ Public Class FrmBuscarDocumento
         ' process open once the main UI closes.
         launchBusqueda.SetApartmentState(Threading.ApartmentState.STA)
         launchBusqueda.IsBackground = True
-        ' A thread start takes a single argument, so the four values are packed into one Object
+        ' A thread start takes a single argument, so the values are packed into one Object
         ' array. Buscar unpacks them by position, so the order must stay: message, users, plugins,
-        ' option.
-        launchBusqueda.Start(New Object() {sMensaje, arrayUsuarios, ColPluginsBusqueda, ItemOpcion})
+        ' option, then the search mode and the values read from the controls.
+        launchBusqueda.Start(New Object() {sMensaje, arrayUsuarios, ColPluginsBusqueda, ItemOpcion, _
+                                           rbBuscarID.Checked, rbBuscarFecha.Checked, txtIDDoc.Text, _
+                                           dtpFechaSeleccionada.Value, txtValor.Text})
 
     End Sub
 
@@ -290,6 +292,12 @@ Public Class FrmBuscarDocumento
         Dim arrayUsuarios() As FenbeNia.CUsuario = objetos(1)
         Dim ColPluginsBusqueda As ColItem = objetos(2)
         Dim ItemOpcion As PririLia.CItem = objetos(3)
+        Dim bBuscarID As Boolean = objetos(4)
+        Dim bBuscarFecha As Boolean = objetos(5)
+        Dim sIDDoc As String = objetos(6)
+        Dim dFecha As Date = objetos(7)
+        Dim sValor As String = objetos(8)
+        Dim sCriterio As String = ""
         Dim ColBusqueda As PririLia.ColItem
         ' One collection is shared by every user's search, so all results end up in a single
         ' FrmResultados window.
@@ -312,18 +320,18 @@ Public Class FrmBuscarDocumento
                     MessageBox.Show("Advertencia: " & ObjGestPlug.UltimaExcepcion, "Advertencia en Gestión de Plugin", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
 
-                If rbBuscarID.Checked Then
-                    sMensaje = sMensaje + "| Búsqued a través de ID: " + txtIDDoc.Text
-                    ObjGestPlug.buscarDocumento(txtIDDoc.Text, ColBusqueda)
-                ElseIf rbBuscarFecha.Checked Then
-                    sMensaje = sMensaje + "| Búsqued a través de Fehca: " + dtpFechaSeleccionada.Value
+                If bBuscarID Then
+                    sCriterio = "| Búsqued a través de ID: " + sIDDoc
+                    lRet = ObjGestPlug.buscarDocumento(sIDDoc, ColBusqueda)
+                ElseIf bBuscarFecha Then
+                    sCriterio = "| Búsqued a través de Fehca: " + dFecha
                     ' The date is passed as separate year, month and day, so the time part of the
                     ' picker is not used.
-                    ObjGestPlug.buscarDocumento(dtpFechaSeleccionada.Value.Year, dtpFechaSeleccionada.Value.Month, dtpFechaSeleccionada.Value.Day, ColBusqueda)
+                    lRet = ObjGestPlug.buscarDocumento(dFecha.Year, dFecha.Month, dFecha.Day, ColBusqueda)
                 Else
-                    sMensaje = sMensaje + "| Búsqued a través de Opciones:" +
-                    " 1) Opcion: " + ItemOpcion.Texto + ", 2) Valor: " + txtValor.Text
-                    ObjGestPlug.buscarDocumento(ItemOpcion.Valor, txtValor.Text, ColBusqueda)
+                    sCriterio = "| Búsqued a través de Opciones:" +
+                    " 1) Opcion: " + ItemOpcion.Texto + ", 2) Valor: " + sValor
+                    lRet = ObjGestPlug.buscarDocumento(ItemOpcion.Valor, sValor, ColBusqueda)
                 End If
 
                 If lRet > 0 Then
@@ -337,6 +345,7 @@ Public Class FrmBuscarDocumento
                 ObjGestPlug.LogOut()
             End If
         Next
+        sMensaje += sCriterio
         ' The form is re-enabled before the results dialog opens, because ShowDialog blocks this
         ' thread until that dialog closes.
         habilitarForm()
