@@ -112,6 +112,7 @@ Public Class FrmEnviarDocumento
   ' topmost.
   FrmNuevoUsuario.TopMost = TopMost
   FrmNuevoUsuario.ShowDialog()
+  FrmNuevoUsuario.Dispose()
 
   'Cargamos los Plugins disponibles para el Consumidor
   ReCargarPlugins()
@@ -199,7 +200,7 @@ Public Class FrmEnviarDocumento
      MessageBox.Show("Excepción: " & ObjGestPlug.UltimaExcepcion, "Excepción en Gestión de Plugin", MessageBoxButtons.OK, MessageBoxIcon.Error)
     Else
      If iRes < 0 Then MessageBox.Show("Advertencia: " & ObjGestPlug.UltimaExcepcion, "Advertencia en Gestión de Plugin", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-     ObjGestPlug.CargarDocumento(txtDocumento.Text, TipoDoc, ColAdjuntos)
+     iRes = ObjGestPlug.CargarDocumento(txtDocumento.Text, TipoDoc, ColAdjuntos)
      If iRes > 0 Then
       MessageBox.Show("Excepción: " & ObjGestPlug.UltimaExcepcion, "Excepción en Gestión de Plugin", MessageBoxButtons.OK, MessageBoxIcon.Error)
      ElseIf iRes < 0 Then
