@@ -81,12 +81,16 @@ Public Class FrmGestUsuario
             Dim Password As String = ""
             ' Each item's Valor must hold a CConector, or this cast throws.
             oPlugin = CType(cmbPlugins.SelectedItem, CItem).Valor
-            ' The fields change only when loading returns 0. Otherwise they keep the previous
-            ' connector's values.
+            ' The fields take the loaded values when loading returns 0. Otherwise they are
+            ' cleared.
             If oPlugin.CargarUsuario(txtCodUsuario.Text, Nombre, Dominio, Password) = 0 Then
                 txtNombre.Text = Nombre
                 txtDominio.Text = Dominio
                 txtPassword.Text = Password
+            Else
+                txtNombre.Text = ""
+                txtDominio.Text = ""
+                txtPassword.Text = ""
             End If
         End If
     End Sub
@@ -163,6 +167,10 @@ Public Class FrmGestUsuario
                         ' rejected.
                         btnModificar_Click(btnModificar, New System.EventArgs)
                     End If
+                End If
+            Else
+                If (txtNombre.Text <> "" OrElse txtDominio.Text <> "" OrElse txtPassword.Text <> "") AndAlso MessageBox.Show("¿Desea modificar los datos del usuario?", "Formulario Gestión de Usuario", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
+                    btnModificar_Click(btnModificar, New System.EventArgs)
                 End If
             End If
 
