@@ -120,7 +120,7 @@ Public Class FrmGestUsuarios
             ' already 0, so the first connector's data is loaded for the new user. Setting 0 needs
             ' at least one connector in the list.
             cmbPluginUsuario.SelectedIndex = -1
-            cmbPluginUsuario.SelectedIndex = 0
+            If cmbPluginUsuario.Items.Count > 0 Then cmbPluginUsuario.SelectedIndex = 0
             '-----------------------
         Else
             grpUsuario.Enabled = False
