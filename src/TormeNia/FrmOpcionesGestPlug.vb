@@ -105,8 +105,9 @@ Public Class FrmOpcionesGestPlug
 
     Private Sub btnGestPlug_Click(sender As Object, e As EventArgs) Handles btnGestPlug.Click
         ' User management works on this same manager instance.
-        Dim frmUsuarios As New FrmGestUsuarios(ObjGestPlug)
-        frmUsuarios.ShowDialog()
+        Using frmUsuarios As New FrmGestUsuarios(ObjGestPlug)
+            frmUsuarios.ShowDialog()
+        End Using
     End Sub
 
     Private Sub btnQuitarPlug_Click(sender As Object, e As EventArgs) Handles btnQuitarPlug.Click
