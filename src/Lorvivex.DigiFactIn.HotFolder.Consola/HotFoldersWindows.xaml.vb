@@ -127,7 +127,7 @@ Public Class HotFoldersWindows
             ' Children(0) is the logo image, because it is the first child added to the card's
             ' grid. RestaurarCardStyle and the card-click handler rely on the same order.
             sender.parent.Children(0).Stretch = Stretch.Fill
-            sender.Parent.ToolTip = "HotFolder Seleccionado"
+            sender.Parent.Parent.ToolTip = "HotFolder Seleccionado"
             sender.parent.Children(0).Opacity = 0.6
             Dim strRutaXml As String = item.Content.ToString
             ActualizarHotFolderSeleccionado(strRutaXml)
@@ -196,6 +196,7 @@ Public Class HotFoldersWindows
         For Each itemCard As Card In TiposDocumento.Children
             itemCard.Content.Children(0).Stretch = Stretch.None
             itemCard.Content.Children(0).Opacity = 1
+            itemCard.Content.Children(1).ClearValue(Control.BackgroundProperty)
             itemCard.ToolTip = "Click para seleccionar este HotFolder."
         Next
 
@@ -242,6 +243,10 @@ Public Class HotFoldersWindows
             Dim mainW As New MainWindow(rutaFile)
             mainW.ShowDialog()
             ContenedorP.IsEnabled = True
+            ActualizarHotFolderSeleccionado(rutaFile)
+            TiposDocumento.Children.Clear()
+
+            CargarElementos()
         Catch ex As Exception
             MessageBox.Show("Error: " & ex.Message, "DigiFactIn.HotFolder.Consola", MessageBoxButton.OK, MessageBoxImage.Information)
         End Try
