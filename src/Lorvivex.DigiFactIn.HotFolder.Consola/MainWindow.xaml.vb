@@ -58,10 +58,10 @@ Public Class MainWindow
     Private Sub AceptarBtn_Click(sender As Object, e As RoutedEventArgs)
         ActualizarConfiguracion()
         Dim resultado As String = MeConf.ValidarConfiguracion()
-        MeConf.GuardarConfiguracion()
         ' The window closes only when validation returns exactly "Ok". Any other text is shown to
         ' the user as the reason.
         If resultado = "Ok" Then
+            MeConf.GuardarConfiguracion()
             Me.Close()
         Else
             MessageBox.Show("Configuración No Valida: " & vbCr & resultado, "Configuración no valida", MessageBoxButton.OK, MessageBoxImage.Information)
