@@ -25,7 +25,7 @@ Public Class ntnUsePdfSing
     ''' </summary>
     Public Function GetPDFBytes(ByVal strRutaPdf As String) As Byte()
         Dim pdfbytes As Byte()
-        Using FileStream As FileStream = File.Open(strRutaPdf, FileMode.Open)
+        Using FileStream As FileStream = File.Open(strRutaPdf, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             FileStream.Position = 0 'Reinicia la posición del flujo de datos
             pdfbytes = _ntnPdfSing.ToByteArray(FileStream)
         End Using
