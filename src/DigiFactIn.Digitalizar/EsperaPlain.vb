@@ -3,6 +3,7 @@ Public Module EsperaPlain
     Public i As New FrmEsperaPlain
 
     Dim EsperaPlainLabelText As String = ""
+    Dim EsperaPlainMostrada As New ManualResetEvent(False)
     'Así para que me deje ponerle mensajes de espera diferentes según el momento del trámite.
 
     Public Function ComenzarEsperaPlain(Optional labeltext As String = "Cargando contenido...") As Boolean
@@ -20,7 +21,9 @@ Public Module EsperaPlain
         ' Windows Forms needs a single-threaded apartment on any thread that creates and shows a
         ' form.
         mthread.SetApartmentState(ApartmentState.STA)
+        EsperaPlainMostrada.Reset()
         mthread.Start()
+        EsperaPlainMostrada.WaitOne()
         Return True
     End Function
 
@@ -29,9 +32,11 @@ Public Module EsperaPlain
             i = New FrmEsperaPlain()
             i.TopMost = False
             i.changeLabel(EsperaPlainLabelText)
+            AddHandler i.Shown, Sub(sender As Object, e As System.EventArgs) EsperaPlainMostrada.Set()
             ' ShowDialog runs this thread's message loop until cerrar closes the form.
             i.ShowDialog()
         Catch ex As Exception
+            EsperaPlainMostrada.Set()
             Try
                 terminarEsperaPlain()
             Catch ex2 As Exception
