@@ -27,8 +27,8 @@ Public Class FrmConfigSubidaWebApiLorvivex
         txtPassServicio.Text = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "PASSSERVICE", String.Empty)
 
         ' These defaults match the values restored when validation fails in btnAceptar_Click.
-        tbNumReintentos.Text = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "REINTENTOS", "2")
-        tbRetardo.Text = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "TEMPORIZADOR", "500")
+        tbNumReintentos.Text = If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "REINTENTOS", "2"), "2")
+        tbRetardo.Text = If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "TEMPORIZADOR", "500"), "500")
         txtPassServicio.Text = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "PASSSERVICE", String.Empty)
         If Not String.IsNullOrEmpty(txtUrlServicio.Text) And Not String.IsNullOrEmpty(txtUsuarioServicio.Text) And Not String.IsNullOrEmpty(txtPassServicio.Text) Then
             EsperaPlain.ComenzarEsperaPlain("Comprobando usuario y contraseña")
@@ -37,6 +37,7 @@ Public Class FrmConfigSubidaWebApiLorvivex
             LoginWebApi_Click(Nothing, Nothing)
             EsperaPlain.terminarEsperaPlain()
         End If
+        hayCambios = False
 
     End Sub
 
@@ -89,6 +90,8 @@ Public Class FrmConfigSubidaWebApiLorvivex
             If MessageBox.Show("Hay cambios sin guardar. " & vbNewLine & "¿Está seguro que desea salir?", "Atención", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = System.Windows.Forms.DialogResult.OK Then
                 Close()
             End If
+        Else
+            Close()
         End If
     End Sub
 
