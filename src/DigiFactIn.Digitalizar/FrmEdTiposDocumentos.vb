@@ -18,8 +18,8 @@ Public Class FrmEdTiposDocumentos
         Dim nuevoTipoDocumento As New FrmInputBox("Introduzca el tipo de documento que desea añadir", "Añadir Tipos de Documentos")
         Dim result As DialogResult = nuevoTipoDocumento.ShowDialog
         If result = Windows.Forms.DialogResult.OK Then
-            ' Duplicates are checked only against list box items, by exact equality.
-            If lstBTiposDocumentos.Items.Contains(nuevoTipoDocumento.txtEntrada.Text) = True Then
+            ' Duplicates are checked against list box items and the collection's types, by exact equality.
+            If lstBTiposDocumentos.Items.Contains(nuevoTipoDocumento.txtEntrada.Text) = True OrElse TipoExiste(nuevoTipoDocumento.txtEntrada.Text) Then
                 MessageBox.Show("El Tipo de Documento que intenta añadir ya está en la lista", "Intento de Duplicidad de Tipo de Documento", MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Exclamation)
             Else
                 lstBTiposDocumentos.Items.Add(nuevoTipoDocumento.txtEntrada.Text)
@@ -34,6 +34,13 @@ Public Class FrmEdTiposDocumentos
         End If
 
     End Sub
+
+    Private Function TipoExiste(ByVal tipo As String) As Boolean
+        For Each tipoExistente In TiposDocumentos
+            If CStr(tipoExistente.Tipo) = tipo Then Return True
+        Next
+        Return False
+    End Function
 
     Private Sub btnGuardar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGuardar.Click
 
