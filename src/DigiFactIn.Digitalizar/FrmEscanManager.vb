@@ -107,9 +107,10 @@ Public Class FrmEscanManager
         For Each TipoDoc In TiposDocumentos
             If (TipoDoc.tipo <> "Factura Electrónica") Then ComboTipoDocumento.Items.Add(TipoDoc)
         Next
-        ' This throws when the list is empty. In the constructor the outer Catch shows the message
-        ' and the settings loop is skipped.
-        ComboTipoDocumento.SelectedIndex = 0
+        ' When the list is empty nothing is selected.
+        If ComboTipoDocumento.Items.Count > 0 Then
+            ComboTipoDocumento.SelectedIndex = 0
+        End If
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object,
@@ -143,6 +144,7 @@ Public Class FrmEscanManager
             TiposDocumentos = frmtipoDoc.TiposDocumentos
             cargarTiposDocumentos()
         End If
+        frmtipoDoc.Dispose()
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
@@ -163,6 +165,7 @@ Public Class FrmEscanManager
     Private Sub btnSubida_Click(sender As Object, e As EventArgs) Handles btnSubida.Click
         Dim frm As FrmConfigSubidaWebApiLorvivex = New FrmConfigSubidaWebApiLorvivex()
         frm.ShowDialog()
+        frm.Dispose()
 
         ' The registry flags are read again so the icon and certificate match what is stored after
         ' the dialog closes.
@@ -199,6 +202,7 @@ Public Class FrmEscanManager
     Private Sub Button3_Click_1(sender As Object, e As EventArgs) Handles btnDocDigitizer.Click
         Dim frm As PriviTix.FrmDocDigitizer = New PriviTix.FrmDocDigitizer()
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     Private Sub FrmEscanManager_Enter(sender As Object, e As EventArgs) Handles Me.Enter
@@ -208,6 +212,7 @@ Public Class FrmEscanManager
     Private Sub FrmEscanManager_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         ' The flag is read again on every activation, so a change made while another window had
         ' focus shows up here.
+        If DigiFactin Is Nothing Then Exit Sub
         VerificarDocDigitizer()
     End Sub
 
