@@ -155,7 +155,7 @@ Public Class KodakPro
                                 Return Nothing
                             Else
                                 Dim fileInfo = New FileInfo(archivosKodakPro.ListaArchivos(0))
-                                If DateDiff(DateInterval.Minute, fileInfo.LastWriteTime, archivosKodakPro.UltimaModificacionImagen) > 2 Then
+                                If Math.Abs(DateDiff(DateInterval.Minute, fileInfo.LastWriteTime, archivosKodakPro.UltimaModificacionImagen)) > 2 Then
                                     MessageBox.Show("El documento no se ha digitalizado en un proceso ininterrumpido desde un canal seguro homologado, no se puede certificar." & vbCr & "No coinciden las fechas del lote y las del archivo.",
                                                     "Error. Documento orígen no válido",
                                                     MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
