@@ -87,6 +87,7 @@ Namespace My
                     Dim mScan As Boolean = False
                     Dim mCarpetaGuardar As String = ""
                     Dim mFileNameGuardar As String = ""
+                    Dim mArchivos As New List(Of String)
                     For index As Integer = 0 To e.CommandLine.Count - 1
                         Select Case e.CommandLine(index).ToString
                             Case "/organo"
@@ -146,6 +147,8 @@ Namespace My
                                     index += 1
                                     mFileNameGuardar = e.CommandLine(index).ToString
                                 End If
+                            Case Else
+                                If index < e.CommandLine.Count - 1 Then mArchivos.Add(e.CommandLine(index).ToString)
                         End Select
                     Next
 
@@ -161,9 +164,9 @@ Namespace My
                     End If
 
 
-                    For index As Integer = 0 To e.CommandLine.Count - 2
-                        LogearApp.AñadirLog("Procesar Archivo -> " + e.CommandLine(index).ToString)
-                        resultAux = ProcesarArchivo(e.CommandLine(index).ToString, "", mPaginaSeparadora, mPaginaSeparadoraFirma, mCodigoSeparadorPag, mUsarNumPag, mNumPag, mCodigoBarras, mTipoDocumento)
+                    For Each mArchivo As String In mArchivos
+                        LogearApp.AñadirLog("Procesar Archivo -> " + mArchivo)
+                        resultAux = ProcesarArchivo(mArchivo, "", mPaginaSeparadora, mPaginaSeparadoraFirma, mCodigoSeparadorPag, mUsarNumPag, mNumPag, mCodigoBarras, mTipoDocumento)
                         If resultAux = False Then Exit For
                     Next
 
