@@ -153,7 +153,7 @@ Class CImportesFactura
 			End If
 		End If
 
-		' The result is the exact check again, with no tolerance.
+		' The result is the same check again.
 		If ValidarTotalBaseImponible() Then
 			bResultado = True
 		End If
@@ -343,7 +343,7 @@ Class CImportesFactura
 				If CImportesFacturasHelper.PareceMejorLeidoBaseImpoQueImporteIva(TotalFactura, _ImporteIva, _BaseImponible, PorcentajeIVA) Then
 					' Parece q ue el Iva esta mal leido.
 					'Recalcular el Iva
-					ReCalcularBaseImponible()
+					RecalcularImporteIva()
 					TotalBaseImponibleCalculada = True
 
 				Else
@@ -361,10 +361,10 @@ Class CImportesFactura
 		End If
 	End Sub
 	''' <summary>
-	''' Exact Double comparison with no rounding, so sums must match to the last binary digit.
+	''' Compares total and sum rounded to 2 decimals, so binary rounding noise does not count.
 	''' </summary>
 	Friend Function ValidarTotalBaseImponible() As Boolean
 		'Debe comparar que la suma de la base impooible más el importe del iva = al total.
-		Return (_TotalBaseImponible = _BaseImponible + _ImporteIva)
+		Return (Math.Round(_TotalBaseImponible, 2) = Math.Round(_BaseImponible + _ImporteIva, 2))
 	End Function
 End Class
