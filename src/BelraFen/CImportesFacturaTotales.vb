@@ -189,12 +189,12 @@ Class CImportesFacturaTotales
 
 	End Sub
 	''' <summary>
-	''' Must match exactly. The check adds the three band totals plus Suplidos and subtracts
+	''' Must match to the cent. The check adds the three band totals plus Suplidos and subtracts
 	''' Retencion: 121 + 11 + 0 + 5 - 2 = 135. BaseExenta, OtrosSuman and OtrosRestan are not part
 	''' of it, and absent bands add 0.
 	''' </summary>
 	Friend Function ValidarTotalFactura() As Boolean
-		Return _TotalFactura = _ImportesBaseGeneral.TotalBaseImponible + _ImportesBaseReducido.TotalBaseImponible +
-			_ImportesBaseSuperReducido.TotalBaseImponible + _Suplidos - _Retencion
+		Return Math.Round(_TotalFactura, 2) = Math.Round(_ImportesBaseGeneral.TotalBaseImponible + _ImportesBaseReducido.TotalBaseImponible +
+			_ImportesBaseSuperReducido.TotalBaseImponible + _Suplidos - _Retencion, 2)
 	End Function
 End Class
