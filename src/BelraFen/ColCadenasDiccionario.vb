@@ -36,7 +36,10 @@ Public Class ColCadenasDiccionario
     ''' <para>Dada una <paramref name="item"/>,determina si esta se encuentra en la colección </para>
     ''' </summary>
     Public Function Contains(item As String) As Boolean Implements ICollection(Of String).Contains
-        Return mItemDicc.Contains(item)
+        For Each s As Object In mItemDicc
+            If CStr(s) = item Then Return True
+        Next
+        Return False
     End Function
 
     ''' <summary>
@@ -65,7 +68,12 @@ Public Class ColCadenasDiccionario
     Public Function Remove(item As String) As Boolean Implements ICollection(Of String).Remove
         ' Any Collection error is ignored and True is returned either way.
         On Error Resume Next
-        mItemDicc.Remove(item)
+        For n As Integer = 1 To mItemDicc.Count
+            If CStr(mItemDicc.Item(n)) = item Then
+                mItemDicc.Remove(n)
+                Exit For
+            End If
+        Next
         Remove = True
     End Function
 
