@@ -404,10 +404,10 @@ L1: Resume L0
     Dim NIFTEMPORAL As String
     Dim moResultado As New ColCadenasDiccionario
 
-    Const EXP_REG_WEB_NUEVA = "((www|w.+?w|ww.+?)\.[a-zA-Z0-9_\-\.]+)((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(( [a-zA-Z0-9\-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)"
+    Const EXP_REG_WEB_NUEVA = "((www|w.+?w|ww.+?)\.[a-zA-Z0-9_\-\.]+)((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([a-zA-Z0-9\-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)"
     Const EXP_REG_WEB4 = "(www|w.+?w|ww.+?|w)\.{1}.*"
     ' The closing \s cannot be an ordinary space, since every space has already become a dot.
-    Const EXP_REG_ULTIMA = "(ht|f)tp(s?)\:\/\/[0-9a-zA-Z]([-.\w]*[0-9a-zA-Z])*(:(0-9)*)*(\/?)( [a-zA-Z0-9\-\.\?\,\'\/\\\+&amp;%\$#_]*)?\s"
+    Const EXP_REG_ULTIMA = "(ht|f)tp(s?)\:\/\/[0-9a-zA-Z]([-.\w]*[0-9a-zA-Z])*(:[0-9]*)*(\/?)( [a-zA-Z0-9\-\.\?\,\'\/\\\+&amp;%\$#_]*)?\s"
 
 
     '1 Reemplazamos buscamos www#
