@@ -299,7 +299,7 @@ L1:
         On Error GoTo L1
         If Valor Is Nothing Then
             ncc = "0" : Exit Function
-        ElseIf Valor = "" Then
+        ElseIf Not IsNumeric(Valor) AndAlso Valor = "" Then
             ncc = "0" : Exit Function
         End If
         ncc = Str(Valor)
@@ -747,6 +747,7 @@ L1:
                             ' A token that is not digits-only ends the group; the pending digits
                             ' are inserted after item i, just before f, whatever their length.
                             unCol.Add(cad, , , i) 'El grupo lo fuerza el valor rep
+                            i = i + 1
                         End If
                         cad = ""
                     End If
@@ -793,7 +794,7 @@ L1:
         ObtenerColeccionItem = unCol
         Exit Function
 L0:
-        Resume
+        Return unCol
     End Function
 
     Function EsSimboloMonedaObmeza(ByVal strcad As String) As Boolean
@@ -860,13 +861,13 @@ L0:
         On Error GoTo L0
         ' Longer runs are replaced first so each pass shrinks what earlier ones left: eight spaces
         ' become three after the first pass and one after the three-space pass.
+        strcad = Replace(strcad, vbTab, " ")
         strcad = Replace(strcad, "      ", " ")
         strcad = Replace(strcad, "      ", " ")
         strcad = Replace(strcad, "     ", " ")
         strcad = Replace(strcad, "    ", " ")
         strcad = Replace(strcad, "   ", " ")
         strcad = Replace(strcad, "  ", " ")
-        strcad = Replace(strcad, vbTab, " ")
         Return strcad
 L0:
     End Function
@@ -1025,7 +1026,8 @@ L0:
                                     End If
                                     resultado = CDbl(strvalor)
                                 Else
-                                    ' Several dots: "1.234.5" becomes "1.234,5", 1234.5; otherwise
+                                    ' Several dots: one or two digits after the last dot make it
+                                    ' decimal, so "1.234.5" becomes "1.234,5", 1234.5; otherwise
                                     ' the dots group thousands and "1.234.567" is 1234567.
                                     If Len(strvalor) - posPunto = 0 Or Right(strvalor, 1) = "." Then
                                         If Len(strvalor) - posPunto2 < 3 Then
@@ -1037,7 +1039,7 @@ L0:
                                     ElseIf Left(Right(strvalor, 2), 1) = "." Then
                                         strvalor = Left(strvalor, Len(strvalor) - 2) & "," & Right(strvalor, 1)
                                         resultado = CDbl(strvalor)
-                                    ElseIf Left(Right(strvalor, 3), 1) = "," Then
+                                    ElseIf Left(Right(strvalor, 3), 1) = "." Then
                                         strvalor = Left(strvalor, Len(strvalor) - 3) & "," & Right(strvalor, 2)
                                         resultado = CDbl(strvalor)
                                     Else
@@ -1072,7 +1074,7 @@ L0:
                                     If Len(strvalor) - posPunto < 3 Then
                                         strvalor = Replace(strvalor, ".", "-")
                                         strvalor = Replace(strvalor, ",", ".")
-                                        strvalor = Replace(strvalor, "-", ".")
+                                        strvalor = Replace(strvalor, "-", ",")
                                         resultado = CDbl(strvalor)
                                     Else
                                         posPunto2 = InStr(posPunto + 1, strvalor, ".")
@@ -1173,9 +1175,9 @@ L2:
                     If cad <> "" And ultimoAnadido <> cad Then
                         unCol.Add(cad)
                         ultimoAnadido = cad
-                        cad = ""
-                        numespacios = 0
                     End If
+                    cad = ""
+                    numespacios = 0
                 End If
             End If
         Next
@@ -1187,7 +1189,7 @@ L2:
         ObtenerColeccionItemTelefono = unCol
         Exit Function
 L0:
-        Resume
+        Return unCol
     End Function
 
     ''' <summary>
