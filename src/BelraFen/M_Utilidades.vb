@@ -128,9 +128,9 @@ Module M_Utilidades
                                 End If
                             Next
 
-                            ' As written, every 4-digit year keeps its last two digits ("2016"
-                            ' becomes "16"), and a 3-digit year keeps its last digit.
-                            If anio.Length = 4 AndAlso Not (CInt(anio.Substring(0, 2)) = 19 AndAlso CInt(anio.Substring(0, 2)) = 20) OrElse anio.Length = 3 Then
+                            ' A 4-digit year not starting with 19 or 20 keeps its last two digits,
+                            ' and a 3-digit year keeps its last digit.
+                            If anio.Length = 4 AndAlso Not (CInt(anio.Substring(0, 2)) = 19 OrElse CInt(anio.Substring(0, 2)) = 20) OrElse anio.Length = 3 Then
                                 anio = anio.Substring(2, anio.Length - 2)
                             End If
 
@@ -248,7 +248,7 @@ Module M_Utilidades
                         End If
                     Next
 
-                    If anio.Length = 4 AndAlso Not (CInt(anio.Substring(0, 2)) = 19 AndAlso CInt(anio.Substring(0, 2)) = 20) OrElse anio.Length = 3 Then
+                    If anio.Length = 4 AndAlso Not (CInt(anio.Substring(0, 2)) = 19 OrElse CInt(anio.Substring(0, 2)) = 20) OrElse anio.Length = 3 Then
                         anio = anio.Substring(2, anio.Length - 2)
                     End If
 
