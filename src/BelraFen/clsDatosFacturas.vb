@@ -671,17 +671,21 @@ L1:
         Next
         mColeccionItemsTelefono = Nothing
         If Not IsNothing(strcad) Then
-            If EsFecha(strcad) = "" Then
+            If IsDate(EsFecha(strcad)) Then
                 Me.m_colFechas.Add(strcad)
             End If
         End If
         If InStr(1, UCase(strcad), "W") > 0 Then
             Dim strcadLimpia As String = QUITARCARACTERESNOIMPRIMIBLES(strcad)
-            colWEB = ExpresionesRegularesNET.ProcesarWEBExpR(QUITARCARACTERESNOIMPRIMIBLES(strcadLimpia))
+            For Each varWEB As Object In ExpresionesRegularesNET.ProcesarWEBExpR(QUITARCARACTERESNOIMPRIMIBLES(strcadLimpia))
+                m_colWEB.Add(varWEB)
+            Next
         End If
         If InStr(1, strcad, "@") > 0 Then
             Dim strcadLimpia As String = QUITARCARACTERESNOIMPRIMIBLES(strcad)
-            colEmail = ProcesarEMAILExpR(strcadLimpia)
+            For Each varEmail As Object In ProcesarEMAILExpR(strcadLimpia)
+                m_colEmail.Add(varEmail)
+            Next
         End If
 
         ' NIteminicioTelefono is the 1-based position of the current token in ColItems, a VB
@@ -1116,8 +1120,11 @@ L1:
             ' Comparing a Short with Nothing tests for 0. When all three configured rates are
             ' non-zero, the percentages read from the text are tried as well as the three rates.
             If Not m_cteTipoIVAGeneral = Nothing And Not m_cteTipoIVAReducido = Nothing And Not m_cteTipoIVASuperReducido = Nothing Then
-                mColporcentajes = m_colPorcentajes
-                mColporcentajes.RemoveDuplicados()
+                mColporcentajes = New ColCadenasDiccionario
+                m_colPorcentajes.RemoveDuplicados()
+                For Each objPorcentaje As Object In m_colPorcentajes
+                    mColporcentajes.Add(objPorcentaje)
+                Next
                 mColporcentajes.Add(m_cteTipoIVAGeneral)
                 mColporcentajes.Add(m_cteTipoIVAReducido)
                 mColporcentajes.Add(m_cteTipoIVASuperReducido)
@@ -1211,7 +1218,7 @@ L1:
                                         ' the gap. Example at 21 %: 33.33 × 0.21 = 7.00; against a
                                         ' total of 40.34 the gap is 0.01.
                                         dbIvaCalculado = Math.Round(dbPorcentaje * Math.Round(inValorPorcentaje / 100, 2), 2)
-                                        If (Math.Round(Abs(dbPorcentaje + dbIvaCalculado - dbMonedaItem + CalcularRetencion(dbPorcentaje, NumeroPorcentajes)), 2) = 0.01 Or Math.Round(Abs(dbPorcentaje + dbIvaCalculado - dbMonedaItem + CalcularRetencion(dbPorcentaje, NumeroPorcentajes)), 2) = 0.02 Or Math.Round(Abs(dbPorcentaje + dbIvaCalculado - dbMonedaItem + CalcularRetencion(dbPorcentaje, NumeroPorcentajes)), 2) = 0.03) And dbIvaCalculado > Math.Round(Abs(dbPorcentaje + dbIvaCalculado - dbMonedaItem + CalcularRetencion(dbPorcentaje, NumeroPorcentajes)), 2) Then
+                                        If (Math.Round(Abs(dbPorcentaje + dbIvaCalculado - dbMonedaItem - CalcularRetencion(dbPorcentaje, NumeroPorcentajes)), 2) = 0.01 Or Math.Round(Abs(dbPorcentaje + dbIvaCalculado - dbMonedaItem - CalcularRetencion(dbPorcentaje, NumeroPorcentajes)), 2) = 0.02 Or Math.Round(Abs(dbPorcentaje + dbIvaCalculado - dbMonedaItem - CalcularRetencion(dbPorcentaje, NumeroPorcentajes)), 2) = 0.03) And dbIvaCalculado > Math.Round(Abs(dbPorcentaje + dbIvaCalculado - dbMonedaItem - CalcularRetencion(dbPorcentaje, NumeroPorcentajes)), 2) Then
                                             dbBase = dbPorcentaje
                                             dbiva = inValorPorcentaje
                                             dbImporte = dbIvaCalculado
@@ -1383,7 +1390,7 @@ L1:
                                                     End If
                                                     ContIvaGeneral = ContIvaGeneral + 1
                                                 Else
-                                                    If dbBase + dbImporte = dbTotal Then
+                                                    If Math.Round(dbBase + dbImporte, 2) = dbTotal Then
                                                         resdbBaseGeneral = dbBase
                                                         resdbTipoIVAGeneral = inValorPorcentaje
                                                         resdbImpIVAGeneral = dbImporte
@@ -1509,7 +1516,7 @@ L1:
                                                     End If
                                                     ContIvaSuperReducido = ContIvaSuperReducido + 1
                                                 Else
-                                                    If dbBase + dbImporte = dbTotal Then
+                                                    If Math.Round(dbBase + dbImporte, 2) = dbTotal Then
                                                         resdbBaseSuperReducido = dbBase
                                                         resdbTipoIVASuperReducido = dbiva
                                                         resdbImpIVASuperReducido = dbImporte
@@ -1575,11 +1582,11 @@ L1:
                     Else
                         resdbTotalFactura = Math.Round(resdbTotalSuperReducido + resdbTotalReducido + resdbTotalGeneral, 2)
                     End If
-                    ' The invoice-wide exempt-base search receives the summed bucket totals as its
+                    ' The invoice-wide exempt-base search receives the summed bucket bases as its
                     ' first argument. It may rewrite resdbTotalFactura through the ByRef total;
                     ' when no amount fits, it returns 0 and the total keeps its value.
                     If _FacturaConBaseExenta Then
-                        Dim dbBaseFactura As Double = Math.Round(resdbTotalSuperReducido + resdbTotalReducido + resdbTotalGeneral, 2)
+                        Dim dbBaseFactura As Double = Math.Round(resdbBaseSuperReducido + resdbBaseReducido + resdbBaseGeneral, 2)
                         Dim dbIvaFactura As Double = Math.Round(resdbImpIVASuperReducido + resdbImpIVAReducido + resdbImpIVAGeneral, 2)
                         Dim dbRetencionFactura As Double = resdbImporteRetencion
                         Dim dbTotalFactura As Double = resdbTotalFactura
