@@ -235,7 +235,7 @@ Public Class CertificarDoc
                 szEx = Excepciones(4)
                 Return 4
             Finally
-                flujoSalida.Close()
+                If (flujoSalida IsNot Nothing) Then flujoSalida.Close()
             End Try
             Try
                 ' The written file is loaded back to confirm it holds a readable certificate. On
