@@ -174,7 +174,7 @@ Public Class CanalHotFolderParametrosNombreArchivo
         ElseIf cont > 5 Then
             Throw New ExcepcionCanalSeguro(ExcepcionCanalSeguro.DiccMensajesCanalSeguro(3))
         End If
-        If String.IsNullOrEmpty(FechaDoc) AndAlso Not Separador.Contains("contador") AndAlso Not Separador.Contains("codigobarras") Then
+        If String.IsNullOrEmpty(FechaDoc) AndAlso Not Separador.ToLower.Contains("contador") AndAlso Not Separador.ToLower.Contains("codigobarras") Then
             AddColetillaPdfCertificado = True
         Else
             AddColetillaPdfCertificado = False
@@ -204,10 +204,10 @@ Public Class CanalHotFolderParametrosNombreArchivo
         Return False
     End Function
     ''' <summary>
-    ''' A date part must be longer than 10 characters and numeric.
+    ''' A date part must have at least 8 characters and be numeric.
     ''' </summary>
     Private Function EsfechaDoc(ByVal Scad As String) As Boolean
-        If Scad.Length > 10 AndAlso IsNumeric(Scad) Then
+        If Scad.Length >= 8 AndAlso IsNumeric(Scad) Then
             Return True
         End If
         Return False
