@@ -25,8 +25,8 @@ Friend Class UsepriviTix
 End Class
 
 ''' <summary>
-''' A constructor failure is only shown in a message box. GetImageData reads the field directly, not
-''' the lazy property.
+''' A constructor failure is only shown in a message box. GetImageData reads through the lazy
+''' property.
 ''' </summary>
 Class ntnUseObdeMex
     Private _ntnPdfToTif As Helpers
@@ -51,6 +51,6 @@ Class ntnUseObdeMex
     End Sub
 
     Public Function GetImageData(ByVal PdfByte As Byte(), ByVal Pwd As String) As Helpers.PdfData
-        Return _ntnPdfToTif.GetDataFromPDF(PdfByte, Pwd)
+        Return ntnPdfToTif.GetDataFromPDF(PdfByte, Pwd)
     End Function
 End Class
