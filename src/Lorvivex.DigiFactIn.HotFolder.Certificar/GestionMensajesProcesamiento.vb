@@ -123,7 +123,7 @@ Public Class GestionMensajesProcesamiento
         ' left unchanged.
         Dim indice As Integer = MensajeResultadoProceso.IndexOf(";")
         If indice > 0 Then
-            PdfCertificado = MensajeResultadoProceso.Substring(0, indice - 1)
+            PdfCertificado = MensajeResultadoProceso.Substring(0, indice)
             ' Takes everything after ";". For "ab;cd", indice is 2 and the count is 5 - 2 - 1 = 2,
             ' giving "cd".
             MensajeResultadoProceso = MensajeResultadoProceso.Substring(indice + 1, MensajeResultadoProceso.Length - indice - 1)
