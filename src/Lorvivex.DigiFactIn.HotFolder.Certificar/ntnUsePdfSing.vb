@@ -35,9 +35,9 @@ Public Class ntnUsePdfSing
     Public Function GetPDFBytes(ByVal strRutaPdf As String) As Byte()
         Dim byteArray() As Byte
 
-        ' Throws if the file is missing. This overload requests read-write access with no
-        ' sharing, so a read-only or locked file fails here.
-        Using stream = System.IO.File.Open(strRutaPdf, IO.FileMode.Open)
+        ' Throws if the file is missing. The file is opened for reading only and shared with
+        ' other readers and writers.
+        Using stream = System.IO.File.Open(strRutaPdf, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
             stream.Position = 0
 
             byteArray = _ntnPdfSing.ToByteArray(stream)
