@@ -17,8 +17,8 @@ Public Class ntnUsepriviTix
     End Property
     Const ProgId_Name As String = "DigiFactIn.Digitalizar"
     ''' <summary>
-    ''' A creation failure is only logged. The property retries on its next access, but most methods
-    ''' below use _cUSerF directly.
+    ''' A creation failure is only logged. The property retries on its next access, and the methods
+    ''' below read it before using _cUSerF directly.
     ''' </summary>
     Sub New()
         Try
@@ -42,7 +42,7 @@ Public Class ntnUsepriviTix
         Dim Mensresult As New List(Of String)
         ' An empty list means failure, with the reason in UltimaExcepcion. Each returned entry is
         ' either a certified PDF path or an error text containing ";".
-        Mensresult = _cUSerF.ProcesarArchivoHotFolder(PdfDoc.PDFByte,
+        Mensresult = CUSerF.ProcesarArchivoHotFolder(PdfDoc.PDFByte,
                                                       "<CLAVE_CANAL_SEGURO>",
                                                       PdfDoc.DatosNomArchivo.TipoDocumento,
                                                       PdfDoc.DatosNomArchivo.Separador,
@@ -85,9 +85,9 @@ Public Class ntnUsepriviTix
             'Subimos los PDF si hay configuración.
             If (UsepriviTix.UseUserfact.CUSerF.OpcionesSubirWebApi.FirmarWebApi = True Or UsepriviTix.UseUserfact.CUSerF.OpcionesSubirWebApi.SubirWebApiFirmado = True) Then
                 If Listasubir.Count > 0 Then
-                    ' The upload outcome becomes the result, so a failed upload keeps the source
+                    ' A failed upload also makes the result False, so it keeps the source
                     ' folder in place.
-                    ResulProceso = EnvioWebapiHotFolder(Listasubir, PdfDoc)
+                    ResulProceso = EnvioWebapiHotFolder(Listasubir, PdfDoc) And ResulProceso
 
                 End If
             End If
@@ -98,15 +98,24 @@ Public Class ntnUsepriviTix
     End Function
 
     ''' <summary>
-    ''' Only errors in starting the thread are caught here. The return value of
-    ''' ProcesarArchivoDigiFactIn is discarded.
+    ''' Errors in starting the thread and in processing on the thread are caught here. The return
+    ''' value of ProcesarArchivoDigiFactIn is discarded.
     ''' </summary>
     Public Sub ProcesarArchivoHilo(pdfdoc As DocumentoPDF)
         Try
-            ' Relaxed delegate conversion binds the function to ParameterizedThreadStart, and the
-            ' object passed to Start arrives as DocumentoPDF.
-            Dim hilo As New System.Threading.Thread(AddressOf ProcesarArchivoDigiFactIn)
-            hilo.Start(pdfdoc) 'Iniciar el hilo y pasar el documento como parámetro
+            ' The lambda captures the document and runs the processing on the new thread.
+            Dim hilo As New System.Threading.Thread(Sub()
+                                                        Try
+                                                            ProcesarArchivoDigiFactIn(pdfdoc)
+                                                        Catch exHilo As Exception
+                                                            AñadirLog("Error ProcesarArchivoHilo: " & exHilo.ToString, pdfdoc.RutaFile)
+                                                            If My.Settings.NotificacionesNoProcesados Or My.Settings.NoProcesados Then
+                                                                Dim MesSalHilo As New GestionMensajesProcesamiento(pdfdoc, "Error al procesar " & exHilo.Message, False)
+                                                                FormCert.UseFormCer.MostrarDocNoPorcesados(MesSalHilo)
+                                                            End If
+                                                        End Try
+                                                    End Sub)
+            hilo.Start() 'Iniciar el hilo con el documento
         Catch ex As Exception
             AñadirLog("Error ProcesarArchivoHilo: " & ex.Message, pdfdoc.RutaFile)
             AñadirLog("Error ProcesarArchivoHilo: " & ex.ToString, pdfdoc.RutaFile)
