@@ -194,6 +194,7 @@ Class CActualizador
     Private WithEvents fdescarga As FrmProgresoDescarga
     Private cancelarDescarga As Boolean = False
     Private HFormDescarga As System.Threading.Thread
+    Private formDescargaLista As New System.Threading.ManualResetEvent(False)
 
     Private Sub Download(
             ByVal uri As [String],
@@ -253,14 +254,21 @@ Class CActualizador
             Throw New ApplicationException(String.Format(
                 "Error descargando el fichero (Exception={0})", ex.Message), ex)
         Finally
-            reader.Close()
-            writer.Close()
+            If reader IsNot Nothing Then reader.Close()
+            If writer IsNot Nothing Then writer.Close()
         End Try
         Me.cerrarFormDescarga()
     End Sub
     Private Sub hiloAbrirFormDescarga()
-        Me.fdescarga = New FrmProgresoDescarga
-        Application.Run(Me.fdescarga)
+        Dim f As FrmProgresoDescarga = Nothing
+        Try
+            f = New FrmProgresoDescarga
+            Dim h As IntPtr = f.Handle
+            Me.fdescarga = f
+        Finally
+            Me.formDescargaLista.Set()
+        End Try
+        Application.Run(f)
     End Sub
     Private Delegate Sub _actualizarFormDescarga(ByVal porcentaje As Integer)
     Private Sub actualizarFormDescarga(ByVal porcentaje As Integer)
@@ -295,7 +303,9 @@ Class CActualizador
             Me.HFormDescarga = New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf hiloAbrirFormDescarga))
             Me.HFormDescarga.IsBackground = True
             Me.HFormDescarga.SetApartmentState(Threading.ApartmentState.STA)
+            Me.formDescargaLista.Reset()
             Me.HFormDescarga.Start()
+            Me.formDescargaLista.WaitOne()
             Download(Actualizacion.Fichero, System.IO.Path.Combine(DirectorioDescarga, System.IO.Path.GetFileName(Actualizacion.Fichero)), AddressOf actualizarFormDescarga)
         Catch ex As Exception
             cerrarFormDescarga()
@@ -308,7 +318,7 @@ Class CActualizador
             Return New Date(Integer.Parse(strTimeStamp.Substring(0, 4)), Integer.Parse(strTimeStamp.Substring(4, 2)), Integer.Parse(strTimeStamp.Substring(6, 2)))
         Catch
         End Try
-        Return Now
+        Return Date.MinValue
     End Function
     Private Sub ComprobarSiTiempoMaximo()
         If Now.Subtract(TimeStampToDate(UltimaComprobacion)).Days >= PeriodoMaximo Then
