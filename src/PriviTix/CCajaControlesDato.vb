@@ -600,7 +600,7 @@ Friend Class CCajaControlesDato
                 Cuenta = Me.ZonaRef.Plantilla.CuentaExplotacion
             Else
                 ncontrol = Me.DatoRef
-                Cuenta = Me.DatoRef.ColDatos.Factura.CuentaExplotacion
+                If Not Me.DatoRef.ColDatos.Factura Is Nothing Then Cuenta = Me.DatoRef.ColDatos.Factura.CuentaExplotacion
             End If
             Try
                 ' The synonym offer applies only when the stored value is a real read text, not
@@ -726,7 +726,7 @@ Friend Class CCajaControlesDato
                                     Me.ZonaRef.Dato.Tipo.idTipoDato = 23 OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 24 OrElse
                                     Me.ZonaRef.Dato.Tipo.idTipoDato = 43) Then
             Me.ZonaRef.CambiarTipo(CZona.ETipoZona.ZonaManual)
-            If Me.ZonaRef.Dato.Tipo.idTipoDato = 19 Then
+            If tipo.idTipoDato = 19 Then
                 Me.ZonaRef.Plantilla.Terminada = False
             End If
             Me.ZonaRef.Plantilla.AddZona(CZona.ETipoZona.ZonaOCR, tipo, iva, Me.ZonaRef.OrdOCR, Me.ZonaRef.Pagina)
@@ -1221,7 +1221,10 @@ Friend Class CCajaControlesDato
                 LineasDetalleCajaControles = frm.ConDataSource
             End If
 
-            ' "Revisadas" is written whatever the dialog result. cntrl_MouseDoubleClick recognises
+            If Not valor.ColDatos.Factura Is Nothing Then
+                If valor.ColDatos.Factura.bFacturaFirmada = True Then Return
+            End If
+            ' On an unsigned invoice, "Revisadas" is written whatever the dialog result. cntrl_MouseDoubleClick recognises
             ' this text, and "Leídas", to reopen the lines editor.
             ponerDato("Revisadas")
         Else
