@@ -36,7 +36,7 @@ Friend Class CCajaTipoDato
             Else
                 btnModificar.Enabled = False
                 btnEliminar.Enabled = False
-                lbTexto.Text = CType(value, Item).Texto
+                lbTexto.Text = If(value Is Nothing, String.Empty, CType(value, Item).Texto)
                 Me.m_TipoDato = value
             End If
         End Set
@@ -88,12 +88,13 @@ Friend Class CCajaTipoDato
             Exit Sub
         End If
 
-        Dim frm As New FrmAddCampo(oTipoDato)
+        Using frm As New FrmAddCampo(oTipoDato)
 
-        ' The event carries no argument and is raised only when the dialog returns OK.
-        If frm.ShowDialog() = DialogResult.OK Then
-            RaiseEvent ModificadoTipoDato()
-        End If
+            ' The event carries no argument and is raised only when the dialog returns OK.
+            If frm.ShowDialog() = DialogResult.OK Then
+                RaiseEvent ModificadoTipoDato()
+            End If
+        End Using
     End Sub
     Private Sub btnEliminar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEliminar.Click
         RaiseEvent EliminadoTipoDato(TipoDato)
