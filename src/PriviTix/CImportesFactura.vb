@@ -266,7 +266,7 @@ Friend Class CImportesFactura
         Dim dCalcularImporteIVAs As Double = 0.0
         'si el total y la base tiene su valor calculamoe el iva
         If _TotalBaseImponible > 0 AndAlso _BaseImponible > 0 Then
-            If Math.Abs(_TotalBaseImponible - (_BaseImponible * PorcentajeIVA) - _BaseImponible) < 1 Then
+            If Math.Abs(_TotalBaseImponible - (_BaseImponible * PorcentajeIVA / 100) - _BaseImponible) < 1 Then
                 dCalcularImporteIVAs = _TotalBaseImponible - _BaseImponible
                 bCorrectoRegImporte = True
             Else
@@ -291,7 +291,7 @@ Friend Class CImportesFactura
             _BaseImponibleCalculada = True
         ElseIf _BaseImponible > 0 Then
             ' si solo tenemos la base suponemos que la base hay decimales
-            _TotalBaseImponible = _BaseImponible * (PorcentajeIVA + 1)
+            _TotalBaseImponible = _BaseImponible * (PorcentajeIVA / 100 + 1)
             dCalcularImporteIVAs = _TotalBaseImponible - _BaseImponible
             _TotalBaseImponibleCalculada = True
         End If
