@@ -21,8 +21,8 @@ Friend Class CImportesFacturaTotales
             Return Math.Round(_TotalFactura, 2)
         End Get
         Set(ByVal Value As Double)
-            ActualizarTotalFacturaEnBasesImponibles()
             _TotalFactura = Value
+            ActualizarTotalFacturaEnBasesImponibles()
         End Set
     End Property
 
@@ -31,8 +31,8 @@ Friend Class CImportesFacturaTotales
             Return _FechaFactura
         End Get
         Set(ByVal Value As Date)
-            ActualizarFehaEnBasesImponibles()
             _FechaFactura = Value
+            ActualizarFehaEnBasesImponibles()
         End Set
     End Property
 
@@ -208,7 +208,7 @@ Friend Class CImportesFacturaTotales
     End Sub
 
     ''' <summary>
-    ''' Compares the unrounded invoice total, suplidos and retention against the rounded band
+    ''' Compares the unrounded invoice total, exempt base, suplidos and retention against the rounded band
     ''' totals, with exact equality. Absent bands add zero. For example, bands of 121 and 110 with
     ''' suplidos 5 and retention 15 give 221.
     ''' </summary>
@@ -216,6 +216,7 @@ Friend Class CImportesFacturaTotales
         Return _TotalFactura = _ImportesBaseGeneral.TotalBaseImponible + _
             _ImportesBaseReducido.TotalBaseImponible + _
             _ImportesBaseSuperReducido.TotalBaseImponible + _
+            _BaseExenta + _
             _Suplidos - _
             _Retencion
     End Function
