@@ -1,6 +1,6 @@
 ''' <summary>
-''' Rates are percentages, so 21 means 21%. The fraction is rounded to two decimals before use, so
-''' 10.5 is rounded from 0.105. Results are rounded to 2 places with Math.Round's default rounding
+''' Rates are percentages, so 21 means 21%. The fraction is used without rounding, so
+''' 10.5 gives 0.105. Results are rounded to 2 places with Math.Round's default rounding
 ''' to even.
 ''' </summary>
 Module CImportesFacturasHelper
@@ -9,27 +9,27 @@ Module CImportesFacturasHelper
 
 
         ' Example: total 121 at 21 gives 121 / 1.21 = 100, then 100 × 0.21 = 21.00.
-        Return Math.Round(((Total / Math.Round(1 + (PorcentajeIva / 100), 2)) * Math.Round((PorcentajeIva / 100), 2)), 2)
+        Return Math.Round(((Total / (1 + (PorcentajeIva / 100))) * (PorcentajeIva / 100)), 2)
 
     End Function
 
     Public Function CalculoImporteIvaSoloconBase(BaseImpo As Double, PorcentajeIva As Double) As Double
 
         ' Example: base 100 at 21 gives 21.00.
-        Return Math.Round(BaseImpo * Math.Round((PorcentajeIva / 100), 2), 2)
+        Return Math.Round(BaseImpo * (PorcentajeIva / 100), 2)
 
     End Function
 
     Public Function CalculoBaseImponibleSoloconTotal(Total As Double, PorcentajeIva As Double) As Double
 
         ' Example: total 121 at 21 gives 121 / 1.21 = 100.00.
-        Return Math.Round((Total / Math.Round(1 + (PorcentajeIva / 100), 2)), 2)
+        Return Math.Round((Total / (1 + (PorcentajeIva / 100))), 2)
 
     End Function
 
     Public Function CalculoBaseImponibleSoloconIva(PImporteIVa As Double, PorcentajeIva As Double) As Double
 
-        ' Unlike the other functions, this one divides by the unrounded rate. Example: 21 × 100 /
+        ' Like the other functions, this one uses the unrounded rate. Example: 21 × 100 /
         ' 21 = 100. A rate of 0 gives Infinity, or NaN when the amount is also 0, not an
         ' exception.
         Return Math.Round((PImporteIVa * 100) / PorcentajeIva, 2)
@@ -39,7 +39,7 @@ Module CImportesFacturasHelper
     Public Function CalculoTotalSoloconBase(BaseImpo As Double, PorcentajeIva As Double) As Double
 
         ' Only the VAT part is rounded; the base is added as given. Example: 100 + 21 = 121.
-        Return BaseImpo + Math.Round(BaseImpo * Math.Round((PorcentajeIva / 100), 2), 2)
+        Return BaseImpo + Math.Round(BaseImpo * (PorcentajeIva / 100), 2)
 
     End Function
 
