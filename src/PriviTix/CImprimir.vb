@@ -38,7 +38,10 @@ Friend Class CImprimir
             ElseIf Not IO.File.Exists(DirImagenAImprimir) Then
                 Throw New Exception("No se encontrado el archivo a imprimir")
             Else
-                m_ImagenAImprimir = Image.FromFile(DirImagenAImprimir)
+                Using imagenArchivo As Image = Image.FromFile(DirImagenAImprimir)
+                    m_ImagenAImprimir = New Bitmap(imagenArchivo)
+                    m_ImagenAImprimir.SetResolution(imagenArchivo.HorizontalResolution, imagenArchivo.VerticalResolution)
+                End Using
             End If
 
         End If
