@@ -561,6 +561,7 @@ Partial Friend Class CPanelDatos
             If DialogResult.OK <> tx.ShowDialog() Then
                 DLLCOM.CUserFact.MensajesError = "Cancelado por el usuario"
                 MostrarErrores()
+                tx.Dispose()
                 Exit Sub
             End If
 
@@ -574,6 +575,7 @@ Partial Friend Class CPanelDatos
                 MsgBox("El nombre de la plantilla no es válido, porque es igual al nombre de un dispositivo de " & _
                        "Windows " & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "Introduzca otro nombre para la " & _
                        "plantilla", MsgBoxStyle.Exclamation, "Nombre de plantilla no válido")
+                tx.Dispose()
                 tx = New FrmInputBox(My.Resources.Cadenas.TextoPlantillas, My.Resources.Cadenas.TituloPlantilas)
                 tx.txtEntrada.Text = Nombre
 
@@ -582,12 +584,14 @@ Partial Friend Class CPanelDatos
                 If DialogResult.OK <> tx.ShowDialog() Then
                     DLLCOM.CUserFact.MensajesError = "Cancelado por el usuario"
                     MostrarErrores()
+                    tx.Dispose()
                     Exit Sub
                 End If
                 Nombre = tx.txtEntrada.Text
             Loop
+            tx.Dispose()
 
-            PlantillaRef.GuardarPlantillaComo(tx.txtEntrada.Text)
+            PlantillaRef.GuardarPlantillaComo(Nombre)
 
         Catch ex As Exception
             Log(ex)
