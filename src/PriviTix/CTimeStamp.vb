@@ -122,7 +122,7 @@ Friend Class CTimeStamp
             reqStream.Write(requestBytes, 0, requestBytes.Length)
             reqStream.Close()
 
-            Dim tsaResp As System.Net.WebResponse = tsaReq.GetResponse()
+            Using tsaResp As System.Net.WebResponse = tsaReq.GetResponse()
             Dim respStream As Stream = tsaResp.GetResponseStream()
 
             Dim output As Stream = New MemoryStream()
@@ -134,11 +134,13 @@ Friend Class CTimeStamp
                 bytesRead = respStream.Read(buffer, 0, buffer.Length)
             Loop
             encoded = CType(output, MemoryStream).ToArray()
+            End Using
 
             tsResp = New TimeStampResponse(encoded)
             ' Validate throws if the response does not match the request, for example a different
             ' nonce or digest. The catch then makes the method return Nothing.
             tsResp.Validate(tsRequest)
+            If tsResp.TimeStampToken Is Nothing Then Return Nothing
 
             Return tsResp
         Catch ex As Exception
