@@ -325,8 +325,9 @@ Friend Class CZona
                 Dim idzona As Integer = 0
                 idzona = Plantilla.Zonas.Length
                 ReDim Preserve Plantilla.m_Zonas(idzona)
-                ' This zone's id equals its index, unlike the reference zone above.
-                Plantilla.m_Zonas(idzona) = New CZona(Plantilla, idzona, CZona.ETipoZona.ZonaCalculada, datoTotal)
+                ' This zone's id is one above the last zone's id, so it differs from the
+                ' reference zone's id above, which is one above its index.
+                Plantilla.m_Zonas(idzona) = New CZona(Plantilla, Plantilla.m_Zonas(idzona - 1).IdZona + 1, CZona.ETipoZona.ZonaCalculada, datoTotal)
             End If
         End If
 
