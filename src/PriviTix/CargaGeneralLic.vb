@@ -395,7 +395,7 @@ Public Class CContadorSeparadorDocumentos
     End Function
 
     Function SolicitarContador() As Boolean
-        Dim frmcont As New FrmContadorSeparador
+        Using frmcont As New FrmContadorSeparador
         ObtenerContador()
         ' Setting Value outside the control's Minimum and Maximum throws
         ' ArgumentOutOfRangeException.
@@ -407,6 +407,7 @@ Public Class CContadorSeparadorDocumentos
             Return True
         End If
         Return False
+        End Using
     End Function
 
     Sub ObtenerContador()
