@@ -155,7 +155,7 @@ Partial Friend Class CntrlEditImaging
                                     pla.ZonasPuntoCorte.Add(OCRMultiple.RelacionConjuntoFiltrosEstandar.Inferior)
                                 Next
                             Else
-                                ListoriginalRelacionConjuntoFiltrosEstandar = pla.ZonasPuntoCorte
+                                ListoriginalRelacionConjuntoFiltrosEstandar = New List(Of OCRMultiple.RelacionConjuntoFiltrosEstandar)(pla.ZonasPuntoCorte)
                             End If
 
                         End If
@@ -174,7 +174,7 @@ Partial Friend Class CntrlEditImaging
                         If Not ListoriginalRelacionConjuntoFiltrosEstandar Is Nothing Then
 
                             For i As Integer = 0 To pla.ZonasPuntoCorte.Count - 1
-                                If ListoriginalRelacionConjuntoFiltrosEstandar(i) <> pla.ZonasPuntoCorte(i) Then
+                                If i >= ListoriginalRelacionConjuntoFiltrosEstandar.Count OrElse ListoriginalRelacionConjuntoFiltrosEstandar(i) <> pla.ZonasPuntoCorte(i) Then
                                     ' A changed cut point equal to NoSeLee does not raise the event.
                                     If pla.ZonasPuntoCorte(i) <> OCRMultiple.RelacionConjuntoFiltrosEstandar.NoSeLee Then
                                         RaiseEvent ZonaFiltroModificado()
@@ -264,7 +264,8 @@ Partial Friend Class CntrlEditImaging
 
         Catch ex As Exception
             ' Exceptions are logged and swallowed. The caller gets whatever was collected so far,
-            ' and VFalloOCR is left unchanged.
+            ' and VFalloOCR is set to True.
+            VFalloOCR = True
             Log(ex)
         End Try
 
@@ -361,10 +362,10 @@ Partial Friend Class CntrlEditImaging
                 nAnotacionesOCR += 1
                 SeleccionarMarcaOCR(nAnotacionesOCR)
                 ' ReIniciarOCRConcpetos calls back into OcrCompleteReleerConceptos, so the marks
-                ' are walked by recursion until nAnotacionesOCR reaches UltimaMarcaOCR(). Each
-                ' nested level also runs OCRCompletado on the way out. For example, with two marks
-                ' left it runs three times.
+                ' are walked by recursion until nAnotacionesOCR reaches UltimaMarcaOCR(). Only the
+                ' innermost level runs OCRCompletado; outer levels return right after the call.
                 ReIniciarOCRConcpetos()
+                Return True
 
             End If
 
