@@ -35,6 +35,7 @@ Public Module ComDocDigitizer
 
                 If response.status = 202 Then
                     Dim rtaId As Object = Await ObtenerDocDigitizerDocumentID(response.task.id, urlDocDigitizer, keyDocDigitizer)
+                    If rtaId.Status = 303 Then
 
                     Dim response1 As New DocDigitizerDocument
                     response1 = Await _communications.GetDocument(rtaId.task.links.Result)
@@ -42,6 +43,7 @@ Public Module ComDocDigitizer
                     ' The row links the image path, the task id and the id of the document fetched
                     ' from the result link.
                     _localDbSqlite.SaveDocumentDocDigitizer(imagen, response.task.id, response1.Document.Id)
+                    End If
                 End If
 
                 terminarEsperaPlain()
