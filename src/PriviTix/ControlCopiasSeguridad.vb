@@ -106,8 +106,9 @@ Public Class ControlCopiasSeguridad
 
     Public Function CrearBackUpVacio(tipoCopiaSeguridad As TipoCopiaSeguridad) As String
         Dim xml As XmlDocument = New XmlDocument()
-        xml.LoadXml(_ContenidoBackUpVacio(TipoCopiaSeguridad.PROVEEDORES))
-        Dim pathBakVacio = CalcularRutaCopiaSeguridad(TipoCopiaSeguridad.PROVEEDORES)
+        xml.LoadXml(_ContenidoBackUpVacio(tipoCopiaSeguridad))
+        Dim pathBakVacio = CalcularRutaCopiaSeguridad(tipoCopiaSeguridad)
+        TryCreateDirectory(CalcularCarpetaCopiaSeguridad())
         xml.Save(pathBakVacio)
         Return pathBakVacio
     End Function
