@@ -61,7 +61,7 @@ Public Class CAgrFechaIVA
                       Case C_VALOR
                           Try
                             ' A parse failure is only logged and leaves valor at 0.
-                            m_valor= Double.Parse(M_Utilidades.CambiarPuntoPorComa(attr.Value))
+                            m_valor= Double.Parse(attr.Value, System.Globalization.CultureInfo.InvariantCulture)
 
                           Catch ex As Exception
                             M_Global.Log(ex)
