@@ -598,6 +598,7 @@ Public Class CBuscador
                 ' here.
                 bBuscadoEnFacturasCert = True
                 Buscar(NifCuentaExplotacion, NumeroDocumento, NifProveedor, TipoDocumento, PeriodoTributario, ColResultados, FuncionQueAnnadeALaLista)
+                bBuscadoEnFacturasCert = False
             End If
 
         Catch ex As Exception
@@ -731,7 +732,7 @@ Public Class CBuscador
             'proveedor
             If Not String.IsNullOrEmpty(proveedor) Then
                 primero = True
-                xpath += "[@nifproveedor='" & proveedor & "'"
+                xpath += "[@nifproveedor=" & LiteralXPath(proveedor)
             End If
 
             'TipoIva
@@ -751,7 +752,7 @@ Public Class CBuscador
                 ' which takes only the first VAT line. An invoice with lines at 21 and 10
                 ' therefore matches a rate filter of 10, but its amount range is checked only on
                 ' the 21 line.
-                xpath += "REGISTROIVA/@tipoiva='" & TipoIva & "'"
+                xpath += "REGISTROIVA/@tipoiva=" & LiteralXPath(TipoIva)
             End If
 
             'Numero de documento
@@ -774,7 +775,7 @@ Public Class CBuscador
                     ' array.
                     ReDim Preserve o(EliminarCadenasVacias(o))
                     If o.Length = 1 AndAlso NumeroDocumento.StartsWith("*") AndAlso Not NumeroDocumento.EndsWith("*") Then
-                        xpath += "substring(@numfact,string-length(@numfact)-string-length('" & o(0) & "')+1,string-length(@numfact))  = '" & o(0) & "'"
+                        xpath += "substring(@numfact,string-length(@numfact)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & LiteralXPath(o(0))
                     Else
                         ' Any other pattern is split again without removing empty pieces. "A*B"
                         ' gives starts-with 'A' and contains 'B'. "*A*" gives starts-with ''
@@ -784,16 +785,16 @@ Public Class CBuscador
                         o = NumeroDocumento.Split("*"c)
                         For i As Integer = 0 To o.Length - 1
                             If i = 0 Then
-                                xpath += "starts-with(@numfact,'" & o(i) & "')"
+                                xpath += "starts-with(@numfact," & LiteralXPath(o(i)) & ")"
                             Else
-                                xpath += "contains(@numfact,'" & o(i) & "')"
+                                xpath += "contains(@numfact," & LiteralXPath(o(i)) & ")"
                             End If
 
                             If i < o.Length - 1 Then xpath += " and "
                         Next
                     End If
                 Else
-                    xpath += "@numfact='" & NumeroDocumento & "'"
+                    xpath += "@numfact=" & LiteralXPath(NumeroDocumento)
                 End If
             End If
 
@@ -939,11 +940,11 @@ Public Class CBuscador
                             Comprobar = False
                         End If
                     End If
-                    ' The upper date is applied only when it is strictly later than the lower one,
-                    ' comparing the yyyyMMdd text. With both dates set to 20130305, only ">=
-                    ' 20130305" is applied. If the lower date was rejected, it is blank here and
+                    ' The upper date is applied only when it is not earlier than the lower one,
+                    ' comparing the yyyyMMdd text. With both dates set to 20130305, both bounds
+                    ' are applied. If the lower date was rejected, it is blank here and
                     ' the upper date is used alone.
-                    If Comprobar AndAlso Not String.IsNullOrEmpty(FechaDesde) Then Comprobar = (FechaHasta > FechaDesde)
+                    If Comprobar AndAlso Not String.IsNullOrEmpty(FechaDesde) Then Comprobar = (FechaHasta >= FechaDesde)
                     If Comprobar Then
                         If Not primero Then
                             primero = True
@@ -1007,7 +1008,7 @@ Public Class CBuscador
                 ' outside the table are compared as they are. An accented letter never equals its
                 ' plain form: "Ávila" and "AVILA" differ.
                 xpath = xpath & "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " & _
-                "translate(normalize-space(translate('" & CentroAdministrativo & "','aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                "translate(normalize-space(translate(" & LiteralXPath(CentroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
                 'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
                 '   centro administrativo, es decir, no definidos y vacíos.
@@ -1585,14 +1586,14 @@ Public Class CBuscador
                 Dim o() As String = numeroDocumento.Split("*"c)
                 ReDim Preserve o(EliminarCadenasVacias(o))
                 If o.Length = 1 AndAlso numeroDocumento.StartsWith("*") AndAlso Not numeroDocumento.EndsWith("*") Then
-                    xpath += "substring(@numfact,string-length(@numfact)-string-length('" & o(0) & "')+1,string-length(@numfact))  = '" & o(0) & "'"
+                    xpath += "substring(@numerofactura,string-length(@numerofactura)-string-length('" & o(0) & "')+1,string-length(@numerofactura))  = '" & o(0) & "'"
                 Else
                     o = numeroDocumento.Split("*"c)
                     For i As Integer = 0 To o.Length - 1
                         If i = 0 Then
-                            xpath += "starts-with(@numfact,'" & o(i) & "')"
+                            xpath += "starts-with(@numerofactura,'" & o(i) & "')"
                         Else
-                            xpath += "contains(@numfact,'" & o(i) & "')"
+                            xpath += "contains(@numerofactura,'" & o(i) & "')"
                         End If
 
                         If i < o.Length - 1 Then xpath += " and "
@@ -2407,7 +2408,7 @@ Public Class CBuscador
                                         End If
 
                                         If Not String.IsNullOrEmpty(TipoIva) Then
-                                            If CInt(nodo.Item("REGISTROSIVA").Item("REGISTROIVA").Item("TIPOIVA").InnerText) <> CDbl(TipoIva) Then
+                                            If CDbl(nodo.Item("REGISTROSIVA").Item("REGISTROIVA").Item("TIPOIVA").InnerText) <> CDbl(TipoIva) Then
                                                 Continue For
                                             End If
                                         End If
@@ -2698,11 +2699,19 @@ Public Class CBuscador
                     sdirProcesadas = Path.Combine(sdirProcesadas, NifCuentaExplotacion)
                     If Directory.Exists(sdirProcesadas) Then
                         'Buscamos por periodo->proveedor->documento
-                        busquedaEnPeriodos(sdirProcesadas, NumeroDocumento, Proveedores, PeriodoTributario, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, FuncionQueAnnadeALaLista, Nothing)
+                        If String.IsNullOrEmpty(TipoDocumento) Then
+                            busquedaEnPeriodos(sdirProcesadas, NumeroDocumento, Proveedores, PeriodoTributario, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, FuncionQueAnnadeALaLista, Nothing)
+                        Else
+                            busquedaEnPeriodos(sdirProcesadas, NumeroDocumento, Proveedores, PeriodoTributario, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, FuncionQueAnnadeALaLista, Nothing, TipoDocumento)
+                        End If
                     End If
                 Else
                     For Each sdirCuentaEx As String In Directory.GetDirectories(sdirProcesadas)
-                        busquedaEnPeriodos(sdirCuentaEx, NumeroDocumento, Proveedores, PeriodoTributario, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, FuncionQueAnnadeALaLista, Nothing)
+                        If String.IsNullOrEmpty(TipoDocumento) Then
+                            busquedaEnPeriodos(sdirCuentaEx, NumeroDocumento, Proveedores, PeriodoTributario, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, FuncionQueAnnadeALaLista, Nothing)
+                        Else
+                            busquedaEnPeriodos(sdirCuentaEx, NumeroDocumento, Proveedores, PeriodoTributario, TipoIva, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Fecha, FechaDesde, FechaHasta, Total, TotalDesde, TotalHasta, NRegistroIVA, ColResultados, FuncionQueAnnadeALaLista, Nothing, TipoDocumento)
+                        End If
                         If DetenBusqueda Then Exit For
                     Next
 
@@ -2719,6 +2728,7 @@ Public Class CBuscador
                Then
                 bBuscadoEnFacturasCert = True
                 Buscar(NifCuentaExplotacion, NumeroDocumento, Proveedores, TipoDocumento, PeriodoTributario, ColResultados, FuncionQueAnnadeALaLista)
+                bBuscadoEnFacturasCert = False
             End If
 
 
@@ -2798,6 +2808,7 @@ Public Class CBuscador
                 TipoDocumento <> "Factura Certificada" And TipoDocumento <> "Nota de Gasto Certificada" And TipoDocumento <> "Factura Electrónica") Then
                 bBuscadoEnFacturasCert = True
                 Buscar(NifCuentaExplotacion, NumeroDocumento, NifProveedor, TipoDocumento, PeriodoTributario, ColResultados, FuncionQueAnnadeALaLista)
+                bBuscadoEnFacturasCert = False
             End If
         Catch ex As Exception
             Log(ex)
@@ -2873,6 +2884,7 @@ Public Class CBuscador
                 TipoDocumento <> "Factura Certificada" And TipoDocumento <> "Nota de Gasto Certificada" And TipoDocumento <> "Factura Electrónica") Then
                 bBuscadoEnFacturasCert = True
                 Buscar(NifCuentaExplotacion, NumeroDocumento, Proveedores, TipoDocumento, PeriodoTributario, ColResultados, FuncionQueAnnadeALaLista)
+                bBuscadoEnFacturasCert = False
             End If
         Catch ex As Exception
             Log(ex)
@@ -2887,6 +2899,16 @@ Public Class CBuscador
     Public Sub detenerBusqueda()
         DetenBusqueda = True
     End Sub
+
+    ''' <summary>
+    ''' Writes a text as an XPath 1.0 string literal, using concat() when it holds both kinds of
+    ''' quote.
+    ''' </summary>
+    Private Function LiteralXPath(ByVal texto As String) As String
+        If Not texto.Contains("'") Then Return "'" & texto & "'"
+        If Not texto.Contains("""") Then Return """" & texto & """"
+        Return "concat('" & texto.Replace("'", "',""'"",'") & "')"
+    End Function
 
     ''' <summary>
     ''' Builds the period folders to search (the named one if it exists, or all of them) and the
@@ -2964,6 +2986,7 @@ Public Class CBuscador
                 If DetenBusqueda Then Exit For
                 Next
 
+                If DetenBusqueda Then Exit For
             Next
 
         Catch ex As Exception
