@@ -348,7 +348,8 @@ Namespace DLLCOM
 
 
                     Catch ex As Exception
-
+                        Log(ex)
+                        m_UltimaExcepcion = ex.Message
                     End Try
                 End If
             End Set
