@@ -138,7 +138,7 @@ Partial Public Class CConfiguracion
 			If M_Global.SalirDeDigiFactIn Then
 				Return
 			End If
-			' Any exception inside this block is swallowed. Execution then continues with the
+			' Any exception inside this block is logged. Execution then continues with the
 			' document folders, the updater and the save.
 			Try
 				'Verificar la existencia del directorio de configuración de los proveedore 
@@ -426,7 +426,7 @@ Partial Public Class CConfiguracion
 									If Not BackupManager.ExisteBackUp(ControlCopiasSeguridad.TipoCopiaSeguridad.TIPOS_DOCUMENTOS) Then
 										BackupManager.CrearBackUpVacio(ControlCopiasSeguridad.TipoCopiaSeguridad.TIPOS_DOCUMENTOS)
 									End If
-									m_tiposdocumentos_real = BackupManager.RutaUltimaCopiaSeguridad(ControlCopiasSeguridad.TipoCopiaSeguridad.TIPOS_DOCUMENTOS)
+									m_XMLConfigTiposDocumentos = BackupManager.RutaUltimaCopiaSeguridad(ControlCopiasSeguridad.TipoCopiaSeguridad.TIPOS_DOCUMENTOS)
 								End If
 							Else
 								M_Global.SalirDeDigiFactIn = True
@@ -532,7 +532,8 @@ Partial Public Class CConfiguracion
 				End If
 
 
-			Catch
+			Catch ex As Exception
+				M_Global.Log(ex)
 			End Try
 
 
