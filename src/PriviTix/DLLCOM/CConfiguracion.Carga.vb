@@ -393,10 +393,16 @@ Partial Public Class CConfiguracion
                     CUserFact.oGestorPlugins.ConectoresAsociados(pluginlist)
                     Dim encontrado As Boolean = False
                     For Each item In pluginlist
-                        Dim ruta As String = item.Valor.Ruta.ToString
                         ' GetAssemblyName throws if the path is missing or not a .NET assembly.
-                        ' That ends the load in the outer Catch, with the export left unchanged.
-                        Dim asm = Reflection.AssemblyName.GetAssemblyName(ruta)
+                        ' Such a connector is logged and skipped, and the search goes on.
+                        Dim asm As Reflection.AssemblyName = Nothing
+                        Try
+                            Dim ruta As String = item.Valor.Ruta.ToString
+                            asm = Reflection.AssemblyName.GetAssemblyName(ruta)
+                        Catch exRuta As Exception
+                            Log(exRuta)
+                            Continue For
+                        End Try
                         ' A connector whose assembly name matches exactly is what enables the
                         ' electronic-invoice export.
                         If (asm.Name = "ObmezaConectEurobits") Then
@@ -419,7 +425,7 @@ Partial Public Class CConfiguracion
 
         Catch ex As Exception
             ' Any failure lands here, including a missing or malformed file, a bad
-            ' CBool/CInt/Convert value or an unreadable plug-in path. Everything read up to that
+            ' CBool/CInt/Convert value. Everything read up to that
             ' point stays applied, and the rest of the attributes and the plug-in setup are
             ' skipped.
             Log(ex)
