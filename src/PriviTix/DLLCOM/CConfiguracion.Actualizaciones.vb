@@ -30,7 +30,11 @@ Partial Public Class CConfiguracion
 
             ' Installing runs only when the check returns 0; that check also creates the
             ' Actualizador used below.
-            If ComprobarVersion() = 0 Then
+            Dim nComprobacion As Integer = ComprobarVersion()
+            If nComprobacion <> 0 Then
+                Return nComprobacion
+            End If
+            If nComprobacion = 0 Then
                 Dim nError As Integer
                 nError = Actualizador.ActualizarBajoDemanda(True, True)
                 If nError > 0 Then
