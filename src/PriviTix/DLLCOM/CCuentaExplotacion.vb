@@ -159,7 +159,7 @@ Namespace DLLCOM
         ''' result is False, so Nothing = Nothing is False and &lt;&gt; is True.
         ''' </summary>
         Public Shared Operator =(emp As CCuentaExplotacion, emp2 As CCuentaExplotacion) As Boolean
-            If (emp IsNot Nothing AndAlso emp2 IsNot Nothing) Then
+            If (emp IsNot Nothing AndAlso emp2 IsNot Nothing AndAlso emp.NIF IsNot Nothing AndAlso emp2.NIF IsNot Nothing) Then
                 Return emp.NIF.ToUpper.Trim = emp2.NIF.ToUpper.Trim
             End If
             Return False
