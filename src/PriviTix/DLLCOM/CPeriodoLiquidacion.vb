@@ -807,7 +807,7 @@ Public Class CPeriodoLiquidacion
                 Else
 
                     Try
-                        File.Delete(System.IO.Path.Combine(Me.Directorio, "indFacturas.xml"))
+                        File.Delete(carpetaIndFacturas)
                     Catch
                     End Try
                     ' With no entries left, the emptied index is saved at carpetaIndFacturas after
@@ -1156,6 +1156,7 @@ Public Class CPeriodoLiquidacion
                 End If
                 Try
                     archivos = Directory.GetFiles(m_DirPeriodoLiquidacion, archivoCierre & "*.xml")
+                    archivos = Array.FindAll(archivos, Function(a As String) Not IO.Path.GetFileName(a).Substring(archivoCierre.Length).StartsWith("Notas", StringComparison.OrdinalIgnoreCase))
                 Catch
                 End Try
                 ' Reopening a period appends a new CIERRE to the last closure file found, so
@@ -1241,7 +1242,9 @@ Public Class CPeriodoLiquidacion
                             facturasAbiertas(indFac).ruta = ruta & ".mod"
                         Catch ex As Exception
                             M_Global.Log(ex.ToString)
-                            Return SalidaFuncion.Satisfactorio
+                            m_UltimaExcepcion = ex.Message
+                            cancelar = True
+                            Return SalidaFuncion.Fallo
                         End Try
 
                         Try
@@ -1359,6 +1362,7 @@ Public Class CPeriodoLiquidacion
                         Catch ex As Exception
                             M_Global.Log(ex)
                             CUserFact.MensajesError = ex.Message
+                            cancelar = True
                             Return SalidaFuncion.Fallo
                         End Try
                     Else
@@ -1527,7 +1531,7 @@ Public Class CPeriodoLiquidacion
 
     ' REVISADO '
     Public Function ObtenerFacturasNoVerificadas() As ColResultados
-        ' An entry with verificada='True' but an empty numregiva matches both this filter and the
+        ' An entry with verificada='True' but an empty numregiva matches this filter and not the
         ' one in ObtenerFacturasVerificadas.
         Dim Coleccion As New ColResultados
         Dim archivoIndex As String = "indFacturas.xml"
@@ -1580,7 +1584,7 @@ Public Class CPeriodoLiquidacion
         xmlDoc.Load(IO.Path.Combine(M_Arrays.CreaRuta(Me.Directorio), archivoIndex))
         Dim nodCabecera As XmlNode = xmlDoc.DocumentElement.SelectSingleNode("CABECERA")
         Dim xn As XmlNode
-        For Each xn In xmlDoc.DocumentElement.SelectNodes("//FACTURAS/FACTURA[@verificada='True' or @numregiva!='']")
+        For Each xn In xmlDoc.DocumentElement.SelectNodes("//FACTURAS/FACTURA[@verificada='True' and @numregiva!='']")
             Coleccion.Add(New CResultado(xn, nodCabecera))
         Next
         Return Coleccion
@@ -1598,7 +1602,7 @@ Public Class CPeriodoLiquidacion
         Dim xn As XmlNode
         Try
             DetenBusqueda = False
-            For Each xn In xmlDoc.DocumentElement.SelectNodes("//FACTURAS/FACTURA[@verificada='True' or @numregiva!='']")
+            For Each xn In xmlDoc.DocumentElement.SelectNodes("//FACTURAS/FACTURA[@verificada='True' and @numregiva!='']")
                 If DetenBusqueda Then Return
                 fAddToControl.Invoke(New CResultado(xn, nodCabecera))
             Next
