@@ -1150,8 +1150,8 @@ Friend Class CPlantillaOCR
                 If Not Double.TryParse(Me.m_Zonas(ord).Dato.Tipo.Porcentaje, Nothing) Then
                     Dim contadorPorcentaje As Integer = 0
                     Dim encontrado As Boolean = False
-                    For Each zona In Me.m_Zonas
-                        If zona.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Porcentaje AndAlso zona.Dato.refDato = Me.m_Zonas(ord).Dato.IdDato Then
+                    For Each zonaPorc As CZona In Me.m_Zonas
+                        If zonaPorc IsNot Nothing AndAlso zonaPorc.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Porcentaje AndAlso zonaPorc.Dato.refDato = Me.m_Zonas(ord).Dato.IdDato Then
                             encontrado = True
                             Exit For
                         End If
@@ -1450,9 +1450,10 @@ Friend Class CPlantillaOCR
             Select Case datoZona.Tipo.enXML
                 Case "N_FOLIO"
                     Dim numAux As Long
-                    While Not Long.TryParse(lineaSep(contador), numAux) AndAlso contador < lineaSep.Length
+                    While contador < lineaSep.Length AndAlso Not Long.TryParse(lineaSep(contador), numAux)
                         contador += 1
                     End While
+                    If contador >= lineaSep.Length Then Return Nothing
                     ' An N_FOLIO longer than 9 digits is stored as "1".
                     If lineaSep(contador).Length > 9 Then
                         Return "1" 'lo truncamos
@@ -1461,9 +1462,10 @@ Friend Class CPlantillaOCR
                     End If
                 Case "N_BIEN"
                     Dim numAux As Long
-                    While Not Long.TryParse(lineaSep(contador), numAux) AndAlso contador < lineaSep.Length
+                    While contador < lineaSep.Length AndAlso Not Long.TryParse(lineaSep(contador), numAux)
                         contador += 1
                     End While
+                    If contador >= lineaSep.Length Then Return Nothing
                     ' N_BIEN aims at 11 characters. An exact 11-digit token is returned as is, a
                     ' longer one is cut to its first 11, and a first numeric token under 5 digits
                     ' is passed over.
@@ -1473,9 +1475,10 @@ Friend Class CPlantillaOCR
                         If lineaSep(contador).Length < 5 Then
                             contador += 1
                         End If
-                        While Not Long.TryParse(lineaSep(contador), numAux) AndAlso contador < lineaSep.Length
+                        While contador < lineaSep.Length AndAlso Not Long.TryParse(lineaSep(contador), numAux)
                             contador += 1
                         End While
+                        If contador >= lineaSep.Length Then Return Nothing
                         Dim indexInicial As Integer = contador
                         If lineaSep(contador).Length = 11 Then
                             Return lineaSep(contador)
@@ -1485,15 +1488,16 @@ Friend Class CPlantillaOCR
                             Dim val As String = lineaSep(indexInicial)
                             contador += 1
                             While val.Length < 11 AndAlso contador < lineaSep.Length
-                                While Not Long.TryParse(lineaSep(contador), numAux) AndAlso contador < lineaSep.Length
+                                While contador < lineaSep.Length AndAlso Not Long.TryParse(lineaSep(contador), numAux)
                                     contador += 1
                                 End While
-                                val &= lineaSep(contador)
+                                If contador < lineaSep.Length Then val &= lineaSep(contador)
+                                contador += 1
                             End While
                             If val.Length = 11 Then
                                 Return val
                             Else
-                                Return val.Substring(0, 11)
+                                Return val.Substring(0, Math.Min(11, val.Length))
                             End If
                         End If
                     End If
@@ -1555,6 +1559,8 @@ Friend Class CPlantillaOCR
             Dim cont As Integer = 0
             Dim con As Integer = -1
             For Each str As String In aux
+                cont = 0
+                con = -1
                 comprobarBarra(formato, str)
                 If formato.Contains("*") Then
                     facturaEncontrada = False
@@ -1870,8 +1876,10 @@ Friend Class CPlantillaOCR
                                     Else
                                         contadorCoincidencia.Add(1)
                                     End If
-                                    If contResul < ConfianzaList.Count AndAlso ConfianzaList(contResul) < res(CErr).Confianza Then
-                                        ConfianzaList(contResul) = res(CErr).Confianza
+                                    If contResul < ConfianzaList.Count Then
+                                        If ConfianzaList(contResul) < res(CErr).Confianza Then
+                                            ConfianzaList(contResul) = res(CErr).Confianza
+                                        End If
                                     Else
                                         ConfianzaList.Add(res(CErr).Confianza)
                                     End If
@@ -1894,8 +1902,10 @@ Friend Class CPlantillaOCR
                             Else
                                 contadorCoincidencia.Add(1)
                             End If
-                            If contResul < ConfianzaList.Count AndAlso ConfianzaList(contResul) < res(CErr).Confianza Then
-                                ConfianzaList(contResul) = res(CErr).Confianza
+                            If contResul < ConfianzaList.Count Then
+                                If ConfianzaList(contResul) < res(CErr).Confianza Then
+                                    ConfianzaList(contResul) = res(CErr).Confianza
+                                End If
                             Else
                                 ConfianzaList.Add(res(CErr).Confianza)
                             End If
@@ -2072,8 +2082,8 @@ Friend Class CPlantillaOCR
                     Next
                     Try
                         If caracteres.Length > formato.Length Then
-                            Dim C2 As Char() = New Char(formato.Length) {}
-                            For cont As Integer = 1 To formato.Length - 1
+                            Dim C2 As Char() = New Char(formato.Length - 1) {}
+                            For cont As Integer = 0 To formato.Length - 1
                                 C2(cont) = caracteres(cont)
                             Next
                             caracteres = New Char(formato.Length) {}
@@ -2119,7 +2129,7 @@ Friend Class CPlantillaOCR
         Try
             If System.IO.File.Exists(txtOCR) Then
                 Dim fs As IO.Stream = New IO.FileStream(txtOCR, IO.FileMode.Open)
-                Dim byte1(fs.Length) As Byte
+                Dim byte1(fs.Length - 1) As Byte
                 Dim S As String
                 Dim lineas() As String
                 Try
@@ -2598,7 +2608,8 @@ Friend Class CPlantillaOCR
     Private Sub CtrlEdImg_EliminadasZonasOCR() Handles CtrlEdImg.EliminadasZonasOCR
         ' The marks are already gone in the editor, so EliminarZona is told not to erase them.
         If (Me.m_AnotacionesImagen Is Me.CtrlEdImg.Anotaciones) Then
-            For Each zona As CZona In Me.m_Zonas
+            For Each zona As CZona In CType(Me.m_Zonas.Clone(), CZona())
+                If System.Array.IndexOf(Me.m_Zonas, zona) = -1 Then Continue For
                 If zona.Tipo = CZona.ETipoZona.ZonaOCR Then
                     If zona.Pagina = Me.CtrlEdImg.PaginaActual Then
                         Me.EliminarZona(zona, False)
@@ -3274,13 +3285,13 @@ Friend Class CPlantillaOCR
                                 Next
                             ElseIf resultadosOcr.Count > 1 AndAlso orden = 0 AndAlso zonaimg.Pagina > 1 AndAlso ((m_Zonas(index - 1).Dato.Tipo.Texto = "Conceptos") OrElse (m_Zonas(index - 1).Dato.TipoIntroduccion = CDatoFactura.ETipoIntroduccion.Automatico)) AndAlso Not OrdenConceptos Is Nothing Then
                                 For k As Integer = 1 To resultadosOcr.Count - 1
-                                    obtDato = ObtenerDatosOCR(resultadosOcr(k).Texto, zonaimg.Pagina, "", "", m_Zonas(k).OrdOCR)
+                                    obtDato = ObtenerDatosOCR(resultadosOcr(k).Texto, zonaimg.Pagina, "", "", m_Zonas(index - 1).OrdOCR)
                                 Next
                             ElseIf resultadosOcr.Count = 1 AndAlso orden = 0 AndAlso zonaimg.Pagina > 1 AndAlso ((m_Zonas(index - 1).Dato.Tipo.Texto = "Conceptos") OrElse (m_Zonas(index - 1).Dato.TipoIntroduccion = CDatoFactura.ETipoIntroduccion.Automatico)) AndAlso Not OrdenConceptos Is Nothing Then
                                 obtDato = ObtenerDatosOCR(resultadosOcr(0).Texto, zonaimg.Pagina, "", "", m_Zonas(index - 1).OrdOCR)
                             ElseIf resultadoZonas.Count > orden AndAlso orden > 0 AndAlso ((m_Zonas(index - 1).Dato.Tipo.Texto = "Conceptos") OrElse (m_Zonas(index - 1).Dato.TipoIntroduccion = CDatoFactura.ETipoIntroduccion.Automatico)) AndAlso Not OrdenConceptos Is Nothing Then
                                 For k As Integer = orden + 1 To resultadoZonas.Count - 1
-                                    obtDato = ObtenerDatosOCR(resultadoZonas(k), zonaimg.Pagina, "", "", m_Zonas(k).OrdOCR)
+                                    obtDato = ObtenerDatosOCR(resultadoZonas(k), zonaimg.Pagina, "", "", m_Zonas(index - 1).OrdOCR)
                                 Next
                             End If
                             orden = 0
