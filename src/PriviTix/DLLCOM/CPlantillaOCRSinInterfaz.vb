@@ -457,7 +457,7 @@ Namespace DLLCOM
                         If Not Zonas Is Nothing Then
                             zonaConceptosEncontrado = False
                             For Each z As CZona In Me.Zonas
-                                If z.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.CCC Then
+                                If z.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.NumeroRegistroIVA Then
                                     zonaConceptosEncontrado = True
                                     Exit For
                                 End If
@@ -520,7 +520,7 @@ Namespace DLLCOM
                                                   Me.ColDatos.Add(CDatoFactura.ETipoDato.PeriodoLiquidacion, CDatoFactura.ETipoIntroduccion.Manual), True)
                             If CUserFact.opcUsarFormRecognition AndAlso CUserFact.opcGetConceptosFormRecognition Then
                                 ReDim Preserve Me.m_Zonas(4)
-                                Me.m_Zonas(4) = New CZona(Me, 3, CZona.ETipoZona.ZonaManual,
+                                Me.m_Zonas(4) = New CZona(Me, 4, CZona.ETipoZona.ZonaManual,
                                                         Me.ColDatos.Add(CDatoFactura.ETipoDato.LineasDetalle, CDatoFactura.ETipoIntroduccion.Manual), True)
                             End If
                         End If
@@ -528,7 +528,7 @@ Namespace DLLCOM
                 Catch ex As Exception
                     M_Global.Log(ex)
                 End Try
-                Return False
+                Return True
             Finally
             End Try
         Finally
@@ -789,9 +789,9 @@ Namespace DLLCOM
                     Dim pb As Double
                     If Not Double.TryParse(Me.m_Zonas(i).Dato.Tipo.Porcentaje, pb) Then
                         Dim iter As Integer = 0
-                        For Each zona In Me.m_Zonas
-                            If zona.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Porcentaje Then
-                                If zona.Dato.refDato = Me.m_Zonas(i).Dato.IdDato Then
+                        For Each zonaPorc As CZona In Me.m_Zonas
+                            If zonaPorc IsNot Nothing AndAlso zonaPorc.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Porcentaje Then
+                                If zonaPorc.Dato.refDato = Me.m_Zonas(i).Dato.IdDato Then
                                     bZonaEliminada = True
                                     Exit For
                                 End If
@@ -1256,9 +1256,9 @@ Namespace DLLCOM
 
             fecha = dia & "/" & mes & "/" & anyo
         Else
-            ' With no date, today's day is combined with the configured month and year as they
-            ' stand, including -1 or 0.
-            fecha = Date.Now.Day & "/" & CUserFact.m_Configuracion.MesCurso & "/" & CUserFact.m_Configuracion.AnyoCurso
+            ' With no date, today's day is combined with the configured month and year, and -1
+            ' or 0 take the current month or year.
+            fecha = Date.Now.Day & "/" & If(CUserFact.m_Configuracion.MesCurso <= 0, Date.Now.Month.ToString, CUserFact.m_Configuracion.MesCurso.ToString) & "/" & If(CUserFact.m_Configuracion.AnyoCurso <= 0, Date.Now.Year.ToString, CUserFact.m_Configuracion.AnyoCurso.ToString)
         End If
         Return fecha
     End Function
@@ -1392,8 +1392,8 @@ Namespace DLLCOM
                     Try
                         If Resultado.Length > formato.Length Then
                             Dim nResultado() As Char
-                            ReDim nResultado(formato.Length)
-                            Dim ic As Integer = 1
+                            ReDim nResultado(formato.Length - 1)
+                            Dim ic As Integer = 0
                             For ct As Integer = formato.Length - 1 To ic Step -1
                                 nResultado(ct) = Resultado(ct)
                             Next
@@ -1446,6 +1446,8 @@ Namespace DLLCOM
             Dim i As Integer = 0
             Dim iterFormato As Integer = -1
             For Each palabra1 As String In palabraSeparada
+                i = 0
+                iterFormato = -1
                 comprobarBarra(formato, palabra1)
                 ' A format containing '*' ends the whole check. Only "!*" can succeed, and it
                 ' needs a numeric word.
@@ -1789,6 +1791,12 @@ Namespace DLLCOM
                 dato = Me.ColDatos.Add(tipoDato, etipoIntro, tipoIVA)
 
                 ReDim Preserve Me.m_Zonas(Tope)
+                If Me.m_Zonas(Tope) Is Nothing Then
+                    Me.m_Zonas(Tope) = New CZona(Me, Tope, tipo, dato, True)
+                    Me.m_Zonas(Tope).CambiarTipo(tipo)
+                    Me.m_Zonas(Tope).m_ordOcr = ordenOCR
+                    Me.m_Zonas(Tope).m_Pagina = pagina
+                End If
                 AddZona = Me.m_Zonas(Tope)
 
                 If dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Conceptos Then
