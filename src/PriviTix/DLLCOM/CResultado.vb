@@ -871,6 +871,10 @@ Namespace DLLCOM
                             End Try
 
 
+                        Catch ex As FileNotFoundException
+                            m_UltimaExcepcion = Excepciones(4)
+                            Return 4
+
                         Catch ex As IOException
                             m_UltimaExcepcion = Excepciones(2)
                             Return 2
@@ -948,8 +952,15 @@ Namespace DLLCOM
                 Dim rutadoc As String = Path.Combine(rutaIndex, "indicePrincipal.xml")
                 Dim ddoc As New XmlDocument()
                 ddoc.Load(rutadoc)
-                If Not IsNothing(ddoc.SelectSingleNode("/Archivos/Anio/Mes/Archivo[@Ruta='" & ruta & "']")) Then
-                    ddoc.SelectSingleNode("/Archivos/Anio/Mes/Archivo[@Ruta='" & ruta & "']").RemoveAll()
+                Dim nodoArchivo As XmlElement = Nothing
+                For Each nodo As XmlElement In ddoc.SelectNodes("/Archivos/Anio/Mes/Archivo")
+                    If nodo.GetAttribute("Ruta") = ruta Then
+                        nodoArchivo = nodo
+                        Exit For
+                    End If
+                Next
+                If Not IsNothing(nodoArchivo) Then
+                    nodoArchivo.RemoveAll()
                     ddoc.Save(rutadoc)
                 End If
 
@@ -1226,9 +1237,9 @@ Namespace DLLCOM
 
             If TipoDocumento <> "Factura Certificada" And TipoDocumento <> "Nota de Gasto Certificada" And TipoDocumento <> "Factura Electrónica" Then
                 Try
-                    ' Code 6 requires all of these: no account, no supplier, no number, and either
-                    ' the period or the date missing. A Nothing oColDatos ends as 500.
-                    If oCuentaExplotacion Is Nothing AndAlso oProveedor Is Nothing AndAlso (oColDatos.Item(CDatoFactura.ETipoDato.PeriodoLiquidacion) Is Nothing OrElse _
+                    ' Code 6 requires all of these: no account, no supplier, no number, and both
+                    ' the period and the date missing. A Nothing oColDatos ends as 500.
+                    If oCuentaExplotacion Is Nothing AndAlso oProveedor Is Nothing AndAlso (oColDatos.Item(CDatoFactura.ETipoDato.PeriodoLiquidacion) Is Nothing AndAlso _
                         oColDatos.Item(CDatoFactura.ETipoDato.Fecha) Is Nothing) AndAlso oColDatos.Item(CDatoFactura.ETipoDato.Numero) Is Nothing Then
                         m_UltimaExcepcion = Excepciones(6)
                         Return 6
@@ -1291,8 +1302,8 @@ Namespace DLLCOM
                         End If
 
                         ' When strRutaPDF names a TIF, that file is moved to the new location and
-                        ' the current file stays where it was. In neither case does this method
-                        ' update RutaArchivo.
+                        ' the current file stays where it was. In both cases RutaArchivo then
+                        ' names the new location.
                         If strRutaPDF.Length > 0 AndAlso strRutaPDF.ToLower.EndsWith("tif") Then
                             'un rollo muy raro que los plugins modifican cuando firman
                             File.Move(strRutaPDF, aFichero)
@@ -1303,6 +1314,10 @@ Namespace DLLCOM
                             File.Move(RutaArchivo, aFichero)
 
                         End If
+                        m_Direccion = aFichero
+                        If Not oCuentaExplotacion Is Nothing Then m_CExplotacion = oCuentaExplotacion.NIF
+                        If Not oProveedor Is Nothing Then m_Proveedor = oProveedor.NIF
+                        m_Periodo = proceso.Fecha
 
 
                     End If
@@ -1449,6 +1464,8 @@ Namespace DLLCOM
 
                         Catch ex As Exception
                             M_Global.Log(ex)
+                            m_UltimaExcepcion = Excepciones(10)
+                            Return 10
                         End Try
                     Finally
                         Try
@@ -1458,8 +1475,10 @@ Namespace DLLCOM
                         End Try
                     End Try
 
-                Catch
-
+                Catch ex As Exception
+                    M_Global.Log(ex)
+                    m_UltimaExcepcion = Excepciones(10)
+                    Return 10
                 End Try
             Finally
                 Try
@@ -1896,8 +1915,8 @@ Namespace DLLCOM
                 m_Verificada = True
             End If
 
-            ' Here only Nothing counts as missing, not an empty string, unlike the other loaders.
-            If Not IsNothing(m_Factura_Certificada) AndAlso (IsNothing(m_Factura_Certificada.Fecha) Or IsNothing(m_Factura_Certificada.NumeroRegistroIVA)) Then
+            ' An empty VAT register number counts as missing, as in the other loaders.
+            If Not IsNothing(m_Factura_Certificada) AndAlso (IsNothing(m_Factura_Certificada.Fecha) Or String.IsNullOrEmpty(m_Factura_Certificada.NumeroRegistroIVA)) Then
                 m_Verificada = False
             End If
 
@@ -1999,6 +2018,7 @@ Namespace DLLCOM
 
                 End If
 
+                Dim indxOriginal As String = m_indx
                 Try
                     If CUserFact.m_Configuracion.GestionPeriodosCerrados = 0 Then
 
@@ -2059,9 +2079,9 @@ Namespace DLLCOM
                         If Not File.Exists(pathFile) Then
                             pathFile = Path.Combine(rutaPeriodo, "indFacturas.xml")
                         End If
-                        ' This composite value stays in m_indx after the call. The Finally below
-                        ' calls Close on a lock that was never opened, which throws and skips the
-                        ' reload.
+                        ' This composite value is kept in m_indx only while the viewer runs. The
+                        ' Finally below calls Close on a lock that was never opened, which throws
+                        ' and skips the reload.
                         m_indx = pathFile & "|" & numeroFactura
                     End If
 
@@ -2071,6 +2091,7 @@ Namespace DLLCOM
                     thr.Start()
                     thr.Join()
                 Finally
+                    m_indx = indxOriginal
                     Try
                         flock.Close()
                         File.Delete(indxfile)
