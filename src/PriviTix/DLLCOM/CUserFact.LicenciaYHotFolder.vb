@@ -360,8 +360,7 @@ Partial Public Class CUserFact
         Dim ListaArchivos As New List(Of String)
         Dim CodigosBarras As New List(Of String)
         Dim IsCount As Boolean = False
-        ' Only the Select Case uses the lowercased value; the StartsWith checks below test the
-        ' original string, so those forms only match in lowercase.
+        ' Both the Select Case and the StartsWith checks below use the lowercased value.
         Dim StringSeparador As String = Separador.ToLower
         Select Case StringSeparador
             Case "paginaseparadora"
@@ -376,14 +375,14 @@ Partial Public Class CUserFact
             Case Else
                 ' Any separator that matches nothing returns an empty list, which the caller
                 ' reports as a failure.
-                If Separador.StartsWith("numeropagina") Then
+                If StringSeparador.StartsWith("numeropagina") Then
                     ' "numeropagina3" and "numeropaginas3" both give 3. CInt throws on any other
                     ' remainder, and the caller's Catch reports that exception.
-                    Dim paginas As String = Separador.Replace("numeropagina", "").Replace("s", "")
+                    Dim paginas As String = StringSeparador.Replace("numeropagina", "").Replace("s", "")
                     ListaArchivos = SepararPDFBytePorNumeroPaginas(FilePDF, RutaPdfCertificado, CInt(paginas), pwd, VFIRMAR, CodigosBarras)
-                ElseIf Separador.StartsWith("paginaseparadora") Then
+                ElseIf StringSeparador.StartsWith("paginaseparadora") Then
                     ListaArchivos = SepararPDFBytePorSeparadoraPagina(FilePDF, RutaPdfCertificado, 2, pwd, VFIRMAR, CodigosBarras)
-                ElseIf Separador.StartsWith("contador") Then
+                ElseIf StringSeparador.StartsWith("contador") Then
                     ListaArchivos = SepararPDFBytePorSeparadoraPagina(FilePDF, RutaPdfCertificado, 2, pwd, VFIRMAR, CodigosBarras, True)
                 End If
 
