@@ -74,7 +74,7 @@ Partial Public Class CUserFact
                         Else
                             colNumero_Vecesrepetida.Add(1)
                         End If
-                    Else
+                    ElseIf indCol >= colNumero_Vecesrepetida.Count Then
                         colNumero_Vecesrepetida.Add(1)
                     End If
                     If colFecha.Item(indCol) = colFecha.Item(colFecha.Count - 1) Then
@@ -83,7 +83,7 @@ Partial Public Class CUserFact
                         Else
                             colFecha_Vecesrepetida.Add(1)
                         End If
-                    Else
+                    ElseIf indCol >= colFecha_Vecesrepetida.Count Then
                         colFecha_Vecesrepetida.Add(1)
                     End If
                     If colTotal.Item(indCol) = colTotal.Item(colTotal.Count - 1) Then
@@ -92,11 +92,11 @@ Partial Public Class CUserFact
                         Else
                             colTotal_Vecesrepetida.Add(1)
                         End If
-                    Else
+                    ElseIf indCol >= colTotal_Vecesrepetida.Count Then
                         colTotal_Vecesrepetida.Add(1)
                     End If
-                    colConfianza.Add(resultadosConTexto.ElementAtOrDefault(filtroUltimo).Confianza)
                 Next
+                colConfianza.Add(resultadosConTexto.ElementAtOrDefault(filtroUltimo).Confianza)
             End If
             filtroUltimo += 1
         Next
@@ -178,12 +178,12 @@ Partial Public Class CUserFact
         End If
         If colTotal.Count > 0 And indConf <> -1 And indConf >= indVecesRepetidaConf Then
             Total = colTotal.Item(indConf)
-            If filtroMasVecesRepetido < colFecha_Vecesrepetida.Item(indConf) Then
+            If filtroMasVecesRepetido < colTotal_Vecesrepetida.Item(indConf) Then
                 filtroIndice = indConf
             End If
         ElseIf Not indVecesRepetidaConf = -1 Then
             Total = colTotal.Item(indVecesRepetidaConf)
-            If filtroMasVecesRepetido < colFecha_Vecesrepetida.Item(indVecesRepetidaConf) Then
+            If filtroMasVecesRepetido < colTotal_Vecesrepetida.Item(indVecesRepetidaConf) Then
                 filtroIndice = indVecesRepetidaConf
             End If
         End If
@@ -252,7 +252,7 @@ Partial Public Class CUserFact
 
                     For ind = 0 To plantillaProveedor.LZonasPlaV4Pagina(pagActual - 1).ZonasSobreImagen.Count - 1
                         rect = New System.Drawing.Rectangle(lzona.Item(ind).X, lzona.Item(ind).Y, lzona.Item(ind).Width, lzona.Item(ind).Height)
-                        Dim CloneBmp As Bitmap = imgfactura(0).Clone(rect, imgfactura(0).PixelFormat)
+                        Dim CloneBmp As Bitmap = imgfactura(pagActual - 1).Clone(rect, imgfactura(pagActual - 1).PixelFormat)
                         Lbmps.Add(CloneBmp)
                         ' Every crop goes to OCR with filter set 0. The order of Lbmps is the
                         ' order of resultado, which OrdOCR indexes into below.
@@ -376,6 +376,13 @@ Partial Public Class CUserFact
         Catch ex As Exception
             ' On any error the results gathered from earlier pages are still handed back, with
             ' False.
+            QuararelLog.LogServidor(ex.ToString)
+            m_UltimaExcepcion = ex.Message
+            For Each img In imgfactura
+                img.Dispose()
+            Next
+            imgfactura = Nothing
+            rutainstanciaImagen.Dispose()
             resultado = ColResultadoOcr
             Return False
         End Try
@@ -413,7 +420,11 @@ Partial Public Class CUserFact
                 pasoTodoBien = False
             End If
             If pasoTodoBien = False Then
-
+                For Each img In imgfactura
+                    img.Dispose()
+                Next
+                imgfactura = Nothing
+                rutainstanciaImagen.Dispose()
                 Return False
             Else
                 imgfactura = Nothing
@@ -458,7 +469,7 @@ Partial Public Class CUserFact
                         End If
                         If ind < colConfianza.Count AndAlso colConfianza.Item(ind) < resultadosConTexto.ElementAtOrDefault(posicion).Confianza Then
                             colConfianza.Item(ind) = resultadosConTexto.ElementAtOrDefault(posicion).Confianza
-                        Else
+                        ElseIf ind >= colConfianza.Count Then
                             colConfianza.Add(resultadosConTexto.ElementAtOrDefault(posicion).Confianza)
                         End If
                     End If
@@ -629,7 +640,11 @@ Partial Public Class CUserFact
             m_UltimaExcepcion = Excepciones(14)
             Return False
         End If
-
+        ' Si se estaba cerrando la APP DigiFactIn, no arrancamos otra sesión
+        If SalirDeDigiFactIn Then
+            m_UltimaExcepcion = Excepciones(9)
+            Return False
+        End If
         Try
             m_UltimaExcepcion = ""
 
