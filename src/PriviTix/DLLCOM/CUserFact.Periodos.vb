@@ -427,9 +427,12 @@ Partial Public Class CUserFact
         Dim xdoc As New XmlDocument
         Dim FicheroPeriodos As String = ""
 
-        ' Unlike the other readers, this one always reads indPeriodos.xml, whatever FacturasONotas
-        ' holds.
-        FicheroPeriodos = Path.Combine(Path.Combine(m_Configuracion.Procesadas, cuentaExplotacion.NIF), "indPeriodos.xml")
+        ' Like the other readers, this one reads the index selected by FacturasONotas.
+        If m_Configuracion.FacturasONotas = 1 Then
+            FicheroPeriodos = Path.Combine(Path.Combine(m_Configuracion.Procesadas, cuentaExplotacion.NIF), "indPeriodos.xml")
+        Else
+            FicheroPeriodos = Path.Combine(Path.Combine(m_Configuracion.Procesadas, cuentaExplotacion.NIF), "indPeriodosNotas.xml")
+        End If
 
         If File.Exists(FicheroPeriodos) Then
 
