@@ -83,9 +83,16 @@ Partial Public Class CUserFact
             .LocalizacionBusqueda = ValneRo.LocalizacionCodigoDeBarras.TodoElDocumento,
             .TipoCodigoEsperado = ValneRo.FormatosCodigoBarras.None
         }
-        Dim fib As Object = FreeImage.LoadFromStream(New MemoryStream(documento))
-        Dim b As Bitmap = FreeImage.GetBitmap(fib)
-        nRet = codigosBarras.LeerCodigoDeBarras(b, cSeparador)
+        Using ms As New MemoryStream(documento)
+            Dim fib As Object = FreeImage.LoadFromStream(ms)
+            Try
+                Using b As Bitmap = FreeImage.GetBitmap(fib)
+                    nRet = codigosBarras.LeerCodigoDeBarras(b, cSeparador)
+                End Using
+            Finally
+                FreeImage.Unload(fib)
+            End Try
+        End Using
 
         Return nRet
     End Function
@@ -215,7 +222,7 @@ Partial Public Class CUserFact
     Public Shared Function LoginWebApi(urlWebApi As String, userWebApi As String, pass As String) As String
         Dim MyBaseUrl = urlWebApi
         ' The Uri constructor throws on a relative or malformed URL before any request is sent.
-        Dim client As New RestClient(New Uri(MyBaseUrl))
+        Using client As New RestClient(New Uri(MyBaseUrl))
         ' SecurityProtocol is process-wide. This assignment replaces any protocols set earlier,
         ' for every later connection in the process.
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
@@ -238,11 +245,12 @@ Partial Public Class CUserFact
         Else
             Return ""
         End If
+        End Using
     End Function
     Public Shared Function CertificatesWebApi(urlWebApi As String, userWebApi As String, auth As String) As List(Of CertificateWebApi)
         Dim MyBaseUrl = urlWebApi
         Dim certificates As New List(Of CertificateWebApi)
-        Dim client As New RestClient(New Uri(MyBaseUrl))
+        Using client As New RestClient(New Uri(MyBaseUrl))
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
         Dim request As New RestRequest("/api/certificates") With {.Method = Method.Get}
         ' The header value is the user name, a space and the token, so user u1 with token t1 sends
@@ -255,6 +263,7 @@ Partial Public Class CUserFact
             Dim respuesta As String = response.Content
             certificates = JsonConvert.DeserializeObject(Of List(Of CertificateWebApi))(respuesta)
         End If
+        End Using
         Return certificates
     End Function
     Public Function LocalizarProveedor(ByVal datosFactura As BelraFen.clsDatosFacturas) As Boolean Implements _CUserFact.LocalizarProveedor
@@ -322,7 +331,7 @@ Partial Public Class CUserFact
                     End If
 
                     If Not datosFactura.colTelefonosCIF.Count < indice Then
-                        If datosFactura.colTelefonosCIF.Item(indice).ToLower.Trim <> CuentasExplotacion.First.NIF.ToLower.Trim Then
+                        If CuentasExplotacion.First.NIF IsNot Nothing AndAlso datosFactura.colTelefonosCIF.Item(indice).ToLower.Trim <> CuentasExplotacion.First.NIF.ToLower.Trim Then
                             If ProveedoresSesion IsNot Nothing Then
                                 For Each prov As CProveedor In ProveedoresSesion
                                     If (ListaNegraProveedores Is Nothing OrElse Not ListaNegraProveedores.Contains(prov)) AndAlso prov.NIF.ToLower.Trim.Substring(1) = datosFactura.colTelefonosCIF.Item(indice).ToLower.Trim Then
