@@ -48,7 +48,7 @@ Public Class PriviTixERPTests
         M_Global.nombreProducto = "DigiFactIn"
         Dim firmado As Boolean
         Assert.Contains("No tiene licencia", String.Join("", Aceptando(Sub() firmado = uf.FirmarPeriodoXML(erp, Cuenta1.NIF, #3/1/2024#))))
-        Assert.True(firmado)
+        Assert.False(firmado)
         Assert.False(File.Exists(Path.Combine(New CPeriodoLiquidacion(Cuenta1, 3, 2024).Directorio, "PeriodoCerrado.xml")))
     End Sub
 End Class

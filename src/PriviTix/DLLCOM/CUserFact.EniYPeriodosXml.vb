@@ -27,7 +27,7 @@ Namespace DLLCOM
                 ' accented vowels, so "MUÑOZ" matches "muñoz". Characters outside the two lists
                 ' stay as they are. The element name is nombreCol in upper case and the attribute
                 ' name is nombreCol in lower case.
-                Dim elementos As XmlNodeList = XMLD.DocumentElement.SelectNodes(nombreCol.ToUpper & "[translate(@" & nombreCol.ToLower & ", """ & TextoMay & """,""" & TextoMin & """)=""" & razonBusqueda.ToLower.Trim & """]")
+                Dim elementos As XmlNodeList = XMLD.DocumentElement.SelectNodes(nombreCol.ToUpper & "[translate(@" & nombreCol.ToLower & ", """ & TextoMay & """,""" & TextoMin & """)=" & LiteralXPath(razonBusqueda.ToLower.Trim) & "]")
 
                 If elementos.Count > 0 Then
 
@@ -97,8 +97,7 @@ Namespace DLLCOM
 
                                 If NifsCandidatos IsNot Nothing AndAlso NifsCandidatos.Length > 0 Then
                                     ' nProv is the candidate count read before the node is added.
-                                    ' After the loop it holds the count as it was before the last
-                                    ' accepted node, not the final length.
+                                    ' After the loop it is set to the final length.
                                     nProv = NifsCandidatos.Length
                                     For Each cnd As SNifCandidato In NifsCandidatos
                                         If el.Attributes("nif").Value = cnd.nif Then
@@ -120,6 +119,7 @@ Namespace DLLCOM
 
                         Next
 
+                        If NifsCandidatos IsNot Nothing Then nProv = NifsCandidatos.Length
                         ' A supplier is chosen only when nProv is 1, and it is always the first
                         ' candidate's NIF.
                         If nProv = 1 Then
@@ -148,6 +148,12 @@ Namespace DLLCOM
             End Try
 
             Return False
+        End Function
+
+        Private Shared Function LiteralXPath(valor As String) As String
+            If Not valor.Contains("""") Then Return """" & valor & """"
+            If Not valor.Contains("'") Then Return "'" & valor & "'"
+            Return "concat(""" & valor.Replace("""", """,'""',""") & """)"
         End Function
 
         Public Function incrementarDigitalizaciones(imagenesTiff As Integer) As Boolean Implements _CUserFact.incrementarDigitalizaciones
@@ -194,8 +200,8 @@ Namespace DLLCOM
 
             Dim _organos As List(Of Organo) = ReadXMLOrganos(rutaArchXMLOrgano)
 
-            ' If no unit matches, Find returns Nothing and the next line throws
-            ' NullReferenceException.
+            ' Organo is a structure: if no unit matches, Find returns an empty one and
+            ' Nothing is returned.
             Dim aux = _organos.Find(Function(x) x.Unidad = unidad)
 
             Return aux.Codigo
@@ -217,6 +223,7 @@ Namespace DLLCOM
             Dim linea As String
             Dim clavesValores As New List(Of String)
             Dim enSeccion As Boolean = False
+            Try
             Do Until lector.Peek() = -1
                 linea = lector.ReadLine()
                 ' The header must match the whole line, ignoring case only. Surrounding spaces
@@ -234,7 +241,9 @@ Namespace DLLCOM
                     enSeccion = False
                 End If
             Loop
-            lector.Close()
+            Finally
+                lector.Close()
+            End Try
             Return clavesValores
         End Function
 
@@ -411,8 +420,8 @@ Namespace DLLCOM
         End Function
 
         Private Function FirmarPeriodoXML_(rutaXML As Byte(), nifCExpl As String, periodo As Date) As Boolean
-            ' An unknown NIF returns False. Every other path returns True, including when
-            ' ImportXML returns Nothing.
+            ' An unknown NIF or ImportXML returning Nothing returns False. Every other path
+            ' returns True.
             Dim cuenta As CCuentaExplotacion = CuentasExplotacion.Where(Function(c) c.NIF = nifCExpl).FirstOrDefault()
 
             If IsNothing(cuenta) Then
@@ -502,6 +511,7 @@ Namespace DLLCOM
             Else
                 MensajesError = Sign.lastError
                 MostrarErrores()
+                Return False
 
             End If
 
