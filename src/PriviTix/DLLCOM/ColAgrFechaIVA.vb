@@ -12,8 +12,8 @@ Partial Public Class ColAgrFechaIVA
     Implements System.Collections.Generic.IEnumerator(Of CAgrFechaIVA)
 
     ''' <summary>
-    ''' The collection is its own enumerator, so this cursor is shared by every enumeration in
-    ''' progress.
+    ''' Cursor of the collection's own enumerator members. For Each does not use it: GetEnumerator
+    ''' hands each enumeration its own enumerator.
     ''' </summary>
     Private m_nActual As Integer = -1
     Private m_ArrayAgrFechaIVA() As CAgrFechaIVA
@@ -135,6 +135,7 @@ Partial Public Class ColAgrFechaIVA
     End Property
 
     Public Function Remove(ByVal item As CAgrFechaIVA) As Boolean Implements System.Collections.Generic.ICollection(Of CAgrFechaIVA).Remove
+        If Me.m_ArrayAgrFechaIVA Is Nothing Then Return False
         Dim nPos As Integer = Array.IndexOf(Me.m_ArrayAgrFechaIVA, item)
         Try
             If nPos > -1 Then
@@ -153,12 +154,13 @@ Partial Public Class ColAgrFechaIVA
         End Try
     End Function
     Public Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of CAgrFechaIVA) Implements System.Collections.Generic.IEnumerable(Of CAgrFechaIVA).GetEnumerator
-        ' No new enumerator is created, so the position continues from wherever the last
-        ' enumeration left it.
-        Return Me
+        ' Each call returns its own enumerator over the current array, so enumerations do not
+        ' share a position.
+        If m_ArrayAgrFechaIVA Is Nothing Then Return DirectCast(New CAgrFechaIVA() {}, System.Collections.Generic.IEnumerable(Of CAgrFechaIVA)).GetEnumerator()
+        Return DirectCast(m_ArrayAgrFechaIVA, System.Collections.Generic.IEnumerable(Of CAgrFechaIVA)).GetEnumerator()
     End Function
     Public Function GetEnumerator1() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-        Return Me
+        Return GetEnumerator()
     End Function
     Public ReadOnly Property Current() As CAgrFechaIVA Implements System.Collections.Generic.IEnumerator(Of CAgrFechaIVA).Current
         Get
