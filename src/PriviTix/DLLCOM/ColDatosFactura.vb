@@ -163,6 +163,7 @@ Namespace DLLCOM
         ''' Devuelve False en caso contrario.
         ''' </returns>
         Public Function Remove(ByVal item As CDatoFactura) As Boolean Implements System.Collections.Generic.ICollection(Of CDatoFactura).Remove
+            If m_ArrayDatosFactura Is Nothing Then Return False
             Dim RemovingIndex As Integer = Array.IndexOf(m_ArrayDatosFactura, item)
             Try
                 If RemovingIndex > -1 Then
@@ -228,8 +229,8 @@ Namespace DLLCOM
             If Not m_ArrayDatosFactura Is Nothing Then
                 For Each oDatosFact As CDatoFactura In m_ArrayDatosFactura
                     If oDatosFact.Tipo.idTipoDato = item.Tipo.idTipoDato Then
-                        If oDatosFact.Tipo.idTipoDato <> 35 _
-                        OrElse Not oDatosFact.Tipo.idTipoDato = 36 Then
+                        If oDatosFact.Tipo.idTipoDato = 35 _
+                        OrElse oDatosFact.Tipo.idTipoDato = 36 Then
                             If oDatosFact.TipoIva Is item.TipoIva Then
                                 Return oDatosFact
                             End If
@@ -869,7 +870,7 @@ Namespace DLLCOM
                             ' An empty or zero amount in a manual zone counts as undefined. The
                             ' last one found is kept in oDFCambiar.
                             If oDF.Valor Is Nothing OrElse oDF.Valor = 0 Then
-                                If oDF.ZonaRef.Tipo = CZona.ETipoZona.ZonaManual Then
+                                If Not oDF.ZonaRef Is Nothing AndAlso oDF.ZonaRef.Tipo = CZona.ETipoZona.ZonaManual Then
                                     nIvasBaseIndefinidas += 1
                                     oDFCambiar = oDF
                                 End If
