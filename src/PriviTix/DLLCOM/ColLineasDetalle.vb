@@ -197,7 +197,8 @@ Public Class ColLineasDetalle
     ''' line leaves a zero-length array rather than Nothing; Count still returns 0.
     ''' </summary>
     Public Function Remove(ByVal item As CLineaDetalleFactura) As Boolean Implements ICollection(Of CLineaDetalleFactura).Remove
-        Dim IndiceArray As Integer = Array.IndexOf(m_ArrayLineasDetalle, item)
+        Dim IndiceArray As Integer = -1
+        If Not m_ArrayLineasDetalle Is Nothing Then IndiceArray = Array.IndexOf(m_ArrayLineasDetalle, item)
 
         If IndiceArray > -1 Then
             'Copiimos por encima del elemento a eliminar
@@ -239,31 +240,13 @@ Public Class ColLineasDetalle
         Return Nothing
     End Function
     ''' <summary>
-    ''' Copies the items of array into this collection, not out of it. If the collection is longer
-    ''' than arrayIndex, lines from arrayIndex on are discarded and replaced by the items of array.
-    ''' For example, 5 lines with arrayIndex 2 and a one-item array leave 3 lines. Otherwise the
-    ''' items are appended after the existing lines.
+    ''' Copies the lines of this collection into array, starting at arrayIndex. The collection
+    ''' itself is not changed. An empty collection copies nothing.
     ''' </summary>
     Public Sub CopyTo(ByVal array() As CLineaDetalleFactura, ByVal arrayIndex As Integer) Implements ICollection(Of CLineaDetalleFactura).CopyTo
-        Dim elemento As CLineaDetalleFactura
-        Dim nPosicion As Integer
-
         If Not m_ArrayLineasDetalle Is Nothing Then
-            If m_ArrayLineasDetalle.Length > arrayIndex Then
-                ReDim Preserve m_ArrayLineasDetalle(arrayIndex)
-                nPosicion = arrayIndex
-            Else
-                nPosicion = m_ArrayLineasDetalle.Length
-            End If
-        Else
-            nPosicion = 0
+            Global.System.Array.Copy(m_ArrayLineasDetalle, 0, array, arrayIndex, m_ArrayLineasDetalle.Length)
         End If
-        ' Each pass grows the array to nPosicion + 1 before writing.
-        For Each elemento In array
-            ReDim Preserve m_ArrayLineasDetalle(nPosicion)
-            m_ArrayLineasDetalle(nPosicion) = elemento
-            nPosicion += 1
-        Next
     End Sub
 
     Public ReadOnly Property IsReadOnly() As Boolean Implements ICollection(Of CLineaDetalleFactura).IsReadOnly
