@@ -99,20 +99,12 @@ Namespace DLLCOM
         Public Sub CopyTo(ByVal array() As CPeriodoLiquidacion, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CPeriodoLiquidacion).CopyTo
             Dim nIndice As Integer
             If m_ArrayPeriodosLiquidacion IsNot Nothing Then
-                If m_ArrayPeriodosLiquidacion.Length > arrayIndex Then
-                    ReDim Preserve m_ArrayPeriodosLiquidacion(arrayIndex)
-                    nIndice = arrayIndex
-                Else
-                    nIndice = m_ArrayPeriodosLiquidacion.Length
-                End If
-            Else
-                nIndice = 0
+                nIndice = arrayIndex
+                For Each variAux As CPeriodoLiquidacion In m_ArrayPeriodosLiquidacion
+                    array(nIndice) = variAux
+                    nIndice = nIndice + 1
+                Next
             End If
-            For Each variAux As CPeriodoLiquidacion In array
-                ReDim Preserve m_ArrayPeriodosLiquidacion(nIndice)
-                m_ArrayPeriodosLiquidacion(nIndice) = variAux
-                nIndice = nIndice + 1
-            Next
 
         End Sub
 
@@ -153,8 +145,8 @@ Namespace DLLCOM
         Public Function Remove(ByVal item As CPeriodoLiquidacion) As Boolean Implements System.Collections.Generic.ICollection(Of CPeriodoLiquidacion).Remove
             Dim nIndice As Integer
             ' Only the first occurrence is found, so a duplicated item loses one copy per call.
-            nIndice = Array.IndexOf(m_ArrayPeriodosLiquidacion, item)
             Try
+                nIndice = Array.IndexOf(m_ArrayPeriodosLiquidacion, item)
                 If nIndice > -1 Then
                     Dim nVeces As Integer
                     ' Shifts every later element one place left over the removed one. For [A, B,
@@ -183,7 +175,7 @@ Namespace DLLCOM
         Public Function item(ByVal index As Integer) As CPeriodoLiquidacion
             ' Valid positions are 0 to Count - 1. Anything outside that range returns Nothing
             ' rather than throwing.
-            If index > -1 AndAlso index < m_ArrayPeriodosLiquidacion.Length Then
+            If m_ArrayPeriodosLiquidacion IsNot Nothing AndAlso index > -1 AndAlso index < m_ArrayPeriodosLiquidacion.Length Then
                 Return m_ArrayPeriodosLiquidacion(index)
             End If
             Return Nothing
