@@ -167,23 +167,9 @@ Public Class ColProveedores
         End Try
     End Function
     Public Sub CopyTo(ByVal array() As CProveedor, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CProveedor).CopyTo
-        Dim nLen As Integer
         If Not m_ArrayProveedores Is Nothing Then
-            If m_ArrayProveedores.Length > arrayIndex Then
-                ReDim Preserve m_ArrayProveedores(arrayIndex)
-                nLen = arrayIndex
-            Else
-                nLen = m_ArrayProveedores.Length
-            End If
-        Else
-            nLen = 0
+            System.Array.Copy(m_ArrayProveedores, 0, array, arrayIndex, m_ArrayProveedores.Length)
         End If
-
-        For Each objeto As CProveedor In array
-            ReDim Preserve m_ArrayProveedores(nLen)
-            m_ArrayProveedores(nLen) = objeto
-            nLen += 1
-        Next
     End Sub
     Public ReadOnly Property IsReadOnly() As Boolean Implements System.Collections.Generic.ICollection(Of CProveedor).IsReadOnly
         Get
