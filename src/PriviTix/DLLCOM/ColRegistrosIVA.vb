@@ -116,6 +116,7 @@ Public Class ColRegistrosIVA
         Dim nPos As Integer
 
         ' Array.IndexOf follows CRegistroIva's Equals, not the values stored in the line.
+        If m_ArrayRegistrosIva Is Nothing Then Return False
         nPos = System.Array.IndexOf(m_ArrayRegistrosIva, item)
 
         Try
@@ -187,24 +188,10 @@ Public Class ColRegistrosIVA
     ''' Copiar un array
     ''' </summary>
     Public Sub CopyTo(ByVal array() As CRegistroIva, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CRegistroIva).CopyTo
-        Dim nPos As Integer
-        ' Copies from the given array into this collection from arrayIndex on. Lines from
-        ' arrayIndex onwards are replaced, and an arrayIndex at or past Count appends.
+        ' Copies the lines of this collection into the given array, starting at arrayIndex.
         If Not m_ArrayRegistrosIva Is Nothing Then
-            If m_ArrayRegistrosIva.Length > arrayIndex Then
-                ReDim Preserve m_ArrayRegistrosIva(arrayIndex)
-                nPos = arrayIndex
-            Else
-                nPos = m_ArrayRegistrosIva.Length
-            End If
-        Else
-            nPos = 0
+            m_ArrayRegistrosIva.CopyTo(array, arrayIndex)
         End If
-        For Each registro As CRegistroIva In array
-            ReDim Preserve m_ArrayRegistrosIva(nPos)
-            m_ArrayRegistrosIva(nPos) = registro
-            nPos += 1
-        Next
     End Sub
 #End Region
 
