@@ -123,10 +123,13 @@ Partial Public Class ColTiposDatos
 
     Public Sub Clear() Implements ICollection(Of CTipoDato).Clear
         If m_ArrayTiposDatos IsNot Nothing Then
-            ' Only the main array is emptied. The added list is left as it is, so
-            ' GuardarTiposDatos still writes those entries.
+            ' The main array is emptied, and the added list below as well, so
+            ' GuardarTiposDatos no longer writes those entries.
             Array.Clear(m_ArrayTiposDatos, 0, m_ArrayTiposDatos.Length)
             m_ArrayTiposDatos = Nothing
+        End If
+        If m_ArrayTDatosAgregados IsNot Nothing Then
+            ReDim m_ArrayTDatosAgregados(-1)
         End If
     End Sub
 
@@ -141,21 +144,36 @@ Partial Public Class ColTiposDatos
     End Property
 
     Public Function Remove(ByVal item As CTipoDato) As Boolean Implements ICollection(Of CTipoDato).Remove
-        ' Remove works only on the added list; the main array keeps the item.
-        Dim Indice As Integer = Array.IndexOf(m_ArrayTDatosAgregados, item)
+        ' Remove takes the item out of both the added list and the main array.
+        Dim Encontrado As Boolean = False
         Try
-            If Indice > -1 Then
-                Dim n As Integer
-                For n = Indice To m_ArrayTDatosAgregados.Length() - 2
-                    m_ArrayTDatosAgregados(n) = m_ArrayTDatosAgregados(n + 1)
-                Next
-                ' Example: with 3 entries and index 0, the entries at 1 and 2 shift down and the
-                ' upper bound becomes 1. With a single entry the bound becomes -1, which leaves an
-                ' empty array.
-                ReDim Preserve m_ArrayTDatosAgregados(m_ArrayTDatosAgregados.Length() - 2)
+            If m_ArrayTDatosAgregados IsNot Nothing Then
+                Dim Indice As Integer = Array.IndexOf(m_ArrayTDatosAgregados, item)
+                If Indice > -1 Then
+                    Dim n As Integer
+                    For n = Indice To m_ArrayTDatosAgregados.Length() - 2
+                        m_ArrayTDatosAgregados(n) = m_ArrayTDatosAgregados(n + 1)
+                    Next
+                    ' Example: with 3 entries and index 0, the entries at 1 and 2 shift down and the
+                    ' upper bound becomes 1. With a single entry the bound becomes -1, which leaves an
+                    ' empty array.
+                    ReDim Preserve m_ArrayTDatosAgregados(m_ArrayTDatosAgregados.Length() - 2)
+                    Encontrado = True
+                End If
             End If
-            ' Returns True even when the item was not found.
-            Return True
+            If m_ArrayTiposDatos IsNot Nothing Then
+                Dim IndicePrin As Integer = Array.IndexOf(m_ArrayTiposDatos, item)
+                If IndicePrin > -1 Then
+                    Dim m As Integer
+                    For m = IndicePrin To m_ArrayTiposDatos.Length() - 2
+                        m_ArrayTiposDatos(m) = m_ArrayTiposDatos(m + 1)
+                    Next
+                    ReDim Preserve m_ArrayTiposDatos(m_ArrayTiposDatos.Length() - 2)
+                    Encontrado = True
+                End If
+            End If
+            ' Returns True only when the item was found.
+            Return Encontrado
         Catch
             Return False
         End Try
@@ -312,27 +330,10 @@ Partial Public Class ColTiposDatos
     End Function
 
     Public Sub CopyTo(ByVal array() As CTipoDato, ByVal arrayIndex As Integer) Implements ICollection(Of CTipoDato).CopyTo
-        Dim IndiceCre As Integer
+        ' CopyTo writes this collection's items into the given array, starting at arrayIndex.
         If m_ArrayTiposDatos IsNot Nothing Then
-            If m_ArrayTiposDatos.Length() > arrayIndex Then
-                ' CopyTo writes the given array into this collection rather than out of it. With
-                ' 10 entries and arrayIndex 4, indices 0 to 4 are kept, index 4 is overwritten by
-                ' the first incoming item, and the rest follow. If arrayIndex is at or past the
-                ' end, the items are appended.
-                ReDim Preserve m_ArrayTiposDatos(arrayIndex)
-                IndiceCre = arrayIndex
-            Else
-                IndiceCre = m_ArrayTiposDatos.Length()
-            End If
-        Else
-            IndiceCre = 0
+            m_ArrayTiposDatos.CopyTo(array, arrayIndex)
         End If
-
-        For Each TipoDato As CTipoDato In array
-            ReDim Preserve m_ArrayTiposDatos(IndiceCre)
-            m_ArrayTiposDatos(IndiceCre) = TipoDato
-            IndiceCre += 1
-        Next
     End Sub
 
     Public ReadOnly Property IsReadOnly() As Boolean Implements ICollection(Of CTipoDato).IsReadOnly
@@ -369,8 +370,8 @@ Partial Public Class ColTiposDatos
                 End If
             Next
 
-            ' If no type qualifies, the existing file is left untouched.
-            If DatoAgregado Then
+            ' If no type qualifies while added types remain, the existing file is left untouched.
+            If DatoAgregado OrElse m_ArrayTDatosAgregados.Length() = 0 Then
                 If Not M_Global.GuardarXML(DocGuardadoTiposDatos, CUserFact.m_Configuracion.XMLConfigTiposDatos, "archivo de configuración de tipos de datos") Then
                     Exit Sub
                 End If
