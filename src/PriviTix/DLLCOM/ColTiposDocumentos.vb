@@ -198,33 +198,20 @@ Public Class ColTiposDocumentos
     End Function
 
     ''' <summary>
-    ''' Copies the argument into this collection. If the collection is longer than arrayIndex, it is
-    ''' cut to arrayIndex items, then everything in array is appended. Example: with 5 items and
-    ''' arrayIndex 2, items 0 and 1 remain, followed by the new ones.
+    ''' Copies the items of this collection into the argument, starting at position arrayIndex of
+    ''' array. The collection itself is not changed.
     ''' </summary>
     Public Sub CopyTo(array() As CTipoDocumento, arrayIndex As Integer) Implements ICollection(Of CTipoDocumento).CopyTo
         Dim nIterator As Integer
-        'antes de poder utilizar copyto, debe tener elementos en el array
-        'Es decir delante del arrayIndex debe haber elementos,
-        'por ejemplo si quiere insertar en la posición 4, necesitará haber 3 elementos delante
-        'de lo contrario, se devuelve de vuelta un error
-        If Not m_ArrayTiposDocumentos Is Nothing Then
-            If m_ArrayTiposDocumentos.Length > arrayIndex Then
-                ReDim Preserve m_ArrayTiposDocumentos(arrayIndex)
-                nIterator = arrayIndex
-            Else
-                nIterator = m_ArrayTiposDocumentos.Length
-            End If
-        Else
-            nIterator = 0
-        End If
+        nIterator = arrayIndex
 
-        'inserta los nuevos elementos
-        For Each oTipoDocumento As CTipoDocumento In array
-            ReDim Preserve m_ArrayTiposDocumentos(nIterator)
-            m_ArrayTiposDocumentos(nIterator) = oTipoDocumento
-            nIterator += 1
-        Next
+        'copia los elementos de la colección en el array
+        If Not m_ArrayTiposDocumentos Is Nothing Then
+            For Each oTipoDocumento As CTipoDocumento In m_ArrayTiposDocumentos
+                array(nIterator) = oTipoDocumento
+                nIterator += 1
+            Next
+        End If
     End Sub
 
     Public ReadOnly Property Count As Integer Implements ICollection(Of CTipoDocumento).Count
@@ -246,8 +233,8 @@ Public Class ColTiposDocumentos
     Public Function Remove(item As CTipoDocumento) As Boolean Implements ICollection(Of CTipoDocumento).Remove
         Dim nIndice As Integer
         Dim nIterator As Integer
-        ' This runs outside the Try, so Array.IndexOf receives Nothing when the collection is
-        ' empty.
+        ' This runs outside the Try; an empty collection returns False before Array.IndexOf.
+        If m_ArrayTiposDocumentos Is Nothing Then Return False
         nIndice = Array.IndexOf(m_ArrayTiposDocumentos, item)
         Try
             If nIndice > -1 Then
@@ -269,6 +256,7 @@ Public Class ColTiposDocumentos
     Public Function Remove(item As String) As Boolean
         ' The loop needs a non-Nothing array. With no match the function returns the default,
         ' False.
+        If m_ArrayTiposDocumentos Is Nothing Then Return False
         For Each tem As CTipoDocumento In m_ArrayTiposDocumentos
             If tem = item Then
                 Remove = Remove(tem)
@@ -289,9 +277,8 @@ Public Class ColTiposDocumentos
         Return Nothing
     End Function
     Public Function item(index As Integer) As CTipoDocumento
-        ' Unlike the String overload, this reads Length directly, so the collection must not be
-        ' Nothing.
-        If index > -1 AndAlso index < m_ArrayTiposDocumentos.Length Then
+        ' Like the String overload, this returns Nothing when the collection is empty.
+        If Not m_ArrayTiposDocumentos Is Nothing AndAlso index > -1 AndAlso index < m_ArrayTiposDocumentos.Length Then
             Return m_ArrayTiposDocumentos(index)
         Else
             Return Nothing
