@@ -183,8 +183,8 @@ Namespace DLLCOM
         ''' <remarks></remarks>
         Public Function Remove(ByVal item As CTipoIva) As Boolean Implements System.Collections.Generic.ICollection(Of CTipoIva).Remove
             Dim nIndice As Integer
-            nIndice = Array.IndexOf(m_ArrayTiposIVA, item)
             Try
+                nIndice = Array.IndexOf(m_ArrayTiposIVA, item)
                 If nIndice > -1 Then
                     Dim nVeces As Integer
                     ' Shifts later rates one place left. Only the first reference found is
@@ -329,9 +329,10 @@ Namespace DLLCOM
         ''' <returns></returns>
         ''' <remarks></remarks>
         Public Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of CTipoIva) Implements System.Collections.Generic.IEnumerable(Of CTipoIva).GetEnumerator
-            ' The collection is its own enumerator, so every For Each over it shares the single
-            ' position m_nActual.
-            Return Me
+            ' Each call returns its own enumerator over the current rates, so nested loops keep
+            ' separate positions.
+            If m_ArrayTiposIVA Is Nothing Then Return New System.Collections.Generic.List(Of CTipoIva)().GetEnumerator()
+            Return CType(m_ArrayTiposIVA, System.Collections.Generic.IEnumerable(Of CTipoIva)).GetEnumerator()
         End Function
         ''' <summary>
         ''' Funcion para modificar el registro al que apunta el enumerador,
