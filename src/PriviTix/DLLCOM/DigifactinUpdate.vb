@@ -41,14 +41,16 @@ Public Class DigifactinUpdate
     ''' <returns>Un objeto de tipo Update disponible, si no hay ninguna disponible, retorna Nothing</returns>
     Public Function CheckUpdateAvailable() As Update
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11
-        Dim client As New WebClient()
-        Dim xml As String = client.DownloadString(webUrl)
+        Dim xml As String
+        Using client As New WebClient()
+            xml = client.DownloadString(webUrl)
+        End Using
         Dim xmlSerializer As New XmlSerializer(GetType(List(Of Update)), New XmlRootAttribute("DigifactinUpdates"))
         Using stream As MemoryStream = GenerateStreamFromString(xml)
             stream.Position = 0
             _updates = CType(xmlSerializer.Deserialize(stream), List(Of Update))
             For Each actualizacion As Update In _updates
-                If Integer.Parse(_actualVersion.Replace(".", "")) < Integer.Parse(actualizacion.Version.Replace(".", "")) Then
+                If IsNewerVersion(_actualVersion, actualizacion.Version) Then
                     actualizacion.OldVersion = _actualVersion
                     Return actualizacion
                 End If
@@ -58,12 +60,25 @@ Public Class DigifactinUpdate
     End Function
 
     Friend Sub Update()
+        If _updates Is Nothing Then Return
         For Each actualizacion As Update In _updates
-            If Integer.Parse(_actualVersion.Replace(".", "")) < Integer.Parse(actualizacion.Version.Replace(".", "")) Then
+            If IsNewerVersion(_actualVersion, actualizacion.Version) Then
                 StartUpdate(actualizacion)
+                Exit For
             End If
         Next
     End Sub
+
+    Private Function IsNewerVersion(ByVal actual As String, ByVal candidate As String) As Boolean
+        Dim a() As String = actual.Split("."c)
+        Dim b() As String = candidate.Split("."c)
+        For i As Integer = 0 To Math.Max(a.Length, b.Length) - 1
+            Dim x As Integer = If(i < a.Length, Integer.Parse(a(i)), 0)
+            Dim y As Integer = If(i < b.Length, Integer.Parse(b(i)), 0)
+            If x <> y Then Return x < y
+        Next
+        Return False
+    End Function
 End Class
 
 <Serializable()>
