@@ -136,6 +136,9 @@ Class PanelFirmaManualDeCalidad
         imageTiff3.Dispose()
         tiffmanual.Dispose()
         tiffinput.Dispose()
+        bmpTiff.Dispose()
+        streamTiff.Dispose()
+        fuente.Dispose()
         Dim pdfBytes As Byte()
         Dim streamsalida As New MemoryStream
         Using outputfilestream = File.OpenRead(outputpath)
@@ -147,6 +150,7 @@ Class PanelFirmaManualDeCalidad
             pdfBytes = pdfNet.ConvertirImagenAPDF(streamsalida, "")
         End Using
         streamsalida.Dispose()
+        File.Delete(outputpath)
 
         Return pdfBytes
 
@@ -174,9 +178,9 @@ Class PanelFirmaManualDeCalidad
         Dim correos = {"info@vendor.example", "administracion@mail.vendor.example"}
         For Each correo In correos
             Try
-                Dim adjunto As Attachment = New Attachment(_rutaManualDeCalidad, "application/pdf")
+                Using adjunto As Attachment = New Attachment(_rutaManualDeCalidad, "application/pdf")
 
-                Dim clientSMTP As New SmtpClient
+                Using clientSMTP As New SmtpClient
                 clientSMTP.Port = 25
                 clientSMTP.Host = "smtp.vendor.example"
                 clientSMTP.EnableSsl = False
@@ -194,13 +198,14 @@ Class PanelFirmaManualDeCalidad
                 cuerpoBody.AppendLine($"Código Postal: {cliente.CodigoPostal}")
                 cuerpoBody.AppendLine($"Ciudad: {cliente.Ciudad}")
                 cuerpoBody.AppendLine($"Provincia {cliente.Provincia}")
-                Dim correoMdC As New MailMessage("info@vendor.example", correo, $"Manual de calidad {cliente.CorreoElectronico}", cuerpoBody.ToString)
+                Using correoMdC As New MailMessage("info@vendor.example", correo, $"Manual de calidad {cliente.CorreoElectronico}", cuerpoBody.ToString)
                 correoMdC.BodyEncoding = System.Text.Encoding.UTF8
                 correoMdC.DeliveryNotificationOptions = DeliveryNotificationOptions.OnFailure 'las notificaciones se envía si hay errores al entregar el cc
                 correoMdC.Attachments.Add(adjunto)
                 clientSMTP.Send(correoMdC)
-                correoMdC.Dispose()
-                clientSMTP.Dispose()
+                End Using
+                End Using
+                End Using
 
             Catch ex As Exception
                 Log(ex)
