@@ -1238,7 +1238,7 @@ L1:
                                             ' 120.98 leaves a gap of 0.02. Retention here is
                                             ' computed on the derived base.
                                             dbBaseCalculada = Math.Round(dbPorcentaje * Math.Round(100 / inValorPorcentaje, 2), 2)
-                                            If (Math.Round(Abs(dbPorcentaje + dbBaseCalculada - dbMonedaItem + CalcularRetencion(dbBaseCalculada, NumeroPorcentajes)), 2) = 0.01 Or Math.Round(Abs(dbPorcentaje + dbBaseCalculada - dbMonedaItem + CalcularRetencion(dbBaseCalculada, NumeroPorcentajes)), 2) = 0.02 Or Math.Round(Abs(dbPorcentaje + dbBaseCalculada - dbMonedaItem + CalcularRetencion(dbBaseCalculada, NumeroPorcentajes)), 2) = 0.03) And dbPorcentaje > 0.5 Then
+                                            If (Math.Round(Abs(dbPorcentaje + dbBaseCalculada - dbMonedaItem - CalcularRetencion(dbBaseCalculada, NumeroPorcentajes)), 2) = 0.01 Or Math.Round(Abs(dbPorcentaje + dbBaseCalculada - dbMonedaItem - CalcularRetencion(dbBaseCalculada, NumeroPorcentajes)), 2) = 0.02 Or Math.Round(Abs(dbPorcentaje + dbBaseCalculada - dbMonedaItem - CalcularRetencion(dbBaseCalculada, NumeroPorcentajes)), 2) = 0.03) And dbPorcentaje > 0.5 Then
                                                 dbBase = dbBaseCalculada
                                                 dbiva = inValorPorcentaje
                                                 dbImporte = dbPorcentaje
