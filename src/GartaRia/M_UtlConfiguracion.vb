@@ -334,9 +334,9 @@ Public Module M_UtlConfiguracion
                                     caracter = remplazarLetrasXNumeros(dato(I))
                                     If Char.IsNumber(caracter) Then año = año & caracter
                                 Next
-                                ' Three- and four-digit years are cut after their first two
-                                ' digits: "2021" becomes "21".
-                                If Not (año.Length <> 4 OrElse CInt(año.Substring(0, 2)) = 19 AndAlso CInt(año.Substring(0, 2)) = 20) OrElse año.Length = 3 Then año = año.Substring(2, año.Length - 2)
+                                ' A four-digit year not starting with 19 or 20 keeps its last two
+                                ' digits, and a three-digit year keeps its last digit.
+                                If Not (año.Length <> 4 OrElse CInt(año.Substring(0, 2)) = 19 OrElse CInt(año.Substring(0, 2)) = 20) OrElse año.Length = 3 Then año = año.Substring(2, año.Length - 2)
 
                                 If Not String.IsNullOrEmpty(año) Then
                                     ' Clamps the day to the month length: 31/2/21 becomes 28/2/21.
@@ -416,7 +416,7 @@ Public Module M_UtlConfiguracion
                     For I = 4 To retorno.Length - 1
                         If Char.IsNumber(retorno(I)) Then año = año & retorno(I)
                     Next
-                    If Not (año.Length <> 4 OrElse CInt(año.Substring(0, 2)) = 19 AndAlso CInt(año.Substring(0, 2)) = 20) OrElse año.Length = 3 Then año = año.Substring(2, año.Length - 2)
+                    If Not (año.Length <> 4 OrElse CInt(año.Substring(0, 2)) = 19 OrElse CInt(año.Substring(0, 2)) = 20) OrElse año.Length = 3 Then año = año.Substring(2, año.Length - 2)
                     ' Date.DaysInMonth rejects year 0, so "00" is taken as 2000.
                     If CInt(año) = 0 Then año = "2000"
 
