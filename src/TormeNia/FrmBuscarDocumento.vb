@@ -110,6 +110,7 @@ Public Class FrmBuscarDocumento
         Formulario.BackColor = Me.BackColor
         Formulario.TopMost = Me.TopMost
         Formulario.ShowDialog()
+        Formulario.Dispose()
         ' The lists are reloaded after the dialog closes so that changes made there show up.
         ' Current selections are lost.
         ReCargarPlugins()
