@@ -140,6 +140,7 @@ Public Class FrmEnviarDocumentos
         obFrmGest.BackColor = Me.BackColor
         obFrmGest.TopMost = Me.TopMost
         obFrmGest.ShowDialog()
+        obFrmGest.Dispose()
         ' Reloads whatever the dialog returned, since users may have been added or removed.
         ReCargarPlugins()
 
