@@ -133,7 +133,13 @@ Public Class FrmGestUsuarios
             If Not String.IsNullOrEmpty(txtCodUsuario.Text) Then
                 With CType(cmbPluginUsuario.SelectedItem, PririLia.CItem)
                     Dim Plugin As FenbeNia.CConector = CType(.Valor, FenbeNia.CConector)
-                    Plugin.CargarUsuario(txtCodUsuario.Text, txtNombre.Text, txtDominio.Text, txtPassword.Text)
+                    ' Without data for this user in the connector the fields are cleared, so the
+                    ' previous connector's values are not kept.
+                    If Plugin.CargarUsuario(txtCodUsuario.Text, txtNombre.Text, txtDominio.Text, txtPassword.Text) <> 0 Then
+                        txtNombre.Text = ""
+                        txtDominio.Text = ""
+                        txtPassword.Text = ""
+                    End If
                 End With
             End If
         End If
