@@ -52,4 +52,19 @@ Public Class BelraFenTests
         Assert.Equal(75.0R, datos.resdbImporteRetencion)
         Assert.Equal(475.0R, datos.resdbTotalFactura)
     End Sub
+
+    <Fact>
+    Public Sub ProcesarResultadoDatosOCR_KeepsTheEmailsOfEveryLine()
+        Dim datos As New clsDatosFacturas
+        datos.ProcesarResultadoDatosOCR("Email administracion@talleresgarcia.es" & vbLf & "Pedidos pedidos@talleresgarcia.es")
+        Assert.Equal("administracion@talleresgarcia.es,pedidos@talleresgarcia.es", String.Join(",", datos.colEmail))
+    End Sub
+
+    <Fact>
+    Public Sub ProcesarMonedas_ReadsCommaThousandsWithDotDecimals()
+        Dim datos As New clsDatosFacturas With {.cteTipoRetencion = 0}
+        datos.ProcesarResultadoDatosOCR("Base 1,020,304.00" & vbLf & "IVA 21% 214,263.84" & vbLf & "Total 1,234,567.84")
+        Assert.True(datos.ProcesarMonedas())
+        Assert.Equal({1020304.0R, 214263.84R, 1234567.84R}, {datos.resdbBaseGeneral, datos.resdbImpIVAGeneral, datos.resdbTotalFactura})
+    End Sub
 End Class
