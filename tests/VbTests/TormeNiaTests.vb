@@ -183,4 +183,25 @@ Public Class TormeNiaTests
         End Using
         Assert.EndsWith(IO.Path.GetFileName(doc), Assert.Single(resultados))
     End Sub
+
+    <Fact>
+    Public Sub CAxGestPlug_AlAceptarGuardaLosDatosDeUnUsuarioSinDatosEnElConector()
+        Dim gestor As CGestPlug = GestorConUsuario()
+        Dim ax As Object = New TormeNia.CAxGestPlug()
+        AlAbrirDialogos(Sub() ax.MostrarFormGestUsuario(gestor, "COD2"),
+                        Function(f)
+                            If f.Name = "FrmGestUsuario" Then
+                                Control(Of TextBox)(f, "txtNombre").Text = "carlos"
+                                f.BeginInvoke(New Action(AddressOf Control(Of Button)(f, "btnAceptar").PerformClick))
+                            Else
+                                f.DialogResult = DialogResult.Yes
+                            End If
+                            Return False
+                        End Function)
+        Dim conectores As ColItem = Nothing
+        gestor.ConectoresAsociados(conectores)
+        Dim nombre As String = "", dominio As String = "", pwd As String = ""
+        Assert.Equal(0, CType(conectores(0).Valor, CConector).CargarUsuario("COD2", nombre, dominio, pwd))
+        Assert.Equal("carlos", nombre)
+    End Sub
 End Class
