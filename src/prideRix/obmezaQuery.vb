@@ -224,7 +224,7 @@ Public Class obmezaQuery
     Public Function ParrafosToHtml() As String
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine("<html>")
-        sb.AppendLine("<head><meta charset=""UTF-8""</head>")
+        sb.AppendLine("<head><meta charset=""UTF-8""></head>")
         sb.AppendLine(String.Format("{0}<body>", vbTab))
         For Each parr In _ResultadoDatos.FormRecognizerJsonParrafos
             Dim rect As Rectangle = createBoundingFromRegion(parr.BoundingRegions(0))
@@ -237,7 +237,7 @@ Public Class obmezaQuery
     Public Function LineasToHtml() As String
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine("<html>")
-        sb.AppendLine("<head><meta charset=""UTF-8""</head>")
+        sb.AppendLine("<head><meta charset=""UTF-8""></head>")
         sb.AppendLine(String.Format("{0}<body>", vbTab))
         Dim maxchar As Integer = 0
         Dim incremento As Integer = 0
@@ -266,7 +266,7 @@ Public Class obmezaQuery
     Public Function LineasPaginaToHtml(pag As Integer) As String
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine("<html>")
-        sb.AppendLine("<head><meta charset=""UTF-8""</head>")
+        sb.AppendLine("<head><meta charset=""UTF-8""></head>")
         sb.AppendLine(String.Format("{0}<body>", vbTab))
         For Each page As Pagina In _ResultadoDatos.FormRecognizerJsonPaginas
             ' Matches on PageNumber, not on list position, and stops at the first match. An
@@ -286,7 +286,7 @@ Public Class obmezaQuery
     Public Function PalabrasToHtml() As String
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine("<html>")
-        sb.AppendLine("<head><meta charset=""UTF-8""</head>")
+        sb.AppendLine("<head><meta charset=""UTF-8""></head>")
         sb.AppendLine(String.Format("{0}<body>", vbTab))
         Dim maxchar As Integer = 0
         Dim incremento As Integer = 0
