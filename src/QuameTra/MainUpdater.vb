@@ -639,10 +639,12 @@ Public Class MainUpdater
                 SimpleLog.Log("Procesando productos opcionales")
                 ret = DescargarInstalarProductos(listaOpcionales)
                 If ret.ErrorCode <> CheckDownloadinstallResultEnum.NoError Then
+                    mutexOpcionales.ReleaseMutex()
                     Return ret
                 End If
                 If ret.MustQuit Then
                     SimpleLog.Log("MustQuit = " & ret.MustQuit.ToString)
+                    mutexOpcionales.ReleaseMutex()
                     Return ret
                 End If
                 mutexOpcionales.ReleaseMutex()
