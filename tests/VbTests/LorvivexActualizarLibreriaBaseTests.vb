@@ -83,6 +83,19 @@ Public Class LorvivexActualizarLibreriaBaseTests
     End Sub
 
     <Fact>
+    Public Sub Ini_DateKeepsDayAndMonthAndAMissingFileGivesTheDefault()
+        Dim ini As New ClsIni(Path.Combine(NuevaConfiguracion(), "fechas.ini"))
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Assert.Equal(#3/5/2024#, ini.ReadFecha("Fechas", "inicio", #3/5/2024#))
+            Assert.Equal(#3/5/2024#, ini.ReadFecha("Fechas", "inicio", #1/1/2000#))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub InstalledProduct_VersionFromItsUninstallKeyDecidesTheUpdate()
         NuevaConfiguracion()
         Using key = Registry.LocalMachine.CreateSubKey(UninstallPath & "QuameTra_is1")
