@@ -96,6 +96,24 @@ Public Class LorvivexActualizarLibreriaBaseTests
     End Sub
 
     <Fact>
+    Public Sub UpdateListDownload_LeavesNoTemporaryFile()
+        Dim dir = NuevaConfiguracion()
+        File.WriteAllText(Path.Combine(dir, "lorvivex-updates.xml"), "<updates>" & Producto("a", "1.0", "u", "h") & "</updates>")
+        Dim srv = Servidor(dir)
+        Dim proxy = Net.WebRequest.DefaultWebProxy
+        Dim antes = Directory.GetFiles(Path.GetTempPath(), "*.xml")
+        Try
+            Net.WebRequest.DefaultWebProxy = New Net.WebProxy($"http://127.0.0.1:{srv.Port}", True)
+            Assert.True(UpdatesInfo.DownloadXml(Path.Combine(dir, "copia.xml"), 5000))
+
+            Assert.Empty(Directory.GetFiles(Path.GetTempPath(), "*.xml").Except(antes))
+        Finally
+            Net.WebRequest.DefaultWebProxy = proxy
+            srv.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub InstalledProduct_VersionFromItsUninstallKeyDecidesTheUpdate()
         NuevaConfiguracion()
         Using key = Registry.LocalMachine.CreateSubKey(UninstallPath & "QuameTra_is1")
