@@ -100,4 +100,27 @@ Public Class DalteRixTests
         Assert.Equal(0, col.Count)
         Assert.Empty(col)
     End Sub
+
+    <Fact>
+    Public Sub CSystemLog_RegistroSinDllVaAlLogNuevoNoALaDllAnterior()
+        Dim cfg As CConfiguracion = ConfiguracionTemporal(3)
+        Dim log As New CSystemLog(cfg)
+        log.IniciarLog("a.exe", "PriviTix", "C", "ConDll", Nothing, "").dispose()
+        log.IniciarLog("b.exe", "", "C", "SinDll", Nothing, "").dispose()
+        log.ContinuarLog("PriviTix", "C", "ConDll2", Nothing, "").dispose()
+        log.ContinuarLog("", "C", "SinDll2", Nothing, "").dispose()
+
+        Dim xml As New Xml.XmlDocument
+        xml.Load(cfg.ArchivoLog)
+        Assert.NotNull(xml.SelectSingleNode("/MANTENIMIENTO/LOGS/LOG[@programa='b.exe']/FUNCION[@nombre='SinDll']"))
+        Assert.NotNull(xml.SelectSingleNode("/MANTENIMIENTO/LOGS/LOG[@programa='b.exe']/FUNCION[@nombre='SinDll2']"))
+    End Sub
+
+    <Fact>
+    Public Sub ColParametros_SeCopiaAUnArraySinAlterarse()
+        Dim col As New ColParametros
+        col.Add(New CParametro("a", "String", "1")) : col.Add(New CParametro("b", "String", "2"))
+        Assert.Equal({"a", "b"}, col.ToArray.Select(Function(p) p.Nombre).ToArray)
+        Assert.Equal({"1", "2"}, col.Select(Function(p) p.Valor).ToArray)
+    End Sub
 End Class
