@@ -336,27 +336,16 @@ Namespace DLLCOM
         End Function
 
         ''' <summary>
-        ''' Copia los elementos de la matriz indicada en ColDatosFactura a partir de la posición indicada
+        ''' Copia los elementos de ColDatosFactura en la matriz indicada a partir de la posición indicada
         ''' </summary>
-        ''' <param name="array">Array unidimensional de tipo DatosFacts cuyos elementos se copian a la colección.</param>
-        ''' <param name="arrayIndex">Índice basado en cero de la colección en el que se inicia la copia</param>
+        ''' <param name="array">Array unidimensional de tipo DatosFacts al que se copian los elementos de la colección.</param>
+        ''' <param name="arrayIndex">Índice basado en cero de la matriz en el que se inicia la copia</param>
         Public Overloads Sub CopyTo(ByVal array() As DLLCOM.CDatoFactura, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CDatoFactura).CopyTo
-            Dim nArrayInit As New Integer
             If Not m_ArrayDatosFactura Is Nothing Then
-                If m_ArrayDatosFactura.Length > arrayIndex Then
-                    ReDim Preserve m_ArrayDatosFactura(arrayIndex)
-                    nArrayInit = arrayIndex
-                Else
-                    nArrayInit = m_ArrayDatosFactura.Length
-                End If
-            Else
-                nArrayInit = 0
+                For nArrayInit As Integer = 0 To m_ArrayDatosFactura.Length - 1
+                    array(arrayIndex + nArrayInit) = m_ArrayDatosFactura(nArrayInit)
+                Next
             End If
-            For Each oDatosFact As CDatoFactura In array
-                ReDim Preserve m_ArrayDatosFactura(nArrayInit)
-                m_ArrayDatosFactura(nArrayInit) = oDatosFact
-                nArrayInit += 1
-            Next
         End Sub
 
         ''' <summary>
