@@ -37,7 +37,7 @@ Friend Class ColAnotaciones
     End Function
 
     Public Sub CopyTo(ByVal array() As CAnotacion, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CAnotacion).CopyTo
-
+        If Not m_ArrayAnotaciones Is Nothing Then m_ArrayAnotaciones.CopyTo(array, arrayIndex)
     End Sub
 
     Public ReadOnly Property Count() As Integer Implements System.Collections.Generic.ICollection(Of CAnotacion).Count
