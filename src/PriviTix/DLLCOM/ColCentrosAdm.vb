@@ -83,31 +83,12 @@ Partial Public Class ColCentrosAdm
         Return Nothing
     End Function
     ''' <summary>
-    ''' This copies the other way round from the usual CopyTo: the given array is written into this
-    ''' collection. Items from arrayIndex on are dropped and the array's items are placed from
-    ''' there. Example: with 5 centres, arrayIndex 2 and 3 new items, centres 0 and 1 are kept and
-    ''' the Count stays 5.
+    ''' Copies the centres of this collection into the given array, starting at arrayIndex.
     ''' </summary>
     Public Sub CopyTo(ByVal array() As CCuentaExplotacion.CCentro, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CCuentaExplotacion.CCentro).CopyTo
-        Dim i As Integer
         If (Me.m_ArrayCentros IsNot Nothing) Then
-            If Me.m_ArrayCentros.Length > arrayIndex Then
-                ReDim Preserve Me.m_ArrayCentros(arrayIndex)
-                i = arrayIndex
-            Else
-                ' If arrayIndex is at or past the end, the array's items are appended after the
-                ' existing ones.
-                i = Me.m_ArrayCentros.Length
-            End If
-        Else
-            i = 0
+            Me.m_ArrayCentros.CopyTo(array, arrayIndex)
         End If
-
-        For Each Centro As CCuentaExplotacion.CCentro In array
-            ReDim Preserve Me.m_ArrayCentros(i)
-            Me.m_ArrayCentros(i) = Centro
-            i += 1
-        Next
     End Sub
     Public ReadOnly Property Count() As Integer Implements System.Collections.Generic.ICollection(Of CCuentaExplotacion.CCentro).Count
         Get
