@@ -72,26 +72,10 @@ Public Class ColFacturas
     ''' Copiar con un determinado indice
     ''' </summary>
     Public Sub CopyTo(ByVal array() As CFactura, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CFactura).CopyTo
-        Dim nPos As Integer
-
-        ' Copies items from the given array into this collection, starting at arrayIndex. With 5
-        ' items, arrayIndex 2 and 3 given items, the result has 5 items: the first 2 kept, then
-        ' the 3 given ones. If arrayIndex is not below Count, the items are appended.
+        ' Copies the invoices of this collection into the given array, starting at arrayIndex.
         If Not m_ArrayFacturas Is Nothing Then
-            If m_ArrayFacturas.Length > arrayIndex Then
-                ReDim Preserve m_ArrayFacturas(arrayIndex)
-                nPos = arrayIndex
-            Else
-                nPos = m_ArrayFacturas.Length
-            End If
-        Else
-            nPos = 0
+            m_ArrayFacturas.CopyTo(array, arrayIndex)
         End If
-        For Each oFactura As CFactura In array
-            ReDim Preserve m_ArrayFacturas(nPos)
-            m_ArrayFacturas(nPos) = oFactura
-            nPos += 1
-        Next
 
     End Sub
     ''' <summary>
