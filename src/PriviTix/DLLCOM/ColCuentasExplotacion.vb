@@ -120,27 +120,10 @@ Partial Public Class ColCuentasExplotacion
     End Function
 
     Public Sub CopyTo(ByVal array() As CCuentaExplotacion, ByVal arrayIndex As Integer) Implements ICollection(Of CCuentaExplotacion).CopyTo
-        Dim nPosLibre As Integer
+        ' Entries are copied into the given array as they are, including Nothing ones.
         If Not m_ArrayCuentasExplotacion Is Nothing Then
-            If m_ArrayCuentasExplotacion.Length > arrayIndex Then
-                ' Keeps the first arrayIndex accounts and appends the incoming ones from there.
-                ' For example, 5 held, arrayIndex 2 and 3 incoming gives 2 + 3 = 5. If arrayIndex
-                ' is at or past the end, the incoming accounts are appended after all existing
-                ' ones.
-                ReDim Preserve m_ArrayCuentasExplotacion(arrayIndex)
-                nPosLibre = arrayIndex
-            Else
-                nPosLibre = m_ArrayCuentasExplotacion.Length
-            End If
-        Else
-            nPosLibre = 0
+            m_ArrayCuentasExplotacion.CopyTo(array, arrayIndex)
         End If
-        ' Entries are copied as they are, including Nothing ones.
-        For Each cuenta As CCuentaExplotacion In array
-            ReDim Preserve m_ArrayCuentasExplotacion(nPosLibre)
-            m_ArrayCuentasExplotacion(nPosLibre) = cuenta
-            nPosLibre = nPosLibre + 1
-        Next
     End Sub
 
     Public ReadOnly Property Count() As Integer Implements ICollection(Of CCuentaExplotacion).Count
