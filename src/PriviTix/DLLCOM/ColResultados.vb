@@ -141,36 +141,12 @@ Public Class ColResultados
     End Function
 
     ''' <summary>
-    ''' Copies the argument into this collection, not out of it. If the collection is longer than
-    ''' arrayIndex, it is cut to arrayIndex items first, then every element of array is appended.
-    ''' Example: with 5 items and arrayIndex 2, items 0 and 1 are kept and the new ones start at 2.
-    ''' With 3 items and arrayIndex 4, the new ones start at 3.
+    ''' Copies the results of this collection into the given array, starting at arrayIndex.
     ''' </summary>
     Public Sub CopyTo(array() As CResultado, arrayIndex As Integer) Implements ICollection(Of CResultado).CopyTo
-        Dim nIterator As Integer
-        'antes de poder utilizar copyto, debe tener elementos en el array
-        'Es decir delante del arrayIndex debe haber elementos,
-        'por ejemplo si quiere insertar en la posición 4, necesitará haber 3 elementos delante
-        'de lo contrario, se devuelve de vuelta un error
         If Not m_ArrayResultados Is Nothing Then
-            If m_ArrayResultados.Length > arrayIndex Then
-                ReDim Preserve m_ArrayResultados(arrayIndex)
-                nIterator = arrayIndex
-            Else
-                nIterator = m_ArrayResultados.Length
-            End If
-        Else
-            nIterator = 0
+            m_ArrayResultados.CopyTo(array, arrayIndex)
         End If
-
-        'inserta los nuevos elementos
-        For Each oResultado As CResultado In array
-            ReDim Preserve m_ArrayResultados(nIterator)
-            m_ArrayResultados(nIterator) = oResultado
-            nIterator += 1
-        Next
-
-
     End Sub
 
     Public ReadOnly Property Count As Integer Implements ICollection(Of CResultado).Count
