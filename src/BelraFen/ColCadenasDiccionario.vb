@@ -46,7 +46,9 @@ Public Class ColCadenasDiccionario
     ''' <para>Copia la colección a la <paramref name="array"/> </para>
     ''' </summary>
     Public Sub CopyTo(array() As String, arrayIndex As Integer) Implements ICollection(Of String).CopyTo
-
+        For n As Integer = 1 To mItemDicc.Count
+            array(arrayIndex + n - 1) = CStr(mItemDicc.Item(n))
+        Next
     End Sub
 
     Public ReadOnly Property Count As Integer Implements ICollection(Of String).Count
