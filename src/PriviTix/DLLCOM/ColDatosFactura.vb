@@ -342,9 +342,7 @@ Namespace DLLCOM
         ''' <param name="arrayIndex">Índice basado en cero de la matriz en el que se inicia la copia</param>
         Public Overloads Sub CopyTo(ByVal array() As DLLCOM.CDatoFactura, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CDatoFactura).CopyTo
             If Not m_ArrayDatosFactura Is Nothing Then
-                For nArrayInit As Integer = 0 To m_ArrayDatosFactura.Length - 1
-                    array(arrayIndex + nArrayInit) = m_ArrayDatosFactura(nArrayInit)
-                Next
+                Global.System.Array.Copy(m_ArrayDatosFactura, 0, array, arrayIndex, m_ArrayDatosFactura.Length)
             End If
         End Sub
 
