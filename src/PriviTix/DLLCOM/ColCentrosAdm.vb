@@ -83,11 +83,12 @@ Partial Public Class ColCentrosAdm
         Return Nothing
     End Function
     ''' <summary>
-    ''' Copies the centres of this collection into the given array, starting at arrayIndex.
+    ''' Copies the centres of this collection into array, starting at arrayIndex. The collection
+    ''' itself is not changed. An empty collection copies nothing.
     ''' </summary>
     Public Sub CopyTo(ByVal array() As CCuentaExplotacion.CCentro, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CCuentaExplotacion.CCentro).CopyTo
         If (Me.m_ArrayCentros IsNot Nothing) Then
-            Me.m_ArrayCentros.CopyTo(array, arrayIndex)
+            Global.System.Array.Copy(Me.m_ArrayCentros, 0, array, arrayIndex, Me.m_ArrayCentros.Length)
         End If
     End Sub
     Public ReadOnly Property Count() As Integer Implements System.Collections.Generic.ICollection(Of CCuentaExplotacion.CCentro).Count
@@ -107,6 +108,7 @@ Partial Public Class ColCentrosAdm
     End Property
 
     Public Function Remove(ByVal item As CCuentaExplotacion.CCentro) As Boolean Implements System.Collections.Generic.ICollection(Of CCuentaExplotacion.CCentro).Remove
+        If Me.m_ArrayCentros Is Nothing Then Return False
         Dim nPos As Integer = Array.IndexOf(Me.m_ArrayCentros, item)
         Try
             If nPos > -1 Then
