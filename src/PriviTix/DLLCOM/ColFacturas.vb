@@ -72,9 +72,10 @@ Public Class ColFacturas
     ''' Copiar con un determinado indice
     ''' </summary>
     Public Sub CopyTo(ByVal array() As CFactura, ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of CFactura).CopyTo
-        ' Copies the invoices of this collection into the given array, starting at arrayIndex.
+        ' Copies the items of this collection into the given array, starting at arrayIndex. The
+        ' collection itself is not changed.
         If Not m_ArrayFacturas Is Nothing Then
-            m_ArrayFacturas.CopyTo(array, arrayIndex)
+            System.Array.Copy(m_ArrayFacturas, 0, array, arrayIndex, m_ArrayFacturas.Length)
         End If
 
     End Sub
@@ -113,6 +114,7 @@ Public Class ColFacturas
     ''' Eliminar una factura del array
     ''' </summary>
     Public Function Remove(ByVal item As CFactura) As Boolean Implements System.Collections.Generic.ICollection(Of CFactura).Remove
+        If m_ArrayFacturas Is Nothing Then Return False
         Dim nPos As Integer = System.Array.IndexOf(m_ArrayFacturas, item)
 
         Try
