@@ -120,9 +120,9 @@ Partial Public Class ColCuentasExplotacion
     End Function
 
     Public Sub CopyTo(ByVal array() As CCuentaExplotacion, ByVal arrayIndex As Integer) Implements ICollection(Of CCuentaExplotacion).CopyTo
-        ' Entries are copied into the given array as they are, including Nothing ones.
         If Not m_ArrayCuentasExplotacion Is Nothing Then
-            m_ArrayCuentasExplotacion.CopyTo(array, arrayIndex)
+            ' Copies the held accounts into array from arrayIndex on. The collection is not changed.
+            Global.System.Array.Copy(m_ArrayCuentasExplotacion, 0, array, arrayIndex, m_ArrayCuentasExplotacion.Length)
         End If
     End Sub
 
