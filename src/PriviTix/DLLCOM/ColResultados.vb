@@ -141,12 +141,15 @@ Public Class ColResultados
     End Function
 
     ''' <summary>
-    ''' Copies the results of this collection into the given array, starting at arrayIndex.
+    ''' Copies the items of this collection into array, starting at arrayIndex. The collection
+    ''' itself is not changed. An empty collection copies nothing.
     ''' </summary>
     Public Sub CopyTo(array() As CResultado, arrayIndex As Integer) Implements ICollection(Of CResultado).CopyTo
         If Not m_ArrayResultados Is Nothing Then
-            m_ArrayResultados.CopyTo(array, arrayIndex)
+            Global.System.Array.Copy(m_ArrayResultados, 0, array, arrayIndex, m_ArrayResultados.Length)
         End If
+
+
     End Sub
 
     Public ReadOnly Property Count As Integer Implements ICollection(Of CResultado).Count
@@ -168,8 +171,7 @@ Public Class ColResultados
     Public Function Remove(item As CResultado) As Boolean Implements ICollection(Of CResultado).Remove
         Dim nIndice As Integer
         Dim nIterator As Integer
-        ' This runs outside the Try, so Array.IndexOf receives Nothing when the collection is
-        ' empty.
+        If m_ArrayResultados Is Nothing Then Return False
         nIndice = Array.IndexOf(m_ArrayResultados, item)
         Try
             ' Only the first element equal to item is removed.
