@@ -208,16 +208,16 @@ Friend Class CImportesFacturaTotales
     End Sub
 
     ''' <summary>
-    ''' Compares the unrounded invoice total, exempt base, suplidos and retention against the rounded band
-    ''' totals, with exact equality. Absent bands add zero. For example, bands of 121 and 110 with
+    ''' Compares the invoice total with the rounded band totals plus exempt base and suplidos minus
+    ''' retention, both rounded to the cent. Absent bands add zero. For example, bands of 121 and 110 with
     ''' suplidos 5 and retention 15 give 221.
     ''' </summary>
     Friend Function ValidarTotalFactura() As Boolean
-        Return _TotalFactura = _ImportesBaseGeneral.TotalBaseImponible + _
+        Return Math.Round(_TotalFactura, 2) = Math.Round(_ImportesBaseGeneral.TotalBaseImponible + _
             _ImportesBaseReducido.TotalBaseImponible + _
             _ImportesBaseSuperReducido.TotalBaseImponible + _
             _BaseExenta + _
             _Suplidos - _
-            _Retencion
+            _Retencion, 2)
     End Function
 End Class
