@@ -356,10 +356,9 @@ Friend Class CImportesFactura
     End Sub
 
     ''' <summary>
-    ''' Compares the unrounded fields with exact equality, so a sum that differs only beyond the
-    ''' second decimal fails even when the rounded properties agree.
+    ''' Compares total and sum rounded to 2 decimals, so binary rounding noise does not count.
     ''' </summary>
     Friend Function ValidarTotalBaseImponible() As Boolean
-        Return _TotalBaseImponible = _BaseImponible + _ImporteIva
+        Return Math.Round(_TotalBaseImponible, 2) = Math.Round(_BaseImponible + _ImporteIva, 2)
     End Function
 End Class
