@@ -97,6 +97,17 @@ Public Class PriviTixConfiguracionTests
     End Sub
 
     <Fact>
+    Public Sub CopiaDeSeguridadVacia_DeCuentasEnLaCarpetaDeUnUsuarioNuevo()
+        ' Going on without an unreachable accounts file, with no backup yet, starts from an empty accounts backup.
+        PriviTixTests.ComoUsuarioNuevo(Sub()
+                                           Dim copias As New ControlCopiasSeguridad()
+                                           Dim ruta = copias.CrearBackUpVacio(ControlCopiasSeguridad.TipoCopiaSeguridad.CUENTAS_EXPLOTACION)
+                                           Assert.Equal(ruta, copias.RutaUltimaCopiaSeguridad(ControlCopiasSeguridad.TipoCopiaSeguridad.CUENTAS_EXPLOTACION))
+                                           Assert.Equal("CUENTASEXPLOTACION", Xml.Linq.XElement.Load(ruta).Name.LocalName)
+                                       End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Actualizacion_SeCompruebaYSeDescargaDelServidor()
         Dim dir = Path.Combine(Path.GetTempPath(), "PriviTixAct" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Path.Combine(dir, "web"))
