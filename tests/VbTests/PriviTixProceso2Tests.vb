@@ -127,4 +127,27 @@ Public Class PriviTixProceso2Tests
         Assert.False(CImportesFacturasHelper.PareceMejorLeidoBaseImpoQueTotalBase(121, 121, 0.5, 21))
     End Sub
 
+    <Fact>
+    Public Sub ImportesFactura_SoloConLaBaseSeCalculanIvaYTotalAlTipoGeneral()
+        Dim importes As New CImportesFactura("General")
+        importes.BaseImponible = 100
+        importes.ReCalcularCampos()
+        Assert.Equal(21.0, importes.ImporteIva)
+        Assert.Equal(121.0, importes.TotalBaseImponible)
+    End Sub
+
+    <Fact>
+    Public Sub LineasDetalle_UnaListaHechaDeLaColeccionRecibeSusLineasYLaDejaIgual()
+        Dim lineas As New ColLineasDetalle()
+        Dim primera As New CLineaDetalleFactura()
+        Dim segunda As New CLineaDetalleFactura()
+        lineas.Add(primera)
+        lineas.Add(segunda)
+        Dim lista = lineas.ToList()
+        Assert.Equal(2, lista.Count)
+        Assert.Same(primera, lista(0))
+        Assert.Same(segunda, lista(1))
+        Assert.Same(segunda, lineas.Item(1))
+    End Sub
+
 End Class
