@@ -2407,7 +2407,7 @@ Public Class SignPdf
             Case "$ReferenciaHomologacion$"
                 variable = C_refHomologacion
             Case "$MarcaHora$"
-                variable = Format(Now, "yyyy-MM-ddTH:m+01:00")
+                variable = Format(Now, "yyyy-MM-ddTHH:mmzzz")
             Case "$FechaHora$"
                 variable = Format(Now, "yyyy-MM-ddThh:mm:ss")
             Case "$Identificador$"
