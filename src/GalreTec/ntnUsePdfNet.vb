@@ -322,8 +322,8 @@ Public Module ntnUsePdfNet
             Case "$referenciahomologacion$"
                 variable = "0520A319F218D85C"
             Case "$marcahora$"
-                ' Hour and minute are not zero-padded here, unlike $fechahora$.
-                variable = Format(Now, "yyyy-MM-ddTH:m+01:00")
+                ' Hour and minute are zero-padded and the offset is the local one.
+                variable = Format(Now, "yyyy-MM-ddTHH:mmzzz")
             Case "$fechahora$"
                 variable = Format(Now, "yyyy-MM-ddThh:mm:ss")
             Case "$identificador$"
