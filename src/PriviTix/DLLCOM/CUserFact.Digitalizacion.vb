@@ -266,10 +266,10 @@ Namespace DLLCOM
                     Metadatos(0).Titulo = "Referencia de Homologacion"
                     Metadatos(0).Descripcion = "0520A319F218D85C"
                     Metadatos(1).Titulo = "Marca de Hora"
-                    ' The offset is written as a fixed +01:00, not taken from the machine. Hours
-                    ' and minutes have no leading zero, so 9:05 becomes "T9:5". The colons follow
-                    ' the current culture's time separator.
-                    Metadatos(1).Descripcion = Format(Now, "yyyy-MM-ddTH:m+01:00")
+                    ' The offset is taken from the machine. Hours and minutes are zero-padded, so
+                    ' 9:05 becomes "T09:05". The colons follow the current culture's time
+                    ' separator.
+                    Metadatos(1).Descripcion = Format(Now, "yyyy-MM-ddTHH:mmzzz")
                     Metadatos(2).Titulo = "Software+Version"
                     Metadatos(2).Descripcion = My.Resources.Resources.ResourceManager.GetString("C_APPLICATION_NAME")
 
