@@ -367,9 +367,9 @@ Partial Friend Class FrmControlFacturasPro
                 metadatos(0).Titulo = "Referencia de Homologacion"
                 metadatos(0).Descripcion = "0520A319F218D85C"
                 metadatos(1).Titulo = "Marca de Hora"
-                ' Hour and minute are written without zero padding (9:05 gives "T9:5"), and the
-                ' "+01:00" offset is fixed text, not taken from the machine's time zone.
-                metadatos(1).Descripcion = Format(Now, "yyyy-MM-ddTH:m+01:00")
+                ' Hour and minute are zero-padded (9:05 gives "T09:05"), and the offset is taken
+                ' from the machine's time zone.
+                metadatos(1).Descripcion = Format(Now, "yyyy-MM-ddTHH:mmzzz")
                 metadatos(2).Titulo = "Software+Version"
                 metadatos(2).Descripcion = My.Resources.Resources.ResourceManager.GetString("C_APPLICATION_NAME")
 
