@@ -80,7 +80,7 @@ Partial Public Class PdfNet
                                 ' Page size in points is pixels × 72 / dpi, as in the TIFF case.
                                 documento.SetPageSize(New Rectangle(72 * bmp.Width / bmp.HorizontalResolution, 72 * bmp.Height / bmp.VerticalResolution))
                                 documento.NewPage()
-                                img.ScalePercent(((72 / bmp.HorizontalResolution) * 100))
+                                img.ScalePercent(((72 / bmp.HorizontalResolution) * 100), ((72 / bmp.VerticalResolution) * 100))
                                 img.SetAbsolutePosition(0, 0)
                                 cb.AddImage(img)
                             Catch
@@ -105,7 +105,7 @@ Partial Public Class PdfNet
                                     pic.Close()
                                     documento.SetPageSize(New Rectangle(72 * bmp.Width / bmp.HorizontalResolution, 72 * bmp.Height / bmp.VerticalResolution))
                                     documento.NewPage()
-                                    img.ScalePercent(((72 / bmp.HorizontalResolution) * 100))
+                                    img.ScalePercent(((72 / bmp.HorizontalResolution) * 100), ((72 / bmp.VerticalResolution) * 100))
                                     img.SetAbsolutePosition(0, 0)
                                     cb.AddImage(img)
                                 Catch ex As Exception
@@ -446,7 +446,7 @@ Partial Public Class PdfNet
                         FreeImage.CloseMemory(streamTif)
                         Dim iTextSharpImg = Image.GetInstance(memoryStreamIter.ToArray)
                         memoryStreamIter.Close()
-                        iTextSharpImg.ScalePercent(((72.0! / resolucionX) * 100))
+                        iTextSharpImg.ScalePercent(((72.0! / resolucionX) * 100), ((72.0! / FreeImage.GetResolutionY(dib)) * 100))
                         iTextSharpImg.SetAbsolutePosition(0, 0)
                         cb.AddImage(iTextSharpImg, True)
 
