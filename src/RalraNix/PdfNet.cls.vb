@@ -165,7 +165,7 @@ Partial Public Class PdfNet
 
                         Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(bytes)
                         ' Para documentos PDFA hay que forzar a que la escala total del documento sea del 100%
-                        img.ScalePercent(CSng(72.0F / CSng(resx)) * 100)
+                        img.ScalePercent(CSng(72.0F / CSng(resx)) * 100, CSng(72.0F / CSng(FreeImage.GetResolutionY(FIBmp))) * 100)
                         img.SetAbsolutePosition(0, 0)
                         directContent.AddImage(img, True)
                         ' A single image loaded with LoadEx is unloaded here. A multipage bitmap
@@ -326,14 +326,18 @@ Partial Public Class PdfNet
                 Dim menssage As String
                 ' The text is read as a file only when it ends in ".txt" (case-sensitive) and the
                 ' file exists. Any other value is written as literal text. The file is decoded as
-                ' UTF-7.
+                ' UTF-8, or as the system ANSI code page when the bytes are not valid UTF-8.
                 If texto.EndsWith(".txt") AndAlso File.Exists(texto) Then
-                    Dim fic2 As Stream = New FileStream(texto, FileMode.Open)
+                    Dim fic2 As Stream = New FileStream(texto, FileMode.Open, FileAccess.Read)
                     Dim b As Byte() = New Byte(fic2.Length) {}
                     Try
                         fic2.Read(b, 0, b.Length)
                         If b.Length > 0 Then
-                            menssage = System.Text.Encoding.UTF7.GetString(b)
+                            Try
+                                menssage = New System.Text.UTF8Encoding(False, True).GetString(b)
+                            Catch exDecodificar As System.Text.DecoderFallbackException
+                                menssage = System.Text.Encoding.Default.GetString(b)
+                            End Try
                         End If
                     Finally
                         fic2.Close()
@@ -487,7 +491,7 @@ Partial Public Class PdfNet
                         Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(memory.ToArray())
                         memory.Close()
                         ' Para documentos PDFA hay que forzar a que la escala total del documento sea del 100%
-                        img.ScalePercent(CSng(72.0F / CSng(resx)) * 100)
+                        img.ScalePercent(CSng(72.0F / CSng(resx)) * 100, CSng(72.0F / CSng(FreeImage.GetResolutionY(FIBmp))) * 100)
                         img.SetAbsolutePosition(0, 0)
                         directContent.AddImage(img, True)
 
