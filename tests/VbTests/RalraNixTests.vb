@@ -199,4 +199,26 @@ Public Class RalraNixTests
         Assert.True(pdfNet.validoPassword(pfx, "buena"))
         Assert.False(pdfNet.validoPassword(pfx, "mala"))
     End Sub
+
+    <Fact>
+    Public Sub ListaAPdfA_CadaImagenEnUnaPaginaDeSuTamano()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim grande = Path.Combine(_dir, "grande.png")
+        Using bmp As New Bitmap(600, 300)
+            bmp.SetResolution(150, 150)
+            bmp.Save(grande, Imaging.ImageFormat.Png)
+        End Using
+        Dim ruta = Path.Combine(_dir, "lista.pdf")
+        ' This conversion reads the sRGB profile through a path relative to the current folder on Mono.
+        Dim icc = Directory.CreateDirectory(Path.Combine(Environment.CurrentDirectory, "spool", "drivers", "color")).FullName
+        File.Copy(Environment.GetFolderPath(Environment.SpecialFolder.System) & "\spool\drivers\color\sRGB Color Space Profile.icm", Path.Combine(icc, "sRGB Color Space Profile.icm"), True)
+
+        pdfNet.ConvertirPDFA({CrearImagen(Path.Combine(_dir, "p.png"), Imaging.ImageFormat.Png), grande}, ruta)
+
+        GC.Collect() ' the list conversion leaves its output stream to the finalizer
+        GC.WaitForPendingFinalizers()
+        Dim reader As New PdfReader(ruta)
+        Assert.Equal(2, reader.NumberOfPages)
+        Assert.Equal(reader.GetPageSize(2).Width / 2, reader.GetPageSize(1).Width, 0) ' 300 px and 600 px at one resolution
+    End Sub
 End Class
