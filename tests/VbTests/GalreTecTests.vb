@@ -132,4 +132,18 @@ Public Class GalreTecTests
             servidor.Detener()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub DividirPorPaginas_OrigenEnMayusculasSeConserva()
+        Dim sign = Validado(New SignPdf())
+        Dim origen = Path.Combine(_dir, "FACTURA.PDF")
+        File.WriteAllBytes(origen, sign.Merge(New List(Of Byte()) From {File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "1.pdf"))),
+                                                                      File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "2.pdf")))}, False))
+
+        Dim partes = sign.SplitPdfsByteNumeroPaginas(File.ReadAllBytes(origen), origen, 1)
+
+        Assert.Equal(2, partes.Count)
+        Assert.True(File.Exists(origen))
+        Assert.Equal(2, New PdfReader(origen).NumberOfPages)
+    End Sub
 End Class
