@@ -100,4 +100,15 @@ Public Class GartaRiaTests
         Assert.Equal({"1.tif"}, IO.Directory.GetFileSystemEntries(destino).Select(Function(f) IO.Path.GetFileName(f)))
         Assert.Equal("viejo", IO.File.ReadAllText(IO.Path.Combine(destino, "1.tif")))
     End Sub
+
+    <Fact>
+    Public Sub EsFecha_AnyoDeCuatroCifrasDelSigloXX()
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            Assert.Equal("15/03/1920", GartaRia.M_UtlConfiguracion.EsFecha("15031920"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+    End Sub
 End Class
