@@ -343,6 +343,7 @@ Public Class HotFoldersWindows
     Private Sub OpcionesServicioSubida_Click(sender As Object, e As RoutedEventArgs)
         Dim cf As New Global.DigiFactIn.Digitalizar.FrmConfigSubidaWebApiLorvivex
         cf.ShowDialog()
+        cf.Dispose()
     End Sub
     ''' <summary>
     ''' Clicks on the Ejecutar button don't reach this handler, because the button handles the
