@@ -49,4 +49,17 @@ Public Class DigiFactInDatosAInterpretarTests
         Assert.Contains("2024-153", d.OtrasFacturas.Cast(Of String))
         Assert.DoesNotContain("1111-222", d.OtrasFacturas.Cast(Of String))
     End Sub
+
+    <Fact>
+    Public Sub ShortLabel_NumberGluedToTheLabelIsRecordedAlone()
+        Dim d = Interpretar(New DatosInterpretados, "Fra 2024153")
+        Assert.Equal(New Object() {"2024153"}, d.OtrasFacturas.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub FormatoNumero_PiecesAfterAColonAndMisreadOInALongerWord()
+        Dim d = Interpretar(New DatosInterpretados With {.formatoNumero = "!!!!"}, "Ref 12AX:1234", "Pedido Ref2O24x")
+        Assert.Contains("1234", d.OtrasFacturas.Cast(Of String))
+        Assert.Contains("2024", d.OtrasFacturas.Cast(Of String))
+    End Sub
 End Class
