@@ -122,6 +122,20 @@ Public Class LorvivexDigiFactInHotFolderCertiTests
     End Sub
 
     <Fact>
+    Public Sub NombreDelArchivo_FechaDeOchoCifras()
+        Dim n As New CanalHotFolderParametrosNombreArchivo
+        n.ObtenerParametros("/tmp/FC_29032019_0001.pdf")
+        Assert.Equal("29032019", n.FechaDoc)
+        Assert.False(n.AddColetillaPdfCertificado)
+    End Sub
+
+    <Fact>
+    Public Sub MensajeDeSalidaNoProcesada_GuardaElNombreCertificadoEntero()
+        Dim m As New GestionMensajesProcesamiento(New DocumentoPDF With {.RutaFile = "/tmp/hot/FC_1.pdf", .NomHotFolder = "Pruebas"}, "Pruebas_FC_1; No se ha podido firmar o securizar el documento.", True)
+        Assert.Equal("Pruebas_FC_1", m.PdfCertificado)
+    End Sub
+
+    <Fact>
     Public Sub DatosArchivo_ExisteEsPdfRecienteYConPropietario()
         Dim d As New DatosArchivo
         Dim ruta As String = Pdf("FC_1.pdf")
