@@ -76,4 +76,37 @@ Public Class DigiFactInDigitalizarTests
         Assert.True(Iniciar(pdf.Replace("/", "\"), "/token-otro.digitalizar.TokenPdf").Cancel)
         Assert.True(File.Exists(pdf))
     End Sub
+
+    <Fact>
+    Public Sub ModoToken_UnaOpcionConSuValorNoSeTomaPorArchivo()
+        Dim raiz As String = PriviTixProcesoTests.PrepararSesion()
+        M_Global.CntCrr = ""
+        If M_Global.mtxComprobadaSincronizacion Is Nothing Then M_Global.mtxComprobadaSincronizacion = New Threading.Mutex(True, "ComprobadaSincronizacion")
+        PriviTixProcesoTests.Responder(Of FrmAcuerdo)(Sub(d) d.DialogResult = DialogResult.OK)
+        Assert.Equal(0, CUserFact.m_Configuracion.AsignarCertificado(PruebasPdf.CrearPfx(Path.Combine(raiz, "c.pfx"), "")))
+        CUserFact.m_Configuracion.SelladoTiempo = 0
+        CUserFact.m_Configuracion.GuardarCambios()
+        PriviTixComTests.CerrandoMensajes(Sub()
+                                              Global.DigiFactIn.Digitalizar.General.UsePdfSing = New Global.DigiFactIn.Digitalizar.ntnUsePdfSing
+                                              PruebasPdf.Validado(GetType(Global.DigiFactIn.Digitalizar.ntnUsePdfSing).GetField("_ntnPdfSing", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Global.DigiFactIn.Digitalizar.General.UsePdfSing))
+                                          End Sub)
+        Dim pdf As String = PruebasPdf.CrearPdf(Path.Combine(raiz, "factura.pdf"))
+
+        ' The option and its value come before the file, as a caller passes them.
+        Assert.True(Iniciar("/tipoDocumento", "Factura", pdf.Replace("/", "\"), "/token-tornero.digitalizar.TokenPdf").Cancel)
+        Assert.Equal(1, PruebasPdf.FirmasValidas(Path.Combine(raiz, "NoProcesadas", "Factura Certificada", "factura.pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub EsperaPlain_SeCierraAunqueSeTermineNadaMasComenzar()
+        Dim anterior = Global.DigiFactIn.Digitalizar.EsperaPlain.i
+        Global.DigiFactIn.Digitalizar.EsperaPlain.ComenzarEsperaPlain("Comprobando usuario y contraseña")
+        Global.DigiFactIn.Digitalizar.EsperaPlain.terminarEsperaPlain()
+        Dim limite = Date.Now.AddSeconds(5)
+        While Not (Global.DigiFactIn.Digitalizar.EsperaPlain.i IsNot anterior AndAlso Global.DigiFactIn.Digitalizar.EsperaPlain.i.IsDisposed) AndAlso Date.Now < limite
+            Threading.Thread.Sleep(100)
+        End While
+        Assert.NotSame(anterior, Global.DigiFactIn.Digitalizar.EsperaPlain.i)
+        Assert.True(Global.DigiFactIn.Digitalizar.EsperaPlain.i.IsDisposed)
+    End Sub
 End Class
