@@ -564,6 +564,7 @@ Partial Friend Class FrmControlFacturasPro
 
                         End If
                     Next
+                    If Not NifsCandidatos Is Nothing Then nCand = NifsCandidatos.Length
                     'si sólo se ha encontrado uno, cargar proveedor
                     If nCand = 1 Then
 
