@@ -239,6 +239,29 @@ Public Class PriviTixComTests
     End Sub
 
     <Fact>
+    Public Sub LocalizarProveedor_UnTelefonoDeDosProveedoresNoEligeNinguno()
+        PriviTixTests.ComoUsuarioNuevo(Sub()
+                                           Crear()
+                                           Dim cuentas As New ColCuentasExplotacion
+                                           cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "A58818501", "Cuenta Norte"))
+                                           M_Utilidades.GuardarCuentasExplotacion(cuentas)
+                                           Dim proveedores As New ColProveedores
+                                           proveedores.Add(New CProveedor(CEmpresa.Persona.Juridica, CProveedor.Residencia.Residente, "B12345674", "Papelería Sur"))
+                                           proveedores.Add(New CProveedor(CEmpresa.Persona.Juridica, CProveedor.Residencia.Residente, "A87654323", "Suministros Norte"))
+                                           M_Utilidades.GuardarProveedores(proveedores)
+                                           M_Utilidades.AnnadirADiccionario(EDiccionario.Telefonos, "912345678", "B12345674")
+                                           M_Utilidades.AnnadirADiccionario(EDiccionario.Telefonos, "912345678", "A87654323")
+                                           CUserFact.m_Configuracion = Nothing
+                                           CUserFact.m_Proveedores = Nothing
+                                           CUserFact.m_CuentasExplotacion = Nothing
+                                           Dim datos As New BelraFen.clsDatosFacturas
+                                           datos.colTelefonos.Add("912345678")
+                                           ' The phone names two suppliers: neither is taken.
+                                           Assert.False(Crear().LocalizarProveedor(datos))
+                                       End Sub)
+    End Sub
+
+    <Fact>
     Public Sub MostrarForm_VentanasSegunNivelYEstado()
         Dim cuf = Crear()
         PriviTixProcesoTests.PrepararSesion()
