@@ -36,6 +36,38 @@ Public Class PriviTixMaestrosTests
     End Sub
 
     <Fact>
+    Public Sub ColProveedores_UnaListaHechaDeLaColeccionLlevaSusProveedores()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim provs As New ColProveedores
+        provs.Add(New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, PriviTixProcesoTests.NifProveedor, "SUMINISTROS NORTE SL"))
+        provs.Add(New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, "A87654323", "PAPELERIA SUR SA"))
+        Dim lista As New List(Of CProveedor)(provs)
+        Assert.Equal({PriviTixProcesoTests.NifProveedor, "A87654323"}, lista.Select(Function(p) p.NIF))
+        Assert.Equal("PAPELERIA SUR SA", provs.Item("A87654323").Nombre)
+    End Sub
+
+    <Fact>
+    Public Sub TiposDatos_UnTipoCreadoQuitadoYGuardadoNoVuelveAlCargar()
+        Dim raiz = PriviTixProcesoTests.PrepararSesion()
+        Dim archivo = Path.Combine(raiz, "tiposdatos.xml")
+        File.WriteAllText(archivo, "<TIPOSTIPODATOS/>")
+        Assert.Equal(0, CUserFact.m_Configuracion.CambiarXMLConfigTiposDatos(archivo))
+        Dim conceptos = CUserFact.opcGetConceptosFormRecognition
+        CUserFact.opcGetConceptosFormRecognition = True
+        Try
+            Dim tipos As New ColTiposDatos
+            tipos.Add("Pedido cliente", "Pedido", CTipoDato.ETipoValor.Cadena, CTipoDato.ETipoComprobacion.NoInterfiere)
+            tipos.GuardarTiposDatos()
+            Dim leidos As New ColTiposDatos
+            Assert.True(leidos.Remove(leidos.Item("Pedido")))
+            leidos.GuardarTiposDatos()
+            Assert.False(New ColTiposDatos().Contains("Pedido"))
+        Finally
+            CUserFact.opcGetConceptosFormRecognition = conceptos
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FrmEdProveedores_RegistraDosProveedoresYLosGuarda()
         PriviTixProcesoTests.PrepararSesion()
         M_Utilidades.GuardarProveedores(New ColProveedores)
