@@ -553,7 +553,12 @@ Partial Module M_Global
         Dim isAvailable As Boolean = NetworkInterface.GetIsNetworkAvailable()
 
         If isAvailable Then
-            Return My.Computer.Network.Ping("www.google.com")
+            ' A host that cannot be resolved throws; that is no internet too.
+            Try
+                Return My.Computer.Network.Ping("www.google.com")
+            Catch ex As Exception
+                Return False
+            End Try
         Else
             Return False
         End If
