@@ -1184,7 +1184,7 @@ Public Class CBuscador
         'proveedor
         If Not String.IsNullOrEmpty(proveedor) Then
             primero = True
-            xpath += "[@nifproveedor='" & proveedor & "'"
+            xpath += "[@nifproveedor=" & LiteralXPath(proveedor)
         End If
         'tipodocumento
         If CUserFact.m_Configuracion.GestionPeriodosCerrados = 1 Then
@@ -1224,21 +1224,21 @@ Public Class CBuscador
                 Dim o() As String = numeroDocumento.Split("*"c)
                 ReDim Preserve o(EliminarCadenasVacias(o))
                 If o.Length = 1 AndAlso numeroDocumento.StartsWith("*") AndAlso Not numeroDocumento.EndsWith("*") Then
-                    xpath += "substring(@numfact,string-length(@numfact)-string-length('" & o(0) & "')+1,string-length(@numfact))  = '" & o(0) & "'"
+                    xpath += "substring(@numfact,string-length(@numfact)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & LiteralXPath(o(0))
                 Else
                     o = numeroDocumento.Split("*"c)
                     For i As Integer = 0 To o.Length - 1
                         If i = 0 Then
-                            xpath += "starts-with(@numfact,'" & o(i) & "')"
+                            xpath += "starts-with(@numfact," & LiteralXPath(o(i)) & ")"
                         Else
-                            xpath += "contains(@numfact,'" & o(i) & "')"
+                            xpath += "contains(@numfact," & LiteralXPath(o(i)) & ")"
                         End If
 
                         If i < o.Length - 1 Then xpath += " and "
                     Next
                 End If
             Else
-                xpath += "@numfact='" & numeroDocumento & "'"
+                xpath += "@numfact=" & LiteralXPath(numeroDocumento)
             End If
         End If
 
@@ -1370,7 +1370,7 @@ Public Class CBuscador
                         Comprobar = False
                     End If
                 End If
-                If Comprobar AndAlso Not String.IsNullOrEmpty(fechaDesde) Then Comprobar = (fechaHasta > fechaDesde)
+                If Comprobar AndAlso Not String.IsNullOrEmpty(fechaDesde) Then Comprobar = (fechaHasta >= fechaDesde)
                 If Comprobar Then
                     If Not primero Then
                         primero = True
@@ -1428,7 +1428,7 @@ Public Class CBuscador
                 xpath += " and "
             End If
             xpath = xpath & "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " & _
-                "translate(normalize-space(translate('" & centroAdministrativo & "','aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                "translate(normalize-space(translate(" & LiteralXPath(centroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
             'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
             '   centro administrativo, es decir, no definidos y vacíos.
@@ -1559,7 +1559,7 @@ Public Class CBuscador
         'proveedor
         If Not String.IsNullOrEmpty(proveedor) Then
             primero = True
-            xpath += "[PROVEEDOR/@nif='" & proveedor & "'"
+            xpath += "[PROVEEDOR/@nif=" & LiteralXPath(proveedor)
         End If
 
         'TipoIva
@@ -1586,21 +1586,21 @@ Public Class CBuscador
                 Dim o() As String = numeroDocumento.Split("*"c)
                 ReDim Preserve o(EliminarCadenasVacias(o))
                 If o.Length = 1 AndAlso numeroDocumento.StartsWith("*") AndAlso Not numeroDocumento.EndsWith("*") Then
-                    xpath += "substring(@numerofactura,string-length(@numerofactura)-string-length('" & o(0) & "')+1,string-length(@numerofactura))  = '" & o(0) & "'"
+                    xpath += "substring(@numerofactura,string-length(@numerofactura)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numerofactura))  = " & LiteralXPath(o(0))
                 Else
                     o = numeroDocumento.Split("*"c)
                     For i As Integer = 0 To o.Length - 1
                         If i = 0 Then
-                            xpath += "starts-with(@numerofactura,'" & o(i) & "')"
+                            xpath += "starts-with(@numerofactura," & LiteralXPath(o(i)) & ")"
                         Else
-                            xpath += "contains(@numerofactura,'" & o(i) & "')"
+                            xpath += "contains(@numerofactura," & LiteralXPath(o(i)) & ")"
                         End If
 
                         If i < o.Length - 1 Then xpath += " and "
                     Next
                 End If
             Else
-                xpath += "@numerofactura='" & numeroDocumento & "'"
+                xpath += "@numerofactura=" & LiteralXPath(numeroDocumento)
             End If
         End If
 
@@ -1728,7 +1728,7 @@ Public Class CBuscador
                         Comprobar = False
                     End If
                 End If
-                If Comprobar AndAlso Not String.IsNullOrEmpty(fechaDesde) Then Comprobar = (fechaHasta > fechaDesde)
+                If Comprobar AndAlso Not String.IsNullOrEmpty(fechaDesde) Then Comprobar = (fechaHasta >= fechaDesde)
                 If Comprobar Then
                     If Not primero Then
                         primero = True
@@ -1786,7 +1786,7 @@ Public Class CBuscador
                 xpath += " and "
             End If
             xpath &= "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " &
-                     "translate(normalize-space(translate('" & centroAdministrativo & "','aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                     "translate(normalize-space(translate(" & LiteralXPath(centroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
             'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
             '   centro administrativo, es decir, no definidos y vacíos.
@@ -1942,10 +1942,10 @@ Public Class CBuscador
                 Dim bEsPrimera As Boolean = True
                 For Each proveedor As CProveedor In proveedores
                     If bEsPrimera Then
-                        xpath = xpath & "@nifproveedor='" & proveedor.NIF & "'"
+                        xpath = xpath & "@nifproveedor=" & LiteralXPath(proveedor.NIF)
                         bEsPrimera = False
                     Else
-                        xpath = xpath & " or " & "@nifproveedor='" & proveedor.NIF & "'"
+                        xpath = xpath & " or " & "@nifproveedor=" & LiteralXPath(proveedor.NIF)
                     End If
                 Next
 
@@ -1976,21 +1976,21 @@ Public Class CBuscador
                     Dim o() As String = NumeroDocumento.Split("*"c)
                     ReDim Preserve o(EliminarCadenasVacias(o))
                     If o.Length = 1 AndAlso NumeroDocumento.StartsWith("*") AndAlso Not NumeroDocumento.EndsWith("*") Then
-                        xpath += "substring(@numfact,string-length(@numfact)-string-length('" & o(0) & "')+1,string-length(@numfact))  = '" & o(0) & "'"
+                        xpath += "substring(@numfact,string-length(@numfact)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & LiteralXPath(o(0))
                     Else
                         o = NumeroDocumento.Split("*"c)
                         For i As Integer = 0 To o.Length - 1
                             If i = 0 Then
-                                xpath += "starts-with(@numfact,'" & o(i) & "')"
+                                xpath += "starts-with(@numfact," & LiteralXPath(o(i)) & ")"
                             Else
-                                xpath += "contains(@numfact,'" & o(i) & "')"
+                                xpath += "contains(@numfact," & LiteralXPath(o(i)) & ")"
                             End If
 
                             If i < o.Length - 1 Then xpath += " and "
                         Next
                     End If
                 Else
-                    xpath += "@numfact='" & NumeroDocumento & "'"
+                    xpath += "@numfact=" & LiteralXPath(NumeroDocumento)
                 End If
             End If
 
@@ -2117,7 +2117,7 @@ Public Class CBuscador
                             Comprobar = False
                         End If
                     End If
-                    If Comprobar AndAlso Not String.IsNullOrEmpty(FechaDesde) Then Comprobar = (FechaHasta > FechaDesde)
+                    If Comprobar AndAlso Not String.IsNullOrEmpty(FechaDesde) Then Comprobar = (FechaHasta >= FechaDesde)
                     If Comprobar Then
                         If Not primero Then
                             primero = True
@@ -2175,7 +2175,7 @@ Public Class CBuscador
                     xpath += " and "
                 End If
                 xpath = xpath & "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " & _
-                "translate(normalize-space(translate('" & CentroAdministrativo & "','aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                "translate(normalize-space(translate(" & LiteralXPath(CentroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
                 'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
                 '   centro administrativo, es decir, no definidos y vacíos.
@@ -3163,10 +3163,10 @@ Public Class CBuscador
                 Dim bEsPrimera As Boolean = True
                 For Each proveedor As CProveedor In proveedores
                     If bEsPrimera Then
-                        xpath = xpath & "@nifproveedor='" & proveedor.NIF & "'"
+                        xpath = xpath & "@nifproveedor=" & LiteralXPath(proveedor.NIF)
                         bEsPrimera = False
                     Else
-                        xpath = xpath & " or " & "@nifproveedor='" & proveedor.NIF & "'"
+                        xpath = xpath & " or " & "@nifproveedor=" & LiteralXPath(proveedor.NIF)
                     End If
                 Next
 
@@ -3198,21 +3198,21 @@ Public Class CBuscador
                     Dim o() As String = NumeroDocumento.Split("*"c)
                     ReDim Preserve o(EliminarCadenasVacias(o))
                     If o.Length = 1 AndAlso NumeroDocumento.StartsWith("*") AndAlso Not NumeroDocumento.EndsWith("*") Then
-                        xpath += "substring(@numfact,string-length(@numfact)-string-length('" & o(0) & "')+1,string-length(@numfact))  = '" & o(0) & "'"
+                        xpath += "substring(@numfact,string-length(@numfact)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & LiteralXPath(o(0))
                     Else
                         o = NumeroDocumento.Split("*"c)
                         For i As Integer = 0 To o.Length - 1
                             If i = 0 Then
-                                xpath += "starts-with(@numfact,'" & o(i) & "')"
+                                xpath += "starts-with(@numfact," & LiteralXPath(o(i)) & ")"
                             Else
-                                xpath += "contains(@numfact,'" & o(i) & "')"
+                                xpath += "contains(@numfact," & LiteralXPath(o(i)) & ")"
                             End If
 
                             If i < o.Length - 1 Then xpath += " and "
                         Next
                     End If
                 Else
-                    xpath += "@numfact='" & NumeroDocumento & "'"
+                    xpath += "@numfact=" & LiteralXPath(NumeroDocumento)
                 End If
             End If
 
@@ -3339,7 +3339,7 @@ Public Class CBuscador
                             Comprobar = False
                         End If
                     End If
-                    If Comprobar AndAlso Not String.IsNullOrEmpty(FechaDesde) Then Comprobar = (FechaHasta > FechaDesde)
+                    If Comprobar AndAlso Not String.IsNullOrEmpty(FechaDesde) Then Comprobar = (FechaHasta >= FechaDesde)
                     If Comprobar Then
                         If Not primero Then
                             primero = True
@@ -3397,7 +3397,7 @@ Public Class CBuscador
                     xpath += " and "
                 End If
                 xpath = xpath & "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " & _
-                "translate(normalize-space(translate('" & CentroAdministrativo & "','aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                "translate(normalize-space(translate(" & LiteralXPath(CentroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
                 'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
                 '   centro administrativo, es decir, no definidos y vacíos.
