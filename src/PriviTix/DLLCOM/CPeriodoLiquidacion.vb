@@ -1456,9 +1456,10 @@ Public Class CPeriodoLiquidacion
             m_UltimaExcepcion = Excepciones(6)
             Return False
         End If
-        ' This pattern also matches "PeriodoCerradoNotas" files, and the last name returned is the
-        ' one checked.
-        archivos = Directory.GetFiles(m_DirPeriodoLiquidacion, "PeriodoCerrado*.xml")
+        ' The closure file of the current document kind is checked, the last name returned.
+        Dim archivoCierre As String = If(CUserFact.m_Configuracion.FacturasONotas = 0, "PeriodoCerradoNotas", "PeriodoCerrado")
+        archivos = Directory.GetFiles(m_DirPeriodoLiquidacion, archivoCierre & "*.xml")
+        archivos = Array.FindAll(archivos, Function(a As String) Not IO.Path.GetFileName(a).Substring(archivoCierre.Length).StartsWith("Notas", StringComparison.OrdinalIgnoreCase))
         If archivos IsNot Nothing AndAlso archivos.Length > 0 Then
             docCierre.Load(archivos(archivos.Length - 1))
         Else
