@@ -42,6 +42,36 @@ Public Class PriviTixBusquedaTests
     End Sub
 
     <Fact>
+    Public Sub Buscar_PorFechaDeUnSoloDia()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
+        ' The index holds the dates as registration writes them.
+        Dim indice = Path.Combine(New CPeriodoLiquidacion(Cuenta1, 3, 2024).Directorio, "indFacturas.xml")
+        File.WriteAllText(indice, File.ReadAllText(indice).Replace("05/03/2024", "2024-03-05").Replace("20/03/2024", "2024-03-20"))
+        Dim resultados As ColResultados = Nothing
+        Call New CBuscador().Buscar(Cuenta1.NIF, "", "", "Factura Certificada", "", "", False, "", "", False, "", "", True, "20240305", "20240305", False, "", "", "", resultados, Nothing)
+        Assert.Equal({"F-1"}, resultados.Cast(Of CResultado).Select(Function(r) r.NumeroDocumento))
+    End Sub
+
+    <Fact>
+    Public Sub CResultado_CambiaSoloElPeriodoDeUnDocumentoSinCertificar()
+        Preparar()
+        Dim carpeta = Directory.CreateDirectory(Path.Combine(New CPeriodoLiquidacion(Cuenta1, 3, 2024).Directorio, "B11111111", "Albaran")).FullName
+        Using imagen As New Drawing.Bitmap(200, 100)
+            imagen.Save(Path.Combine(carpeta, "A-1.tif"), Drawing.Imaging.ImageFormat.Tiff)
+        End Using
+        Dim resultados As ColResultados = Nothing
+        Call New CBuscador().Buscar(Cuenta1.NIF, "", "", "Albaran", "", resultados)
+        Dim r = resultados.Cast(Of CResultado).Single()
+        Dim datos As New ColDatosFactura
+        datos.Add(CDatoFactura.ETipoDato.PeriodoLiquidacion, CDatoFactura.ETipoIntroduccion.Manual, "4,2024")
+        Assert.Equal(0, r.ModificarDatos(Nothing, Nothing, Nothing, datos, ""))
+        Assert.Equal("2024-04", r.Periodo)
+        Assert.True(File.Exists(r.RutaArchivo), r.RutaArchivo)
+    End Sub
+
+    <Fact>
     Public Sub CResultado_CambiaRegistroIvaYProveedorYEliminaConCopia()
         Dim dir = Preparar()
         Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)

@@ -307,6 +307,16 @@ Public Class PriviTixPeriodosTests
     End Sub
 
     <Fact>
+    Public Sub ObtenerFacturasVerificadas_DejaFueraLaNoVerificadaConRegistroIva()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250, verificada:=False)
+        Dim verificadas As New List(Of String)
+        Call New CPeriodoLiquidacion(Cuenta1, 3, 2024).ObtenerFacturasVerificadas(Sub(r) verificadas.Add(r.NumeroDocumento))
+        Assert.Equal({"F-1"}, verificadas)
+    End Sub
+
+    <Fact>
     Public Sub FrmGestionPeriodosCerrados_ImportaDelErpExportaBorraYFirmaTrasLaLicencia()
         Dim dir = Preparar()
         Dim c = CUserFact.m_Configuracion
