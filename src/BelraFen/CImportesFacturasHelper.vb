@@ -1,21 +1,20 @@
 ''' <summary>
-''' Rate formulas. Results are rounded to 2 decimals, and the rate factor is rounded to 2 decimals
-''' first. That keeps whole percents exact, but a percent such as 10.5 does not survive the
-''' rounding.
+''' Rate formulas. Results are rounded to 2 decimals; the rate factor is used without rounding, so
+''' a percent such as 10.5 gives 0.105.
 ''' </summary>
 Module CImportesFacturasHelper
 	Public Function CalculoImporteIvaSoloConTotal(ByVal Total As Double, ByVal PorcentajeIva As Double) As Double
 		'1ºRedondeo.
 		Dim dResultado As Double
 		' At 21%, total 121: 121 / 1.21 = 100, and 100 * 0.21 = 21.
-		dResultado = Math.Round((Total / Math.Round(1 + (PorcentajeIva / 100), 2)) * Math.Round((PorcentajeIva / 100), 2), 2)
+		dResultado = Math.Round((Total / (1 + (PorcentajeIva / 100))) * (PorcentajeIva / 100), 2)
 		Return dResultado
 	End Function
 
 	Public Function CalculoImporteIvaSoloconBase(ByVal BaseImpo As Double, ByVal PorcentajeIva As Double) As Double
 		Dim dResultado As Double
 		' At 21%, base 100 gives 21.
-		dResultado = Math.Round(BaseImpo * Math.Round(PorcentajeIva / 100, 2), 2)
+		dResultado = Math.Round(BaseImpo * (PorcentajeIva / 100), 2)
 		Return dResultado
 
 	End Function
@@ -23,13 +22,13 @@ Module CImportesFacturasHelper
 	Public Function CalculoBaseImponibleSoloconTotal(ByVal Total As Double, ByVal PorcentajeIva As Double) As Double
 		Dim dResultado As Double
 		' At 21%, total 121 gives 100.
-		dResultado = Math.Round(Total / Math.Round(1 + (PorcentajeIva / 100), 2), 2)
+		dResultado = Math.Round(Total / (1 + (PorcentajeIva / 100)), 2)
 		Return dResultado
 	End Function
 
 	Public Function CalculoBaseImponibleSoloconIva(ByVal PImporteIVa As Double, ByVal PorcentajeIva As Double) As Double
 		Dim dResultado As Double
-		' The rate is not rounded here. A rate of 0 gives Infinity or NaN, not an exception. At
+		' A rate of 0 gives Infinity or NaN, not an exception. At
 		' 21%, VAT 21 gives 21*100/21 = 100.
 		dResultado = Math.Round(PImporteIVa * 100 / PorcentajeIva, 2)
 		Return dResultado
@@ -38,7 +37,7 @@ Module CImportesFacturasHelper
 	Public Function CalculoTotalSoloconBase(ByVal BaseImpo As Double, ByVal PorcentajeIva As Double) As Double
 		Dim dResultado As Double
 		' The base plus its rounded VAT: at 21%, 100 gives 121.
-		dResultado = BaseImpo + Math.Round(BaseImpo * Math.Round(PorcentajeIva / 100, 2), 2)
+		dResultado = BaseImpo + Math.Round(BaseImpo * (PorcentajeIva / 100), 2)
 
 		Return dResultado
 	End Function
