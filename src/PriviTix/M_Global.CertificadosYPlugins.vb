@@ -55,7 +55,9 @@ Partial Module M_Global
         Dim Espera As New Thread(New ThreadStart(AddressOf AbrirEsperaPlain))
         Espera.IsBackground = True
         Espera.SetApartmentState(ApartmentState.STA)
+        EsperaPlainMostrada.Reset()
         Espera.Start()
+        EsperaPlainMostrada.WaitOne()
     End Function
 
     Public Function ComenzarEsperaPlain(ByVal text As String, Optional ByVal text1 As String = "") As Boolean
@@ -69,7 +71,9 @@ Partial Module M_Global
         Dim Espera As New Thread(New ThreadStart(AddressOf AbrirEsperaPlain))
         Espera.IsBackground = True
         Espera.SetApartmentState(ApartmentState.STA)
+        EsperaPlainMostrada.Reset()
         Espera.Start()
+        EsperaPlainMostrada.WaitOne()
         Return True
     End Function
 
@@ -85,10 +89,12 @@ Partial Module M_Global
                 EsperaPlain.Label1.Text = textoLabel1
             End If
 
+            AddHandler EsperaPlain.Shown, Sub(sender As Object, e As System.EventArgs) EsperaPlainMostrada.Set()
             ' ShowDialog blocks this worker thread until cerrar closes the form, so nothing after
             ' it runs while the window is shown.
             EsperaPlain.ShowDialog()
         Catch ex As Exception
+            EsperaPlainMostrada.Set()
             Log(ex)
             Try
                 terminarEsperaPlain()

@@ -135,6 +135,7 @@ Partial Module M_Global
     Public bMostrarMensajes As Boolean = True
     Public Marquesina As FrmEspera
     Public EsperaPlain As FrmEsperaPlain
+    Private EsperaPlainMostrada As New ManualResetEvent(False)
     Public textoLabel2 As String = ""
     Public textoLabel1 As String = ""
 

@@ -85,6 +85,7 @@ Partial Friend Class ProxyWnd
     Friend ListFimgStream As New List(Of System.IO.Stream)
     Friend ListBMP As New List(Of System.Drawing.Bitmap)
     Private EsperaPlainLabelText As String = ""
+    Private EsperaPlainMostrada As New ManualResetEvent(False)
     Public integracionSAP As Boolean
     Public paginaSeparacion As Boolean
     Public paginaSeparacionCodigoDeBarras As Boolean
@@ -1276,7 +1277,9 @@ Partial Friend Class ProxyWnd
 
         hilo.IsBackground = True
         hilo.SetApartmentState(System.Threading.ApartmentState.STA)
+        EsperaPlainMostrada.Reset()
         hilo.Start()
+        EsperaPlainMostrada.WaitOne()
         Return True
 
     End Function
@@ -1285,9 +1288,11 @@ Partial Friend Class ProxyWnd
             EsperaPlain = New Form1
             EsperaPlain.TopMost = False
             EsperaPlain.changeLabel(EsperaPlainLabelText)
+            AddHandler EsperaPlain.Shown, Sub(sender As Object, e As System.EventArgs) EsperaPlainMostrada.Set()
             EsperaPlain.ShowDialog()
 
         Catch ex As Exception
+            EsperaPlainMostrada.Set()
             Try
                 terminarEsperaPlain()
             Catch ex2 As Exception
