@@ -51,7 +51,7 @@ Partial Public Class PdfNet
                                 Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(ms.ToArray)
                                 doc.SetPageSize(New iTextSharp.text.Rectangle(72 * bmp.Width / bmp.HorizontalResolution,
                                                                               72 * bmp.Height / bmp.VerticalResolution))
-                                img.ScalePercent(72.0F / bmp.HorizontalResolution * 100.0F)
+                                img.ScalePercent(72.0F / bmp.HorizontalResolution * 100.0F, 72.0F / bmp.VerticalResolution * 100.0F)
                                 img.SetAbsolutePosition(0, 0)
                                 cb.AddImage(img)
 
@@ -73,7 +73,7 @@ Partial Public Class PdfNet
                                     ms.Close()
                                     doc.SetPageSize(New iTextSharp.text.Rectangle(72 * bmp.Width / bmp.HorizontalResolution,
                                                                                   72 * bmp.Height / bmp.VerticalResolution))
-                                    img.ScalePercent(72.0F / bmp.HorizontalResolution * 100.0F)
+                                    img.ScalePercent(72.0F / bmp.HorizontalResolution * 100.0F, 72.0F / bmp.VerticalResolution * 100.0F)
                                     img.SetAbsolutePosition(0, 0)
                                     cb.AddImage(img)
                                 Catch ex As Exception
@@ -192,7 +192,7 @@ Partial Public Class PdfNet
                             FreeImage.CloseMemory(memory)
 
                             Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(data)
-                            img.ScalePercent(72.0F / resh * 100.0F)
+                            img.ScalePercent(72.0F / resh * 100.0F, 72.0F / FreeImage.GetResolutionY(Bitmap) * 100.0F)
                             img.SetAbsolutePosition(0, 0)
                             cb.AddImage(img, True)
                             If multiBitmap.IsNull Then
