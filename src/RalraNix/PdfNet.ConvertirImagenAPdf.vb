@@ -149,9 +149,9 @@ Partial Public Class PdfNet
 
                             Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(imgbyte)
 
-                            ' Scaling by 72 / dpi makes the image match the page width. At 300 dpi
+                            ' Scaling each axis by 72 / its dpi makes the image match the page. At 300 dpi
                             ' this is 24 percent, so 2480 pixels fill 595.2 points.
-                            img.ScalePercent(72.0F / dpiX * 100)
+                            img.ScalePercent(72.0F / dpiX * 100, 72.0F / FreeImageAPI.FreeImage.GetResolutionY(k) * 100)
                             img.SetAbsolutePosition(0, 0)
                             cb.AddImage(img, True)
 
@@ -292,7 +292,7 @@ Partial Public Class PdfNet
 
                             Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(imgbyte)
 
-                            img.ScalePercent(72.0F / dpiX * 100)
+                            img.ScalePercent(72.0F / dpiX * 100, 72.0F / FreeImageAPI.FreeImage.GetResolutionY(k) * 100)
                             img.SetAbsolutePosition(0, 0)
                             cb.AddImage(img, True)
 
@@ -434,7 +434,7 @@ Partial Public Class PdfNet
 
                             Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(imgbyte)
 
-                            img.ScalePercent(72.0F / dpiX * 100)
+                            img.ScalePercent(72.0F / dpiX * 100, 72.0F / FreeImageAPI.FreeImage.GetResolutionY(k) * 100)
                             img.SetAbsolutePosition(0, 0)
                             cb.AddImage(img, True)
 
