@@ -105,10 +105,10 @@ Partial Public Class PdfNet
                             FreeImage.CloseMemory(memoriaImagen)
 
                             Dim Imagen As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(bytesJpeg)
-                            ' Scaling by 72/dpi draws the image at its physical size, for example
+                            ' Scaling each axis by 72/its dpi draws the image at its physical size, for example
                             ' 24% at 300 dpi, so it exactly fills the page computed from the same
                             ' values.
-                            Imagen.ScalePercent(72 / resolution * 100)
+                            Imagen.ScalePercent(72 / resolution * 100, 72 / FreeImage.GetResolutionY(bitmap) * 100)
                             Imagen.setAbsolutePosition(0, 0)
                             ' True embeds the image inline in the page content stream.
                             cb.AddImage(Imagen, True)
@@ -470,7 +470,7 @@ Partial Public Class PdfNet
                         FreeImage.CloseMemory(memoriaImagen)
 
                         Dim Imagen As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(bytesJpeg)
-                        Imagen.ScalePercent(72 / resolution * 100)
+                        Imagen.ScalePercent(72 / resolution * 100, 72 / FreeImage.GetResolutionY(bitmap) * 100)
                         Imagen.setAbsolutePosition(0, 0)
                         cb.AddImage(Imagen, True)
                         If multi.IsNull Then
