@@ -135,7 +135,7 @@ Partial Public Class PdfNet
                             'Ahora cerramos la memoria y creamos la imagen
                             FreeImage.CloseMemory(fmem)
                             pdfImg = Image.GetInstance(bytesImagen)
-                            pdfImg.ScalePercent(72F / resX * 100)
+                            pdfImg.ScalePercent(72F / resX * 100, 72F / FreeImage.GetResolutionY(fEntrada) * 100)
 
                             pdfImg.SetAbsolutePosition(0, 0)
                             cb.AddImage(pdfImg, True)
@@ -576,7 +576,7 @@ Partial Public Class PdfNet
                             'Ahora cerramos la memoria y creamos la imagen
                             FreeImage.CloseMemory(fmem)
                             pdfImg = Image.GetInstance(bytesImagen)
-                            pdfImg.ScalePercent(72F / resX * 100)
+                            pdfImg.ScalePercent(72F / resX * 100, 72F / FreeImage.GetResolutionY(fEntrada) * 100)
 
                             pdfImg.SetAbsolutePosition(0, 0)
                             cb.AddImage(pdfImg, True)
