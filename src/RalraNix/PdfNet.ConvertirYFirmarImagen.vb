@@ -83,7 +83,7 @@ Partial Public Class PdfNet
                         Marshal.Copy(MemImage, data, 0, sizeInBytes)
                         FreeImage.CloseMemory(memoria)
                         Dim imagenPagina As Image = Image.GetInstance(data)
-                        imagenPagina.ScalePercent((72.0! / widthDPI) * 100)
+                        imagenPagina.ScalePercent((72.0! / widthDPI) * 100, (72.0! / FreeImage.GetResolutionY(FImg)) * 100)
                         imagenPagina.SetAbsolutePosition(0.0!, 0.0!)
                         cb.AddImage(imagenPagina, True)
 
