@@ -149,8 +149,8 @@ Partial Public Class PdfNet
 
                     Dim pdfImage As Image = Image.GetInstance(ImgListBytes2)
                     ' The scale is 72 / dpi as a percentage: 300 dpi gives 24%, so 2480 px draws
-                    ' at 595.2 pt and fills the page width. The X resolution scales both axes.
-                    pdfImage.ScalePercent((72.0F / DPIresX) * 100.0F)
+                    ' at 595.2 pt and fills the page width. Each axis is scaled by its own resolution.
+                    pdfImage.ScalePercent((72.0F / DPIresX) * 100.0F, (72.0F / FreeImage.GetResolutionY(bitmapFT)) * 100.0F)
                     pdfImage.SetAbsolutePosition(0, 0)
                     DirectContent.AddImage(pdfImage, True)
                     FreeImage.Unload(bitmapFT)
@@ -267,7 +267,7 @@ Partial Public Class PdfNet
                     '******************************************
 
                     Dim pdfImage As Image = Image.GetInstance(ImgListByte)
-                    pdfImage.ScalePercent((72.0F / DPIresX) * 100.0F)
+                    pdfImage.ScalePercent((72.0F / DPIresX) * 100.0F, (72.0F / FreeImage.GetResolutionY(bitmapFT)) * 100.0F)
                     pdfImage.SetAbsolutePosition(0, 0)
                     DirectContent.AddImage(pdfImage, True)
                 Catch ex As Exception
