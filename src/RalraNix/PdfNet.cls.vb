@@ -176,15 +176,18 @@ Partial Public Class PdfNet
                         Else
                             FreeImage.UnlockPage(fic, FIBmp, 0)
                         End If
+                        FIBmp = Nothing
 
                     End If
                 Next
                 If Not fic.IsNull Then
                     FreeImage.CloseMultiBitmap(fic, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+                    fic = Nothing
                 End If
 
             Else
                 FreeImage.CloseMultiBitmap(fic, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+                fic = Nothing
                 ' The Finally block still runs before this return. Because the document was never
                 ' created, nothing is closed there.
                 Return False
@@ -196,6 +199,12 @@ Partial Public Class PdfNet
         Finally
 
             Try
+                If Not fic.IsNull Then
+                    If Not FIBmp.IsNull Then
+                        FreeImage.UnlockPage(fic, FIBmp, False)
+                    End If
+                    FreeImage.CloseMultiBitmap(fic, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+                End If
 
                 Try
 
@@ -509,11 +518,13 @@ Partial Public Class PdfNet
                         Else
                             FreeImage.UnlockPage(fic, FIBmp, 0)
                         End If
+                        FIBmp = Nothing
 
                     End If
                 Next
                 If Not fic.IsNull Then
                     FreeImage.CloseMultiBitmap(fic, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+                    fic = Nothing
                 End If
             Else
                 codRetorno = 3
@@ -527,6 +538,12 @@ Partial Public Class PdfNet
         Finally
 
             Try
+                If Not fic.IsNull Then
+                    If Not FIBmp.IsNull Then
+                        FreeImage.UnlockPage(fic, FIBmp, False)
+                    End If
+                    FreeImage.CloseMultiBitmap(fic, FREE_IMAGE_SAVE_FLAGS.DEFAULT)
+                End If
 
                 If document IsNot Nothing Then
                     document.Close()
