@@ -62,6 +62,7 @@ Partial Public Class PdfNet
                             Dim sr As New StreamReader(nodo)
                             Try
                                 documento.SetPageSize(PageSize.A4)
+                                documento.NewPage()
                                 documento.Add(New Paragraph(sr.ReadToEnd))
                                 documento.NewPage()
                             Catch

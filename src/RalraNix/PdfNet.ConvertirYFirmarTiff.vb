@@ -35,6 +35,7 @@ Partial Public Class PdfNet
                             Try
                                 Dim Chunk As Paragraph
                                 doc.SetPageSize(PageSize.A4)
+                                doc.NewPage()
                                 Chunk = New Paragraph(sr.ReadToEnd())
                                 doc.Add(Chunk)
                                 doc.NewPage()
@@ -51,6 +52,7 @@ Partial Public Class PdfNet
                                 Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(ms.ToArray)
                                 doc.SetPageSize(New iTextSharp.text.Rectangle(72 * bmp.Width / bmp.HorizontalResolution,
                                                                               72 * bmp.Height / bmp.VerticalResolution))
+                                doc.NewPage()
                                 img.ScalePercent(72.0F / bmp.HorizontalResolution * 100.0F, 72.0F / bmp.VerticalResolution * 100.0F)
                                 img.SetAbsolutePosition(0, 0)
                                 cb.AddImage(img)
@@ -73,6 +75,7 @@ Partial Public Class PdfNet
                                     ms.Close()
                                     doc.SetPageSize(New iTextSharp.text.Rectangle(72 * bmp.Width / bmp.HorizontalResolution,
                                                                                   72 * bmp.Height / bmp.VerticalResolution))
+                                    doc.NewPage()
                                     img.ScalePercent(72.0F / bmp.HorizontalResolution * 100.0F, 72.0F / bmp.VerticalResolution * 100.0F)
                                     img.SetAbsolutePosition(0, 0)
                                     cb.AddImage(img)
