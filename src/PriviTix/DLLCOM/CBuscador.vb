@@ -732,7 +732,7 @@ Public Class CBuscador
             'proveedor
             If Not String.IsNullOrEmpty(proveedor) Then
                 primero = True
-                xpath += "[@nifproveedor=" & LiteralXPath(proveedor)
+                xpath += "[@nifproveedor=" & CUserFact.LiteralXPath(proveedor)
             End If
 
             'TipoIva
@@ -752,7 +752,7 @@ Public Class CBuscador
                 ' which takes only the first VAT line. An invoice with lines at 21 and 10
                 ' therefore matches a rate filter of 10, but its amount range is checked only on
                 ' the 21 line.
-                xpath += "REGISTROIVA/@tipoiva=" & LiteralXPath(TipoIva)
+                xpath += "REGISTROIVA/@tipoiva=" & CUserFact.LiteralXPath(TipoIva)
             End If
 
             'Numero de documento
@@ -775,7 +775,7 @@ Public Class CBuscador
                     ' array.
                     ReDim Preserve o(EliminarCadenasVacias(o))
                     If o.Length = 1 AndAlso NumeroDocumento.StartsWith("*") AndAlso Not NumeroDocumento.EndsWith("*") Then
-                        xpath += "substring(@numfact,string-length(@numfact)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & LiteralXPath(o(0))
+                        xpath += "substring(@numfact,string-length(@numfact)-string-length(" & CUserFact.LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & CUserFact.LiteralXPath(o(0))
                     Else
                         ' Any other pattern is split again without removing empty pieces. "A*B"
                         ' gives starts-with 'A' and contains 'B'. "*A*" gives starts-with ''
@@ -785,16 +785,16 @@ Public Class CBuscador
                         o = NumeroDocumento.Split("*"c)
                         For i As Integer = 0 To o.Length - 1
                             If i = 0 Then
-                                xpath += "starts-with(@numfact," & LiteralXPath(o(i)) & ")"
+                                xpath += "starts-with(@numfact," & CUserFact.LiteralXPath(o(i)) & ")"
                             Else
-                                xpath += "contains(@numfact," & LiteralXPath(o(i)) & ")"
+                                xpath += "contains(@numfact," & CUserFact.LiteralXPath(o(i)) & ")"
                             End If
 
                             If i < o.Length - 1 Then xpath += " and "
                         Next
                     End If
                 Else
-                    xpath += "@numfact=" & LiteralXPath(NumeroDocumento)
+                    xpath += "@numfact=" & CUserFact.LiteralXPath(NumeroDocumento)
                 End If
             End If
 
@@ -1008,7 +1008,7 @@ Public Class CBuscador
                 ' outside the table are compared as they are. An accented letter never equals its
                 ' plain form: "Ávila" and "AVILA" differ.
                 xpath = xpath & "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " & _
-                "translate(normalize-space(translate(" & LiteralXPath(CentroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                "translate(normalize-space(translate(" & CUserFact.LiteralXPath(CentroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
                 'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
                 '   centro administrativo, es decir, no definidos y vacíos.
@@ -1184,7 +1184,7 @@ Public Class CBuscador
         'proveedor
         If Not String.IsNullOrEmpty(proveedor) Then
             primero = True
-            xpath += "[@nifproveedor=" & LiteralXPath(proveedor)
+            xpath += "[@nifproveedor=" & CUserFact.LiteralXPath(proveedor)
         End If
         'tipodocumento
         If CUserFact.m_Configuracion.GestionPeriodosCerrados = 1 Then
@@ -1224,21 +1224,21 @@ Public Class CBuscador
                 Dim o() As String = numeroDocumento.Split("*"c)
                 ReDim Preserve o(EliminarCadenasVacias(o))
                 If o.Length = 1 AndAlso numeroDocumento.StartsWith("*") AndAlso Not numeroDocumento.EndsWith("*") Then
-                    xpath += "substring(@numfact,string-length(@numfact)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & LiteralXPath(o(0))
+                    xpath += "substring(@numfact,string-length(@numfact)-string-length(" & CUserFact.LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & CUserFact.LiteralXPath(o(0))
                 Else
                     o = numeroDocumento.Split("*"c)
                     For i As Integer = 0 To o.Length - 1
                         If i = 0 Then
-                            xpath += "starts-with(@numfact," & LiteralXPath(o(i)) & ")"
+                            xpath += "starts-with(@numfact," & CUserFact.LiteralXPath(o(i)) & ")"
                         Else
-                            xpath += "contains(@numfact," & LiteralXPath(o(i)) & ")"
+                            xpath += "contains(@numfact," & CUserFact.LiteralXPath(o(i)) & ")"
                         End If
 
                         If i < o.Length - 1 Then xpath += " and "
                     Next
                 End If
             Else
-                xpath += "@numfact=" & LiteralXPath(numeroDocumento)
+                xpath += "@numfact=" & CUserFact.LiteralXPath(numeroDocumento)
             End If
         End If
 
@@ -1428,7 +1428,7 @@ Public Class CBuscador
                 xpath += " and "
             End If
             xpath = xpath & "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " & _
-                "translate(normalize-space(translate(" & LiteralXPath(centroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                "translate(normalize-space(translate(" & CUserFact.LiteralXPath(centroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
             'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
             '   centro administrativo, es decir, no definidos y vacíos.
@@ -1559,7 +1559,7 @@ Public Class CBuscador
         'proveedor
         If Not String.IsNullOrEmpty(proveedor) Then
             primero = True
-            xpath += "[PROVEEDOR/@nif=" & LiteralXPath(proveedor)
+            xpath += "[PROVEEDOR/@nif=" & CUserFact.LiteralXPath(proveedor)
         End If
 
         'TipoIva
@@ -1586,21 +1586,21 @@ Public Class CBuscador
                 Dim o() As String = numeroDocumento.Split("*"c)
                 ReDim Preserve o(EliminarCadenasVacias(o))
                 If o.Length = 1 AndAlso numeroDocumento.StartsWith("*") AndAlso Not numeroDocumento.EndsWith("*") Then
-                    xpath += "substring(@numerofactura,string-length(@numerofactura)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numerofactura))  = " & LiteralXPath(o(0))
+                    xpath += "substring(@numerofactura,string-length(@numerofactura)-string-length(" & CUserFact.LiteralXPath(o(0)) & ")+1,string-length(@numerofactura))  = " & CUserFact.LiteralXPath(o(0))
                 Else
                     o = numeroDocumento.Split("*"c)
                     For i As Integer = 0 To o.Length - 1
                         If i = 0 Then
-                            xpath += "starts-with(@numerofactura," & LiteralXPath(o(i)) & ")"
+                            xpath += "starts-with(@numerofactura," & CUserFact.LiteralXPath(o(i)) & ")"
                         Else
-                            xpath += "contains(@numerofactura," & LiteralXPath(o(i)) & ")"
+                            xpath += "contains(@numerofactura," & CUserFact.LiteralXPath(o(i)) & ")"
                         End If
 
                         If i < o.Length - 1 Then xpath += " and "
                     Next
                 End If
             Else
-                xpath += "@numerofactura=" & LiteralXPath(numeroDocumento)
+                xpath += "@numerofactura=" & CUserFact.LiteralXPath(numeroDocumento)
             End If
         End If
 
@@ -1786,7 +1786,7 @@ Public Class CBuscador
                 xpath += " and "
             End If
             xpath &= "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " &
-                     "translate(normalize-space(translate(" & LiteralXPath(centroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                     "translate(normalize-space(translate(" & CUserFact.LiteralXPath(centroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
             'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
             '   centro administrativo, es decir, no definidos y vacíos.
@@ -1942,10 +1942,10 @@ Public Class CBuscador
                 Dim bEsPrimera As Boolean = True
                 For Each proveedor As CProveedor In proveedores
                     If bEsPrimera Then
-                        xpath = xpath & "@nifproveedor=" & LiteralXPath(proveedor.NIF)
+                        xpath = xpath & "@nifproveedor=" & CUserFact.LiteralXPath(proveedor.NIF)
                         bEsPrimera = False
                     Else
-                        xpath = xpath & " or " & "@nifproveedor=" & LiteralXPath(proveedor.NIF)
+                        xpath = xpath & " or " & "@nifproveedor=" & CUserFact.LiteralXPath(proveedor.NIF)
                     End If
                 Next
 
@@ -1976,21 +1976,21 @@ Public Class CBuscador
                     Dim o() As String = NumeroDocumento.Split("*"c)
                     ReDim Preserve o(EliminarCadenasVacias(o))
                     If o.Length = 1 AndAlso NumeroDocumento.StartsWith("*") AndAlso Not NumeroDocumento.EndsWith("*") Then
-                        xpath += "substring(@numfact,string-length(@numfact)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & LiteralXPath(o(0))
+                        xpath += "substring(@numfact,string-length(@numfact)-string-length(" & CUserFact.LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & CUserFact.LiteralXPath(o(0))
                     Else
                         o = NumeroDocumento.Split("*"c)
                         For i As Integer = 0 To o.Length - 1
                             If i = 0 Then
-                                xpath += "starts-with(@numfact," & LiteralXPath(o(i)) & ")"
+                                xpath += "starts-with(@numfact," & CUserFact.LiteralXPath(o(i)) & ")"
                             Else
-                                xpath += "contains(@numfact," & LiteralXPath(o(i)) & ")"
+                                xpath += "contains(@numfact," & CUserFact.LiteralXPath(o(i)) & ")"
                             End If
 
                             If i < o.Length - 1 Then xpath += " and "
                         Next
                     End If
                 Else
-                    xpath += "@numfact=" & LiteralXPath(NumeroDocumento)
+                    xpath += "@numfact=" & CUserFact.LiteralXPath(NumeroDocumento)
                 End If
             End If
 
@@ -2175,7 +2175,7 @@ Public Class CBuscador
                     xpath += " and "
                 End If
                 xpath = xpath & "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " & _
-                "translate(normalize-space(translate(" & LiteralXPath(CentroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                "translate(normalize-space(translate(" & CUserFact.LiteralXPath(CentroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
                 'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
                 '   centro administrativo, es decir, no definidos y vacíos.
@@ -2901,16 +2901,6 @@ Public Class CBuscador
     End Sub
 
     ''' <summary>
-    ''' Writes a text as an XPath 1.0 string literal, using concat() when it holds both kinds of
-    ''' quote.
-    ''' </summary>
-    Private Function LiteralXPath(ByVal texto As String) As String
-        If Not texto.Contains("'") Then Return "'" & texto & "'"
-        If Not texto.Contains("""") Then Return """" & texto & """"
-        Return "concat('" & texto.Replace("'", "',""'"",'") & "')"
-    End Function
-
-    ''' <summary>
     ''' Builds the period folders to search (the named one if it exists, or all of them) and the
     ''' document types (the given one, or every configured type). It then searches each folder and
     ''' type pair. GestionPeriodosCerrados 0 uses the type's own index, and any other value uses
@@ -3163,10 +3153,10 @@ Public Class CBuscador
                 Dim bEsPrimera As Boolean = True
                 For Each proveedor As CProveedor In proveedores
                     If bEsPrimera Then
-                        xpath = xpath & "@nifproveedor=" & LiteralXPath(proveedor.NIF)
+                        xpath = xpath & "@nifproveedor=" & CUserFact.LiteralXPath(proveedor.NIF)
                         bEsPrimera = False
                     Else
-                        xpath = xpath & " or " & "@nifproveedor=" & LiteralXPath(proveedor.NIF)
+                        xpath = xpath & " or " & "@nifproveedor=" & CUserFact.LiteralXPath(proveedor.NIF)
                     End If
                 Next
 
@@ -3198,21 +3188,21 @@ Public Class CBuscador
                     Dim o() As String = NumeroDocumento.Split("*"c)
                     ReDim Preserve o(EliminarCadenasVacias(o))
                     If o.Length = 1 AndAlso NumeroDocumento.StartsWith("*") AndAlso Not NumeroDocumento.EndsWith("*") Then
-                        xpath += "substring(@numfact,string-length(@numfact)-string-length(" & LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & LiteralXPath(o(0))
+                        xpath += "substring(@numfact,string-length(@numfact)-string-length(" & CUserFact.LiteralXPath(o(0)) & ")+1,string-length(@numfact))  = " & CUserFact.LiteralXPath(o(0))
                     Else
                         o = NumeroDocumento.Split("*"c)
                         For i As Integer = 0 To o.Length - 1
                             If i = 0 Then
-                                xpath += "starts-with(@numfact," & LiteralXPath(o(i)) & ")"
+                                xpath += "starts-with(@numfact," & CUserFact.LiteralXPath(o(i)) & ")"
                             Else
-                                xpath += "contains(@numfact," & LiteralXPath(o(i)) & ")"
+                                xpath += "contains(@numfact," & CUserFact.LiteralXPath(o(i)) & ")"
                             End If
 
                             If i < o.Length - 1 Then xpath += " and "
                         Next
                     End If
                 Else
-                    xpath += "@numfact=" & LiteralXPath(NumeroDocumento)
+                    xpath += "@numfact=" & CUserFact.LiteralXPath(NumeroDocumento)
                 End If
             End If
 
@@ -3397,7 +3387,7 @@ Public Class CBuscador
                     xpath += " and "
                 End If
                 xpath = xpath & "(translate(normalize-space(translate(@centroadministrativo,'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')),' ','') = " & _
-                "translate(normalize-space(translate(" & LiteralXPath(CentroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
+                "translate(normalize-space(translate(" & CUserFact.LiteralXPath(CentroAdministrativo) & ",'aábcdeéfghiíjklmnoópqrstuúvwxyz','AÁBCDEÉFGHIÍJKLMNOÓPQRSTUÚVWXYZ')), ' ','')"
 
                 'Si el centroAdministrativo es FiltroDocsSinCentroAdministrativo, buscamos los documentos sin 
                 '   centro administrativo, es decir, no definidos y vacíos.

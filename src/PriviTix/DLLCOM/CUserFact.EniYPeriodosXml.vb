@@ -150,7 +150,7 @@ Namespace DLLCOM
             Return False
         End Function
 
-        Private Shared Function LiteralXPath(valor As String) As String
+        Friend Shared Function LiteralXPath(valor As String) As String
             If Not valor.Contains("""") Then Return """" & valor & """"
             If Not valor.Contains("'") Then Return "'" & valor & "'"
             Return "concat(""" & valor.Replace("""", """,'""',""") & """)"
