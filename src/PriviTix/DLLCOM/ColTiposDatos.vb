@@ -145,38 +145,29 @@ Partial Public Class ColTiposDatos
 
     Public Function Remove(ByVal item As CTipoDato) As Boolean Implements ICollection(Of CTipoDato).Remove
         ' Remove takes the item out of both the added list and the main array.
-        Dim Encontrado As Boolean = False
         Try
-            If m_ArrayTDatosAgregados IsNot Nothing Then
-                Dim Indice As Integer = Array.IndexOf(m_ArrayTDatosAgregados, item)
-                If Indice > -1 Then
-                    Dim n As Integer
-                    For n = Indice To m_ArrayTDatosAgregados.Length() - 2
-                        m_ArrayTDatosAgregados(n) = m_ArrayTDatosAgregados(n + 1)
-                    Next
-                    ' Example: with 3 entries and index 0, the entries at 1 and 2 shift down and the
-                    ' upper bound becomes 1. With a single entry the bound becomes -1, which leaves an
-                    ' empty array.
-                    ReDim Preserve m_ArrayTDatosAgregados(m_ArrayTDatosAgregados.Length() - 2)
-                    Encontrado = True
-                End If
-            End If
-            If m_ArrayTiposDatos IsNot Nothing Then
-                Dim IndicePrin As Integer = Array.IndexOf(m_ArrayTiposDatos, item)
-                If IndicePrin > -1 Then
-                    Dim m As Integer
-                    For m = IndicePrin To m_ArrayTiposDatos.Length() - 2
-                        m_ArrayTiposDatos(m) = m_ArrayTiposDatos(m + 1)
-                    Next
-                    ReDim Preserve m_ArrayTiposDatos(m_ArrayTiposDatos.Length() - 2)
-                    Encontrado = True
-                End If
-            End If
+            Dim EnAgregados As Boolean = QuitarDeArray(m_ArrayTDatosAgregados, item)
+            Dim EnPrincipal As Boolean = QuitarDeArray(m_ArrayTiposDatos, item)
             ' Returns True only when the item was found.
-            Return Encontrado
+            Return EnAgregados OrElse EnPrincipal
         Catch
             Return False
         End Try
+    End Function
+
+    Private Shared Function QuitarDeArray(ByRef lista() As CTipoDato, ByVal item As CTipoDato) As Boolean
+        If lista Is Nothing Then Return False
+        Dim Indice As Integer = Array.IndexOf(lista, item)
+        If Indice = -1 Then Return False
+        Dim n As Integer
+        For n = Indice To lista.Length() - 2
+            lista(n) = lista(n + 1)
+        Next
+        ' Example: with 3 entries and index 0, the entries at 1 and 2 shift down and the
+        ' upper bound becomes 1. With a single entry the bound becomes -1, which leaves an
+        ' empty array.
+        ReDim Preserve lista(lista.Length() - 2)
+        Return True
     End Function
 
     Public Function Contains(ByVal item As CTipoDato) As Boolean Implements ICollection(Of CTipoDato).Contains
