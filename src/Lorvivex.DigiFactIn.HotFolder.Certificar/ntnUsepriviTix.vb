@@ -108,22 +108,25 @@ Public Class ntnUsepriviTix
                                                         Try
                                                             ProcesarArchivoDigiFactIn(pdfdoc)
                                                         Catch exHilo As Exception
-                                                            AñadirLog("Error ProcesarArchivoHilo: " & exHilo.ToString, pdfdoc.RutaFile)
-                                                            If My.Settings.NotificacionesNoProcesados Or My.Settings.NoProcesados Then
-                                                                Dim MesSalHilo As New GestionMensajesProcesamiento(pdfdoc, "Error al procesar " & exHilo.Message, False)
-                                                                FormCert.UseFormCer.MostrarDocNoPorcesados(MesSalHilo)
-                                                            End If
+                                                            AvisarErrorProceso(pdfdoc, exHilo)
                                                         End Try
                                                     End Sub)
             hilo.Start() 'Iniciar el hilo con el documento
         Catch ex As Exception
             AñadirLog("Error ProcesarArchivoHilo: " & ex.Message, pdfdoc.RutaFile)
-            AñadirLog("Error ProcesarArchivoHilo: " & ex.ToString, pdfdoc.RutaFile)
-            If My.Settings.NotificacionesNoProcesados Or My.Settings.NoProcesados Then
-                Dim MesSal As New GestionMensajesProcesamiento(pdfdoc, "Error al procesar " & ex.Message, False)
-                FormCert.UseFormCer.MostrarDocNoPorcesados(MesSal)
-            End If
+            AvisarErrorProceso(pdfdoc, ex)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Logs the whole error and, when documents not processed are notified, shows it.
+    ''' </summary>
+    Private Sub AvisarErrorProceso(pdfdoc As DocumentoPDF, ex As Exception)
+        AñadirLog("Error ProcesarArchivoHilo: " & ex.ToString, pdfdoc.RutaFile)
+        If My.Settings.NotificacionesNoProcesados Or My.Settings.NoProcesados Then
+            Dim MesSal As New GestionMensajesProcesamiento(pdfdoc, "Error al procesar " & ex.Message, False)
+            FormCert.UseFormCer.MostrarDocNoPorcesados(MesSal)
+        End If
     End Sub
 
     ''' <summary>
