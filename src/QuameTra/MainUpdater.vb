@@ -681,14 +681,19 @@ Public Class MainUpdater
             SimpleLog.Log("Descargando actualizaciones " & nTry)
             updResult.DownloadResult = product.DescargarActualizaciones(updInfo, updResult.ErrorMessage, updResult.Message)
             Select Case updResult.DownloadResult
-                Case ResultDescargarEnum.Error
-                    SimpleLog.Log(updResult.ErrorMessage)
-                    SimpleLog.Log(New StackTrace().ToString)
+                ' EnCursoEnOtroEquipo waits and counts toward MaxTries like Error, and is returned
+                ' as is once the limit is passed. The loop ends on Descargado or past that limit.
+                Case ResultDescargarEnum.Error, ResultDescargarEnum.EnCursoEnOtroEquipo
+                    If updResult.DownloadResult = ResultDescargarEnum.Error Then
+                        SimpleLog.Log(updResult.ErrorMessage)
+                        SimpleLog.Log(New StackTrace().ToString)
+                    Else
+                        SimpleLog.Log("ResultDescargarEnum.EnCursoEnOtroEquipo")
+                    End If
                     ' numRetries is compared before it is incremented, so a product gets MaxTries
                     ' + 2 download attempts. With MaxTries = 3, failures at numRetries 0, 1, 2 and
                     ' 3 each wait and retry, and the fifth failure returns Error.
                     If (numRetries > _config.Download.MaxTries) Then
-                        updResult.DownloadResult = ResultDescargarEnum.Error
                         Return updResult
                     End If
                     ' Random.Next treats the upper bound as exclusive and throws if
@@ -706,19 +711,6 @@ Public Class MainUpdater
                     ' Sleep blocks the calling thread. When called from the UI thread, the window
                     ' does not respond until the wait ends.
                     System.Threading.Thread.Sleep(ms)
-                ' EnCursoEnOtroEquipo waits and counts toward MaxTries like Error. The loop ends
-                ' on Descargado or once the retry limit is passed.
-                Case ResultDescargarEnum.EnCursoEnOtroEquipo
-                    SimpleLog.Log("ResultDescargarEnum.EnCursoEnOtroEquipo")
-                    If (numRetries > _config.Download.MaxTries) Then
-                        Return updResult
-                    End If
-                    Dim msEnCurso As Integer = rnd.Next(_config.Download.MinMiliSecondsToWait, _config.Download.MaxMiliSecondsToWait)
-                    If Debugger.IsAttached Then
-                        msEnCurso = msEnCurso \ 10000
-                    End If
-                    numRetries += 1
-                    System.Threading.Thread.Sleep(msEnCurso)
                 Case ResultDescargarEnum.Descargado
                     updResult.DownloadResult = ResultDescargarEnum.Descargado
                     SimpleLog.Log("Descarga OK. Saliendo de bucle")
