@@ -31,9 +31,6 @@ Partial Public Class CConfiguracion
             ' Installing runs only when the check returns 0; that check also creates the
             ' Actualizador used below.
             Dim nComprobacion As Integer = ComprobarVersion()
-            If nComprobacion <> 0 Then
-                Return nComprobacion
-            End If
             If nComprobacion = 0 Then
                 Dim nError As Integer
                 nError = Actualizador.ActualizarBajoDemanda(True, True)
@@ -43,6 +40,8 @@ Partial Public Class CConfiguracion
                     ' m_UltimaExcepcion.
                     Return 500
                 End If
+            Else
+                Return nComprobacion
             End If
             Return 0
         End Function
