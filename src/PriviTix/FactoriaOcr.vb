@@ -115,7 +115,7 @@ Friend Class FactoriaOcr
     End Function
 
     Public Shared Function ProcesarOcrConjuntoDeFiltrosEspecifico(img As Bitmap, roi As Rectangle?, conjuntoFiltros As OCRMultiple.RelacionConjuntoFiltrosEstandar, Optional numPagina As Integer = 1) As ResultadoOcr
-        Return doOcr(img, Nothing, , conjuntoFiltros)
+        Return doOcr(img, roi, numPagina, conjuntoFiltros)
     End Function
 
     ''' <summary>
@@ -192,8 +192,15 @@ Friend Class FactoriaOcr
     ''' </summary>
     Private Shared Function doOcr(img As Bitmap, roi As Rectangle?, Optional intPagina As Integer = 1, Optional ByRef filtro As OCRMultiple.RelacionConjuntoFiltrosEstandar = OCRMultiple.RelacionConjuntoFiltrosEstandar.FiltroSencilloCeo, Optional ByRef ListaRes As List(Of ResultadoOcr) = Nothing) As ResultadoOcr
         Dim resultado As New ResultadoOcr
+        Dim recorte As Bitmap = Nothing
 
         Try
+            If intPagina > 1 AndAlso intPagina <= img.GetFrameCount(Drawing.Imaging.FrameDimension.Page) Then img.SelectActiveFrame(Drawing.Imaging.FrameDimension.Page, intPagina - 1)
+            If roi.HasValue Then
+                recorte = img.Clone(roi.Value, img.PixelFormat)
+                img = recorte
+            End If
+
             Select Case filtro
                 Case OCRMultiple.RelacionConjuntoFiltrosEstandar.Desconocido
                     Dim resultadosMultiplesProcesamiento = _ocrMultiple.RealizarOcrDiccionarioFiltrosEstandarAsync(img)
@@ -264,6 +271,8 @@ Friend Class FactoriaOcr
             resultado = New ResultadoOcr()
             resultado.Texto = String.Empty
             resultado.Confianza = -1
+        Finally
+            If recorte IsNot Nothing Then recorte.Dispose()
         End Try
 
         Return resultado
