@@ -43,9 +43,16 @@ Friend Class FrmAgrFechaIVA
         ' while the three arrays above are empty.
         Dim Pct(TipoIva.ColAgrFechasIVA.Count) As Label
         Dim btnEliminar(TipoIva.ColAgrFechasIVA.Count) As Button, ipos As Integer = 0
-        ' Every edit rebuilds the panel from the collection. The old row controls and their
-        ' handlers go with Clear.
+        ' Every edit rebuilds the panel from the collection. The old row controls are removed
+        ' and disposed.
+        Dim controlesAnteriores As New List(Of Control)
+        For Each ctl As Control In pnFechas.Controls
+            controlesAnteriores.Add(ctl)
+        Next
         pnFechas.Controls.Clear()
+        For Each ctl As Control In controlesAnteriores
+            ctl.Dispose()
+        Next
         TipoIva.ColAgrFechasIVA.Ordenar()
         For Each AgrFechaIva As DLLCOM.CAgrFechaIVA In TipoIva.ColAgrFechasIVA
             dtpInicio(ipos) = New DateTimePicker
@@ -98,11 +105,13 @@ Friend Class FrmAgrFechaIVA
         lbTitleNuevo.AutoSize = True
         pnFechas.Controls.Add(lbTitleNuevo)
         dtpNuevoInicio = New DateTimePicker
+        dtpNuevoInicio.Value = Date.Today
         dtpNuevoInicio.Top = 25 * (ipos + 1) + 10 + 20
         dtpNuevoInicio.Left = 5
         dtpNuevoInicio.Width = 140
         dtpNuevoInicio.Format = DateTimePickerFormat.Short
         dtpNuevoFin = New DateTimePicker
+        dtpNuevoFin.Value = Date.Today
         dtpNuevoFin.Top = 25 * (ipos + 1) + 10 + 20
         dtpNuevoFin.Width = 140
         dtpNuevoFin.Left = dtpNuevoInicio.Left + dtpNuevoInicio.Width + 5
@@ -133,9 +142,9 @@ Friend Class FrmAgrFechaIVA
         Else
             'cambiar Fecha de inicio
             For Each otroFechaIva As DLLCOM.CAgrFechaIVA In TipoIva.ColAgrFechasIVA
-                ' Any period that spans the new start date is cut to end the day before it. For
+                ' Any other period that spans the new start date is cut to end the day before it. For
                 ' example, a period from 1 Jan to 31 Dec with a new start of 1 Jul ends on 30 Jun.
-                If otroFechaIva.FechaInicio < txtDTP.Value AndAlso otroFechaIva.FechaFin > txtDTP.Value Then
+                If otroFechaIva IsNot AgrFechaIVA AndAlso otroFechaIva.FechaInicio < txtDTP.Value AndAlso otroFechaIva.FechaFin > txtDTP.Value Then
                     otroFechaIva.m_FechaFin = txtDTP.Value.AddDays(-1)
                 End If
             Next
@@ -148,6 +157,8 @@ Friend Class FrmAgrFechaIVA
         If CType(sender, DateTimePicker).Value = AgrFechaIVA.m_FechaFin Then
         ElseIf txtDTP.Value <= AgrFechaIVA.FechaInicio Then
             Advertencia("La Fecha de Fin no puede ser inferior a la Fecha de Inicio")
+        ElseIf CubrePeriodoPosterior(AgrFechaIVA, txtDTP.Value) Then
+            Advertencia("La Fecha de Fin no puede cubrir por completo un periodo posterior")
         Else
             'cambiar Fecha de fin
             For Each otroFechaIva As DLLCOM.CAgrFechaIVA In TipoIva.ColAgrFechasIVA
@@ -161,6 +172,12 @@ Friend Class FrmAgrFechaIVA
             Call cargarFechas()
         End If
     End Sub
+    Private Function CubrePeriodoPosterior(ByVal AgrFechaIVA As DLLCOM.CAgrFechaIVA, ByVal nuevaFin As Date) As Boolean
+        For Each otroFechaIva As DLLCOM.CAgrFechaIVA In TipoIva.ColAgrFechasIVA
+            If otroFechaIva.FechaInicio > AgrFechaIVA.FechaInicio AndAlso otroFechaIva.FechaInicio < nuevaFin AndAlso otroFechaIva.FechaFin <= nuevaFin Then Return True
+        Next
+        Return False
+    End Function
     Private Sub CambiarValor(sender As Object, e As EventArgs)
         Dim AgrFechaIVA As DLLCOM.CAgrFechaIVA = CType(sender.tag, DLLCOM.CAgrFechaIVA), Valor As Double,
             txtTB As TextBox = CType(sender, TextBox)
