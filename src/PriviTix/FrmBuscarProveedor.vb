@@ -116,7 +116,7 @@ Friend Class FrmBuscarProveedor
     End Sub
 
     Private Sub dgvProveedores_CellDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvProveedores.CellDoubleClick
-        If dgvProveedores.SelectedCells IsNot Nothing Then
+        If dgvProveedores.SelectedCells IsNot Nothing AndAlso dgvProveedores.SelectedCells.Count > 0 Then
             If dgvProveedores.Rows(dgvProveedores.SelectedCells(0).RowIndex).Tag IsNot Nothing Then
                 ProvSelec = CType(dgvProveedores.Rows(dgvProveedores.SelectedCells(0).RowIndex).Tag, DLLCOM.CProveedor)
                 Me.DialogResult = System.Windows.Forms.DialogResult.OK
