@@ -43,6 +43,11 @@ Friend Class FrmBusquedaAvanzada
     ''' </summary>
     Dim filasSeleccionadas As Integer = 0
 
+    ''' <summary>
+    ''' Number of results received by AnnadirALista in the current search, shown or not.
+    ''' </summary>
+    Dim iResultadosRecibidos As Integer = 0
+
 #End Region
 
     Public Sub New()
@@ -321,9 +326,12 @@ Friend Class FrmBusquedaAvanzada
             Dim _SetlstDelegado As New _AnnadirALista(AddressOf AnnadirALista)
             Me.Invoke(_SetlstDelegado, New Object() {resultado})
         Else
-            ' With TipoGestion 0 the constructor removed the account column, so each row carries
-            ' one value fewer.
-            If CUserFact.m_Configuracion.TipoGestion = 0 Then
+            ' Each call is the next entry of Resultados, whether or not it is shown.
+            Dim iIndiceResultado As Integer = iResultadosRecibidos
+            iResultadosRecibidos += 1
+            ' With a session account or TipoGestion 0 the constructor removed the account column,
+            ' so each row carries one value fewer.
+            If CUserFact.CuentaSesion IsNot Nothing OrElse CUserFact.m_Configuracion.TipoGestion = 0 Then
                 ' The supplier column shows the NIF while the NIF combo is visible, and the
                 ' supplier name otherwise.
                 If ComboProveedor.Visible Then
@@ -344,10 +352,9 @@ Friend Class FrmBusquedaAvanzada
                 End If
             End If
 
-            ' Tag holds the row's position in the grid. Opening, deleting and plugin sending use
-            ' it as the index into Resultados, so the n-th grid row is taken to be the n-th entry
-            ' of Resultados.
-            dgvResultados.Rows(dgvResultados.Rows.Count - 1).Tag = dgvResultados.Rows.Count - 1
+            ' Tag holds the result's position in Resultados. Opening, deleting and plugin sending
+            ' use it as the index into Resultados.
+            dgvResultados.Rows(dgvResultados.Rows.Count - 1).Tag = iIndiceResultado
             lbNuResult.Text = dgvResultados.Rows.Count
         End If
     End Sub
@@ -439,6 +446,8 @@ Friend Class FrmBusquedaAvanzada
         If btnBuscar.Text = "&Buscar" Then
             dgvResultados.Rows.Clear()
             lbNuResult.Text = 0
+            filasSeleccionadas = 0
+            iResultadosRecibidos = 0
 
             ' The search runs on a background STA thread so the form stays responsive. Every
             ' control value it needs is read through the Invoke helpers, and results come back
@@ -687,8 +696,8 @@ Friend Class FrmBusquedaAvanzada
             Else
                 ' Any GestionPeriodosCerrados other than 0 uses the VisorDocumento overload. That
                 ' overload also receives the type and account filters and cells 1 and 5 of the
-                ' selected grid row.
-                If (Rsl.VisorDocumento(ObtenerValorControl(ComboTipoDocumento), ObtenerCuentaExplotacion(cmbCuentasExplotacion), dgvResultados.Rows(dgvResultados.SelectedCells(0).RowIndex).Cells(1).Value, dgvResultados.Rows(dgvResultados.SelectedCells(0).RowIndex).Cells(5).Value) > 0) Then
+                ' document's own grid row.
+                If (Rsl.VisorDocumento(ObtenerValorControl(ComboTipoDocumento), ObtenerCuentaExplotacion(cmbCuentasExplotacion), ObtenerValorCelda(itm, 1), ObtenerValorCelda(itm, 5)) > 0) Then
                     CUserFact.MensajesError = Rsl.UltimaExcepcion
                     M_Global.MostrarErrores()
                 End If
@@ -715,6 +724,17 @@ Friend Class FrmBusquedaAvanzada
 
     End Sub
 
+    Private Delegate Function _ObtenValorCelda(ByVal iTag As Integer, ByVal iCelda As Integer) As Object
+    Private Function ObtenerValorCelda(ByVal iTag As Integer, ByVal iCelda As Integer) As Object
+        If dgvResultados.InvokeRequired Then
+            Return dgvResultados.Invoke(New _ObtenValorCelda(AddressOf ObtenerValorCelda), New Object() {iTag, iCelda})
+        End If
+        For Each dgvr As DataGridViewRow In dgvResultados.Rows
+            If dgvr.Tag IsNot Nothing AndAlso CInt(dgvr.Tag) = iTag Then Return dgvr.Cells(iCelda).Value
+        Next
+        Return Nothing
+    End Function
+
     Private Sub colorearResultadosAbiertos()
         If Me.InvokeRequired Then
             Dim _SetlstDelegado As New _generico(AddressOf Me.colorearResultadosAbiertos)
@@ -730,6 +750,7 @@ Friend Class FrmBusquedaAvanzada
                 dgvr.DefaultCellStyle.BackColor = Color.Salmon
             End If
         Next
+        filasSeleccionadas = 0
     End Sub
 
     Private Sub OpcionesAv_Click(ByVal sender As Object, ByVal e As EventArgs) Handles OpcionesAv.Click
@@ -790,6 +811,7 @@ Friend Class FrmBusquedaAvanzada
                 ' supplier.
                 ComboProveedor.SelectedIndex = -1
                 comboProveedorNombre.SelectedIndex = -1
+                PatternProveedor = ""
                 If ComboProveedor.Text <> "" Then ComboProveedor.Text = ""
                 If comboProveedorNombre.Text <> "" Then comboProveedorNombre.Text = ""
             Case "btnLimpiarTipoDoc"
@@ -883,7 +905,7 @@ Friend Class FrmBusquedaAvanzada
         ' Handles LostFocus despite its name. Both pickers' limits are first widened to the full
         ' range, so the new limits set below never clash with older, narrower ones.
         restablecerFechas()
-        If Not String.IsNullOrEmpty(cmbPeriodoTributario.Text) Then
+        If cmbPeriodoTributario.SelectedItem IsNot Nothing AndAlso Not String.IsNullOrEmpty(cmbPeriodoTributario.Text) Then
             Dim sCadenaTexto As String = CStr(cmbPeriodoTributario.SelectedItem)
 
             Dim sDiaSegundo As String
@@ -1168,7 +1190,7 @@ Friend Class FrmBusquedaAvanzada
                     Dim sPathArchivoIndice As String = M_Global.rutaArchivoIndice(rsl.Factura_Certificada.NumOrden, rsl.Factura_Certificada.TipoDocumento.Tipo)
                     texto &= (System.IO.File.GetLastWriteTime(sPathArchivoIndice)).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture) & ";"
                 Else
-                    texto &= ";;;;;;;;;"
+                    texto &= ";;;;;;;;;;"
 
 
                     texto &= (System.IO.File.GetLastWriteTime(rsl.RutaArchivo)).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture) & ";"
