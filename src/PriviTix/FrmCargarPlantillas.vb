@@ -48,10 +48,10 @@ Class FrmCargarPlantillas
                 rutasPlantillas(0) = CUserFact.m_Configuracion.RutasPlantillas
             End If
 
-            ' A missing or empty folder entry, such as one left by a trailing ';', makes
-            ' GetDirectories throw. The catch below then stops all remaining loading, and only the
-            ' nodes added so far stay in the tree.
+            ' A missing or empty folder entry, such as one left by a trailing ';', is skipped so
+            ' the remaining folders still load.
             For Each rutaPlantilla As String In rutasPlantillas
+                If Not Directory.Exists(rutaPlantilla) Then Continue For
 
                 For Each directorio As String In Directory.GetDirectories(rutaPlantilla)
                     ' Filtrar para coger los que existan como proveedores
@@ -79,8 +79,12 @@ Class FrmCargarPlantillas
                             ' "Factura Certificada" is accepted even when it is missing from the
                             ' document-type list.
                             If CUserFact.m_TiposDocumentos.Contains(nombreTipoDocumento) OrElse nombreTipoDocumento = "Factura Certificada" Then
-                                Dim nodoTD As New TreeNode(nombreTipoDocumento)
-                                nodoProveedor.Nodes.Add(nodoTD)
+                                Dim nodoTD As TreeNode = nodoProveedor.Nodes.Item(nombreTipoDocumento)
+                                If nodoTD Is Nothing Then
+                                    nodoTD = New TreeNode(nombreTipoDocumento)
+                                    nodoTD.Name = nombreTipoDocumento
+                                    nodoProveedor.Nodes.Add(nodoTD)
+                                End If
 
                                 For Each plantilla As String In Directory.GetFiles(tipoDocumento, "*.pla4")
                                     Dim nombreFichero As String = plantilla.Substring(plantilla.LastIndexOf("\") + 1)
