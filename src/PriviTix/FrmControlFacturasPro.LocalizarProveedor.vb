@@ -85,7 +85,7 @@ Partial Friend Class FrmControlFacturasPro
                     Next
                 Next
                 'Si se usa formrecognition realiza el mapeo del proveedor y carga la razón social y ciudad
-                If DLLCOM.CUserFact.opcUsarFormRecognition AndAlso IsNothing(DLLCOM.CUserFact.ResultadoFormRecognition) Then
+                If DLLCOM.CUserFact.opcUsarFormRecognition AndAlso Not IsNothing(DLLCOM.CUserFact.ResultadoFormRecognition) Then
 
                     If DLLCOM.CUserFact.opcUsarFormRecognition AndAlso Not IsNothing(DLLCOM.CUserFact.ResultadoFormRecognition) Then
                         Dim oGestionProv As New GestionProveedoresFormRecognition(DLLCOM.CUserFact.ResultadoFormRecognition, CuentaExplotacion)
@@ -689,6 +689,7 @@ Partial Friend Class FrmControlFacturasPro
                 ElseIf Proveedor Is Nothing Then
                     reasignarProveedorCombo()
                 End If
+                FrmAutoProveedores.Dispose()
             Else
 
                 ' The current supplier is passed in. A reload happens only if the dialog returns a
@@ -703,6 +704,7 @@ Partial Friend Class FrmControlFacturasPro
                         _rellenarListaPlantillas_()
                     End If
                 End If
+                FrmAutoProveedores.Dispose()
             End If
         Catch ex As Exception
             Log(ex)
