@@ -90,6 +90,9 @@ Partial Friend Class FrmControlFacturasPro
             ' Background thread so it never keeps the process alive. BackgroundStart immediately
             ' re-invokes itself on the UI thread, so the combo boxes are only touched from the
             ' thread that owns them.
+            ' The window handle is created here, on the UI thread, so that InvokeRequired and
+            ' Invoke work from the loading thread.
+            Dim hForm As IntPtr = Me.Handle
             Dim oThread As System.Threading.Thread = New System.Threading.Thread(AddressOf HBackStart)
             oThread.IsBackground = True
             oThread.SetApartmentState(System.Threading.ApartmentState.STA)
