@@ -48,10 +48,9 @@ Partial Class FrmControlFacturasPro
                         cmbProveedor.Items.Add(New ItemEmpresa(prov)) 'CProveedor
                         Dim j As Integer = 0
                         For Each el_prov As CProveedor In CUserFact.m_Proveedores
-                            ' Suppliers are matched by reference identity. A session supplier that
-                            ' is only equal in value to a stored one is treated as new, appended
-                            ' and saved.
-                            If prov Is el_prov Then
+                            ' Suppliers are matched by NIF, so a session supplier equal to a
+                            ' stored one replaces it instead of being appended and saved.
+                            If prov = el_prov Then
                                 ' Replace keeps the stored position. j counts the enumeration
                                 ' index, so it must advance on every non-matching pass.
                                 CUserFact.m_Proveedores.Replace(j, prov)
@@ -108,8 +107,8 @@ Partial Class FrmControlFacturasPro
                         Dim i As Integer
                         i = 0
                         For Each el_tiposdoc As CTipoDocumento In CUserFact.m_TiposDocumentos
-                            ' Types are matched with the = operator of CTipoDocumento, not by
-                            ' reference as the suppliers are.
+                            ' Types are matched with the = operator of CTipoDocumento, as the
+                            ' suppliers are with that of CProveedor.
                             If el_tiposdoc = tipoDocumento Then
                                 CUserFact.m_TiposDocumentos.Replace(i, tipoDocumento)
                                 bTipoActualizado(j) = True
@@ -129,10 +128,13 @@ Partial Class FrmControlFacturasPro
 
                     'si es uno
                     If CUserFact.TiposDocumentosSesion.Count = 1 Then
-                        ' If FindString does not find the configured type it returns -1, and that
-                        ' clears the selection made just before. The combo is locked either way.
+                        ' The configured type is selected only when FindString finds it, otherwise
+                        ' the first entry stays selected. The combo is locked either way.
                         cmbTipoDocumento.SelectedIndex = 0
-                        cmbTipoDocumento.SelectedIndex = cmbTipoDocumento.FindString(CUserFact.m_Configuracion.TipoDocumento)
+                        Dim idxTipo As Integer = cmbTipoDocumento.FindString(CUserFact.m_Configuracion.TipoDocumento)
+                        If idxTipo >= 0 Then
+                            cmbTipoDocumento.SelectedIndex = idxTipo
+                        End If
                         cmbTipoDocumento.Enabled = False
                         btnEdTipoDoc.Enabled = False
                         ' No lo guardamos en base de datos de usuario, la base de datos provienen de un servidor
@@ -605,18 +607,18 @@ Partial Class FrmControlFacturasPro
             End If
 
 
-            ' This repeats cambiarTipoVisualizacionComboProveedores(True), so the visible supplier
-            ' combo always gets focus after loading.
+            ' This repeats cambiarTipoVisualizacionComboProveedores(True), except that a locked
+            ' single supplier stays disabled, so the visible supplier combo always gets focus after loading.
             tsmnMostrarPorNIF.Checked = CUserFact.m_Configuracion.MostrarPorNombre = 0
             If CUserFact.m_Configuracion.MostrarPorNombre = 1 Then
                 Me.cmbProveedorNIF.Visible = False
                 Me.cmbProveedorNIF.Enabled = False
                 Me.cmbProveedor.Visible = True
-                Me.cmbProveedor.Enabled = True
+                Me.cmbProveedor.Enabled = Not (CUserFact.bNoMasProveedores AndAlso cmbProveedor.Items.Count = 1)
                 Me.cmbProveedor.Focus()
             Else
                 Me.cmbProveedorNIF.Visible = True
-                Me.cmbProveedorNIF.Enabled = True
+                Me.cmbProveedorNIF.Enabled = Not (CUserFact.bNoMasProveedores AndAlso cmbProveedor.Items.Count = 1)
                 Me.cmbProveedorNIF.Focus()
                 Me.cmbProveedor.Visible = False
                 Me.cmbProveedor.Enabled = False
