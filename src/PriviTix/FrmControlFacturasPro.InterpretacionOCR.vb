@@ -233,12 +233,12 @@ Partial Class FrmControlFacturasPro
                     obDatosFactura._DatosInter.useDatosInterpretados.CodPostalProveedor = Proveedor.codPostal
                     obDatosFactura._DatosInter.useDatosInterpretados.CodPostalCuentaExplotacion = CuentaExplotacion.codPostal
                     obDatosFactura.ProcesarResultadoDatosOCR(cntrlEdImg.ResultadoOCRCompleto, "")
-                    ' Values found by OCR processing take priority. DatosComplProv must hold at
-                    ' least two entries: index 0 fills a missing number, index 1 a missing date.
-                    If String.IsNullOrEmpty(obDatosFactura._DatosInter.useDatosInterpretados.OtraFactura) Then
+                    ' Values found by OCR processing take priority. When set, DatosComplProv must
+                    ' hold at least two entries: index 0 fills a missing number, index 1 a missing date.
+                    If String.IsNullOrEmpty(obDatosFactura._DatosInter.useDatosInterpretados.OtraFactura) AndAlso DatosComplProv IsNot Nothing Then
                         obDatosFactura._DatosInter.useDatosInterpretados.OtraFactura = DatosComplProv(0).Valor
                     End If
-                    If String.IsNullOrEmpty(obDatosFactura._DatosInter.useDatosInterpretados.OtraFecha) Then
+                    If String.IsNullOrEmpty(obDatosFactura._DatosInter.useDatosInterpretados.OtraFecha) AndAlso DatosComplProv IsNot Nothing Then
                         obDatosFactura._DatosInter.useDatosInterpretados.OtraFecha = DatosComplProv(1).Valor
                     End If
                     ' Stores the current OCR filter on the provider and saves the whole provider
@@ -259,13 +259,14 @@ Partial Class FrmControlFacturasPro
                         Plantilla.ImportesAutomaticos()
                     End If
                     ' When Form Recognition gave no invoice id or no date, the regular OCR button
-                    ' is run. opcUsarFormRecognition is off during that call and set to True
+                    ' is run. opcUsarFormRecognition is off during that call and restored
                     ' afterwards.
                     If (Not String.IsNullOrEmpty(cntrlEdImg.TextoPDF) OrElse CUserFact.opcUsarFormRecognition) AndAlso (IsNothing(CUserFact.ResultadoFormRecognition) OrElse String.IsNullOrEmpty(CUserFact.ResultadoFormRecognition.InvoiceId) OrElse
                             IsNothing(CUserFact.ResultadoFormRecognition.InvoiceDate)) Then
+                        Dim bUsarFormRecognitionPrevio As Boolean = CUserFact.opcUsarFormRecognition
                         CUserFact.opcUsarFormRecognition = False
                         btnOCR_Click(btnOCR, New EventArgs)
-                        CUserFact.opcUsarFormRecognition = True
+                        CUserFact.opcUsarFormRecognition = bUsarFormRecognitionPrevio
                     Else
 
                     End If
@@ -507,7 +508,7 @@ Partial Class FrmControlFacturasPro
             ElseIf NuevoProveedor.bCambiosGuardados AndAlso NuevoProveedor.cmbProveedores.Items.Count > 0 AndAlso (Proveedor IsNot Nothing AndAlso NuevoProveedor.proveliminados.Contains(Proveedor.NIF)) Then
                 ponerProveedor(CType(NuevoProveedor.cmbProveedores.Items(NuevoProveedor.cmbProveedores.Items.Count - 1), CProveedor))
             ElseIf NuevoProveedor.bCambiosGuardados AndAlso NuevoProveedor.cmbProveedoresNombre.SelectedItem IsNot Nothing Then
-                ponerProveedor(CType(NuevoProveedor.cmbProveedores.SelectedItem, CProveedor))
+                ponerProveedor(DirectCast(NuevoProveedor.cmbProveedoresNombre.SelectedItem, ItemEmpresa).Empresa)
             End If
 
         Catch ex As Exception
