@@ -113,7 +113,9 @@ Partial Class FrmControlFacturasPro
             If Not frmEdCuentasExpl.CmbCuentaExplotacionNombre.SelectedItem Is Nothing AndAlso frmEdCuentasExpl.cmbCuentasExplotacion.SelectedItem IsNot CuentaExplotacion Then
                 ponerCuenta(frmEdCuentasExpl.cmbCuentasExplotacion.SelectedItem)
             ElseIf frmEdCuentasExpl.bCambiosGuardados AndAlso Not Me.CuentaExplotacion Is Nothing AndAlso frmEdCuentasExpl.cexeliminadas.contains(Me.cuentaexplotacion.NIF) Then
-                ponerCuenta(frmEdCuentasExpl.cmbCuentasExplotacion.Items(frmEdCuentasExpl.cmbCuentasExplotacion.Items.Count - 1))
+                If frmEdCuentasExpl.cmbCuentasExplotacion.Items.Count > 0 Then
+                    ponerCuenta(frmEdCuentasExpl.cmbCuentasExplotacion.Items(frmEdCuentasExpl.cmbCuentasExplotacion.Items.Count - 1))
+                End If
             ElseIf frmEdCuentasExpl.bCambiosGuardados AndAlso Not frmEdCuentasExpl.CmbCuentaExplotacionNombre.SelectedItem Is Nothing Then
                 ponerCuenta(frmEdCuentasExpl.cmbCuentasExplotacion.SelectedItem)
             End If
@@ -394,6 +396,8 @@ Partial Class FrmControlFacturasPro
             ' button.
             If MessageBox.Show(sMensaje, CUserFact.m_Configuracion.NombrePrograma & " Procesar Directorio", MessageBoxButtons.YesNo, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1) = DialogResult.No Then Exit Sub
             reinicializarPantalla()
+            ImagenesTIFF = Nothing
+            CertificadoPDF = Nothing
             'forzamos a que analice todo el contenido de comprobación de imágenes
             Me.cntrlEdImg.TextoPDF = ""
 
