@@ -24,6 +24,8 @@ Partial Friend Class FrmControlFacturasPro
                 End If
             ElseIf String.IsNullOrEmpty(cmbCuentasExplotacion.Text) Then
                 CuentaExplotacion = Nothing
+                If Not Factura Is Nothing Then Factura.m_CuentaExplotacion = Nothing
+                cmbCuentasExplotacionNIF.SelectedIndex = -1
             End If
         Catch ex As Exception
             M_Global.Log(ex)
@@ -72,6 +74,7 @@ Partial Friend Class FrmControlFacturasPro
             ElseIf String.IsNullOrEmpty(cmbCuentasExplotacionNIF.Text) Then
                 ' Both combos are reset so that name and tax ID never show a stale account.
                 CuentaExplotacion = Nothing
+                If Not Factura Is Nothing Then Factura.m_CuentaExplotacion = Nothing
                 cmbCuentasExplotacionNIF.SelectedIndex = -1
                 cmbCuentasExplotacion.SelectedIndex = -1
             End If
@@ -271,6 +274,7 @@ Partial Friend Class FrmControlFacturasPro
             If Not Frm.lstBTiposDocumentos.SelectedItem Is Nothing Then
                 cmbTipoDocumento.SelectedItem = Frm.lstBTiposDocumentos.SelectedItem
             End If
+            Frm.Dispose()
 
         Catch ex As Exception
             M_Global.Log(ex)
@@ -306,6 +310,7 @@ Partial Friend Class FrmControlFacturasPro
                 ' any exist, otherwise "Sin Plantilla".
                 cmbPlantillas.SelectedIndex = 0
             End If
+            Frm.Dispose()
         Catch ex As Exception
             M_Global.Log(ex)
             MessageBox.Show("Error: " & ex.Message, "Panel de Control DigiFactIn", MessageBoxButtons.OK, MessageBoxIcon.Information)
