@@ -226,6 +226,7 @@ Partial Friend Class FrmControlFacturasPro
                         cntrlEdImg.BorrarMarcaOCR(cntrlEdImg.UltimaMarcaOCR())
                     End If
                 End If
+                f.Dispose()
             End If
             ' Also reached when the zone dialog or the warning was cancelled.
             cntrlEdImg.HabilitarOCR()
