@@ -106,14 +106,15 @@ Friend Class FrmCorrectResult
                 'la APP sugiere la extension y ruta que debe utilizar
                 If saveCopy.ShowDialog() = DialogResult.OK Then
                     'Exportamos
-                    If File.Exists(saveCopy.FileName) Then File.Delete(saveCopy.FileName)
-                    ' The two-argument File.Copy does not overwrite, so an existing target is
-                    ' deleted first.
-                    File.Copy(resultado.RutaArchivo, saveCopy.FileName)
+                    ' The three-argument File.Copy overwrites an existing target only when the
+                    ' copy succeeds.
+                    File.Copy(resultado.RutaArchivo, saveCopy.FileName, True)
                 End If
             End If
 
         Catch ex As Exception
+            MessageBox.Show("No se pudo guardar la copia del documento." & vbCrLf & ex.Message, _
+                            "Guardar copia de documento", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
