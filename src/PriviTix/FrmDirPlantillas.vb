@@ -11,9 +11,9 @@ Friend Class FrmDirPlantillas
         Public EnRutaCorta As Boolean
         Public Sub New(ByVal sRuta As String)
             ruta = sRuta
-            ' Paths over 58 characters show as the first 30, "...", then the last 30, so a
+            ' Paths over 63 characters show as the first 30, "...", then the last 30, so a
             ' 100-character path displays as 63 characters. The full path stays in ruta.
-            If (ruta.Length > 58) Then
+            If (ruta.Length > 63) Then
                 rutaCorta = ruta.Substring(0, 30)
                 rutaCorta &= "..."
                 rutaCorta &= ruta.Substring(ruta.Length - 30)
