@@ -123,7 +123,7 @@ Public Class FrmDocDigitizer
                 _localSqliteDB.SetDownloadedDocument(doc.Id)
             End If
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -142,10 +142,12 @@ Public Class FrmDocDigitizer
     End Sub
 
     Private Sub DataGridView1_CellContentDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.CellContentDoubleClick
+        If e.RowIndex < 0 Then Return
         _documentSelected = _documents(e.RowIndex)
         _pdfPathDocSelected = _localSqliteDB.FindDocument(_documentSelected.Id).PdfPath
-        Dim frmInvoice As New FrmInvoiceDocDigitizer(_documentSelected, _pdfPathDocSelected)
-        frmInvoice.ShowDialog()
+        Using frmInvoice As New FrmInvoiceDocDigitizer(_documentSelected, _pdfPathDocSelected)
+            frmInvoice.ShowDialog()
+        End Using
     End Sub
 
     ''' <summary>
@@ -164,8 +166,8 @@ Public Class FrmDocDigitizer
     Private Sub LoadDocumentos()
         DocumentosSQLite.Clear()
         For Each document In _documents
-            Dim documentoSql = _localSqliteDB.FindDocument(document.Id)
             SaveXmlfactura(document)
+            Dim documentoSql = _localSqliteDB.FindDocument(document.Id)
             DocumentosSQLite.Add(documentoSql)
         Next
     End Sub
