@@ -29,7 +29,7 @@ Public Class FrmDocEnviado
 
         ' XPath 1.0 lacks ends-with, so substring tests that DirFichero ends with the file name:
         ' "C:\d\a.tif" (10) against "a.tif" (5) compares from position 6.
-        Dim xn As XmlNodeList = docEnviado.SelectNodes("//DOCUMENTO[@IdDocumento='" & Factura.NumOrden & "' and substring(@DirFichero, string-length(@DirFichero)- string-length('" & strDocsEnviados & "') +1)='" & strDocsEnviados & "']")
+        Dim xn As XmlNodeList = docEnviado.SelectNodes("//DOCUMENTO[@IdDocumento='" & Factura.NumOrden & "' and substring(@DirFichero, string-length(@DirFichero)- string-length(" & XPathLiteral(strDocsEnviados) & ") +1)=" & XPathLiteral(strDocsEnviados) & "]")
         If xn.Count = 0 Then
             lbInfo = New Label
             lbInfo.Top = 6
@@ -70,7 +70,7 @@ Public Class FrmDocEnviado
     ''' Clearing first keeps the rebuild from stacking onto the old controls.
     ''' </summary>
     Sub EnviadoDocumento()
-        pnDocEnviados.Controls.Clear()
+        VaciarPanel()
         cargar()
     End Sub
 
@@ -103,7 +103,26 @@ Public Class FrmDocEnviado
         End If
         EnviarDocumentoPorPlugins(Factura, Nothing)
 
-        pnDocEnviados.Controls.Clear()
+        VaciarPanel()
         cargar()
+    End Sub
+
+    Private Shared Function XPathLiteral(ByVal s As String) As String
+        If InStr(s, "'") = 0 Then Return "'" & s & "'"
+        If InStr(s, """") = 0 Then Return """" & s & """"
+        Return "concat('" & s.Replace("'", "', ""'"", '") & "')"
+    End Function
+
+    Private Sub VaciarPanel()
+        Dim viejos(pnDocEnviados.Controls.Count - 1) As Control
+        pnDocEnviados.Controls.CopyTo(viejos, 0)
+        pnDocEnviados.Controls.Clear()
+        Me.BeginInvoke(New Action(Of Control())(AddressOf DisponerControles), New Object() {viejos})
+    End Sub
+
+    Private Sub DisponerControles(ByVal viejos As Control())
+        For Each c As Control In viejos
+            c.Dispose()
+        Next
     End Sub
 End Class
