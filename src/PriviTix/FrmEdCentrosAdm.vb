@@ -222,6 +222,7 @@ Friend Class FrmEdCentrosAdm
             ' Switching centres discards any unsaved name or code edit on the previously selected
             ' centre by writing back the values saved before the edit.
             PonerValoresAnterioresEnCentroModif(CentroAnterior)
+            CodigoAnterior = Nothing
 
 
         End If
@@ -240,7 +241,6 @@ Friend Class FrmEdCentrosAdm
             BtnAdd.Enabled = True
             btnQuitar.Enabled = True
             btnAnnadir.Text = My.Resources.Cadenas.AddProveedor
-            cmbCentros.Enabled = True
 
             If Not cmbCentros.SelectedItem Is Nothing Then
                 Centro_Sel = cmbCentros.SelectedItem
@@ -264,6 +264,7 @@ Friend Class FrmEdCentrosAdm
                 Centro_Sel = cmbCentros.SelectedItem
 
             End If
+            cmbCentros.Enabled = True
 
         Else
             If Not cmbCentros.SelectedItem Is Nothing Then
@@ -326,6 +327,7 @@ Friend Class FrmEdCentrosAdm
             lstSinonimos.Items.Clear()
             ' Clearing Centro_Sel stops the TextChanged handlers from writing the new centre's
             ' values into the previously selected centre.
+            PonerValoresAnterioresEnCentroModif(Centro_Sel)
             Centro_Sel = Nothing
             CType(sender, Button).Text = My.Resources.Cadenas.RegProveedor
         Else
