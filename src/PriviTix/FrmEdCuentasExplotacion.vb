@@ -190,10 +190,11 @@ Friend Class FrmEdCuentasExplotacion
         End If
 
         ' With TipoGestion 0 or a session account, adding, deleting, switching accounts and
-        ' importing are disabled.
+        ' importing are disabled, except that an add already started can still be confirmed or
+        ' cancelled.
         If DLLCOM.CUserFact.m_Configuracion.TipoGestion = 0 OrElse DLLCOM.CUserFact.CuentaSesion IsNot Nothing Then
-            btnAnnadir.Enabled = False
-            btnEliminar.Enabled = False
+            btnAnnadir.Enabled = bAddUnItem
+            btnEliminar.Enabled = bAddUnItem
             CmbCuentaExplotacionNombre.Enabled = False
             cmbCuentasExplotacion.Enabled = False
             btnNombreNif.Enabled = False
@@ -213,7 +214,7 @@ Friend Class FrmEdCuentasExplotacion
         bInicializando = True
         bForzarSeleccion = forzarSeleccion
         If forzarSeleccion Then
-            cmbCuentasExplotacion.SelectedIndex = 0
+            If cmbCuentasExplotacion.Items.Count > 0 Then cmbCuentasExplotacion.SelectedIndex = 0
             btnGuardar.Image = My.Resources.Colocar
             btnGuardar.Text = My.Resources.Cadenas.CambiaGuardaAColocar
         End If
@@ -274,10 +275,11 @@ Friend Class FrmEdCuentasExplotacion
         cmbCuentasExplotacion.Visible = False
         btnAnnadir.Visible = False
         btnEliminar.Visible = False
-        cmbCuentasExplotacion.Items.Add(CuentaUnicaAEditar)
-        CmbCuentaExplotacionNombre.Items.Add(New ItemEmpresa(CuentaUnicaAEditar, Color.Black))
-        cmbCuentasExplotacion.SelectedIndex = 0
-        CmbCuentaExplotacionNombre.SelectedIndex = 0
+        ' Both lists are sorted, so the account is selected at the index where Add placed it.
+        Dim indice As Integer = cmbCuentasExplotacion.Items.Add(CuentaUnicaAEditar)
+        Dim indiceNombre As Integer = CmbCuentaExplotacionNombre.Items.Add(New ItemEmpresa(CuentaUnicaAEditar, Color.Black))
+        cmbCuentasExplotacion.SelectedIndex = indice
+        CmbCuentaExplotacionNombre.SelectedIndex = indiceNombre
         bInicializando = False
     End Sub
     ''' <summary>
@@ -1127,6 +1129,7 @@ Friend Class FrmEdCuentasExplotacion
                 ' The change itself is made in txtNif_TextChanged.
                 txtNif.Text = inputbox.txtEntrada.Text
             End If
+            inputbox.Dispose()
         End If
     End Sub
 
@@ -1384,7 +1387,7 @@ Friend Class FrmEdCuentasExplotacion
                     ' btnGuardar_Click closes the form itself.
                     e.Cancel = True
                     btnGuardar_Click(Me, New EventArgs)
-                    e.Cancel = False
+                    e.Cancel = (DialogResult <> System.Windows.Forms.DialogResult.OK)
                 Else
                     ' Discarding reverts the current account's edits and replaces the shared list
                     ' with a fresh one from ObtenerCuentasExplotacion. The configuration is
@@ -1510,6 +1513,7 @@ Friend Class FrmEdCuentasExplotacion
         Else
             DLLCOM.CUserFact.m_Configuracion.CuentaPorDefecto = Nothing
         End If
+        bCambiosCuentaDefecto = True
     End Sub
 
     ''' <summary>
@@ -1560,6 +1564,7 @@ Friend Class FrmEdCuentasExplotacion
             btnCentros.Enabled = True
             chkCuentaPorDefecto.Enabled = True
             btnAnnadir.Text = My.Resources.Cadenas.AddCuenta
+            bAddUnItem = False
         End If
 
         If bCambios Then
