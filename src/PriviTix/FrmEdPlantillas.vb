@@ -35,9 +35,8 @@ Friend Class FrmEdPlantillas
             End If
 
             Try
-                ' This is a case-insensitive substring test against the whole root list, not an
-                ' entry-by-entry match.
-                If Not CUserFact.m_Configuracion.RutasPlantillas.ToLower().Contains(CUserFact.m_Configuracion.RutaGuardarPlantillas.ToLower()) Then
+                ' This is a case-insensitive entry-by-entry match against the root list.
+                If Not Array.Exists(UserPlantillas, Function(r As String) String.Equals(r, CUserFact.m_Configuracion.RutaGuardarPlantillas, StringComparison.OrdinalIgnoreCase)) Then
                     Dim lByReUserPlantillas As Integer = UserPlantillas.Length
                     ' This adds one slot. With 2 roots the upper bound becomes 2, so the save
                     ' folder lands at index 2 as the third root.
@@ -196,13 +195,14 @@ Friend Class FrmEdPlantillas
                     ' "X\fact".
                     Dim PathDirDesc As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(plantilla.DireccionEnDisco), System.IO.Path.GetFileNameWithoutExtension(plantilla.DireccionEnDisco))
                     Dim DirInfo As New System.IO.DirectoryInfo(PathDirDesc)
-                    ' If that folder does not exist, GetFiles throws, the outer catch reports it,
-                    ' and the item stays in the list.
-                    For Each DirFile In DirInfo.GetFiles("*.*")
-                        My.Computer.FileSystem.DeleteFile(DirFile.FullName, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
-                    Next
-                    ' This delete is not recursive. It throws if a subfolder remains.
-                    DirInfo.Delete()
+                    ' If that folder does not exist, there is nothing more to delete.
+                    If DirInfo.Exists Then
+                        For Each DirFile In DirInfo.GetFiles("*.*")
+                            My.Computer.FileSystem.DeleteFile(DirFile.FullName, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
+                        Next
+                        ' This delete is not recursive. It throws if a subfolder remains.
+                        DirInfo.Delete()
+                    End If
 
                     ' The item is removed only after the file and its folder are gone.
                     lstBPlantillas.Items.Remove(lstBPlantillas.SelectedItem)
