@@ -800,7 +800,7 @@ FinDeMismoNombre:
                 res = MessageBox.Show("No se ha registrado ningún proveedor con ese nombre" & vbNewLine & "¿Desea darlo de alta en la base de datos", "DigiFactIn", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
                 If res = MsgBoxResult.No Then
                     HabilitarElementos(False)
-                    Me.cmbProveedores.Text = ""
+                    Me.cmbProveedoresNombre.Text = ""
                     Exit Sub
                 Else
                     Me.btnAnnadir_Click(Me.btnAnnadir, New EventArgs)
@@ -853,8 +853,8 @@ FinDeMismoNombre:
                 HabilitarElementos(True)
 
                 ' bNoCambiarCuenta is set, so cmbProveedores_SelectedIndexChanged returns at once.
-                ' This handler therefore fills the fields itself and does not restore the previous
-                ' supplier's values.
+                ' This handler therefore fills the fields and restores the previous supplier's
+                ' values itself.
                 Me.cmbProveedores.SelectedItem = prov
 
                 'Guardamos los estados anteriores que me hayan podido cambiar
@@ -895,6 +895,46 @@ FinDeMismoNombre:
                         Exit For
                     End If
                 Next
+
+                Select Case prov.FactPagTotal
+                    Case "1"
+                        cmbPagina.SelectedIndex = 0
+                        lbNPagina.Visible = False
+                        txtPagTotal.Visible = False
+                    Case "-1"
+                        cmbPagina.SelectedIndex = 1
+                        lbNPagina.Visible = False
+                        txtPagTotal.Visible = False
+                    Case "2"
+                        cmbPagina.SelectedIndex = 2
+                        lbNPagina.Visible = True
+                        txtPagTotal.Visible = True
+                End Select
+
+                Select Case prov.FiltroOCR
+                    Case 0
+                        cmbFiltroOCR.SelectedIndex = 0
+                    Case 1
+                        cmbFiltroOCR.SelectedIndex = 2
+                    Case 2
+                        cmbFiltroOCR.SelectedIndex = 3
+                    Case 3
+                        cmbFiltroOCR.SelectedIndex = 4
+                    Case 4
+                        cmbFiltroOCR.SelectedIndex = 5
+                    Case 5
+                        cmbFiltroOCR.SelectedIndex = 6
+                    Case 6
+                        cmbFiltroOCR.SelectedIndex = 7
+                    Case 7
+                        cmbFiltroOCR.SelectedIndex = 8
+                    Case 8
+                        cmbFiltroOCR.SelectedIndex = 9
+                    Case 9
+                        cmbFiltroOCR.SelectedIndex = 10
+                    Case 10
+                        cmbFiltroOCR.SelectedIndex = 1
+                End Select
 
                 Me.cmbTipoPersona.SelectedIndex = IIf(prov.Tipo = CEmpresa.Persona.Fisica, 1, 0)
                 Me.cmbTipoResidencia.SelectedIndex = IIf(prov.TipoResidencia = CProveedor.Residencia.Extranjero, 2, IIf(prov.TipoResidencia = CProveedor.Residencia.Residente, 0, 1))
@@ -958,6 +998,7 @@ FinDeMismoNombre:
                 If (bCambiosProvSelec AndAlso proveliminados.Contains(Me.ProvAnterior)) Then
                     bCambiosProvSelec = False
                 End If
+                PonerValoresAnterioresEnProveedorModif(Me.ProvAnterior)
 
                 If prov.Modificado > 0 Then
                     notificarModificado(prov)
@@ -1171,7 +1212,8 @@ FinDeMismoNombre:
             txtCiudad.Text = ""
             SetTextboxNull(txtProvincia)
             txtProvincia.Text = ""
-            SetTextboxNull(txtPagTotal)
+            bAddUnItem = True
+            prov = Nothing
 
             ' Defaults for a new supplier: general VAT only, no exempt base, no retention, 0 %,
             ' the first page and OCR options, Spain, Juridica and Residente.
@@ -1183,9 +1225,6 @@ FinDeMismoNombre:
             txtPorcentajeRetencion.Text = "0"
             cmbPagina.SelectedIndex = 0
             cmbFiltroOCR.SelectedIndex = 0
-
-            bAddUnItem = True
-            prov = Nothing
 
             For Each entry As Item In cmbPais.Items
                 If entry.Texto = "ESP - España" Then
@@ -1289,6 +1328,11 @@ FinDeMismoNombre:
                 Dim validacionIVAReducido As Integer
                 Dim validacionIVASuperReducido As Integer
                 Dim filtroocr As Integer
+                Dim porcentajeRetencion As Double
+                If Not Double.TryParse(txtPorcentajeRetencion.Text, porcentajeRetencion) Then
+                    MsgBox("Solo puede introducir numeros", MsgBoxStyle.Exclamation, "Error al introducir la retención")
+                    Exit Sub
+                End If
 
 
                 If cmbPais.SelectedItem IsNot Nothing Then
@@ -1410,7 +1454,7 @@ FinDeMismoNombre:
             End If
         End If
         ' An empty page setting is stored as "1", the value cmbPagina index 0 writes.
-        If prov.FactPagTotal = "" Then
+        If prov IsNot Nothing AndAlso prov.FactPagTotal = "" Then
             prov.FactPagTotal = "1"
         End If
         ' Reverts a name that collides with another supplier before anything is written.
@@ -1621,6 +1665,7 @@ FinDeMismoNombre:
                     notificarModificado(prov)
                 End If
             End If
+            frm.Dispose()
         End If
     End Sub
 
@@ -1904,6 +1949,7 @@ FinDeMismoNombre:
             If frm.bCambiosGuardados Then
                 Me.bCambiosGuardados = True
             End If
+            frm.Dispose()
         End If
     End Sub
 
@@ -1916,6 +1962,7 @@ FinDeMismoNombre:
         If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Me.cmbProveedores.SelectedItem = frm.ProvSelec
         End If
+        frm.Dispose()
     End Sub
 
     Private Sub pctAyuda_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PctAyuda.Click
@@ -1999,6 +2046,7 @@ FinDeMismoNombre:
             Dim frm = New FrmConfigAutoProveedores(Me.prov)
             frm.TopMost = Me.TopMost
             frm.ShowDialog()
+            frm.Dispose()
 
         End If
     End Sub
@@ -2034,6 +2082,7 @@ FinDeMismoNombre:
             ' A non-zero result means failure; the message comes from UltimaExcepcion.
             If clsUser.RecuperarDatosProveedoresERP(fileDialog.FileName) > 0 Then
                 Advertencia(clsUser.UltimaExcepcion)
+                fileDialog.Dispose()
                 Exit Sub
             End If
             ' Both lists are rebuilt from the shared supplier list plus this session's additions.
@@ -2042,6 +2091,7 @@ FinDeMismoNombre:
             bCargado = True
 
         End If
+        fileDialog.Dispose()
 
         If bCargado Then
             If CUserFact.m_Proveedores Is Nothing Then
@@ -2307,6 +2357,7 @@ FinDeMismoNombre:
                 End If
             End If
         End If
+        frmFmtNum.Dispose()
     End Sub
 
     ''' <summary>
@@ -2334,6 +2385,7 @@ FinDeMismoNombre:
                 End If
             End If
         End If
+        n.Dispose()
     End Sub
 
     ''' <summary>
