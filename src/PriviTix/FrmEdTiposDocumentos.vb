@@ -86,12 +86,18 @@ Class FrmEdTiposDocumentos
 
     Private Sub btnCambiar_Click(sender As System.Object, e As System.EventArgs) Handles btnCambiar.Click
         If lstBTiposDocumentos.SelectedItem IsNot Nothing Then
-            ' Certified types cannot be renamed.
+            ' Protected types cannot be renamed.
             If lstBTiposDocumentos.SelectedItem = "Factura Certificada" Then
                 MessageBox.Show("Tipo de Documento no modificable", "Factura Certificada", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             ElseIf lstBTiposDocumentos.SelectedItem = "Nota de Gasto Certificada" Then
                 MessageBox.Show("Tipo de Documento no modificable", "Nota de Gasto Certificada", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
+            ElseIf lstBTiposDocumentos.SelectedItem = "Factura Electrónica" Then
+                MessageBox.Show("Tipo de Documento no modificable", "Factura Electrónica", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
+            ElseIf lstBTiposDocumentos.SelectedItem = "Copia Auténtica (ENI)" Then
+                MessageBox.Show("Tipo de Documento no modificable", "Copia Auténtica (ENI)", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
 
@@ -160,7 +166,7 @@ Class FrmEdTiposDocumentos
                 End If
             Next
             ' Types that are no longer in the list box leave both lists and are marked as removed.
-            For Each docs1 As DLLCOM.CTipoDocumento In CUserFact.TiposDocumentosSesion
+            For Each docs1 As DLLCOM.CTipoDocumento In New List(Of DLLCOM.CTipoDocumento)(CUserFact.TiposDocumentosSesion)
                 If Not Me.lstBTiposDocumentos.Items.Contains(docs1) Then
                     CUserFact.TiposDocumentosSesion.Remove(docs1)
                     CUserFact.m_TiposDocumentos.Remove(docs1)
