@@ -70,7 +70,7 @@ Friend Class FrmFormato
     Private Sub AñadirNumeroToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AñadirNumeroToolStripMenuItem.Click
         Me.txtFormato.Text = Me.txtFormato.Text.Replace("!*", "")
         Me.txtFormato.Text = Me.txtFormato.Text.Replace("*", "")
-        Dim frm As New FrmCantidad
+        Using frm As New FrmCantidad
         If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Me.txtFormato.Text &= New String("!"c, frm.Cantidad)
         Else
@@ -78,6 +78,7 @@ Friend Class FrmFormato
             ' same with '?'.
             Me.txtFormato.Text &= "!"
         End If
+        End Using
     End Sub
 
     Private Sub AñadirLetraToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AñadirLetraToolStripMenuItem.Click
