@@ -7,6 +7,7 @@ Partial Class FrmFormatoFecha
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
             If disposing Then DisposeShapeContainer(ShapeContainer1)
+            If disposing Then DisposeShapeContainer(ShapeContainer2)
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
