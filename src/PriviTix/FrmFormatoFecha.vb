@@ -32,7 +32,7 @@ Friend Class FrmFormatoFecha
         InitializeComponent()
 
         ' Agregue cualquier inicialización después de la llamada a InitializeComponent().
-        formato = formato.Replace("a", "y")
+        If Not IsNothing(formato) Then formato = formato.Replace("a", "y")
 
         If Not IsNothing(formato) Then
             Try
@@ -59,7 +59,7 @@ Friend Class FrmFormatoFecha
 
 
         ' The standard list is written with "a", so the comparison below needs the same form.
-        formato = formato.Replace("y", "a")
+        If Not IsNothing(formato) Then formato = formato.Replace("y", "a")
 
         Dim aa As Integer = 0
 
@@ -228,7 +228,7 @@ Friend Class FrmFormatoFecha
 
     Private Sub btnPrimerSeparador_Click(sender As Object, e As EventArgs) Handles btnPrimerSeparador.Click
 
-        Dim frmMapaCaracteres As New FrmMapaCaracteres
+        Using frmMapaCaracteres As New FrmMapaCaracteres
         frmMapaCaracteres.BackColor = Me.BackColor
         frmMapaCaracteres.StartPosition = FormStartPosition.CenterParent
         frmMapaCaracteres.Font = Me.Font
@@ -236,13 +236,14 @@ Friend Class FrmFormatoFecha
         If result = Windows.Forms.DialogResult.OK Then
             txtSeparador1.Text = CStr(frmMapaCaracteres.CaracterSeleccionado)
         End If
+        End Using
         ' The list is reset even if the character map is cancelled.
         CBFormatosEstandar.SelectedIndex = 0
     End Sub
 
     Private Sub btnSegundoSeparador_Click(sender As Object, e As EventArgs) Handles btnSegundoSeparador.Click
 
-        Dim frmMapaCaracteres As New FrmMapaCaracteres
+        Using frmMapaCaracteres As New FrmMapaCaracteres
         frmMapaCaracteres.BackColor = Me.BackColor
         frmMapaCaracteres.StartPosition = FormStartPosition.CenterParent
         frmMapaCaracteres.Font = Me.Font
@@ -250,6 +251,7 @@ Friend Class FrmFormatoFecha
         If result = Windows.Forms.DialogResult.OK Then
             txtSeparador2.Text = CStr(frmMapaCaracteres.CaracterSeleccionado)
         End If
+        End Using
         CBFormatosEstandar.SelectedIndex = 0
     End Sub
 
