@@ -571,6 +571,7 @@ Partial Class FrmGestionPeriodosCerrados
         Me.Controls.Add(Me.pnDisplay)
         Me.Controls.Add(Me.rtBInfo)
         Me.Controls.Add(Me.btnDesplazamiento)
+        Me.Controls.Add(Me.ShapeContainer1)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MinimumSize = New System.Drawing.Size(804, 608)
         Me.Name = "FrmGestionPeriodosCerrados"
