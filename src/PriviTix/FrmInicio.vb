@@ -48,6 +48,9 @@ Friend Class FrmInicio
                                                , DLLCOM.CCuentaExplotacion.EPeriodoTributario.Trismestral _
                                                , txtNifEmpresa.Text _
                                                , txtNombreEmpresa.Text)
+            If CUserFact.m_CuentasExplotacion Is Nothing Then
+                CUserFact.m_CuentasExplotacion = New DLLCOM.ColCuentasExplotacion
+            End If
             CUserFact.m_CuentasExplotacion.Add(CuentaInicio)
         End If
         Dim frmEdCuenta As New FrmEdCuentasExplotacion(CuentaInicio, False)
@@ -62,6 +65,7 @@ Friend Class FrmInicio
 
             End If
         End If
+        frmEdCuenta.Dispose()
 
     End Sub
 
@@ -76,13 +80,13 @@ Friend Class FrmInicio
         t.Join()
         ' Loads the default account by key when one is configured, otherwise the first account in
         ' the list.
-        If CUserFact.m_Configuracion IsNot Nothing AndAlso CUserFact.m_CuentasExplotacion.Count > 0 Then
+        If CUserFact.m_Configuracion IsNot Nothing AndAlso CUserFact.m_CuentasExplotacion IsNot Nothing AndAlso CUserFact.m_CuentasExplotacion.Count > 0 Then
             If Not String.IsNullOrEmpty(CUserFact.m_Configuracion.CuentaPorDefecto) Then
                 Me.CuentaInicio = CUserFact.m_CuentasExplotacion.Item(CUserFact.m_Configuracion.CuentaPorDefecto)
             Else
                 Me.CuentaInicio = CUserFact.m_CuentasExplotacion.Item(0)
             End If
-        Else
+        ElseIf CUserFact.m_CuentasExplotacion IsNot Nothing AndAlso CUserFact.m_CuentasExplotacion.Count > 0 Then
             Me.CuentaInicio = CUserFact.m_CuentasExplotacion.Item(0)
 
         End If
