@@ -83,9 +83,9 @@ Partial Friend Class FrmOpciones
         chkLeerImportes.Enabled = CUserFact.m_Configuracion.AutoDetectarProveedores = 1
         chkMostrarAdvertenciasOCR.Checked = CUserFact.m_Configuracion.AdvertenciasOCR = 1
         chkPaginaSeparadora.Checked = CUserFact.m_Configuracion.PaginaSeparadora = 1
-        ' This overrides the enabled state set in the ADF branch above. With no separator page the
-        ' control is enabled even when utilizarADF is not 1.
-        numDApartirDe.Enabled = CUserFact.m_Configuracion.PaginaSeparadora = 0
+        ' This overrides the enabled state set in the ADF branch above. The control is enabled
+        ' only with no separator page and utilizarADF set to 1.
+        numDApartirDe.Enabled = CUserFact.m_Configuracion.PaginaSeparadora = 0 AndAlso CUserFact.m_Configuracion.utilizarADF = 1
         ' Establecer valores DocDigitizer
         cbDocDigitizer.Checked = CUserFact.m_Configuracion.DocDigitizer <> 0
         txtExtremoDocDigitizer.Text = CUserFact.m_Configuracion.DocDigitizerUrl
@@ -176,9 +176,14 @@ Partial Friend Class FrmOpciones
 
                     Dim assembl = cit.Valor.Ruta.ToString
                     ' GetAssemblyName throws if the path is missing or is not a .NET assembly.
-                    ' There is no Try here, so the constructor would fail.
-                    Dim name = System.Reflection.AssemblyName.GetAssemblyName(assembl)
-                    If name.Name = "ObmezaConectEurobits" Then
+                    ' The error is logged and that connector is skipped.
+                    Dim name As System.Reflection.AssemblyName = Nothing
+                    Try
+                        name = System.Reflection.AssemblyName.GetAssemblyName(assembl)
+                    Catch ex As Exception
+                        Log(ex)
+                    End Try
+                    If name IsNot Nothing AndAlso name.Name = "ObmezaConectEurobits" Then
                         bExiteConector = True
                         Exit For
                     End If
