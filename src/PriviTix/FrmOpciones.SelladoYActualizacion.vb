@@ -89,9 +89,12 @@ Partial Friend Class FrmOpciones
 
                         m_Configuracion.SelladoTiempo = E_TipoSellado.HoraSistema
                     Else
-                        ' Declining the agreement returns to ROA, which raises that radio button's
-                        ' handler again.
+                        ' Declining the agreement returns to ROA. Its handler does not run here,
+                        ' so it cannot fall back to system time again.
+                        bInicializado = False
                         rdBSincronizacionROA.Checked = True
+                        bInicializado = True
+                        m_Configuracion.SelladoTiempo = E_TipoSellado.SincronizacionROA
                     End If
                 Finally
                     ' Runs even if the agreement dialog throws, so the wait cursor is always
@@ -234,7 +237,7 @@ Partial Friend Class FrmOpciones
                 p.StartInfo.WindowStyle = ProcessWindowStyle.Maximized
                 p.StartInfo.FileName = IO.Path.Combine(M_Utilidades.PathDigiFactIn(), "Demo\ProyectoDemo.exe")
                 Log("/procesadas " & m_Configuracion.Procesadas & " /noprocesadas " & m_Configuracion.NoProcesadas & " /plantillas " & m_Configuracion.RutaGuardarPlantillas & " /confprov " & m_Configuracion.XMLConfigProveedores & " /confcuent" & m_Configuracion.XMLConfigCuentasExplotacion)
-                p.StartInfo.Arguments = "/procesadas " & m_Configuracion.Procesadas & " /noprocesadas " & m_Configuracion.NoProcesadas & " /plantillas " & m_Configuracion.RutaGuardarPlantillas & " /confprov " & m_Configuracion.XMLConfigProveedores & " /confcuent" & m_Configuracion.XMLConfigCuentasExplotacion
+                p.StartInfo.Arguments = "/procesadas """ & m_Configuracion.Procesadas & """ /noprocesadas """ & m_Configuracion.NoProcesadas & """ /plantillas """ & m_Configuracion.RutaGuardarPlantillas & """ /confprov """ & m_Configuracion.XMLConfigProveedores & """ /confcuent """ & m_Configuracion.XMLConfigCuentasExplotacion & """"
                 p.Start()
                 ' Blocks this window until the demo installer exits, then reloads the
                 ' configuration it may have changed.
@@ -248,12 +251,14 @@ Partial Friend Class FrmOpciones
                 c = CuentaExplotacionPorNif("Y000000", False)
                 If c Is Nothing Then
                     btnArchDemo.Enabled = True
+                Else
+                    btnArchDemo.Enabled = False
                 End If
-                btnArchDemo.Enabled = False
                 bInicializado = True
             End If
 
         Catch ex As Exception
+            bInicializado = True
             terminarEsperaPlain()
             Advertencia("Excepción: " & ex.Message)
             Log(ex.ToString())
@@ -392,6 +397,7 @@ Partial Friend Class FrmOpciones
                 Application.Exit()
             End If
         Catch ex As Exception
+            Advertencia("Excepción: " & ex.Message)
             Log(ex)
         End Try
     End Sub
@@ -605,8 +611,9 @@ Partial Friend Class FrmOpciones
                         End If
                     End If
                 Catch ex As Exception
-                    ' Any failure while loading or copying is only logged, and the text box keeps
-                    ' its previous path.
+                    ' Any failure while loading or copying is reported and logged, and the text box
+                    ' keeps its previous path.
+                    Advertencia("Excepción: " & ex.Message)
                     Log(ex)
                 End Try
             End If
