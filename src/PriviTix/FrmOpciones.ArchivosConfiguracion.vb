@@ -232,7 +232,7 @@ Partial Friend Class FrmOpciones
             Dim Dialogo As New OpenFileDialog
             Dialogo.Filter = "Archivos XML (*.xml)|*.xml|" & _
                              "Todos los archivos (*.*)|*.*"
-            Dialogo.Title = "Exportar archivo de configuración " & Nombre
+            Dialogo.Title = "Importar archivo de configuración " & Nombre
             If Dialogo.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 ' Picking the configured file itself does nothing.
                 If Dialogo.FileName <> NombreArchivo Then
@@ -249,6 +249,7 @@ Partial Friend Class FrmOpciones
                                     Dim cFichero As New DLLCOM.CUserFact
                                     cFichero.RecuperarDatosProveedoresERP(Dialogo.FileName)
                                 Catch ex As Exception
+                                    Log(ex)
 
                                 End Try
                             ElseIf TipoRaiz = "CUENTASEXPLOTACION" Then
@@ -256,6 +257,7 @@ Partial Friend Class FrmOpciones
                                     Dim cFichero As New DLLCOM.CUserFact
                                     cFichero.RecuperarDatosCuentasExplotacionERP(Dialogo.FileName)
                                 Catch ex As Exception
+                                    Log(ex)
 
                                 End Try
                             Else
@@ -290,6 +292,7 @@ Partial Friend Class FrmOpciones
                                         DLLCOM.CUserFact.m_TiposDocumentos = M_Utilidades.ObtenerTiposDocumentos(False)
                                 End Select
                             Catch ex As Exception
+                                Log(ex)
 
                             End Try
                         End If
