@@ -34,7 +34,13 @@ Partial Class FrmOpciones
                 Dim rutaPlugin As String = it.Valor.Ruta.ToString()
                 ' GetAssemblyName reads the file's identity without loading it into the process.
                 ' It throws if the path is missing or not a managed assembly.
-                Dim nombreEnsamblado = AssemblyName.GetAssemblyName(rutaPlugin)
+                Dim nombreEnsamblado As AssemblyName
+                Try
+                    nombreEnsamblado = AssemblyName.GetAssemblyName(rutaPlugin)
+                Catch ex As Exception
+                    Log(ex)
+                    Continue For
+                End Try
                 ' The match is on the assembly's simple name, not the file name, so a renamed DLL
                 ' is still found. The comparison is case-sensitive.
                 If nombreEnsamblado.Name = "ObmezaConectEurobits" Then
@@ -128,7 +134,7 @@ Partial Class FrmOpciones
     End Sub
 
     Private Sub PrintDocument1_PrintPage(sender As Object, e As PrintPageEventArgs) Handles PrintDocument1.PrintPage
-        Dim separadora As Image = Image.FromFile(System.IO.Path.Combine(PathDigiFactIn(), "PaginaSeparadora.tif"))
+        Using separadora As Image = Image.FromFile(System.IO.Path.Combine(PathDigiFactIn(), "PaginaSeparadora.tif"))
         ' Two pages per print job: frame 0 of the TIFF, then frame 1. The TIFF must have at least
         ' two frames. Resetting currentPage to 0 makes the next job start at frame 0 again.
         If currentPage = 0 Then
@@ -144,6 +150,7 @@ Partial Class FrmOpciones
             currentPage = 0
             e.HasMorePages = False
         End If
+        End Using
 
     End Sub
 
