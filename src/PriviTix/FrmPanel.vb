@@ -90,8 +90,10 @@ Partial Friend Class FrmPanel
             M_Global.terminarEsperaPlain()
             M_Global.Log(ex)
         Finally
-            HabilitarControl(CmdProcesarFact, True)
-            HabilitarControl(pctProcesarFact, True)
+            If DLLCOM.CUserFact.m_Configuracion.GestionPeriodosCerrados <> 1 Then
+                HabilitarControl(CmdProcesarFact, True)
+                HabilitarControl(pctProcesarFact, True)
+            End If
             HabilitarItem(tsmnProcesar, True)
             M_Global.terminarEsperaPlain()
 
