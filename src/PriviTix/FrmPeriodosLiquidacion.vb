@@ -27,6 +27,8 @@ Friend Class FrmPeriodosLiquidacion
     Private bAlternadoFacturasAbiertas As Boolean
     Private PeriodoEnProgreso As CPeriodoLiquidacion
     Private MarquesinaEnviarAPlugins As FrmEsperaEnviarAPlugins
+    Private ReadOnly BloqueoAnteProceso As New Object
+    Private ReadOnly MarquesinaCreada As New ManualResetEvent(False)
 
 
     Public Sub New()
@@ -151,7 +153,7 @@ Friend Class FrmPeriodosLiquidacion
                     Next
                 End If
             End If
-            If Not result Then
+            If Not result AndAlso cmbCuentasExplotacion.Items.Count > 0 Then
                 cmbCuentasExplotacion.SelectedIndex = 0
             End If
             ' With TipoGestion 0 the user cannot change the account.
@@ -194,7 +196,7 @@ Friend Class FrmPeriodosLiquidacion
 
                 End If
 
-                ' An exception on one period is swallowed, so the rest of the periods are still
+                ' An exception on one period is logged, so the rest of the periods are still
                 ' listed.
                 For Each periodo As CPeriodoLiquidacion In Periodos
                     Try
@@ -246,6 +248,7 @@ Friend Class FrmPeriodosLiquidacion
 
                     End Select
                     Catch ex As Exception
+                        M_Global.Log(ex.ToString)
 
                     End Try
 
@@ -787,6 +790,7 @@ Friend Class FrmPeriodosLiquidacion
                 End If
             Next
         End If
+        SyncLock BloqueoAnteProceso
         If Not bEnAnteProceso Then
             bEnAnteProceso = True
             Dim per As CPeriodoLiquidacion = CType(CType(sender, DataGridView).Rows(sender.SelectedCells(0).rowindex).Tag, CPeriodoLiquidacion)
@@ -796,6 +800,7 @@ Friend Class FrmPeriodosLiquidacion
             t.SetApartmentState(ApartmentState.STA)
             t.Start(New Object() {per, sender.SelectedCells(0).ColumnIndex})
         End If
+        End SyncLock
     End Sub
 
     Public Sub HiloCargarFacturas(ByVal caso As Object)
@@ -1163,13 +1168,16 @@ Friend Class FrmPeriodosLiquidacion
         t.IsBackground = True
         t.SetApartmentState(ApartmentState.STA)
 
+        MarquesinaCreada.Reset()
         t.Start()
+        MarquesinaCreada.WaitOne()
 
     End Function
 
     Private Sub AbrirMarquesinaEnviarAPlugins()
         MarquesinaEnviarAPlugins = New FrmEsperaEnviarAPlugins()
         MarquesinaEnviarAPlugins.TopMost = False
+        AddHandler MarquesinaEnviarAPlugins.Shown, Sub() MarquesinaCreada.Set()
         System.Windows.Forms.Application.Run(MarquesinaEnviarAPlugins)
 
     End Sub
@@ -1416,7 +1424,7 @@ Friend Class FrmPeriodosLiquidacion
                     ' The last field of a line has no trailing separator.
                     buffer &= System.IO.File.GetLastWriteTime(rutaIndice).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture)
                 Else
-                    buffer &= ";;;;;;;;;"
+                    buffer &= ";;;;;;;;;;"
                     buffer &= System.IO.File.GetLastWriteTime(res.RutaArchivo).ToString("dd/MM/yyyy HH:mm", System.Globalization.CultureInfo.InvariantCulture) & ";"
                     End If
                 buffer &= vbCrLf
@@ -1548,6 +1556,7 @@ Friend Class FrmPeriodosLiquidacion
 
 
 
+                terminarMarquesinaEnviarAPlugins()
             End If
         Catch ex As Exception
             If CUserFact.m_Configuracion.ExtenderPlugins = 1 AndAlso
