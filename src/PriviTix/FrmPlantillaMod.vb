@@ -59,6 +59,7 @@ Friend Class FrmPlantillaMod
             f.txtEntrada.Text = Nombre
             If f.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Nombre = f.txtEntrada.Text
+                f.Dispose()
                 ' Keeps asking until comprobarNombreArchivo accepts the name. Each round opens a
                 ' new FrmInputBox filled with the rejected name. Cancelling here leaves this
                 ' dialog open and saves nothing.
@@ -67,16 +68,19 @@ Friend Class FrmPlantillaMod
                     f = New FrmInputBox(My.Resources.Cadenas.TextoPlantillas, My.Resources.Cadenas.TituloPlantilas)
                     f.txtEntrada.Text = Nombre
                     If f.ShowDialog <> Windows.Forms.DialogResult.OK Then
+                        f.Dispose()
                         CUserFact.MensajesError = "Cancelado por el usuario"
                         MostrarErrores()
                         Exit Sub
                     End If
                     Nombre = f.txtEntrada.Text
+                    f.Dispose()
                 Loop
-                Plantilla.GuardarPlantillaComo(f.txtEntrada.Text)
+                Plantilla.GuardarPlantillaComo(Nombre)
                 Me.Close()
             Else
                 ' Cancelling the first prompt also keeps this dialog open.
+                f.Dispose()
                 CUserFact.MensajesError = "Cancelado por usuario"
                 MostrarErrores()
                 Exit Sub
