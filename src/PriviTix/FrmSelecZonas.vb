@@ -642,6 +642,7 @@ Friend Class FrmSelecZonas
 
         ' The array and the panel must be emptied before reloading. AnnadirTipoDato appends after
         ' the current length, so old entries would push new boxes further down.
+        LiberarCajas()
         CajasTiposDatos = Nothing
         Me.pnZonas.Controls.Clear()
 
@@ -651,9 +652,23 @@ Friend Class FrmSelecZonas
 
     Private Sub ActualizarCajasTipoDato()
         ' Same reset as after a deletion, so every box is rebuilt from the current data.
+        LiberarCajas()
         CajasTiposDatos = Nothing
         Me.pnZonas.Controls.Clear()
         Cargar()
+    End Sub
+
+    Private Sub LiberarCajas()
+        If CajasTiposDatos Is Nothing Then Return
+        For Each Caja As CCajaTipoDato In CajasTiposDatos
+            If Caja Is Nothing Then Continue For
+            RemoveHandler Caja.TipoDatoSeleccionado, AddressOf DatoSeleccionado
+            RemoveHandler Caja.DobleClickTipoDatoSeleccionado, AddressOf DobleClickDatoSeleccionado
+            RemoveHandler Caja.EliminadoTipoDato, AddressOf EliminarTipodato
+            RemoveHandler Caja.ModificadoTipoDato, AddressOf ActualizarCajasTipoDato
+            pnZonas.Controls.Remove(Caja)
+            Caja.Dispose()
+        Next
     End Sub
 
     Private Sub pctAyuda_Click(sender As Object, e As EventArgs) Handles PctAyuda.Click
