@@ -79,7 +79,7 @@ Friend Class FrmSeleccionarArchivo
 
         Try
             'Comprueba que se haya seleccionado un archivo
-            Dim archivo = rutaImagneTiff.ToUpper
+            Dim archivo = If(rutaImagneTiff, "").ToUpper
             If archivo = "" Then
                 MsgBox("No ha seleccionado ningún Archivo válido", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "No ha seleccionado ningún archivo.")
                 Exit Sub
