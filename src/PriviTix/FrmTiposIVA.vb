@@ -109,7 +109,15 @@ Partial Friend Class FrmTiposIVA
         Dim BtnFechas(ColeTiposIva.Count - 1) As System.Windows.Forms.Button
         Dim btnEliminar(ColeTiposIva.Count - 1) As System.Windows.Forms.Button
         'vaciar el panel
+        Dim oControles(pnTipoIvas.Controls.Count - 1) As Control
+        pnTipoIvas.Controls.CopyTo(oControles, 0)
         pnTipoIvas.Controls.Clear()
+        For Each oControl As Control In oControles
+            Dim oImagen As Drawing.Image = Nothing
+            If TypeOf oControl Is ButtonBase Then oImagen = DirectCast(oControl, ButtonBase).Image
+            oControl.Dispose()
+            If oImagen IsNot Nothing Then oImagen.Dispose()
+        Next
         Dim i As Integer = 0
         For Each oTipoIva As CTipoIva In ColeTiposIva
             'crear el label con la información
@@ -221,13 +229,14 @@ Partial Friend Class FrmTiposIVA
     ''' <remarks></remarks>
     Private Sub FechasIva(ByVal sender As Object, ByVal e As EventArgs)
         If sender.tag IsNot Nothing Then
-            Dim oFechaIVa As New FrmAgrFechaIVA(DirectCast(sender.tag, CTipoIva))
-            ' The list is redrawn only on OK, since the dates dialog may have changed the current
-            ' value shown.
-            If oFechaIVa.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                'hay que volver a cargar la colección
-                cargarColTiposIVA()
-            End If
+            Using oFechaIVa As New FrmAgrFechaIVA(DirectCast(sender.tag, CTipoIva))
+                ' The list is redrawn only on OK, since the dates dialog may have changed the current
+                ' value shown.
+                If oFechaIVa.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                    'hay que volver a cargar la colección
+                    cargarColTiposIVA()
+                End If
+            End Using
         End If
     End Sub
     ''' <summary>
@@ -240,7 +249,7 @@ Partial Friend Class FrmTiposIVA
 
         If sender.tag IsNot Nothing AndAlso TypeOf sender.tag Is CTipoIva Then
 
-            Dim sValor As String = sender.text
+            Dim sValor As String = M_Utilidades.CambiarPuntoPorComa(CStr(sender.text))
             Dim dValor As Double = Nothing
             ' Nothing happens unless the text parses and differs from the current value, so
             ' leaving a box untouched does not ask the question.
@@ -251,6 +260,7 @@ Partial Friend Class FrmTiposIVA
                                 "DigiFactIn", _
                                 MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                     'cerrar los periodos abiertos 
+                    Dim lstEliminar As New List(Of CAgrFechaIVA)
                     For Each oFechaIVa As CAgrFechaIVA In DirectCast(sender.tag, CTipoIva).ColAgrFechasIVA
                         ' Periods that started before today are closed yesterday. Periods starting
                         ' today or later are dropped so that the new period from today takes their
@@ -259,12 +269,15 @@ Partial Friend Class FrmTiposIVA
                             oFechaIVa.m_FechaFin = Today.AddDays(-1) ' el dia anterior
                         Else
                             'eliminar el rango
-                            DirectCast(sender.tag, CTipoIva).ColAgrFechasIVA.Remove(oFechaIVa)
+                            lstEliminar.Add(oFechaIVa)
                         End If
                     Next
-                    ' The new period has no end date set here and takes the text as typed, parsed
-                    ' with the current culture.
-                    Dim oNuevaFechaIva As New CAgrFechaIVA(Today, Double.Parse(CStr(sender.text)))
+                    For Each oFechaIVa As CAgrFechaIVA In lstEliminar
+                        DirectCast(sender.tag, CTipoIva).ColAgrFechasIVA.Remove(oFechaIVa)
+                    Next
+                    ' The new period has no end date set here and takes the value parsed above,
+                    ' with a point read as the decimal mark.
+                    Dim oNuevaFechaIva As New CAgrFechaIVA(Today, dValor)
                     DirectCast(sender.tag, CTipoIva).ColAgrFechasIVA.Add(oNuevaFechaIva)
                 End If
             End If
@@ -353,13 +366,15 @@ Partial Friend Class FrmTiposIVA
                 Else
                     MsgBox("No se han podido guardar los tipos de IVA", MsgBoxStyle.Critical, "Error al guardar la configuración")
                 End If
-            Catch
-
+            Catch ex As Exception
+                M_Global.Log(ex)
+                MsgBox("No se han podido guardar los tipos de IVA", MsgBoxStyle.Critical, "Error al guardar la configuración")
+                Exit Sub
             End Try
 
 
         End If
-        ' The dialog ends with OK on every path, including a failed save or a thrown error.
+        ' The dialog ends with OK on every path that does not throw, including a failed save.
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
 
@@ -372,7 +387,7 @@ Partial Friend Class FrmTiposIVA
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnAnnadir_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAnnadir.Click
-        Dim oColTiposIva As New FrmColTipoIVA()
+        Using oColTiposIva As New FrmColTipoIVA()
         If oColTiposIva.ShowDialog() = Windows.Forms.DialogResult.OK Then
             'cargar los combos
             'vaciar el comboBox
@@ -387,6 +402,7 @@ Partial Friend Class FrmTiposIVA
                 cmbTiposIva.SelectedItem = oColTiposIva.TiposIVACreado
             End If
         End If
+        End Using
     End Sub
 
 
