@@ -54,7 +54,6 @@ Friend Class FrmVisorFacturas
                 Catch ex As Exception
                     M_Global.Log(ex)
                 End Try
-                strDirArchiSeleccionado = nuevoPath
                 CntrlEditImaging1.asignarArchivo(strDirArchiSeleccionado)
             End If
         Catch ex As Exception
