@@ -391,6 +391,7 @@ Partial Friend Class FrmVisorPDF
             If Not IO.File.Exists(indx) Then
 
                 MsgBox("La factura no existe", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Factura no encontrada")
+                Exit Sub
             End If
             docInfoDoc.Load(indx)
             indexac.LoadXml(docInfoDoc.DocumentElement.OuterXml)
@@ -1020,7 +1021,7 @@ Partial Friend Class FrmVisorPDF
                             For Each datRef As DLLCOM.CDatoFactura In Factura.m_Datos
                                 If Not datRef Is dato Then
                                     If datRef.Tipo.idTipoDato = dato.Tipo.TipoDatoRef Then
-                                        If dato.TipoIva Is Nothing AndAlso datRef.TipoIva Is Nothing OrElse dato.TipoIva.Tipo = datRef.TipoIva.Tipo Then
+                                        If (dato.TipoIva Is Nothing AndAlso datRef.TipoIva Is Nothing) OrElse (dato.TipoIva IsNot Nothing AndAlso datRef.TipoIva IsNot Nothing AndAlso dato.TipoIva.Tipo = datRef.TipoIva.Tipo) Then
 
                                             dato.AsignarDatoRef(datRef)
                                             datRef.AsignarDatoRef(dato)
@@ -1073,7 +1074,7 @@ Partial Friend Class FrmVisorPDF
                             For Each datRef As DLLCOM.CDatoFactura In Factura.m_Datos
                                 If Not datRef Is dato Then
                                     If datRef.Tipo.idTipoDato = dato.Tipo.TipoDatoRef Then
-                                        If dato.TipoIva Is Nothing AndAlso datRef.TipoIva Is Nothing OrElse dato.TipoIva.Tipo = datRef.TipoIva.Tipo Then
+                                        If (dato.TipoIva Is Nothing AndAlso datRef.TipoIva Is Nothing) OrElse (dato.TipoIva IsNot Nothing AndAlso datRef.TipoIva IsNot Nothing AndAlso dato.TipoIva.Tipo = datRef.TipoIva.Tipo) Then
 
                                             dato.AsignarDatoRef(datRef)
                                             datRef.AsignarDatoRef(dato)
@@ -1248,7 +1249,7 @@ Partial Friend Class FrmVisorPDF
         ' dialog's list is used. Otherwise a saved dialog's selection is applied.
         If frmE.CmbCuentaExplotacionNombre.SelectedItem IsNot Nothing AndAlso frmE.cmbCuentasExplotacion.SelectedItem IsNot CuentaEx Then
             ponerCuenta(frmE.cmbCuentasExplotacion.SelectedItem)
-        ElseIf frmE.bCambiosGuardados AndAlso Not CuentaEx Is Nothing AndAlso frmE.cexeliminadas.Contains(CuentaEx.NIF) Then
+        ElseIf frmE.bCambiosGuardados AndAlso frmE.cmbCuentasExplotacion.Items.Count > 0 AndAlso Not CuentaEx Is Nothing AndAlso frmE.cexeliminadas.Contains(CuentaEx.NIF) Then
             ponerCuenta(frmE.cmbCuentasExplotacion.Items(frmE.cmbCuentasExplotacion.Items.Count - 1))
         Else
             If frmE.bCambiosGuardados AndAlso Not frmE.CmbCuentaExplotacionNombre.SelectedItem Is Nothing Then
@@ -1318,7 +1319,7 @@ Partial Friend Class FrmVisorPDF
                     ' run from (trimestre + 1) * 3 - 2 to (trimestre + 1) * 3, so trimestre = 1
                     ' gives "04--06" after the four-digit year and a dash. The other branch gives
                     ' year and month, e.g. mes 7 gives "-07" after the year.
-                    If cuenta.PeriodoTributario = DLLCOM.CCuentaExplotacion.EPeriodoTributario.Mensual Then
+                    If cuenta.PeriodoTributario <> DLLCOM.CCuentaExplotacion.EPeriodoTributario.Mensual Then
                         fechahasta = Format(anyo, "0000") & "-" & Format((trimestre + 1) * 3 - 2, "00") & "--" & Format((trimestre + 1) * 3, "00")
                     Else
                         fechahasta = Format(anyo, "0000") & "-" & Format(mes, "00")
@@ -1464,6 +1465,8 @@ Partial Friend Class FrmVisorPDF
                     End Try
 
                 Catch exS As Exception
+                    M_Global.Log(exS)
+                    DLLCOM.CUserFact.MensajesError = exS.Message & vbNewLine & DLLCOM.CUserFact.MensajesError
                     Exit Sub
                 End Try
             Else
@@ -1641,6 +1644,8 @@ Partial Friend Class FrmVisorPDF
                             cmbCuentasExplotacion.SelectedItem = CuentaEx
 
                             Factura = New DLLCOM.CFactura(DocXML)
+                            pnZonas.Controls.Clear()
+                            pnZonas.Controls.Add(Factura.Datos.PanelDatos)
 
                             M_Global.MostrarErrores()
 
