@@ -8,7 +8,7 @@ Public Class FrmZoomZona
         Try
             ' The picture box takes the image's exact size, so StretchImage does not distort it.
             ' The form adds a 50 px margin.
-            If m_ImgZoom.Width > Me.Width Then
+            If m_ImgZoom.Width > Me.Width AndAlso m_ImgZoom.Height > Me.Height Then
                 Me.Width = m_ImgZoom.Width + 50
                 Me.PictureBox1.Width = m_ImgZoom.Width
                 Me.Height = m_ImgZoom.Height + 50
