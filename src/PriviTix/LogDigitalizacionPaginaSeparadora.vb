@@ -30,11 +30,11 @@ Public Class LogDigitalizacionPaginaSeparadora
     Public Function RutaCarpeta() As String
         Dim Ruta = Path.Combine(DLLCOM.CUserFact.m_Configuracion.NoProcesadas, C_CarpetaLogDigitalizacion)
         If Not Directory.Exists(Ruta) Then
-            ' A failure to create the folder is ignored, and the path is returned anyway.
+            ' A failure to create the folder is passed on to the caller.
             Try
                 Directory.CreateDirectory(Ruta)
             Catch ex As Exception
-
+                Throw
             End Try
         End If
         Return Ruta
@@ -52,5 +52,6 @@ Public Class LogDigitalizacionPaginaSeparadora
         frm.LbTotalDocumentos.Text = Me.TotalDocumentos.ToString
         frm.LbTramo.Text = "Del " + Me.ContadorIncial.ToString + " al " + Me.ContadorFinal.ToString
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 End Class
