@@ -136,11 +136,10 @@ Module M_GestorTransaccional
                 'Revisamos los indPeriodos y los recorremos.
                 For Each CPaEn In arrCPaEn
                     Try
-                        ' A missing periods index ends the loop for this account and all following
-                        ' ones.
-                        If Not IO.File.Exists(CPaEn.sXMLFilePeriodos) Then Exit For
+                        ' A missing periods index skips this account only.
+                        If Not IO.File.Exists(CPaEn.sXMLFilePeriodos) Then Continue For
                     Catch ex As Exception
-                        Exit For
+                        Continue For
                     End Try
                     CPaEn.xIndPeriodos = New Xml.XmlDocument
                     CPaEn.xIndPeriodos.Load(CPaEn.sXMLFilePeriodos)
@@ -151,7 +150,7 @@ Module M_GestorTransaccional
                         Dim year = 0
                         If TipoTransaccion = ETipoTransaccion.CambioNifProveedor Then
                             Dim esperiodo As Boolean = False
-                            For Each periodoPDF In CPaEn.arrPeriodosPDF
+                            For Each periodoPDF In If(CPaEn.arrPeriodosPDF, New String() {})
                                 ' For a supplier NIF change, only periods where that supplier has
                                 ' PDFs are processed here; TIF-only periods are handled in the
                                 ' Finally block.
@@ -254,8 +253,11 @@ Module M_GestorTransaccional
                             End Try
                             rutaIndxIT = IO.Path.Combine(rutaAmpliada, indxIt)
 
-                            ' An invoice whose indx file is missing is skipped without error.
-                            If Not IO.File.Exists(rutaIndxIT) Then Continue For
+                            ' An invoice whose indx file is missing stops the move and the call returns False.
+                            If Not IO.File.Exists(rutaIndxIT) Then
+                                error1 = True
+                                Return False
+                            End If
 
 
                             Try
@@ -274,6 +276,7 @@ Module M_GestorTransaccional
                                 arrFactAbier(contFactAbier).ruta = rutaIndxIT & ".mod"
                             Catch ex As Exception
                                 Log(ex.ToString)
+                                error1 = True
                                 Return False
                             End Try
 
@@ -399,6 +402,11 @@ Module M_GestorTransaccional
                                 rutaDestFinal = M_Arrays.CreaRuta(IO.Path.Combine(rutaDestFinal, tipoDocumento))
 
                                 Dim nombreFacturaGen = IO.Path.Combine(rutaDestFinal, Format(Now, "yyyyMMddTHmssfff"))
+                                Dim sufijoGen As Integer = 0
+                                Do While IO.File.Exists(nombreFacturaGen)
+                                    sufijoGen += 1
+                                    nombreFacturaGen = IO.Path.Combine(rutaDestFinal, Format(Now, "yyyyMMddTHmssfff") & "_" & sufijoGen)
+                                Loop
 
                                 'Copiamos los archivos modificados.
                                 IO.File.Copy(rutaFactGenerada, nombreFacturaGen, True)
@@ -694,19 +702,22 @@ Module M_GestorTransaccional
 
                                 'Guardamos los indFactura.
                                 If CPaEn.oIndFacturas IsNot Nothing Then
+                                    Dim indFacturasGuardados As Boolean = True
                                     For Each IndxFact In CPaEn.oIndFacturas
                                         Try
                                             IndxFact.xIndFactra.Save(IndxFact.sXMLFileFacturas)
-                                        Catch
+                                        Catch ex As Exception
+                                            Log(ex.ToString)
+                                            indFacturasGuardados = False
                                         End Try
                                     Next
-                                    If CPaEn.arrPeriodosPDF IsNot Nothing Then
+                                    If indFacturasGuardados AndAlso CPaEn.arrPeriodosPDF IsNot Nothing Then
                                         For Each periodoPDF In CPaEn.arrPeriodosPDF
                                             Dim ruta = IO.Path.Combine(IO.Path.Combine(DLLCOM.CUserFact.m_Configuracion.Procesadas, CPaEn.sNIFCExplt), periodoPDF)
-                                            ' The old supplier folder is kept when the period
-                                            ' holds a PeriodoCerrado*.xml file, and that is
-                                            ' reported through bEnPeriodosCerrados.
-                                            If BorrarSiNoPeriodoCerrado(CPaEn.sOldNif, ruta) Then bEnPeriodosCerrados = True
+                                            ' The old supplier's folder for this document type is
+                                            ' kept when the period holds a PeriodoCerrado*.xml
+                                            ' file, and that is reported through bEnPeriodosCerrados.
+                                            If BorrarSiNoPeriodoCerrado(IO.Path.Combine(CPaEn.sOldNif, tipoDocumento), ruta) Then bEnPeriodosCerrados = True
                                         Next
                                     End If
                                     If CPaEn.arrPeriodosTIF IsNot Nothing Then
@@ -716,7 +727,9 @@ Module M_GestorTransaccional
                                             Try
                                                 'copiamos el directorio con los tif de baujo
                                                 M_Arrays.CopiarDirectorio(IO.Path.Combine(ruta, CPaEn.sOldNif), IO.Path.Combine(ruta, CPaEn.sNewNIF), False, "*.tif", False)
-                                            Catch
+                                            Catch ex As Exception
+                                                Log(ex.ToString)
+                                                Continue For
                                             End Try
                                             '29 de septiembre--para el caso de que no existan los pdf si se borra todo el directorio(cuentaexplotacion de año)
                                             If BorrarSiNoPeriodoCerrado(CPaEn.sOldNif, ruta) Then bEnPeriodosCerrados = True
