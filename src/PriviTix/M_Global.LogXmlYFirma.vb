@@ -21,12 +21,24 @@ Imports System.Security.Cryptography
 Imports System.Security.Cryptography.Xml
 Imports System.Security.Cryptography.X509Certificates
 Imports System
+Imports System.Collections.Generic
 
 Partial Module M_Global
+
+    <ThreadStatic> Private xmlLogEnCurso As Boolean
+    <ThreadStatic> Private xmlLogPendientes As List(Of String())
 
     Friend Sub XmlLog(tipo As String, usuario As String, general As String, selladoTiempo As String)
         Dim flgInUse As Boolean
         Dim fi As FileStream
+
+        ' A call made on this thread while it already holds the lock is queued and written once
+        ' the lock is released.
+        If xmlLogEnCurso Then
+            If xmlLogPendientes Is Nothing Then xmlLogPendientes = New List(Of String())
+            xmlLogPendientes.Add(New String() {tipo, usuario, general, selladoTiempo})
+            Exit Sub
+        End If
 
         ' The flag file opened with FileShare.None works as a lock across processes. An
         ' IOException means another writer holds it, so this retries with no delay and no limit.
@@ -42,6 +54,7 @@ Partial Module M_Global
                 Exit Sub
             End Try
         Loop While flgInUse
+        xmlLogEnCurso = True
 
         Try
             Dim ArchivoLogXML As String = IO.Path.Combine(DirectorioConfiguracionUsuario(), C_ArchivoLogXML)
@@ -76,9 +89,8 @@ Partial Module M_Global
                 nivelA("USUARIO").InnerText = usuario
             End If
 
-            ' Hour and minute are unpadded. The +01:00 offset is literal text and is not taken
-            ' from the local time zone.
-            nivelA("FECHA").InnerText = Format(Now, "yyyy-MM-ddTH:m:ss.fff+01:00")
+            ' Hour and minute are padded. The offset is taken from the local time zone.
+            nivelA("FECHA").InnerText = Format(Now, "yyyy-MM-ddTHH:mm:ss.fffzzz")
 
             If Not String.IsNullOrEmpty(selladoTiempo) Then
                 nivelA("SELLADO_TIEMPO").InnerText = selladoTiempo
@@ -87,10 +99,10 @@ Partial Module M_Global
             nivelA("GENERAL").InnerText = general
 
             ' This Id is both the LOG element's Id and the signature's Reference URI (#Id), and
-            ' VerificarXML looks the signature up by it. Hour and minute are not padded, so
-            ' 9:05:07.123 gives a time part of "T9507123". Two calls in the same millisecond get
+            ' VerificarXML looks the signature up by it. Hour and minute are padded, so
+            ' 9:05:07.123 gives a time part of "T090507123". Two calls in the same millisecond get
             ' the same Id.
-            Dim stTime As String = Format(Now, "yyyyMMddTHmssfff")
+            Dim stTime As String = Format(Now, "yyyyMMddTHHmmssfff")
 
             nivelA.Attributes.Append(xmlDoc.CreateAttribute("Id"))
             nivelA.Attributes("Id").Value = stTime
@@ -153,12 +165,21 @@ Partial Module M_Global
             CUserFact.MensajesError = ex.Message
             Exit Sub
         Finally
+            xmlLogEnCurso = False
             fi.Close()
             Try
                 File.Delete(Path.Combine(DirectorioConfiguracionUsuario(), C_Flag_ArchivoLogXML))
             Catch
 
             End Try
+
+            Dim pendientes As List(Of String()) = xmlLogPendientes
+            xmlLogPendientes = Nothing
+            If pendientes IsNot Nothing Then
+                For Each p As String() In pendientes
+                    XmlLog(p(0), p(1), p(2), p(3))
+                Next
+            End If
 
         End Try
     End Sub
@@ -436,6 +457,7 @@ Partial Module M_Global
             ' If any process already holds the named mutex, the time check is skipped. This
             ' returns 0 for success and 500 for failure or when the agreement is refused.
             Dim mtx As Mutex = Mutex.OpenExisting("ComprobadaSincronizacion")
+            mtx.Dispose()
             Return 0
         Catch
         End Try
@@ -496,7 +518,7 @@ Partial Module M_Global
 
                 Catch exh As Exception
                     Log(exh)
-                    CUserFact.MensajesError = ex.Message
+                    CUserFact.MensajesError = exh.Message
                     Return 500
                 End Try
             End Try
