@@ -205,11 +205,11 @@ Partial Module M_Global
     ''' <param name="FactAEnviar">ColFacturas, que incluye las facturas que se van a enviar</param>
     ''' <remarks></remarks>
     Friend Sub IniciarEnvioBG(bTodosDocumentos As Boolean, FactAEnviar As ColFacturas)
+        If FactAEnviar Is Nothing OrElse FactAEnviar.Count = 0 Then Exit Sub
+
         ' GetTempFileName creates an empty file on disk straight away.
         Dim fIch As String = IO.Path.GetTempFileName
         Dim escritor As New StreamWriter(fIch)
-
-        If FactAEnviar Is Nothing OrElse FactAEnviar.Count = 0 Then Exit Sub
 
         For Each doc As CFactura In FactAEnviar
             ' Order numbers are written space-separated with a trailing space. For example, 12 and
@@ -412,7 +412,7 @@ L2:
             ' text.
             strmat = " " & strmat & " "
 
-            Dim pattern As String = "(?:[\W|\D])([0-9-A-Z]{12}[\s|-]?[0-9]{5}\W)"
+            Dim pattern As String = "(?:[\W|\D])([0-9-A-Z]{12}[\s|-]?[0-9]{5})\W"
             colTipoBastidores = New List(Of Int32)
             strBastidores = New List(Of String)
             Dim rg As New Regex(pattern)
@@ -420,22 +420,22 @@ L2:
                 If rg.Matches(strmat).Item(0).Groups.Count > 0 Then
                     bRet = True
                     colTipoBastidores.Add(0)
-                    ' Groups(0) is the whole match, including the leading and trailing delimiter
-                    ' characters. CorregiNumBastidor removes them only when they are spaces, dots,
+                    ' Groups(1) is the number without the leading and trailing delimiter
+                    ' characters. CorregiNumBastidor removes inner spaces, dots,
                     ' dashes, asterisks or slashes.
-                    strUltBastidor = CorregiNumBastidor(rg.Matches(strmat).Item(0).Groups(0).Value, True)
+                    strUltBastidor = CorregiNumBastidor(rg.Matches(strmat).Item(0).Groups(1).Value, True)
                     strBastidores.Add(strUltBastidor)
                 End If
             Else
                 ' This also accepts 6-4-4-3 groups, 17 characters in all, with optional
                 ' separators.
-                pattern = "(?:[\W|\D])([0-9-A-Z]{6}[\s|-]?[0-9-A-Z]{4}[\s|-]?[0-9-A-Z]{4}[\s|-]?[0-9]{3}\W)"
+                pattern = "(?:[\W|\D])([0-9-A-Z]{6}[\s|-]?[0-9-A-Z]{4}[\s|-]?[0-9-A-Z]{4}[\s|-]?[0-9]{3})\W"
                 Dim rg2 As New Regex(pattern)
                 If rg2.Matches(strmat).Count > 0 Then
                     If rg2.Matches(strmat).Item(0).Groups.Count > 0 Then
                         bRet = True
                         colTipoBastidores.Add(0)
-                        strUltBastidor = CorregiNumBastidor(rg2.Matches(strmat).Item(0).Groups(0).Value, True)
+                        strUltBastidor = CorregiNumBastidor(rg2.Matches(strmat).Item(0).Groups(1).Value, True)
                         strBastidores.Add(strUltBastidor)
                     End If
                 Else
