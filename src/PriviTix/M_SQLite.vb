@@ -53,7 +53,7 @@ Module M_SQLite
             CrearTablas(dbConnection)
             Dim cont As Integer = 0
             For Each cuenta As DLLCOM.CCuentaExplotacion In cuentas
-                ' Each account has its own Try. A failing account is skipped without being logged,
+                ' Each account has its own Try. A failing account is logged and skipped,
                 ' and the loop moves on to the next one.
                 Try
                     ' Rows are matched on idBBDD. Any flag value above zero means a change is
@@ -117,12 +117,13 @@ Module M_SQLite
                     ' exception.
                     cont = cont + 1
                 Catch ex As Exception
-
+                    M_Global.Log(ex)
                 End Try
             Next
 
 
         Catch ex As Exception
+            M_Global.Log(ex)
         Finally
             dbConnection.Close()
         End Try
@@ -240,7 +241,7 @@ Module M_SQLite
                 End If
             Next
         Catch ex As Exception
-            ' Errors are logged here. The account save above discards its errors instead.
+            ' Errors are logged here, as in the account save above.
             M_Global.Log(ex)
         Finally
             ' The connection was opened before the Try, so it is not Nothing at this point.
@@ -253,9 +254,9 @@ Module M_SQLite
     ''' is positioned on it.
     ''' </summary>
     Public Function ObtenerProveedoresBBDD() As DLLCOM.ColProveedores
-        Dim dbConnection As SQLiteConnection
+        Dim dbConnection As SQLiteConnection = Nothing
         Dim dbCommand As SQLiteCommand
-        Dim sqlReader As SQLiteDataReader
+        Dim sqlReader As SQLiteDataReader = Nothing
         Dim sql As String = ""
         Dim rutadbConnection As String = ""
         Dim proveedores As New DLLCOM.ColProveedores
@@ -280,7 +281,8 @@ Module M_SQLite
             ' separately from an empty collection.
             Return Nothing
         Finally
-
+            If sqlReader IsNot Nothing Then sqlReader.Close()
+            If dbConnection IsNot Nothing Then dbConnection.Close()
         End Try
     End Function
     ''' <summary>
@@ -289,7 +291,8 @@ Module M_SQLite
     ''' database is open, any exception also gives False.
     ''' </summary>
     Public Function ExportarProveedoresABd() As Boolean
-        Dim dbConnection As SQLiteConnection
+        Dim dbConnection As SQLiteConnection = Nothing
+        Dim dbTransaction As SQLiteTransaction = Nothing
         Dim dbCommand As SQLiteCommand
         Dim sqlReader As SQLiteDataReader
         Dim sql As String = ""
@@ -315,17 +318,19 @@ Module M_SQLite
             dbConnection = New SQLiteConnection("data source='" & rutadbConnection & "';Binary GUID=False;Version=3;")
             dbConnection.Open()
             CrearTablas(dbConnection)
+            dbTransaction = dbConnection.BeginTransaction()
             dbCommand = dbConnection.CreateCommand()
-            ' Every row with Id > 0 is deleted before any XML node is read. If a later step fails,
-            ' the function returns False with the table already emptied and holding only the nodes
-            ' inserted so far. Rows with Id <= 0 are kept.
+            ' Every row with Id > 0 is deleted before any XML node is read. The delete and the
+            ' inserts share one transaction, so if a later step fails the function returns False
+            ' and the table keeps its earlier rows. Rows with Id <= 0 are kept.
             dbCommand.CommandText = "DELETE FROM Proveedores WHERE Id > 0"
             sqlReader = dbCommand.ExecuteReader()
+            sqlReader.Close()
             If Not doc Is Nothing Then
                 If (doc.HasChildNodes) Then
                     Dim xnl As Xml.XmlNodeList
                     ' The root element must be named PROVEEDORES. If it is not, Item returns
-                    ' Nothing and the loop throws after the delete has already run.
+                    ' Nothing and the loop throws after the delete, which is then rolled back.
                     xnl = doc.Item("PROVEEDORES").ChildNodes
                     Dim cont As Integer = 0
                     For Each xn As Xml.XmlNode In xnl
@@ -369,24 +374,29 @@ Module M_SQLite
                                 .Add(New SQLiteParameter("@factretencion", xn.Attributes("factretencion").InnerText))
                                 .Add(New SQLiteParameter("@factporcentajeretencion", xn.Attributes("factporcentajeretencion").InnerText))
                             Else
-                                .Add(New SQLiteParameter("@factformatonumero", vbNull))
-                                .Add(New SQLiteParameter("@factformatofecha", vbNull))
-                                .Add(New SQLiteParameter("@factpagtotal", vbNull))
-                                .Add(New SQLiteParameter("@filtroocr", vbNull))
-                                .Add(New SQLiteParameter("@factbaseexenta", vbNull))
-                                .Add(New SQLiteParameter("@factretencion", vbNull))
-                                .Add(New SQLiteParameter("@factporcentajeretencion", vbNull))
+                                .Add(New SQLiteParameter("@factformatonumero", DBNull.Value))
+                                .Add(New SQLiteParameter("@factformatofecha", DBNull.Value))
+                                .Add(New SQLiteParameter("@factpagtotal", DBNull.Value))
+                                .Add(New SQLiteParameter("@filtroocr", DBNull.Value))
+                                .Add(New SQLiteParameter("@factbaseexenta", DBNull.Value))
+                                .Add(New SQLiteParameter("@factretencion", DBNull.Value))
+                                .Add(New SQLiteParameter("@factporcentajeretencion", DBNull.Value))
                             End If
                         End With
                         sqlReader = dbCommand.ExecuteReader()
+                        sqlReader.Close()
                         cont = cont + 1
                     Next
 
                 End If
 
             End If
+            dbTransaction.Commit()
         Catch ex As Exception
             Return False
+        Finally
+            If dbTransaction IsNot Nothing Then dbTransaction.Dispose()
+            If dbConnection IsNot Nothing Then dbConnection.Close()
         End Try
         Return True
     End Function
@@ -395,7 +405,7 @@ Module M_SQLite
     ''' configuration and loads the XML before touching the database.
     ''' </summary>
     Public Function ExportarCExpABd() As Boolean
-        Dim dbConnection As SQLiteConnection
+        Dim dbConnection As SQLiteConnection = Nothing
         Dim dbCommand As SQLiteCommand
         Dim sqlReader As SQLiteDataReader
         Dim sql As String = ""
@@ -427,6 +437,7 @@ Module M_SQLite
             ' returns False and leaves the table only partly rebuilt.
             dbCommand.CommandText = "DELETE FROM CuentasExplotacion WHERE Id > 0"
             sqlReader = dbCommand.ExecuteReader()
+            sqlReader.Close()
             If Not doc Is Nothing Then
                 If (doc.HasChildNodes) Then
                     Dim xnl As Xml.XmlNodeList
@@ -455,6 +466,7 @@ Module M_SQLite
                             .Add(New SQLiteParameter("@periodotributario", xn.Attributes("periodotributario").InnerText))
                         End With
                         sqlReader = dbCommand.ExecuteReader()
+                        sqlReader.Close()
                         cont = cont + 1
                     Next
                 End If
@@ -462,6 +474,8 @@ Module M_SQLite
             End If
         Catch ex As Exception
             Return False
+        Finally
+            If dbConnection IsNot Nothing Then dbConnection.Close()
         End Try
         Return True
     End Function
@@ -471,9 +485,9 @@ Module M_SQLite
     ''' collection for an empty table.
     ''' </summary>
     Public Function ObtenerCuentasExplotacionBBDD() As DLLCOM.ColCuentasExplotacion
-        Dim dbConnection As SQLiteConnection
+        Dim dbConnection As SQLiteConnection = Nothing
         Dim dbCommand As SQLiteCommand
-        Dim sqlReader As SQLiteDataReader
+        Dim sqlReader As SQLiteDataReader = Nothing
         Dim sql As String = ""
         Dim rutadbConnection As String = ""
         Dim cexpbbdd As New DLLCOM.ColCuentasExplotacion
@@ -496,6 +510,9 @@ Module M_SQLite
             Return cexpbbdd
         Catch ex As Exception
             Return Nothing
+        Finally
+            If sqlReader IsNot Nothing Then sqlReader.Close()
+            If dbConnection IsNot Nothing Then dbConnection.Close()
         End Try
 
     End Function
