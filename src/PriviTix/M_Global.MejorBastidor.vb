@@ -66,11 +66,11 @@ Friend Module M_Global
     Public Function BuscarMejorBastidor() As String
         strUltBastidor = ""
 
-        ' Each item clears the flag, so it stays True when strBastidores is empty.
+        ' The first item clears the flag, so it stays True when strBastidores is empty.
         VdudosoBastidor = True
         Dim k As Integer = 0
         For Each item As String In strBastidores
-            VdudosoBastidor = False
+            If k = 0 Then VdudosoBastidor = False
             If strUltBastidor = "" Then
                 strUltBastidor = item
                 ' And does not short-circuit, so validation also runs for items whose type is not
