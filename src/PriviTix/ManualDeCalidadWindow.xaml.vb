@@ -153,9 +153,9 @@ Public Class ManualDeCalidadWindow
     End Sub
 
     Private Function guardarStreamEnDirectorioTemporal(pdfStream As Stream) As String
-        ' "hh" is the 12-hour clock, so the name carries no AM/PM. CreateNew throws if the file
-        ' already exists, for example after two clicks in the same second.
-        Dim pdfFilePath As String = IO.Path.Combine(IO.Path.GetTempPath(), Date.Now.ToString("ddMMyy_hhmmss") + ".pdf")
+        ' "hh" is the 12-hour clock, so the name carries no AM/PM. A unique suffix keeps each name
+        ' new, since CreateNew throws if the file already exists.
+        Dim pdfFilePath As String = IO.Path.Combine(IO.Path.GetTempPath(), Date.Now.ToString("ddMMyy_hhmmss") + "_" + Guid.NewGuid().ToString("N") + ".pdf")
         Using fs As New FileStream(pdfFilePath, FileMode.CreateNew)
             Dim pdf As Byte() = StreamToByteArray(pdfStream)
 
