@@ -171,8 +171,8 @@ Friend Class usezalvaLin
 
             End If
         Catch ex As Exception
-            ' On an exception _OcrIsSuccesfull is not updated and keeps the value from the
-            ' previous call.
+            ' On an exception _OcrIsSuccesfull is set to ErrorServicio.
+            _OcrIsSuccesfull = EnumResultOCRCognitive.ErrorServicio
             vok = False
         End Try
         Return vok
