@@ -53,8 +53,12 @@ Public Class OpcionesFirmaEniForm
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         ' Stores the shown text, which Load compares against, so the next opening preselects it.
-        Me._currentConfigurationClass.ENI_Organo = cbOrganos.Items(Me.cbOrganos.SelectedIndex).ToString
-        Me._currentConfigurationClass.ENI_TipoDocumental = cbTiposDoc.Items(Me.cbTiposDoc.SelectedIndex).ToString
+        If Me.cbOrganos.SelectedIndex >= 0 Then
+            Me._currentConfigurationClass.ENI_Organo = cbOrganos.Items(Me.cbOrganos.SelectedIndex).ToString
+        End If
+        If Me.cbTiposDoc.SelectedIndex >= 0 Then
+            Me._currentConfigurationClass.ENI_TipoDocumental = cbTiposDoc.Items(Me.cbTiposDoc.SelectedIndex).ToString
+        End If
         Me._currentConfigurationClass.GuardarCambios()
         Me.DialogResult = DialogResult.OK
         Me.Close()
