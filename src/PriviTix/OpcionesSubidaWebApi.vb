@@ -45,7 +45,7 @@ Public Class OpcionesSubidaWebApi
         Get
             ' An empty string means "not loaded", so an empty value is read again on every access.
             If String.IsNullOrEmpty(_URlService) Then
-                _URlService = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "URLSERVICE", String.Empty).ToString
+                _URlService = If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "URLSERVICE", String.Empty), String.Empty).ToString
             End If
             Return _URlService
         End Get
@@ -53,7 +53,7 @@ Public Class OpcionesSubidaWebApi
     Public ReadOnly Property USERSERVICE As String
         Get
             If String.IsNullOrEmpty(_USERSERVICE) Then
-                _USERSERVICE = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "USERSERVICE", String.Empty).ToString
+                _USERSERVICE = If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "USERSERVICE", String.Empty), String.Empty).ToString
             End If
             Return _USERSERVICE
         End Get
@@ -61,7 +61,7 @@ Public Class OpcionesSubidaWebApi
     Public ReadOnly Property PASSSERVICE As String
         Get
             If String.IsNullOrEmpty(_PASSSERVICE) Then
-                _PASSSERVICE = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "PASSSERVICE", String.Empty).ToString
+                _PASSSERVICE = If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "PASSSERVICE", String.Empty), String.Empty).ToString
             End If
             Return _PASSSERVICE
         End Get
@@ -85,7 +85,7 @@ Public Class OpcionesSubidaWebApi
     Public ReadOnly Property CERTIFICATE As String
         Get
             If String.IsNullOrEmpty(_CERTIFICATE) Then
-                _CERTIFICATE = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "CERTIFICATE", String.Empty).ToString
+                _CERTIFICATE = If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "CERTIFICATE", String.Empty), String.Empty).ToString
             End If
             Return _CERTIFICATE
         End Get
@@ -95,7 +95,7 @@ Public Class OpcionesSubidaWebApi
             ' 0 means "not loaded"; a missing value gives 2 retries, and a stored 0 is read again
             ' each time.
             If _REINTENTOS = 0 Then
-                _REINTENTOS = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "REINTENTOS", 2).ToString
+                _REINTENTOS = If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "REINTENTOS", 2), 2).ToString
             End If
             Return _REINTENTOS
         End Get
