@@ -79,9 +79,9 @@ Public Class ProcesarArchivoHotFolderHelper
             End If
             nombre = Path.Combine(RutaCarpeta, nombre)
             If File.Exists(nombre) Then
-                ' Inserts the timestamp before every ".pdf" in the path, so "a.pdf" becomes
+                ' Inserts the timestamp before the extension of the file name, so "a.pdf" becomes
                 ' "a<timestamp>.pdf". The new name is not checked again.
-                nombre = nombre.Replace(".pdf", Format$(Now, "yyyy-MM-ddThh_m_ss_fff") + ".pdf")
+                nombre = Path.Combine(Path.GetDirectoryName(nombre), Path.GetFileNameWithoutExtension(nombre) + Format$(Now, "yyyy-MM-ddThh_m_ss_fff") + Path.GetExtension(nombre))
             End If
 
             Return nombre
