@@ -54,13 +54,13 @@ Public Class UCEnviadosPlugin
             ' rows get the hover and click handlers.
             If NodoConector.Attributes("exito").Value = 0 Then
                 pctExito.BackgroundImage = My.Resources.semafororojo
-                lbPlugin.Text = "No Enviado - " & oConector.Texto
+                lbPlugin.Text = "No Enviado - " & If(oConector Is Nothing, "", oConector.Texto)
                 AddHandler lbPlugin.MouseMove, AddressOf AlPasarPorEncima
                 AddHandler lbPlugin.MouseLeave, AddressOf AlMarcharse
                 AddHandler lbPlugin.Click, AddressOf AlClic
             Else
                 pctExito.BackgroundImage = My.Resources.semaforoverde
-                lbPlugin.Text = "Enviado con éxito - " & oConector.Texto
+                lbPlugin.Text = "Enviado con éxito - " & If(oConector Is Nothing, "", oConector.Texto)
                 btnVolverEnviar.Visible = False
             End If
         End If
