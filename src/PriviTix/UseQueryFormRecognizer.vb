@@ -121,14 +121,18 @@ Public Class UseQueryFormRecognizer
         Return s_res
     End Function
     ''' <summary>
-    ''' The first exception stops the loop and returns the texts read so far, so the list can be
-    ''' shorter than listRec. Nothing for listRec gives an empty list.
+    ''' A zone that throws gives an empty text in its place, so the list stays aligned with
+    ''' listRec. Nothing for listRec gives an empty list.
     ''' </summary>
     Public Function LeerListaZonas(ByVal listRec As List(Of Rectangle)) As List(Of String)
         Dim lista As New List(Of String)
         Try
             For i = 0 To listRec.Count - 1
-                lista.Add(LeerTextoZona(listRec(i)))
+                Try
+                    lista.Add(LeerTextoZona(listRec(i)))
+                Catch exZona As Exception
+                    lista.Add(String.Empty)
+                End Try
             Next
         Catch ex As Exception
 
