@@ -50,9 +50,9 @@ Public Module Mapping
     Public Function GenericMappingList(Of T, Y As New)(lstFrom As IEnumerable(Of T)) As List(Of Y)
 
         Dim lst As New List(Of Y)
-        ' For Each over a ParallelQuery runs the body on this thread. Without AsOrdered, the
-        ' result order may differ from lstFrom.
-        For Each objFrom As T In lstFrom.AsParallel()
+        ' For Each over a ParallelQuery runs the body on this thread. AsOrdered keeps the
+        ' result in the same order as lstFrom.
+        For Each objFrom As T In lstFrom.AsParallel().AsOrdered()
             Dim item As New Y
             item = GenericMapping(objFrom, item)
             lst.Add(item)
@@ -64,7 +64,7 @@ Public Module Mapping
     Public Function GenericMappingList2(Of T, Y)(lstFrom As IEnumerable(Of T)) As List(Of Y)
 
         Dim lst As New List(Of Y)
-        For Each objFrom As T In lstFrom.AsParallel()
+        For Each objFrom As T In lstFrom.AsParallel().AsOrdered()
             Dim item As Y = Activator.CreateInstance(Of Y)()
             item = GenericMapping(objFrom, CType(item, Object))
             lst.Add(item)
