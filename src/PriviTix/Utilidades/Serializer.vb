@@ -81,8 +81,11 @@ Friend Class Serializer
         Dim fs As Object = New FileStream(fileName, FileMode.Create)
         Dim bf As Object = New BinaryFormatter
 
-        bf.Serialize(fs, obj)
-        fs.Close()
+        Try
+            bf.Serialize(fs, obj)
+        Finally
+            fs.Close()
+        End Try
     End Sub
 
     Public Function BinarySerializeToStream(ByVal obj As Object) As MemoryStream Implements ISerializer.BinarySerializeToStream
@@ -102,9 +105,11 @@ Friend Class Serializer
         Dim bf As Object = New BinaryFormatter
         Dim ret As Object
 
-        ret = CType(bf.Deserialize(fs), T)
-
-        fs.Close()
+        Try
+            ret = CType(bf.Deserialize(fs), T)
+        Finally
+            fs.Close()
+        End Try
 
         Return ret
     End Function
