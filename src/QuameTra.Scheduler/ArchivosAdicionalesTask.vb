@@ -53,11 +53,16 @@ Public Class ArchivosAdicionalesTask
         ' is left untouched.
         If Not ftp.DownloadFromFtp(filename, destinationFile, message, "", "") Then
             Log(message)
+            If System.IO.File.Exists(destinationFile) Then System.IO.File.Delete(destinationFile)
             MyBase.NextExecutionTime = Now.AddMinutes(Me.IntervalInMinutes)
             Return
         Else
             Log("Archivo descargado")
-            DoRealWorkWithDownloadedXmLFile(destinationFile, archivosAdicionalesDirPath)
+            Try
+                DoRealWorkWithDownloadedXmLFile(destinationFile, archivosAdicionalesDirPath)
+            Finally
+                If System.IO.File.Exists(destinationFile) Then System.IO.File.Delete(destinationFile)
+            End Try
         End If
 
         'Calcular proxima ejecucion
