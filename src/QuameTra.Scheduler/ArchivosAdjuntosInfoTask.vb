@@ -147,9 +147,17 @@ Partial Public Class ArchivosAdjuntosInfoTask
 
         Dim mensajeroClient As New IntnMensajeroClient(baseHttpWsBinding, endpointAddress)
 
-        Dim result As Boolean = mensajeroClient.EnviarMensajeSync(msg)
+        Try
+            Dim result As Boolean = mensajeroClient.EnviarMensajeSync(msg)
 
-        Return result
+            Return result
+        Finally
+            Try
+                mensajeroClient.Close()
+            Catch
+                mensajeroClient.Abort()
+            End Try
+        End Try
     End Function
 
     Private Sub UpdateXmlFile(xmlFilePath As String, resultData As ResultDataClass)
