@@ -100,7 +100,14 @@ Public Class ArchivosDigGenTask : Inherits LorvivexTaskBase
                 'Enviamos el XML al webservice
                 Dim doc As New System.Xml.XmlDocument()
                 doc.Load(xf)
-                Me.EnviarMensaje(doc.DocumentElement.OuterXml)
+                Dim enviado As Boolean = False
+                Try
+                    enviado = Me.EnviarMensaje(doc.DocumentElement.OuterXml)
+                Finally
+                    If Not enviado Then
+                        File.Delete(xf)
+                    End If
+                End Try
             End If
         End If
     End Sub
@@ -113,13 +120,13 @@ Public Class ArchivosDigGenTask : Inherits LorvivexTaskBase
 
             For Each TryPath In tryKeys
                 Dim k = TryPath & "\" & Key
-                Dim objKey As Microsoft.Win32.RegistryKey
-                objKey = Registry.LocalMachine.OpenSubKey(k, False)
+                Using objKey As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey(k, False)
 
-                If Not (objKey Is Nothing) Then
-                    'Esta sería la versión
-                    Return New KeyValuePair(Of String, String)(Key, CStr(objKey.GetValue("DisplayVersion")))
-                End If
+                    If Not (objKey Is Nothing) Then
+                        'Esta sería la versión
+                        Return New KeyValuePair(Of String, String)(Key, CStr(objKey.GetValue("DisplayVersion")))
+                    End If
+                End Using
             Next
         Next
 
@@ -141,6 +148,13 @@ Public Class ArchivosDigGenTask : Inherits LorvivexTaskBase
         Dim ep = New EndpointAddress(endpoint)
 
         Dim mensajeroClient As New MensajeroServiceReference.IntnMensajeroClient(binding, ep)
-        Return mensajeroClient.EnviarMensajeSync(m)
+        Try
+            Dim resultado = mensajeroClient.EnviarMensajeSync(m)
+            mensajeroClient.Close()
+            Return resultado
+        Catch
+            mensajeroClient.Abort()
+            Throw
+        End Try
     End Function
 End Class
