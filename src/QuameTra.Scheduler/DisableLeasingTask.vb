@@ -83,7 +83,14 @@ Public Class DisableLeasingTask
         SimpleLog.Log(String.Format("Lanzando el ejecutable {0}", strFileNameToExec))
         ' Start does not wait for the tool to finish. The task disables itself right after
         ' launching, so a failure inside the tool is not seen here.
-        pr.Start()
+        Try
+            pr.Start()
+        Catch ex As Exception
+            SimpleLog.Log(String.Format("No se ha podido lanzar {0}: {1}", strFileNameToExec, ex.Message))
+            Exit Sub
+        Finally
+            pr.Dispose()
+        End Try
         Enabled = False
     End Sub
 End Class
