@@ -81,18 +81,19 @@ Public Class NET4Task
     Private Function DotNet4Installed() As Boolean
         ' Nos leemos el valor de Install como indica la documentación
         ' de Microsoft
-        Dim rkDotNet = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", False)
-        If rkDotNet Is Nothing Then
-            Return False
-        End If
-        Dim vlrInstall = rkDotNet.GetValue("Install")
-        If vlrInstall Is Nothing Then
-            Return False
-        End If
-        If CInt(vlrInstall) <> 1 Then
-            Return False
-        End If
-        Return True
+        Using rkDotNet = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", False)
+            If rkDotNet Is Nothing Then
+                Return False
+            End If
+            Dim vlrInstall = rkDotNet.GetValue("Install")
+            If vlrInstall Is Nothing Then
+                Return False
+            End If
+            If CInt(vlrInstall) <> 1 Then
+                Return False
+            End If
+            Return True
+        End Using
     End Function
 
     ''' <summary>
@@ -175,9 +176,9 @@ Public Class NET4Task
                     File.Delete(strInstallerTemp)
                 End If
             End If
-            ' Arguments: no credentials, no progress UI, a 600 millisecond connection timeout, and
+            ' Arguments: no credentials, no progress UI, the default 100 second connection timeout, and
             ' overwrite off.
-            My.Computer.Network.DownloadFile(downloadUrl, strInstallerTemp, String.Empty, String.Empty, False, 600, False)
+            My.Computer.Network.DownloadFile(downloadUrl, strInstallerTemp, String.Empty, String.Empty, False, 100000, False)
             If Not File.Exists(strInstallerTemp) Then
                 Return False
             End If
