@@ -73,10 +73,11 @@ Public Class OfficeDowngradeTask
 
                 If Not sha1Verifier.VerififyFileSha1(zipFilePath, zipSha1) Then Return ' file corrupt. skip downgrade
                 If Not Directory.Exists(extractDirPath) Then Directory.CreateDirectory(extractDirPath)
-                Dim zipFile = New ZipFile(zipFilePath)
-                ' Overwrites files that failed the check; files not in the list are neither
-                ' removed nor checked.
-                zipFile.ExtractAll(extractDirPath, ExtractExistingFileAction.OverwriteSilently)
+                Using zipFile = New ZipFile(zipFilePath)
+                    ' Overwrites files that failed the check; files not in the list are neither
+                    ' removed nor checked.
+                    zipFile.ExtractAll(extractDirPath, ExtractExistingFileAction.OverwriteSilently)
+                End Using
             End If
 
             fLock.RealeaseLock()
