@@ -9,6 +9,8 @@ Imports PriviTix.DLLCOM
 Module MM_DigiFactIn
     'Para evitar que se declare de nuevo el Splash Screen
     Dim splashScreen As New FrmSplashScreen
+    'Se activa cuando el hilo del Splash Screen ha mostrado su formulario
+    Private splashListo As New ManualResetEvent(False)
 
     <STAThread>
     Public Sub Main()
@@ -81,7 +83,9 @@ Module MM_DigiFactIn
         hiloSplash.IsBackground = True
         ' Windows Forms needs an STA thread to show a form.
         hiloSplash.SetApartmentState(ApartmentState.STA)
+        splashListo.Reset()
         hiloSplash.Start()
+        splashListo.WaitOne() 'Esperamos a que el nuevo formulario esté asignado y visible
 
         Return True
 
@@ -94,6 +98,7 @@ Module MM_DigiFactIn
     Public Sub AbrirSplashScreen()
         Try
             splashScreen = New FrmSplashScreen
+            AddHandler splashScreen.Shown, Sub(sender, e) splashListo.Set()
             ' ShowDialog runs this thread's own message loop and blocks until cerrar closes the
             ' form.
             splashScreen.ShowDialog()
@@ -102,6 +107,8 @@ Module MM_DigiFactIn
                 terminarSplashScreen()
             Catch ex2 As Exception
             End Try
+        Finally
+            splashListo.Set()
         End Try
     End Sub
 
