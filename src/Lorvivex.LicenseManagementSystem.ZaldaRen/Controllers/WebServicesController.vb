@@ -119,7 +119,9 @@ Public Class WebServicesController
         Dim client = _ServiceFactory.CreateMasterLicensesWebservice
         ' The list goes to the service as an array, and the reply comes back as a List. A Nothing
         ' ListOfRequest throws before any call is made.
-        Return client.MakeRequests(Computer, UClient, ListOfRequest.ToArray()).ToList
+        Dim result As List(Of com.POCOResponseToRequest) = client.MakeRequests(Computer, UClient, ListOfRequest.ToArray()).ToList
+        _ServiceFactory.CloseAndDispose(client)
+        Return result
     End Function
 
     Public Function GetDistributor(Distributor As co.POCODistributors) As co.POCODistributors Implements IWebServicesController.GetDistributor
