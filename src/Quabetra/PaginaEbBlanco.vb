@@ -12,7 +12,7 @@ Public Class PaginaEbBlanco
             Dim Bytes As Long = FreeImage.GetHeight(fImg) * FreeImage.GetPitch(fImg)
             Dim Blancos As Long = 0
             Dim ptrData As IntPtr = FreeImage.GetBits(fImg)
-            Dim data As Byte() = New Byte(CInt(Bytes)) {}
+            Dim data As Byte() = New Byte(CInt(Bytes) - 1) {}
             Marshal.Copy(ptrData, data, 0, CInt(Bytes))
             For Each Bt As Byte In data
                 ' Background bytes are 0 on inverted pages and 255 otherwise; any other byte
