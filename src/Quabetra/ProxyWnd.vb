@@ -479,12 +479,12 @@ Partial Friend Class ProxyWnd
                     Try
                         cap = Nothing
                         l_strCapacidad = ""
-                        If bActivarDuplex = -1 Then
+                        If bActivarDuplex = 1 Then
                             m_twain.CsvToCapability(cap, l_strCapacidad, "CAP_DUPLEXENABLED,TWON_ONEVALUE,TWTY_BOOL,True")
                         Else
                             m_twain.CsvToCapability(cap, l_strCapacidad, "CAP_DUPLEXENABLED,TWON_ONEVALUE,TWTY_BOOL,false")
                         End If
-                        PonCapacidad(cap)
+                        If PonCapacidad(cap) Then EstadoDuplex = bActivarDuplex
                     Finally
                         cap = Nothing
                     End Try

@@ -194,8 +194,8 @@ Public Class ScanDoc
     End Property
 
     ''' <summary>
-    ''' Ignored when the device has no duplex. Even when stored, cargarCapacidades replaces the
-    ''' value with bEstadoDuplex.
+    ''' Ignored when the device has no duplex. When not stored, cargarCapacidades sends
+    ''' bEstadoDuplex instead.
     ''' </summary>
     Public WriteOnly Property ActivarDuplex As Boolean
         Set(value As Boolean)
@@ -467,6 +467,7 @@ Public Class ScanDoc
             If IsNothing(Dispositivo) Then
                 ComprobarCap()
             End If
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -506,6 +507,7 @@ Public Class ScanDoc
             If IsNothing(Dispositivo) Then
                 ComprobarCap()
             End If
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -671,6 +673,7 @@ Public Class ScanDoc
             If Not IO.Path.HasExtension(nombreArchivo) Then
                 nombreArchivo = nombreArchivo + ".bmp"
             End If
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -722,6 +725,7 @@ Public Class ScanDoc
             If IsNothing(Dispositivo) Then
                 ComprobarCap()
             End If
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(Dispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -787,6 +791,7 @@ Public Class ScanDoc
             If IsNothing(Dispositivo) Then
                 ComprobarCap()
             End If
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -851,6 +856,7 @@ Public Class ScanDoc
             If String.IsNullOrEmpty(strDirArchivos) OrElse Not IO.Directory.Exists(strDirArchivos) Then
                 strDirArchivos = IO.Path.GetTempPath
             End If
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -901,6 +907,7 @@ Public Class ScanDoc
             If IsNothing(Dispositivo) Then
                 ComprobarCap()
             End If
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -956,6 +963,7 @@ Public Class ScanDoc
             If IsNothing(Dispositivo) Then
                 ComprobarCap()
             End If
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -1095,6 +1103,7 @@ Public Class ScanDoc
 
             Log("va a crear una nueva ventana para gestionar el TWAIN del dispositivo")
 
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -1205,6 +1214,7 @@ Public Class ScanDoc
 
             Log("va a crear una nueva ventana para gestionar el TWAIN del dispositivo")
 
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -1249,9 +1259,10 @@ Public Class ScanDoc
             If wProxy.ErrorRetornado > 0 Then
                 Throw New Exception(wProxy.ErrorRetornado)
             End If
-            ' Unscanned invoices do not change the result. Their names are appended to szEx after
-            ' its earlier text and shown in a message box, and the method still returns 0.
+            ' Unscanned invoices do not change the result. szEx is cleared, their names are
+            ' written to it and shown in a message box, and the method still returns 0.
             If wProxy.FacturasNoDigitalizadas.Count > 0 Then
+                szEx = String.Empty
                 For Each Factura As String In wProxy.FacturasNoDigitalizadas
                     szEx &= ". " + vbCrLf + Factura
                 Next
@@ -1333,6 +1344,7 @@ Public Class ScanDoc
 
             Log("va a crear una nueva ventana para gestionar el TWAIN del dispositivo")
 
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -1431,6 +1443,7 @@ Public Class ScanDoc
                 Throw New Exception("8")
             End If
 
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -1521,6 +1534,7 @@ Public Class ScanDoc
                 Throw New Exception("8")
             End If
 
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -1606,6 +1620,7 @@ Public Class ScanDoc
 
             Log("va a crear una nueva ventana para gestionar el TWAIN del dispositivo")
 
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = tiDispositivo
@@ -1670,6 +1685,7 @@ Public Class ScanDoc
     ''' </summary>
     Public Function MostarCuadroSeleccion() As Integer
         Try
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             wProxy.peticion = ProxyWnd.EnPeticiones.MostrarSeleccionador
             wProxy.UsarTwain32 = UsarTwain32
@@ -1696,6 +1712,7 @@ Public Class ScanDoc
     ''' <remarks>si se ha abierto el cuadro de selección, pero no se ha seleccionado ningún dispositivo te devuelve cadena vacia</remarks>
     Public Function MostarCuadroSeleccion(ByRef nomDispositivo As String) As Integer
         Try
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             wProxy.peticion = ProxyWnd.EnPeticiones.MostrarSeleccionador
             wProxy.UsarTwain32 = UsarTwain32
@@ -1771,6 +1788,7 @@ Public Class ScanDoc
     ''' </returns>     
     Public Function ObtenerDispositivos(ByRef dispositivos() As TWAIN.TW_IDENTITY) As Integer
         Try
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             wProxy.peticion = ProxyWnd.EnPeticiones.TodosLosDispositvos
             wProxy.UsarTwain32 = UsarTwain32
@@ -1818,6 +1836,7 @@ Public Class ScanDoc
             If Not bModificaDT Then
                 Throw New Exception("3")
             End If
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
             If Not IsNothing(tiDispositivo) Then
                 wProxy.SourceId = Dispositivo
@@ -1873,10 +1892,10 @@ Public Class ScanDoc
         wnd.EstadoDuplex = bEstadoDuplex
         wnd.PuedeOcultarDT = PuedeOcultarUI
         wnd.ActivaSoloUI = ModificaDT
-        ' This overwrites whatever ActivarDuplex stored with the duplex state read by
-        ' ComprobarCap. bEstadoDuplex starts at 0, so the check further down always passes and the
-        ' proxy always receives the device's state.
-        bActivarDuplex = bEstadoDuplex
+        ' The value stored by ActivarDuplex is sent when present; otherwise the duplex state read
+        ' by ComprobarCap. bEstadoDuplex starts at 0, so the check further down always passes and
+        ' the proxy always receives a duplex value.
+        Dim nActivarDuplex As Integer = If(bActivarDuplex > -1, bActivarDuplex, bEstadoDuplex)
         ' Not binds looser than =, so this reads Not (bShowUI = -1). The value is forwarded only
         ' once MostrarUI has been set.
         If Not bShowUI = -1 Then
@@ -1897,8 +1916,8 @@ Public Class ScanDoc
         If nProfBit > -1 Then
             wnd.nProfBit = nProfBit
         End If
-        If bActivarDuplex > -1 Then
-            wnd.bActivarDuplex = bActivarDuplex
+        If nActivarDuplex > -1 Then
+            wnd.bActivarDuplex = nActivarDuplex
         End If
         If PrctjDescarte > -1 Then
             wnd.DescartarVacuos = PrctjDescarte
@@ -1927,6 +1946,7 @@ Public Class ScanDoc
         ' instance. Errors are only logged; the flags then keep their previous values and the
         ' caller is not told.
         Try
+            If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
 
             ' The guard tests the field, not the parameter. While tiDispositivo is still Nothing
