@@ -100,6 +100,7 @@ Friend MustInherit Class SeparadorBase
 
             Call FreeImage.AppendPage(_meProxy.FMPaginaCert, PaginaFImg)
             Call FreeImage.Unload(PaginaFImg)
+            PaginaFImg = Nothing
             Dim versionCJ As String = FreeImage.GetVersion
         End If
         resultado = EnumResultadoSeparador.Continuar
