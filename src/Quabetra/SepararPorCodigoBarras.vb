@@ -51,7 +51,7 @@ Class SepararPorCodigoBarras
     End Function
 
     Public Overrides Sub NombrarDocumento()
-        _meProxy.nombreArchivoPorLote = Path.Combine(_meProxy.directorioLote, String.Format("{0}.tif", nombreleido))
+        _meProxy.nombreArchivoPorLote = nombreleido
     End Sub
 
 
