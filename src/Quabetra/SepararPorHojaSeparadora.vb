@@ -190,10 +190,9 @@ Class SepararPorHojaSeparadora
                 If _meProxy.CrearPDFMetadatoSecure Then
                     _meProxy.ListFimgStream.Add(PaginaStream)
                 Else
-                    ' The bitmap is released right after appending and must not be used after this
-                    ' point.
+                    ' The bitmap is released at the end of this function and must not be used after
+                    ' that point.
                     FreeImage.AppendPage(_meProxy.FMPaginaCert, PaginaFImg)   'se inicio la original
-                    FreeImage.Unload(PaginaFImg)
                 End If
             End If
 
@@ -205,12 +204,13 @@ Class SepararPorHojaSeparadora
                 Else
                     FreeImage.AppendPage(_meProxy.FMPaginaCert, PaginaFImg)   'se inicio la original
 
-                    FreeImage.Unload(PaginaFImg)
                 End If
 
 
             End If
         End If
+
+        FreeImage.Unload(PaginaFImg)
 
         resultado = EnumResultadoSeparador.Continuar
 
@@ -430,7 +430,7 @@ Class SepararPorHojaSeparadora
                 Cantidad = FreeImage.GetHeight(Fimg2) * FreeImage.GetPitch(Fimg2)
                 P = 0
                 pBuffer = FreeImage.GetBits(Fimg2)
-                ReDim arrayValor(Cantidad)
+                ReDim arrayValor(Cantidad - 1)
                 Marshal.Copy(pBuffer, arrayValor, 0, Cantidad)
 
                 For Each valor In arrayValor
@@ -456,6 +456,9 @@ Class SepararPorHojaSeparadora
             End If
         Catch ex As Exception
             Return False
+        Finally
+            If Not Fimg2.IsNull Then FreeImage.Unload(Fimg2)
+            If Not FimgSugerencia.IsNull AndAlso Not FimgSugerencia.Equals(FImg) Then FreeImage.Unload(FimgSugerencia)
         End Try
 
         Return continuar
