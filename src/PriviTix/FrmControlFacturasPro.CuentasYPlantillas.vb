@@ -132,10 +132,9 @@ Partial Friend Class FrmControlFacturasPro
                 Dirs(0) = DLLCOM.CUserFact.m_Configuracion.RutasPlantillas
             End If
             Try
-                ' The save folder is added as an extra root only when its path does not already
-                ' occur in the configured list. The check is a case-insensitive substring test,
-                ' not an exact match per root.
-                If Not DLLCOM.CUserFact.m_Configuracion.RutasPlantillas.ToLower.Contains(DLLCOM.CUserFact.m_Configuracion.RutaGuardarPlantillas.ToLower) Then
+                ' The save folder is added as an extra root only when no configured root is that
+                ' folder (case-insensitive).
+                If Not Array.Exists(Dirs, Function(r As String) String.Equals(r, DLLCOM.CUserFact.m_Configuracion.RutaGuardarPlantillas, StringComparison.OrdinalIgnoreCase)) Then
                     Dim S As Integer = Dirs.Length
                     ReDim Preserve Dirs(S)
                     Dirs(S) = DLLCOM.CUserFact.m_Configuracion.RutaGuardarPlantillas
