@@ -197,4 +197,75 @@ Public Class PriviTixMaestrosTests
         Assert.Equal("A87654323", telefonos.SelectSingleNode("//TELEFONO[@telefono='912345678']").Attributes("nif").Value)
     End Sub
 
+    <Fact>
+    Public Sub FrmEdProveedores_AnnadirOtroNoCambiaLaRetencionDelMostrado()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim provs As New ColProveedores
+        Dim norte As New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, PriviTixProcesoTests.NifProveedor, "SUMINISTROS NORTE SL")
+        norte.FactRetencion = 1
+        norte.FactPorcentajeRetencion = 15
+        provs.Add(norte)
+        M_Utilidades.GuardarProveedores(provs)
+        Using f As New FrmEdProveedores()
+            Modal(f, Sub(d)
+                         ' The stored supplier is shown; Añadir clears the fields for a new one.
+                         d.btnAnnadir.PerformClick()
+                         d.txtNif.Text = "A87654323"
+                         d.txtNombre.Text = "PAPELERIA SUR SA"
+                         d.btnAnnadir.PerformClick()
+                         d.btnGuardar.PerformClick()
+                     End Sub)
+        End Using
+        Dim guardado = M_Utilidades.ProveedorPorNif(PriviTixProcesoTests.NifProveedor)
+        Assert.Equal(1, guardado.FactRetencion)
+        Assert.Equal(15, guardado.FactPorcentajeRetencion)
+    End Sub
+
+    <Fact>
+    Public Sub FrmEdProveedores_CancelarElAltaSinProveedoresYGuardar()
+        PriviTixProcesoTests.PrepararSesion()
+        M_Utilidades.GuardarProveedores(New ColProveedores)
+        Using f As New FrmEdProveedores()
+            f.Show()
+            ' With no suppliers stored the form opens in add mode; Cancelar leaves it with none.
+            f.btnEliminar.PerformClick()
+            f.btnGuardar.PerformClick()
+        End Using
+        Assert.Equal(0, M_Utilidades.ObtenerProveedores().Count)
+    End Sub
+
+    <Fact>
+    Public Sub FrmEdCuentasExplotacion_UnicaEmpresaRegistraLaPrimeraCuenta()
+        PriviTixProcesoTests.PrepararSesion()
+        ' One account kept (the options' management type 0) and none stored yet.
+        CUserFact.m_Configuracion.TipoGestion = 0
+        M_Utilidades.GuardarCuentasExplotacion(New ColCuentasExplotacion)
+        Using f As New FrmEdCuentasExplotacion()
+            f.Show()
+            ' The editor opens in add mode; registering the account saves it.
+            f.txtNif.Text = "B11111119"
+            f.txtNombre.Text = "EMPRESA PRUEBA SL"
+            f.btnAnnadir.PerformClick()
+        End Using
+        Assert.Equal({"B11111119"}, M_Utilidades.ObtenerCuentasExplotacion().Select(Function(c) c.NIF).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub FrmEdCentrosAdm_UnCentroNuevoLlevaSuNombreTrasEditarOtro()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim cuenta As New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "B11111119", "EMPRESA PRUEBA SL")
+        cuenta.AddCentro(New CCuentaExplotacion.CCentro("CENTRAL MADRID", "C01"))
+        Using f As New FrmEdCentrosAdm(cuenta)
+            f.Show()
+            ' The shown centre's name is edited, then a new centre is added without saving that edit.
+            f.txtNombre.Text = "CENTRAL MADRID NORTE"
+            f.btnAnnadir.PerformClick()
+            f.txtCodigo.Text = "C02"
+            f.txtNombre.Text = "SUCURSAL BILBAO"
+            f.btnAnnadir.PerformClick()
+            Dim nuevo = f.cmbCentros.Items.Cast(Of CCuentaExplotacion.CCentro).Single(Function(c) c.Codigo = "C02")
+            Assert.Equal("SUCURSAL BILBAO", nuevo.NombreCentro)
+        End Using
+    End Sub
+
 End Class
