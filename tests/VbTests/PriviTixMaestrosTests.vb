@@ -268,4 +268,18 @@ Public Class PriviTixMaestrosTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FrmEdCuentasExplotacion_MuestraLaCuentaSinNifQueSeLePasa()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim cuentas As New ColCuentasExplotacion
+        cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "A58818501", "ALFA SUMINISTROS SL"))
+        cuentas.Add(New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "B11111119", "ZETA PAPELERIA SA"))
+        M_Utilidades.GuardarCuentasExplotacion(cuentas)
+        ' An account without its NIF, as the start passes one to be completed.
+        Dim sinNif As New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "", "MEDIO SERVICIOS SL")
+        Using f As New FrmEdCuentasExplotacion(sinNif)
+            Assert.Same(sinNif, f.CuentaSeleccionada)
+        End Using
+    End Sub
+
 End Class
