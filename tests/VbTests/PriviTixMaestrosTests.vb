@@ -282,4 +282,30 @@ Public Class PriviTixMaestrosTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FrmEdTiposDocumentos_LaFacturaElectronicaNoSeRenombra()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim tipos As New ColTiposDocumentos
+        tipos.Add(New CTipoDocumento("Factura Electrónica"))
+        tipos.Add(New CTipoDocumento("Factura"))
+        M_Utilidades.GuardarTiposDocumentos(tipos)
+        ' The user accepts whatever opens: the refusal, or a rename prompt with a new name.
+        Dim respuestas As New Timer With {.Interval = 100}
+        AddHandler respuestas.Tick, Sub()
+                                        For Each m In FormulariosAbiertos().Where(Function(x) x.Modal).ToList()
+                                            If TypeOf m Is TormeNia.FrmInputBox Then DirectCast(m, TormeNia.FrmInputBox).txtEntrada.Text = "Factura Digital"
+                                            m.DialogResult = DialogResult.OK
+                                        Next
+                                    End Sub
+        respuestas.Start()
+        Using f As New FrmEdTiposDocumentos()
+            f.Show()
+            f.lstBTiposDocumentos.SelectedItem = f.lstBTiposDocumentos.Items.Cast(Of CTipoDocumento).Single(Function(t) t.Tipo = "Factura Electrónica")
+            f.btnCambiar.PerformClick()
+            f.btnGuardar.PerformClick()
+        End Using
+        respuestas.Stop()
+        Assert.Contains("Factura Electrónica", M_Utilidades.ObtenerTiposDocumentos(False).Cast(Of CTipoDocumento).Select(Function(t) t.Tipo))
+    End Sub
+
 End Class
