@@ -2124,6 +2124,7 @@ FinDeMismoNombre:
             lbTitulo.Text = seleccioneProveedor
             Me.btnNombreNif.Visible = True
             Me.btnAnnadir.Text = My.Resources.Cadenas.AddProveedor
+            bAddUnItem = False
         End If
 
         ' Also runs when the file dialog was cancelled.
