@@ -1917,7 +1917,7 @@ FinDeMismoNombre:
                     ' btnGuardar_Click clears bHayCambios and bCambiosProvSelec before its own
                     ' Close, so the prompt is not shown again.
                     btnGuardar_Click(Me, New EventArgs)
-                    e.Cancel = False
+                    e.Cancel = (DialogResult <> System.Windows.Forms.DialogResult.OK)
 
                 Else
                     ' Declining reverts the current supplier's captured values and reloads the
