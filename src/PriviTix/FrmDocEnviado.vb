@@ -70,7 +70,7 @@ Public Class FrmDocEnviado
     ''' Clearing first keeps the rebuild from stacking onto the old controls.
     ''' </summary>
     Sub EnviadoDocumento()
-        VaciarPanel()
+        VaciarPanel(pnDocEnviados)
         cargar()
     End Sub
 
@@ -103,24 +103,24 @@ Public Class FrmDocEnviado
         End If
         EnviarDocumentoPorPlugins(Factura, Nothing)
 
-        VaciarPanel()
+        VaciarPanel(pnDocEnviados)
         cargar()
     End Sub
 
-    Private Shared Function XPathLiteral(ByVal s As String) As String
+    Friend Shared Function XPathLiteral(ByVal s As String) As String
         If InStr(s, "'") = 0 Then Return "'" & s & "'"
         If InStr(s, """") = 0 Then Return """" & s & """"
         Return "concat('" & s.Replace("'", "', ""'"", '") & "')"
     End Function
 
-    Private Sub VaciarPanel()
-        Dim viejos(pnDocEnviados.Controls.Count - 1) As Control
-        pnDocEnviados.Controls.CopyTo(viejos, 0)
-        pnDocEnviados.Controls.Clear()
-        Me.BeginInvoke(New Action(Of Control())(AddressOf DisponerControles), New Object() {viejos})
+    Friend Shared Sub VaciarPanel(ByVal pn As Control)
+        Dim viejos(pn.Controls.Count - 1) As Control
+        pn.Controls.CopyTo(viejos, 0)
+        pn.Controls.Clear()
+        pn.BeginInvoke(New Action(Of Control())(AddressOf DisponerControles), New Object() {viejos})
     End Sub
 
-    Private Sub DisponerControles(ByVal viejos As Control())
+    Private Shared Sub DisponerControles(ByVal viejos As Control())
         For Each c As Control In viejos
             c.Dispose()
         Next
