@@ -211,4 +211,28 @@ Public Class PriviTixBusquedaTests
         Call New CBuscador().Buscar(cuenta, numero, proveedor, "Factura Certificada", periodo, resultados)
         Return resultados.Cast(Of CResultado).Select(Function(r) r.NumeroDocumento).OrderBy(Function(n) n).ToArray()
     End Function
+    <Fact>
+    Public Sub FrmBusquedaAvanzada_ConCuentaDeSesionListaCadaDatoEnSuColumna()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        ' A session account drops the account column, as TipoGestion 0 does, also in an office that manages several.
+        CUserFact.m_Configuracion.TipoGestion = 1
+        CUserFact.CuentaSesion = Cuenta1
+        Try
+            Using f As New FrmBusquedaAvanzada()
+                f.Show()
+                Clic(f.btnBuscar)
+                Dim espera = Diagnostics.Stopwatch.StartNew()
+                Do Until (f.dgvResultados.Rows.Count = 1 AndAlso f.btnBuscar.Text = "&Buscar") OrElse espera.Elapsed.TotalSeconds > 30
+                    Windows.Forms.Application.DoEvents()
+                    Threading.Thread.Sleep(50)
+                Loop
+                Dim fila = f.dgvResultados.Rows(0)
+                Assert.Equal({"2024-03", "F-1"}, {CStr(fila.Cells(0).Value), CStr(fila.Cells(4).Value)})
+                Assert.Null(fila.Cells(fila.Cells.Count - 1).Value) ' the tick box stays unticked
+            End Using
+        Finally
+            CUserFact.CuentaSesion = Nothing
+        End Try
+    End Sub
 End Class
