@@ -240,7 +240,11 @@ Public Class usemelleTia
         Dim ListTextoZona As New List(Of String)
         Try
             For Counter = 0 To listRec.Count - 1
-                ListTextoZona.Add(LeerTextoZona(listRec.Item(Counter)))
+                Try
+                    ListTextoZona.Add(LeerTextoZona(listRec.Item(Counter)))
+                Catch exZona As Exception
+                    ListTextoZona.Add(String.Empty)
+                End Try
             Next
         Catch ex As Exception
 
