@@ -101,9 +101,9 @@ Partial Friend Class FrmControlFacturasPro
             If cmbTipoDocumento.Items.Count = 1 Then
                 cmbTipoDocumento.SelectedIndex = 0
             ElseIf cmbTipoDocumento.Items.Count > 1 Then
-                ' FindString takes the first item whose text starts with the configured type,
+                ' FindStringExact takes the first item whose text equals the configured type,
                 ' ignoring case. It returns -1 when none does, which leaves no selection.
-                cmbTipoDocumento.SelectedIndex = cmbTipoDocumento.FindString(CUserFact.m_Configuracion.TipoDocumento)
+                cmbTipoDocumento.SelectedIndex = cmbTipoDocumento.FindStringExact(CUserFact.m_Configuracion.TipoDocumento)
             End If
 
         Catch ex As Exception
