@@ -30,11 +30,11 @@ Public Class FrmEscanManager
             TiposDocumentos = DigiFactin.TiposDocumentos
             cargarTiposDocumentos()
 
-            ' "Factura Electrónica" is never added to the list, so it keeps index 0. If FindString
+            ' "Factura Electrónica" is never added to the list, so it keeps index 0. If FindStringExact
             ' finds no match it returns -1, which clears the selection.
             If DigiFactin.Configuracion.TipoDocumento <> "Factura Electrónica" Then
                 ComboTipoDocumento.SelectedIndex =
-                    ComboTipoDocumento.FindString(DigiFactin.Configuracion.TipoDocumento)
+                    ComboTipoDocumento.FindStringExact(DigiFactin.Configuracion.TipoDocumento)
             End If
 
             ' This must run before the settings loop, because RellenarComboModo replaces this

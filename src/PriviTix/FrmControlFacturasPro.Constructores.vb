@@ -132,9 +132,9 @@ Partial Friend Class FrmControlFacturasPro
                 cargarProveedores()
                 cargarCuentasExplotacion()
                 reColocarFacturaCertificada()
-                ' FindString returns -1 when no type matches the configured name, which leaves no
+                ' FindStringExact returns -1 when no type matches the configured name, which leaves no
                 ' document type selected.
-                cmbTipoDocumento.SelectedIndex = cmbTipoDocumento.FindString(PriviTix.dllCom.CUserFact.m_Configuracion.TipoDocumento)
+                cmbTipoDocumento.SelectedIndex = cmbTipoDocumento.FindStringExact(PriviTix.dllCom.CUserFact.m_Configuracion.TipoDocumento)
                 ' A session account forces the selection and locks the combo. If it is not in the
                 ' list, nothing is selected but the combo is still disabled.
                 If PriviTix.dllCom.CUserFact.CuentaSesion IsNot Nothing Then
