@@ -199,6 +199,8 @@ Partial Friend Class FrmControlFacturasPro
             Application.EnableVisualStyles()
             PriviTix.dllCom.CUserFact.InstanciarMotorOcr("")
 
+            ' As in New(): the handle first, so that the loading thread invokes on the UI thread.
+            Dim hForm As IntPtr = Me.Handle
             Dim oThread As System.Threading.Thread = New System.Threading.Thread(AddressOf HBckStart)
             oThread.IsBackground = True
             oThread.SetApartmentState(System.Threading.ApartmentState.STA)
