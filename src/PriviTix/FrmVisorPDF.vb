@@ -1284,7 +1284,7 @@ Partial Friend Class FrmVisorPDF
                     ponerProveedor(frmE.cmbProveedores.Items(frmE.cmbProveedores.Items.Count - 1))
                 Else
                     If Not frmE.cmbProveedoresNombre.SelectedItem Is Nothing Then
-                        ponerProveedor(frmE.cmbProveedores.SelectedItem)
+                        ponerProveedor(DirectCast(frmE.cmbProveedoresNombre.SelectedItem, ItemEmpresa).Empresa)
                     End If
                 End If
             End If
