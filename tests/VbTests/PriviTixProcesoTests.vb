@@ -173,4 +173,28 @@ Public Class PriviTixProcesoTests
         Assert.Equal(valido, M_Utilidades.Verificar_CIF(cif))
     End Sub
 
+    <Fact>
+    Public Sub DetectarDatosProveedorCompleto_LeeLaPaginaPedidaDeUnTiffDeVariasPaginas()
+        Dim raiz = PrepararSesion()
+        CUserFact.InstanciarMotorOcr("")
+        CUserFact.m_Configuracion.LeerImporte = 1
+        Dim provs As New ColProveedores
+        provs.Add(New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, NifProveedor, "SUMINISTROS NORTE SL"))
+        M_Utilidades.GuardarProveedores(provs)
+        ' A blank first page, the invoice on page 2.
+        Dim tif = Path.Combine(raiz, "dos.tif")
+        Dim blanca As New Bitmap(1240, 1754)
+        Using g = Graphics.FromImage(blanca)
+            g.Clear(Color.White)
+        End Using
+        Using t As New TiffImage.InMemoryTiff(blanca), factura = FacturaEscaneada()
+            t.MergeToFile(tif, {factura})
+        End Using
+        CUserFact.PaginaTotal = 2
+        Using b As New Bitmap(tif)
+            Dim datos = CUserFact.DetectarDatosProveedorCompleto(b, M_Utilidades.ProveedorPorNif(NifProveedor), 2)
+            Assert.Equal("F-2024-0153", CStr(datos(0).Valor))
+        End Using
+    End Sub
+
 End Class
