@@ -68,7 +68,13 @@ Partial Class FrmOpciones
                 Dim bExisteEurobits As Boolean = False
                 For Each it In cols
                     Dim rutaPlugin As String = it.Valor.Ruta.ToString()
-                    Dim nombreEnsamblado = AssemblyName.GetAssemblyName(rutaPlugin)
+                    Dim nombreEnsamblado As AssemblyName
+                    Try
+                        nombreEnsamblado = AssemblyName.GetAssemblyName(rutaPlugin)
+                    Catch ex As Exception
+                        Log(ex)
+                        Continue For
+                    End Try
                     If nombreEnsamblado.Name = "ObmezaConectEurobits" Then
                         bExisteEurobits = True
                         Exit For
