@@ -452,7 +452,7 @@ Partial Friend Class FrmOpciones
                 chkContadorSeparador.Enabled = True
             Else
                 m_Configuracion.PaginaSeparadora = 0
-                numDApartirDe.Enabled = True
+                numDApartirDe.Enabled = m_Configuracion.utilizarADF = 1
                 ChkPreguntar.Enabled = True
                 cbPosicionCodigoBarras.Enabled = True
                 txtMascara.Enabled = True
