@@ -104,7 +104,7 @@ Public Class OpcionesSubidaWebApi
         Get
             If _TEMPORIZADOR = 0 Then
                 ' A missing value gives 500.
-                _TEMPORIZADOR = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "TEMPORIZADOR", 500)
+                _TEMPORIZADOR = If(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LorviVex\WebService", "TEMPORIZADOR", 500), 500)
             End If
             Return _TEMPORIZADOR
         End Get
