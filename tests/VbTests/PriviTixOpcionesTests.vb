@@ -99,4 +99,52 @@ Public Class PriviTixOpcionesTests
         Dim telefonos As New Xml.XmlDocument
         Assert.True(M_Utilidades.CargarDicTelefonos(telefonos))
     End Sub
+
+    <Fact>
+    Public Sub FrmTiposIVA_NuevoValorConPuntoDesdeHoySeGuardaComoDecimal()
+        Dim raiz = PriviTixProcesoTests.PrepararSesion()
+        Dim archivo = Path.Combine(raiz, "tiposiva.xml")
+        File.WriteAllBytes(archivo, PriviTix.My.Resources.Resources.tiposiva)
+        Assert.Equal(0, CUserFact.m_Configuracion.CambiarXMLConfigImpuestos(archivo))
+        CUserFact.ColTiposIVA = M_Utilidades.ObtenerColTiposIVA()
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Dim pregunta As New Timer With {.Interval = 100}
+        AddHandler pregunta.Tick, Sub()
+                                      For Each m In FormulariosAbiertos().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+                                          m.DialogResult = DialogResult.Yes
+                                      Next
+                                  End Sub
+        Try
+            Using f As New FrmTiposIVA()
+                f.Show()
+                Dim txt = f.pnTipoIvas.Controls.OfType(Of TextBox)().First(Function(t) TypeOf t.Tag Is CTipoIva)
+                Dim tipo = DirectCast(txt.Tag, CTipoIva)
+                ' A period of this rate already starts today; the user types 10.5 and answers Yes.
+                tipo.ColAgrFechasIVA.Add(Today, Today.AddYears(1), 7)
+                txt.Text = "10.5"
+                pregunta.Start()
+                GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(txt, {EventArgs.Empty})
+                Assert.Equal(10.5, tipo.ValorActual())
+                Assert.Single(tipo.ColAgrFechasIVA.Where(Function(p) p.FechaInicio = Today))
+            End Using
+        Finally
+            pregunta.Stop()
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FrmAgrFechaIVA_InicioPosteriorDejaElFinDelPeriodo()
+        Dim tipo As New CTipoIva("Reducido", 10, New ColTiposIVA("PRU", "Prueba"))
+        Dim periodo = tipo.ColAgrFechasIVA.First()
+        Dim fin = periodo.FechaFin
+        Using f As New FrmAgrFechaIVA(tipo)
+            Dim inicio = f.pnFechas.Controls.OfType(Of DateTimePicker)().First(Function(d) d.Tag Is periodo)
+            inicio.Value = New Date(2020, 1, 1)
+            GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(inicio, {EventArgs.Empty})
+        End Using
+        Assert.Equal(New Date(2020, 1, 1), periodo.FechaInicio)
+        Assert.Equal(fin, periodo.FechaFin)
+    End Sub
 End Class
