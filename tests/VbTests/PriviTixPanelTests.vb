@@ -90,4 +90,23 @@ Public Class PriviTixPanelTests
             Assert.True(panel.Visible)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Panel_ConPeriodosCerradosElProcesadoSigueDeshabilitadoAlVolver()
+        M_Global.NivelLicencia = ENivelLicencia.Completa
+        Dim gestion = CUserFact.m_Configuracion.GestionPeriodosCerrados
+        CUserFact.m_Configuracion.GestionPeriodosCerrados = 1
+        EstadoLicencia.DeboBloquearLaIUDeProcesadoDeDocumentos = True
+        Try
+            Using panel As New FrmPanel()
+                panel.Show()
+                ' Opened from the tray menu entry, which closed-period management leaves enabled.
+                PriviTixComTests.CerrandoMensajes(Sub() panel.AbrirControlFacturas())
+                Assert.False(panel.CmdProcesarFact.Enabled)
+                Assert.False(panel.pctProcesarFact.Enabled)
+            End Using
+        Finally
+            CUserFact.m_Configuracion.GestionPeriodosCerrados = gestion
+        End Try
+    End Sub
 End Class
