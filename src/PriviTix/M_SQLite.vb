@@ -406,6 +406,7 @@ Module M_SQLite
     ''' </summary>
     Public Function ExportarCExpABd() As Boolean
         Dim dbConnection As SQLiteConnection = Nothing
+        Dim dbTransaction As SQLiteTransaction = Nothing
         Dim dbCommand As SQLiteCommand
         Dim sqlReader As SQLiteDataReader
         Dim sql As String = ""
@@ -432,9 +433,10 @@ Module M_SQLite
             dbConnection = New SQLiteConnection("data source='" & rutadbConnection & "';Binary GUID=False;Version=3;")
             dbConnection.Open()
             CrearTablas(dbConnection)
+            dbTransaction = dbConnection.BeginTransaction()
             dbCommand = dbConnection.CreateCommand()
-            ' This delete also runs before the XML nodes are read. An error during the inserts
-            ' returns False and leaves the table only partly rebuilt.
+            ' This delete also runs before the XML nodes are read, in the same transaction as the
+            ' inserts, so an error during the inserts returns False and keeps the earlier rows.
             dbCommand.CommandText = "DELETE FROM CuentasExplotacion WHERE Id > 0"
             sqlReader = dbCommand.ExecuteReader()
             sqlReader.Close()
@@ -442,7 +444,7 @@ Module M_SQLite
                 If (doc.HasChildNodes) Then
                     Dim xnl As Xml.XmlNodeList
                     ' The root element must be named CUENTASEXPLOTACION. If it is missing, the
-                    ' exception comes after the table has been emptied.
+                    ' exception comes after the delete, which is then rolled back.
                     xnl = doc.Item("CUENTASEXPLOTACION").ChildNodes
                     Dim cont As Integer = 0
 
@@ -472,9 +474,11 @@ Module M_SQLite
                 End If
 
             End If
+            dbTransaction.Commit()
         Catch ex As Exception
             Return False
         Finally
+            If dbTransaction IsNot Nothing Then dbTransaction.Dispose()
             If dbConnection IsNot Nothing Then dbConnection.Close()
         End Try
         Return True
