@@ -35,6 +35,24 @@ Public Class PriviTixExportTests
         Assert.Equal({"A00000000", "99999999R"}, cuentas.Select(Function(x) x.NIF & "").ToArray())
         Assert.Equal("Madrid", cuentas.Item("A00000000").Ciudad)
     End Sub
+
+    <Fact>
+    Public Sub ExportarABd_UnNodoSinAtributoDejaLasFilasQueHabia()
+        Dim dir = Preparar()
+        Dim c = CUserFact.m_Configuracion
+        c.BBDDConfig = Path.Combine(dir, "bbddDigifactin.db")
+        Assert.True(M_SQLite.ExportarProveedoresABd())
+        Assert.True(M_SQLite.ExportarCExpABd())
+        ' A first node without its nif makes each rebuild fail after the table's delete.
+        File.WriteAllText(c.XMLConfigProveedores, File.ReadAllText(c.XMLConfigProveedores).Replace("<PROVEEDORES>", "<PROVEEDORES><PROVEEDOR nombre=""Sin Nif"" />"))
+        File.WriteAllText(c.XMLConfigCuentasExplotacion, File.ReadAllText(c.XMLConfigCuentasExplotacion).Replace("<CUENTASEXPLOTACION>", "<CUENTASEXPLOTACION><CUENTAEXPLOTACION nombre=""Sin Nif"" />"))
+
+        Assert.False(M_SQLite.ExportarProveedoresABd())
+        Assert.False(M_SQLite.ExportarCExpABd())
+
+        Assert.Equal(2, M_SQLite.ObtenerProveedoresBBDD().Count)
+        Assert.Equal(2, M_SQLite.ObtenerCuentasExplotacionBBDD().Count)
+    End Sub
 End Class
 
 <Collection("PriviTix")>
