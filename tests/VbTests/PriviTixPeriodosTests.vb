@@ -437,4 +437,15 @@ Public Class PriviTixPeriodosTests
         Assert.Equal("2024-04--06", M_Utilidades.PeriodoACarpeta(trimestral, 6, 2024))
         Assert.Equal("2024-10--12", M_Utilidades.PeriodoACarpeta(trimestral, "12,2024"))
     End Sub
+
+    <Fact>
+    Public Sub FrmPeriodosLiquidacion_SinCuentasAbreConSuAyudaYSinEnvioAPlugins()
+        Preparar()
+        CUserFact.m_CuentasExplotacion = New ColCuentasExplotacion()
+        CUserFact.m_Configuracion.ExtenderPlugins = 0
+        Using f As New FrmPeriodosLiquidacion()
+            Assert.NotEqual("", f.rtBInfo.Text.Trim())
+            Assert.False(f.btnEnviarPlug.Enabled)
+        End Using
+    End Sub
 End Class
