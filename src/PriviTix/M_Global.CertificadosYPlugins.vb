@@ -58,6 +58,7 @@ Partial Module M_Global
         EsperaPlainMostrada.Reset()
         Espera.Start()
         EsperaPlainMostrada.WaitOne()
+        Return True
     End Function
 
     Public Function ComenzarEsperaPlain(ByVal text As String, Optional ByVal text1 As String = "") As Boolean
@@ -302,11 +303,15 @@ Partial Module M_Global
             Try
                 ' This exclusive file acts as a lock between processes. Opening with
                 ' FileShare.None makes a second opener get an IOException, and that case is
-                ' retried at once with no delay. Any other error aborts. The lock is taken before
+                ' retried at once with no delay. A missing folder or any other error aborts. The lock is taken before
                 ' CertAceptados.xml is read, so two writers cannot each load the list and then
                 ' overwrite the other's new entry.
                 flagFS = File.Open(Path.Combine(DirectorioConfiguracionUsuario, C_Flag_CertAceptados), FileMode.Create, FileAccess.ReadWrite, FileShare.None)
                 bFileError = False
+
+            Catch ex As DirectoryNotFoundException
+                DLLCOM.CUserFact.MensajesError = ex.Message
+                Return False
 
             Catch ex As IOException
                 bFileError = True
@@ -348,10 +353,10 @@ Partial Module M_Global
             oNodo.AppendChild(oXDoc.CreateElement("USUARIO"))
             oNodo.AppendChild(oXDoc.CreateElement("FECHA"))
             oNodo.Item("RUTA").InnerText = rutaCertificado
-            oNodo.Item("FECHA").InnerText = Format(Now, "yyyy-MM-ddTH:m:ss.fff+01:00") ' v2 Zona horaria.
+            oNodo.Item("FECHA").InnerText = Format(Now, "yyyy-MM-ddTH:m:ss.fffzzz") ' v2 Zona horaria.
             ' This value is the reference passed to FirmarXML and VerificarXML. It goes down to
             ' milliseconds so that each new entry gets its own Id within the file.
-            Dim Id As String = Format(Now, "yyyyMMddTHmssfff")
+            Dim Id As String = Format(Now, "yyyyMMddTHHmmssfff")
 
             oNodo.Attributes.Append(oXDoc.CreateAttribute("Id"))
             oNodo.Attributes("Id").Value = Id
@@ -645,8 +650,11 @@ Partial Module M_Global
                 ColAdj.Add(ItemAdj3)
             End If
 
-            DLLCOM.CUserFact.oGestorPlugins.CargarDocumento(Factura.RutaDocumento, ColAdj)
-            DLLCOM.CUserFact.oGestorPlugins.LogOut()
+            Try
+                DLLCOM.CUserFact.oGestorPlugins.CargarDocumento(Factura.RutaDocumento, ColAdj)
+            Finally
+                DLLCOM.CUserFact.oGestorPlugins.LogOut()
+            End Try
 
         Catch ex As Exception
             Log(ex.ToString())
@@ -676,8 +684,11 @@ Partial Module M_Global
             coladjun.Add(AdjunItem)
 
 
-            DLLCOM.CUserFact.oGestorPlugins.CargarDocumento(auxRutaDoc, coladjun)
-            DLLCOM.CUserFact.oGestorPlugins.LogOut()
+            Try
+                DLLCOM.CUserFact.oGestorPlugins.CargarDocumento(auxRutaDoc, coladjun)
+            Finally
+                DLLCOM.CUserFact.oGestorPlugins.LogOut()
+            End Try
 
 
         Catch ex As Exception
@@ -724,12 +735,13 @@ Partial Module M_Global
                 ' to do.
                 ItemAdj.Texto = "DeleteDocument"
                 ColAdj2.Add(ItemAdj)
-                Dim pResult = DLLCOM.CUserFact.oGestorPlugins.CargarDocumento(pathInd_TF, ColAdj2)
-
-
-                '    SI SE PIDE MARCAR COMO PROCESADO COMO PROPIEDADES, SE CREAN EN CItem.Valor del item texto "Mark As Processed" el valor expresado, si no quiere marcar como procesado valor = "0",
-                '                 si quiere marcar como procesado valor = "1". Si no lo necesita que no se meta en la propiedades del item VALOR. Otro item podria ser Delete Document.
-                DLLCOM.CUserFact.oGestorPlugins.LogOut()
+                Try
+                    Dim pResult = DLLCOM.CUserFact.oGestorPlugins.CargarDocumento(pathInd_TF, ColAdj2)
+                Finally
+                    '    SI SE PIDE MARCAR COMO PROCESADO COMO PROPIEDADES, SE CREAN EN CItem.Valor del item texto "Mark As Processed" el valor expresado, si no quiere marcar como procesado valor = "0",
+                    '                 si quiere marcar como procesado valor = "1". Si no lo necesita que no se meta en la propiedades del item VALOR. Otro item podria ser Delete Document.
+                    DLLCOM.CUserFact.oGestorPlugins.LogOut()
+                End Try
                 Return True
             End If
         Catch ex As Exception
@@ -746,9 +758,12 @@ Partial Module M_Global
                 DLLCOM.CUserFact.oGestorPlugins.LoginUsuario(Conectores, CodUsuario)
             End If
 
-            DLLCOM.CUserFact.oGestorPlugins.CargarDocumento(Doc, ColAdj)
-            'NO SE LE PASA NINGUN TIPO DE DOCUMENTO A ENVIAR
-            DLLCOM.CUserFact.oGestorPlugins.LogOut()
+            Try
+                DLLCOM.CUserFact.oGestorPlugins.CargarDocumento(Doc, ColAdj)
+                'NO SE LE PASA NINGUN TIPO DE DOCUMENTO A ENVIAR
+            Finally
+                DLLCOM.CUserFact.oGestorPlugins.LogOut()
+            End Try
 
 
         Catch ex As Exception
