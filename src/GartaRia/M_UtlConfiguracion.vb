@@ -91,9 +91,9 @@ Public Module M_UtlConfiguracion
                 Try
                     xdoc.Load(System.IO.Path.Combine(Carpeta, "Propiedades.xml"))
                 Catch ex As Exception
-                    ' An unreadable file is replaced by an empty document, and the save below
-                    ' overwrites it, dropping every stored property.
-                    xdoc.LoadXml("<PROPIEDADES></PROPIEDADES>")
+                    ' An unreadable file is left untouched and nothing is saved.
+                    Log(Carpeta, ex)
+                    Return False
                 End Try
             End If
 
@@ -132,7 +132,8 @@ Public Module M_UtlConfiguracion
                 Try
                     xdoc.Load(System.IO.Path.Combine(Carpeta, "Propiedades.xml"))
                 Catch ex As Exception
-                    xdoc.LoadXml("<PROPIEDADES></PROPIEDADES>")
+                    Log(Carpeta, ex)
+                    Return False
                 End Try
             End If
 
