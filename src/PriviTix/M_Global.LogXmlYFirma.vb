@@ -42,11 +42,14 @@ Partial Module M_Global
 
         ' The flag file opened with FileShare.None works as a lock across processes. An
         ' IOException means another writer holds it, so this retries with no delay and no limit.
-        ' Any other error gives up without writing anything.
+        ' A missing folder or any other error gives up without writing anything.
         Do
             Try
                 fi = File.Open(Path.Combine(DirectorioConfiguracionUsuario(), C_Flag_ArchivoLogXML), FileMode.Create, FileAccess.ReadWrite, FileShare.None)
                 flgInUse = False
+            Catch ex As DirectoryNotFoundException
+                CUserFact.MensajesError = ex.Message
+                Exit Sub
             Catch ex As IOException
                 flgInUse = True
             Catch ex As Exception
@@ -358,19 +361,19 @@ Partial Module M_Global
                             ' The configured URL and token are joined into raw XML text. If that
                             ' text does not parse, LoadXml throws and the catch writes a
                             ' local-time entry instead.
-                            docTime.LoadXml("<IN><Web_TimeStampService>" & CUserFact.m_Configuracion.WebSelladoTiempo & "</Web_TimeStampService><TimeStamp>" & Format(st.Fecha, "yyyy-MM-ddTH:m:ss.fff+01:00") & "</TimeStamp><base64_TimeStampToken>" & st.B64_TimeStampToken & "</base64_TimeStampToken></IN>")
+                            docTime.LoadXml("<IN><Web_TimeStampService>" & CUserFact.m_Configuracion.WebSelladoTiempo & "</Web_TimeStampService><TimeStamp>" & Format(st.Fecha, "yyyy-MM-ddTHH:mm:ss.fffzzz") & "</TimeStamp><base64_TimeStampToken>" & st.B64_TimeStampToken & "</base64_TimeStampToken></IN>")
                         Catch
-                            docTime.LoadXml("<IN><TimeStamp>" & Format(Now, "yyyy-MM-ddTH:m:ss.fff+01:00") & "</TimeStamp></IN>")
+                            docTime.LoadXml("<IN><TimeStamp>" & Format(Now, "yyyy-MM-ddTHH:mm:ss.fffzzz") & "</TimeStamp></IN>")
                         End Try
 
                     Else
-                        docTime.LoadXml("<IN><TimeStamp>" & Format(Now, "yyyy-MM-ddTH:m:ss.fff+01:00") & "</TimeStamp></IN>")
+                        docTime.LoadXml("<IN><TimeStamp>" & Format(Now, "yyyy-MM-ddTHH:mm:ss.fffzzz") & "</TimeStamp></IN>")
                     End If
                 Case 1
                     Call SincronizarConROA()
-                    docTime.LoadXml("<IN><TimeStamp>" & Format(Now, "yyyy-MM-ddTH:m:ss.fff+01:00") & "</TimeStamp></IN>")
+                    docTime.LoadXml("<IN><TimeStamp>" & Format(Now, "yyyy-MM-ddTHH:mm:ss.fffzzz") & "</TimeStamp></IN>")
                 Case 0
-                    docTime.LoadXml("<IN><TimeStamp>" & Format(Now, "yyyy-MM-ddTH:m:ss.fff+01:00") & "</TimeStamp></IN>")
+                    docTime.LoadXml("<IN><TimeStamp>" & Format(Now, "yyyy-MM-ddTHH:mm:ss.fffzzz") & "</TimeStamp></IN>")
             End Select
 
             Dim dObj As System.Security.Cryptography.Xml.DataObject = New System.Security.Cryptography.Xml.DataObject()
