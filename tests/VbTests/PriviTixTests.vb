@@ -178,4 +178,33 @@ Public Class PriviTixTests
         Assert.Null(fallo)
         Assert.True(espera.IsDisposed)
     End Sub
+
+    ''' <summary>A chassis number after a colon and before a line break is stored without those delimiters.</summary>
+    <Fact>
+    Public Sub ExtraerNumBastidor_GuardaElNumeroSinSusDelimitadores()
+        Assert.True(M_Global.ExtraerNumBastidor("Bastidor:WVWZZZ1JZ3W386752" & vbCrLf))
+        Assert.Equal("WVWZZZ1JZ3W386752", M_Global.BuscarMejorBastidor())
+    End Sub
+
+    ''' <summary>A connector's result row without the connector's name is still built.</summary>
+    <Fact>
+    Public Sub UCEnviadosPlugin_FilaDeUnResultadoSinNombreDeConector()
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml("<CONECTOR exito=""0""/>")
+        Using fila As New UCEnviadosPlugin(doc.DocumentElement, CType(Nothing, CFactura), False)
+            Assert.Equal("No Enviado - ", fila.lbPlugin.Text)
+        End Using
+    End Sub
+
+    ''' <summary>A destination name with an upper-case extension that already exists gets a new name.</summary>
+    <Fact>
+    Public Sub GetRutaPdfCertificado_NoDevuelveUnPdfEnMayusculasQueYaExiste()
+        Dim carpeta As String = IO.Path.Combine(IO.Path.GetTempPath(), "PriviTixTests_" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(carpeta)
+        Dim existente As String = IO.Path.Combine(carpeta, "FACTURA.PDF")
+        IO.File.WriteAllText(existente, "")
+        Dim ruta As String = New ProcesarArchivoHotFolderHelper().GetRutaPdfCertificado("FC", carpeta, "FACTURA.PDF")
+        Assert.NotEqual(existente, ruta)
+        Assert.False(IO.File.Exists(ruta))
+    End Sub
 End Class
