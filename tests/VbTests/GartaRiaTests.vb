@@ -111,4 +111,14 @@ Public Class GartaRiaTests
             Threading.Thread.CurrentThread.CurrentCulture = cultura
         End Try
     End Sub
+
+    ''' <summary>A Propiedades.xml that does not load (half written) is not overwritten by the next property.</summary>
+    <Fact>
+    Public Sub ColocarPropConfig_NoSobrescribeUnArchivoQueNoSeLee()
+        Dim carpeta As String = CarpetaTemporal()
+        Dim archivo As String = IO.Path.Combine(carpeta, "Propiedades.xml")
+        IO.File.WriteAllText(archivo, "<PROPIEDADES><PROPIEDAD name=""ruta"" valor=""datos""/>")
+        Assert.False(ColocarPropConfig(carpeta, "v", "x"))
+        Assert.Equal("<PROPIEDADES><PROPIEDAD name=""ruta"" valor=""datos""/>", IO.File.ReadAllText(archivo))
+    End Sub
 End Class
