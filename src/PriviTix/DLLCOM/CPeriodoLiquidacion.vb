@@ -1168,12 +1168,12 @@ Public Class CPeriodoLiquidacion
                     xmlPeriodoCerrado.LoadXml(My.Resources.PeriodoCerrado)
                 End If
 
-                ' The closing id is the local time with unpadded hour and minute. For example, 9 h
-                ' 5 min 4 s 123 ms gives "T9504123" after the eight date digits, so ids have no
-                ' fixed width. The same value is used as the CIERRE id, as the cierre stamp of
+                ' The closing id is the local time with padded hour and minute. For example, 9 h
+                ' 5 min 4 s 123 ms gives "T090504123" after the eight date digits. The same value
+                ' is used as the CIERRE id, as the cierre stamp of
                 ' every entry signed now, and as the reference passed to FirmarXML and
                 ' VerificarXML.
-                Dim horaCierre As String = Format(Now, "yyyyMMddTHmssfff")
+                Dim horaCierre As String = Format(Now, "yyyyMMddTHHmmssfff")
                 Dim nodCierre As XmlNode = xmlPeriodoCerrado.DocumentElement.AppendChild(xmlPeriodoCerrado.CreateElement("CIERRE"))
                 nodCierre.Attributes.Append(xmlPeriodoCerrado.CreateAttribute("id"))
                 nodCierre.Attributes("id").Value = horaCierre
