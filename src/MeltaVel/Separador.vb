@@ -1255,7 +1255,7 @@ Public Class Separador
                 pitch = FreeImage.GetPitch(FImg_copy)
                 c = 0
                 ptr = FreeImage.GetBits(FImg_copy)
-                ReDim bits_vec(height * pitch) : Marshal.Copy(ptr, bits_vec, 0, height * pitch)
+                ReDim bits_vec(height * pitch - 1) : Marshal.Copy(ptr, bits_vec, 0, height * pitch)
                 ' Counts bytes, not pixels. After thresholding each byte holds eight 1-bit pixels,
                 ' and a byte counts as ink when any of its bits is ink. Padding bytes inside the
                 ' pitch are counted too.
@@ -1273,6 +1273,9 @@ Public Class Separador
             End If
         Catch e As Exception
             Return False
+        Finally
+            If Not FImg_copy.IsNull Then FreeImage.Unload(FImg_copy)
+            If Not T_img.IsNull AndAlso T_img <> FImg Then FreeImage.Unload(T_img)
         End Try
         Return False
     End Function
