@@ -150,4 +150,14 @@ Public Class QuabetraTests
         Alimentador({Banda}, {Texto}, {Banda}, {Texto})
         EnEspañol(Sub() Assert.Equal(9, sd.AdquirirLoteCertificar(0, pfx, "prueba", False, Nothing, tiffs, pdfs)))
     End Sub
+
+    <Fact>
+    Public Sub AdquirirLoteCodigoDeBarras_ElDocumentoLlevaUnaSolaExtensionTif()
+        Dim carpeta As String = Alimentador(CodigoDeBarras("FACTURA-3"), {Texto})
+        Dim tiffs() As String = Nothing, pdfs() As String = Nothing
+        Dim sd As ScanDoc = EscanerValidado()
+        sd.PaginaSeparacionCodigoDeBarras = True
+        EnEspañol(Sub() Assert.Equal(0, sd.AdquirirLoteCodigoDeBarras(0, tiffs, pdfs, "", Nothing, IO.Path.Combine(carpeta, "salida"), False)))
+        Assert.Equal({IO.Path.Combine(carpeta, "salida", "FACTURA-3.tif")}, tiffs)
+    End Sub
 End Class
