@@ -57,4 +57,41 @@ Public Class QuameTraSchedulerTests
         Assert.Contains("archivos-digigen-v1", File.ReadAllText(Directory.GetFiles(mensajes, "*_EnviarMensajeSync_*").Single()))
     End Sub
 
+    <Fact>
+    Public Sub DigiGenTask_ResendsAReportTheMensajeroDidNotTake()
+        NuevaConfiguracion()
+        LicenceAgentEnvironment.Prepare()
+        Dim clave = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\LorvivexDigigen_is1"
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(clave).SetValue("DisplayVersion", "4.2.1")
+        Dim datos = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Lorvivex")
+        Directory.CreateDirectory(datos)
+        File.Delete(Path.Combine(datos, "QuameTra", "Data", "DigiGenConfInfo.xml"))
+        Dim mensajes = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "men_" & Guid.NewGuid.ToString("N"))).FullName
+        Dim puerto = New Random().Next(20000, 40000)
+        Dim proxy = Net.WebRequest.DefaultWebProxy
+        Dim tarea As New DigiGenEnPrueba
+        Try
+            Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & puerto)
+            Record.Exception(Sub() tarea.Ejecutar()) ' the service is not up yet: the report is not taken
+            Dim servidor As New Mensajero.Servidor(puerto, mensajes)
+            servidor.Iniciar()
+            Try
+                tarea.Ejecutar() ' next run, the service is back and the sources have not changed
+            Finally
+                servidor.Detener()
+            End Try
+        Finally
+            Net.WebRequest.DefaultWebProxy = proxy
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(clave, False)
+        End Try
+        Assert.Contains("archivos-digigen-v1", File.ReadAllText(Directory.GetFiles(mensajes, "*_EnviarMensajeSync_*").Single()))
+    End Sub
+
+    Private Class DigiGenEnPrueba
+        Inherits QuameTra.Scheduler.ArchivosDigGenTask
+        Sub Ejecutar()
+            DoRealWork()
+        End Sub
+    End Class
+
 End Class
