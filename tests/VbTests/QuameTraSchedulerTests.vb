@@ -94,4 +94,30 @@ Public Class QuameTraSchedulerTests
         End Sub
     End Class
 
+    <Fact>
+    Public Sub AdditionalFilesTask_LeavesNoTemporaryList()
+        Dim dir = NuevaConfiguracion()
+        Directory.CreateDirectory(Path.Combine(dir, "instalar", "Archivos_Adicionales"))
+        File.WriteAllText(Path.Combine(dir, "archivos-adicionales.xml"), "<ARCHIVOS_ADICIONALES/>")
+        Dim srv = Servidor(dir)
+        Dim proxy = Net.WebRequest.DefaultWebProxy
+        Dim antes = Directory.GetFiles(Path.GetTempPath(), "*.xml")
+        Try
+            Net.WebRequest.DefaultWebProxy = New Net.WebProxy($"http://127.0.0.1:{srv.Port}", True)
+            Call New ArchivosAdicionalesEnPrueba().Ejecutar()
+
+            Assert.Empty(Directory.GetFiles(Path.GetTempPath(), "*.xml").Except(antes))
+        Finally
+            Net.WebRequest.DefaultWebProxy = proxy
+            srv.Stop()
+        End Try
+    End Sub
+
+    Private Class ArchivosAdicionalesEnPrueba
+        Inherits QuameTra.Scheduler.ArchivosAdicionalesTask
+        Sub Ejecutar()
+            DoRealWork()
+        End Sub
+    End Class
+
 End Class
