@@ -24,16 +24,18 @@ Friend Class MessageSender
     ''' </summary>
     Public Function ComunicationProcess(ByRef xmlResultado As String) As Boolean
         xmlResultado = ""
+        Dim factoria As ServiceModel.ChannelFactory(Of MensajeroT.IntnMensajero) = Nothing
         Try
             Dim mensaje As New MensajeroT.obmezaMensaje With {
                 .TipoMensaje = "digifactin-estado",
                 .TextData = JsonConvert.SerializeObject(New DigiFactInMessageCreator().CreateDigiFactInMessage())}
-            Dim factoria As New ServiceModel.ChannelFactory(Of MensajeroT.IntnMensajero)(New ServiceModel.BasicHttpBinding(), New ServiceModel.EndpointAddress(UrlMensajero))
+            factoria = New ServiceModel.ChannelFactory(Of MensajeroT.IntnMensajero)(New ServiceModel.BasicHttpBinding(), New ServiceModel.EndpointAddress(UrlMensajero))
             Dim respuesta As MensajeroT.obmezaMensaje = factoria.CreateChannel().Enviar_y_Recibir(mensaje)
             factoria.Close()
             If respuesta IsNot Nothing AndAlso respuesta.XMLData IsNot Nothing Then xmlResultado = respuesta.XMLData
             Return True
         Catch ex As Exception
+            If factoria IsNot Nothing Then factoria.Abort()
             Log(ex)
             Return False
         End Try
