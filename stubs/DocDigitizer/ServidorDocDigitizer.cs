@@ -41,7 +41,8 @@ namespace DocDigitizer
             var req = ctx.Request;
             string ruta = req.Url.AbsolutePath.TrimEnd('/');
             string auth = req.Headers["Authorization"] ?? "";
-            if (!auth.StartsWith("API_KEY ") || auth.Length <= 8)
+            // The original's link (content_href) is fetched without the key, as the program does.
+            if (!ruta.EndsWith("/original") && (!auth.StartsWith("API_KEY ") || auth.Length <= 8))
             {
                 Responder(ctx, 401, "{\"status\":401,\"detail\":\"Invalid API key\"}");
                 return;

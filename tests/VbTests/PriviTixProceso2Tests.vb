@@ -36,8 +36,9 @@ Public Class PriviTixProceso2Tests
         Return p
     End Function
 
-    <Fact>
-    Public Sub DocDigitizer_DescargaLaFacturaEnviadaYLaCargaDesdeSuXml()
+    ''' <summary>Without the sent file, the original is downloaded in the same pass and its invoice loads.</summary>
+    <Theory, InlineData(False), InlineData(True)>
+    Public Sub DocDigitizer_DescargaLaFacturaEnviadaYLaCargaDesdeSuXml(sinOriginal As Boolean)
         Dim raiz = PriviTixProcesoTests.PrepararSesion()
         Using servidor = New DocDigitizer.ServidorDocDigitizer(PuertoLibre()).Iniciar()
             CUserFact.m_Configuracion.DocDigitizerUrl = servidor.Url.TrimEnd("/"c)
@@ -57,13 +58,17 @@ Public Class PriviTixProceso2Tests
             Dim desde = Date.Now.AddMinutes(-1)
             Assert.Equal(202, Esperar(ComDocDigitizer.EnvioDocDigitizer({tif}, CUserFact.m_Configuracion.DocDigitizerUrl, "clave", CUserFact.m_Configuracion.BBDDConfig)).Estado)
 
+            If sinOriginal Then
+                File.Delete(tif)
+                Directory.CreateDirectory(Path.Combine(CUserFact.m_Configuracion.NoProcesadas, "Factura Certificada"))
+            End If
             Using frm As New FrmDocDigitizer
                 ' The test thread runs no message loop: the awaits go on in the pool.
                 Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
                 Dim facturas = Esperar(frm.ObtenerDocumentosAsync(desde))
                 Assert.Equal(1, facturas.Count)
                 Dim fac As CFactura = facturas.ArrayFacturas(0)
-                Assert.Equal(tif, fac.RutaDocumento)
+                Assert.Equal(If(sinOriginal, Path.ChangeExtension(fac.RutaDocumento, "tiff"), tif), fac.RutaDocumento)
                 Assert.Equal("B11111119", fac.CuentaExplotacion.NIF)
                 Assert.Equal("F-2024-0153", fac.NumeroFactura)
                 Assert.Equal(PriviTixProcesoTests.NifProveedor, fac.Proveedor.NIF)
