@@ -2690,10 +2690,8 @@ Namespace DLLCOM
                     xmlFactura = New XmlDocument
                     xmlFactura.LoadXml(My.Resources.modFactura)
                     xmlFactura.DocumentElement.SelectSingleNode("//CABECERA/RECEPTOR").InnerText = CuentaExplotacion.NIF
-                    ' The "+01:00" offset is a literal. The times are the machine's local clock
-                    ' whatever its time zone, and H and m are not zero-padded.
-                    xmlFactura.DocumentElement.SelectSingleNode("//CABECERA/FECHA_DIGITALIZACION").InnerText = Format(IO.File.GetCreationTime(rutaAGuardarTemp), "yyyy-MM-ddTH:m:ss.fff+01:00")
-                    xmlFactura.DocumentElement.SelectSingleNode("//CABECERA/FECHA_REGISTRO").InnerText = Format(Now, "yyyy-MM-ddTH:m:ss.fff+01:00")
+                    xmlFactura.DocumentElement.SelectSingleNode("//CABECERA/FECHA_DIGITALIZACION").InnerText = Format(IO.File.GetCreationTime(rutaAGuardarTemp), "yyyy-MM-ddTHH:mm:ss.fffzzz")
+                    xmlFactura.DocumentElement.SelectSingleNode("//CABECERA/FECHA_REGISTRO").InnerText = Format(Now, "yyyy-MM-ddTHH:mm:ss.fffzzz")
                     xmlFactura.DocumentElement.SelectSingleNode("//CABECERA/PERIODO").InnerText = oPeriodoLiq.Fecha
 
                     xmlFactura.DocumentElement.SelectSingleNode("//CABECERA/VERIFICADA").InnerText = CType(Comprobado, String)
