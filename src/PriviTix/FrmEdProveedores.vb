@@ -648,53 +648,10 @@ FinDeMismoNombre:
                     End If
                 Next
 
-                'activar el checkbox de páginas en el proveedor
-                Select Case prov.FactPagTotal
-                    Case "1"
-                        cmbPagina.SelectedIndex = 0
-                        lbNPagina.Visible = False
-                        txtPagTotal.Visible = False
-                    Case "-1"
-                        cmbPagina.SelectedIndex = 1
-                        lbNPagina.Visible = False
-                        txtPagTotal.Visible = False
-                    Case "2"
-                        cmbPagina.SelectedIndex = 2
-                        lbNPagina.Visible = True
-                        txtPagTotal.Visible = True
-                End Select
+                MostrarPaginaYFiltroOCR(prov)
 
                 Me.cmbTipoPersona.SelectedIndex = IIf(prov.Tipo = CEmpresa.Persona.Fisica, 1, 0)
                 Me.cmbTipoResidencia.SelectedIndex = IIf(prov.TipoResidencia = CProveedor.Residencia.Extranjero, 2, IIf(prov.TipoResidencia = CProveedor.Residencia.Residente, 0, 1))
-
-                ' Stored value 10 sits at list position 1, 0 at position 0, and n from 1 to 9 at
-                ' position n+1; for example 3 maps to index 4. The inverse mapping is used at
-                ' registration and in cmbFiltroOCR_SelectedIndexChanged. Values outside 0–10 leave
-                ' the selection unchanged.
-                Select Case prov.FiltroOCR
-                    Case 0
-                        cmbFiltroOCR.SelectedIndex = 0
-                    Case 1
-                        cmbFiltroOCR.SelectedIndex = 2
-                    Case 2
-                        cmbFiltroOCR.SelectedIndex = 3
-                    Case 3
-                        cmbFiltroOCR.SelectedIndex = 4
-                    Case 4
-                        cmbFiltroOCR.SelectedIndex = 5
-                    Case 5
-                        cmbFiltroOCR.SelectedIndex = 6
-                    Case 6
-                        cmbFiltroOCR.SelectedIndex = 7
-                    Case 7
-                        cmbFiltroOCR.SelectedIndex = 8
-                    Case 8
-                        cmbFiltroOCR.SelectedIndex = 9
-                    Case 9
-                        cmbFiltroOCR.SelectedIndex = 10
-                    Case 10
-                        cmbFiltroOCR.SelectedIndex = 1
-                End Select
 
 
                 ' Values other than 0 and 1 leave the checkbox as it was. The same holds for the
@@ -896,45 +853,7 @@ FinDeMismoNombre:
                     End If
                 Next
 
-                Select Case prov.FactPagTotal
-                    Case "1"
-                        cmbPagina.SelectedIndex = 0
-                        lbNPagina.Visible = False
-                        txtPagTotal.Visible = False
-                    Case "-1"
-                        cmbPagina.SelectedIndex = 1
-                        lbNPagina.Visible = False
-                        txtPagTotal.Visible = False
-                    Case "2"
-                        cmbPagina.SelectedIndex = 2
-                        lbNPagina.Visible = True
-                        txtPagTotal.Visible = True
-                End Select
-
-                Select Case prov.FiltroOCR
-                    Case 0
-                        cmbFiltroOCR.SelectedIndex = 0
-                    Case 1
-                        cmbFiltroOCR.SelectedIndex = 2
-                    Case 2
-                        cmbFiltroOCR.SelectedIndex = 3
-                    Case 3
-                        cmbFiltroOCR.SelectedIndex = 4
-                    Case 4
-                        cmbFiltroOCR.SelectedIndex = 5
-                    Case 5
-                        cmbFiltroOCR.SelectedIndex = 6
-                    Case 6
-                        cmbFiltroOCR.SelectedIndex = 7
-                    Case 7
-                        cmbFiltroOCR.SelectedIndex = 8
-                    Case 8
-                        cmbFiltroOCR.SelectedIndex = 9
-                    Case 9
-                        cmbFiltroOCR.SelectedIndex = 10
-                    Case 10
-                        cmbFiltroOCR.SelectedIndex = 1
-                End Select
+                MostrarPaginaYFiltroOCR(prov)
 
                 Me.cmbTipoPersona.SelectedIndex = IIf(prov.Tipo = CEmpresa.Persona.Fisica, 1, 0)
                 Me.cmbTipoResidencia.SelectedIndex = IIf(prov.TipoResidencia = CProveedor.Residencia.Extranjero, 2, IIf(prov.TipoResidencia = CProveedor.Residencia.Residente, 0, 1))
@@ -2499,6 +2418,53 @@ terminoCodigoSubPrograma:
             End If
         End If
         SetTextboxNotNull(txtPorcentajeRetencion)
+    End Sub
+
+    ''' <summary>Shows the supplier's page setting and OCR filter in their combos.</summary>
+    Private Sub MostrarPaginaYFiltroOCR(prov As CProveedor)
+        'activar el checkbox de páginas en el proveedor
+        Select Case prov.FactPagTotal
+            Case "1"
+                cmbPagina.SelectedIndex = 0
+                lbNPagina.Visible = False
+                txtPagTotal.Visible = False
+            Case "-1"
+                cmbPagina.SelectedIndex = 1
+                lbNPagina.Visible = False
+                txtPagTotal.Visible = False
+            Case "2"
+                cmbPagina.SelectedIndex = 2
+                lbNPagina.Visible = True
+                txtPagTotal.Visible = True
+        End Select
+        ' Stored value 10 sits at list position 1, 0 at position 0, and n from 1 to 9 at
+        ' position n+1; for example 3 maps to index 4. The inverse mapping is used at
+        ' registration and in cmbFiltroOCR_SelectedIndexChanged. Values outside 0–10 leave
+        ' the selection unchanged.
+        Select Case prov.FiltroOCR
+            Case 0
+                cmbFiltroOCR.SelectedIndex = 0
+            Case 1
+                cmbFiltroOCR.SelectedIndex = 2
+            Case 2
+                cmbFiltroOCR.SelectedIndex = 3
+            Case 3
+                cmbFiltroOCR.SelectedIndex = 4
+            Case 4
+                cmbFiltroOCR.SelectedIndex = 5
+            Case 5
+                cmbFiltroOCR.SelectedIndex = 6
+            Case 6
+                cmbFiltroOCR.SelectedIndex = 7
+            Case 7
+                cmbFiltroOCR.SelectedIndex = 8
+            Case 8
+                cmbFiltroOCR.SelectedIndex = 9
+            Case 9
+                cmbFiltroOCR.SelectedIndex = 10
+            Case 10
+                cmbFiltroOCR.SelectedIndex = 1
+        End Select
     End Sub
 
     ''' <summary>
