@@ -29,7 +29,7 @@ Public Class FrmDocEnviado
 
         ' XPath 1.0 lacks ends-with, so substring tests that DirFichero ends with the file name:
         ' "C:\d\a.tif" (10) against "a.tif" (5) compares from position 6.
-        Dim xn As XmlNodeList = docEnviado.SelectNodes("//DOCUMENTO[@IdDocumento='" & Factura.NumOrden & "' and substring(@DirFichero, string-length(@DirFichero)- string-length(" & XPathLiteral(strDocsEnviados) & ") +1)=" & XPathLiteral(strDocsEnviados) & "]")
+        Dim xn As XmlNodeList = docEnviado.SelectNodes("//DOCUMENTO[@IdDocumento='" & Factura.NumOrden & "' and substring(@DirFichero, string-length(@DirFichero)- string-length(" & DLLCOM.CUserFact.LiteralXPath(strDocsEnviados) & ") +1)=" & DLLCOM.CUserFact.LiteralXPath(strDocsEnviados) & "]")
         If xn.Count = 0 Then
             lbInfo = New Label
             lbInfo.Top = 6
@@ -106,12 +106,6 @@ Public Class FrmDocEnviado
         VaciarPanel(pnDocEnviados)
         cargar()
     End Sub
-
-    Friend Shared Function XPathLiteral(ByVal s As String) As String
-        If InStr(s, "'") = 0 Then Return "'" & s & "'"
-        If InStr(s, """") = 0 Then Return """" & s & """"
-        Return "concat('" & s.Replace("'", "', ""'"", '") & "')"
-    End Function
 
     Friend Shared Sub VaciarPanel(ByVal pn As Control)
         Dim viejos(pn.Controls.Count - 1) As Control

@@ -162,7 +162,7 @@ Public Class FrmEnviaraPlugins
                 ' XPath 1.0 has no ends-with, so the suffix is compared with substring. Example:
                 ' DirFichero "C:\x\f.pdf" (10 chars) and name "f.pdf" (5 chars) compare from
                 ' position 10-5+1=6, which gives "f.pdf".
-                Dim NodosDoc As Xml.XmlNodeList = Enviados?.SelectNodes("//DOCUMENTO[@IdDocumento='" & Fact.NumOrden & "' and substring(@DirFichero, string-length(@DirFichero)- string-length(" & FrmDocEnviado.XPathLiteral(FicheroSinExt) & ") +1)=" & FrmDocEnviado.XPathLiteral(FicheroSinExt) & "]")
+                Dim NodosDoc As Xml.XmlNodeList = Enviados?.SelectNodes("//DOCUMENTO[@IdDocumento='" & Fact.NumOrden & "' and substring(@DirFichero, string-length(@DirFichero)- string-length(" & DLLCOM.CUserFact.LiteralXPath(FicheroSinExt) & ") +1)=" & DLLCOM.CUserFact.LiteralXPath(FicheroSinExt) & "]")
                 ' With Enviados Nothing, NodosDoc is Nothing too. AndAlso keeps Count from being
                 ' read, and the invoice falls through to the full send.
                 If Not Enviados Is Nothing AndAlso NodosDoc.Count > 0 Then
@@ -496,7 +496,7 @@ Public Class FrmEnviaraPlugins
         For Each Fact In Facturas
             Dim FicheroSinExt As String = IO.Path.GetFileName(Fact.RutaDocumento)
 
-            Dim NodosDoc As Xml.XmlNodeList = Enviados.SelectNodes("//DOCUMENTO[@IdDocumento='" & Fact.NumOrden & "' and substring(@DirFichero, string-length(@DirFichero)- string-length(" & FrmDocEnviado.XPathLiteral(FicheroSinExt) & ") +1)=" & FrmDocEnviado.XPathLiteral(FicheroSinExt) & "]")
+            Dim NodosDoc As Xml.XmlNodeList = Enviados.SelectNodes("//DOCUMENTO[@IdDocumento='" & Fact.NumOrden & "' and substring(@DirFichero, string-length(@DirFichero)- string-length(" & DLLCOM.CUserFact.LiteralXPath(FicheroSinExt) & ") +1)=" & DLLCOM.CUserFact.LiteralXPath(FicheroSinExt) & "]")
             If NodosDoc.Count > 0 Then
                 For Each nodoDoc As XmlNode In NodosDoc
                     Dim vEnviado As New UCGrupoEnviado(nodoDoc, Fact.Proveedor.Nombre & "-" & Fact.NumeroFactura, Fact)
