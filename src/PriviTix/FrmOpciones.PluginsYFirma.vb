@@ -23,32 +23,9 @@ Partial Class FrmOpciones
         Me.TopMost = bTopMost
 
         ' When extension is on and a connector assembly named ObmezaConectEurobits is present,
-        ' FacturaE export is forced on and its box locked. chkExtenPlugins_CheckedChanged repeats
-        ' this logic, so keep both in step.
+        ' FacturaE export is forced on and its box locked, as in chkExtenPlugins_CheckedChanged.
         If CUserFact.m_Configuracion.ExtenderPlugins = 1 Then
-            Dim cols = New ColItem
-            Dim it = New CItem
-            CUserFact.oGestorPlugins.ConectoresAsociados(cols)
-            Dim bExisteEurobits As Boolean = False
-            For Each it In cols
-                Dim rutaPlugin As String = it.Valor.Ruta.ToString()
-                ' GetAssemblyName reads the file's identity without loading it into the process.
-                ' It throws if the path is missing or not a managed assembly.
-                Dim nombreEnsamblado As AssemblyName
-                Try
-                    nombreEnsamblado = AssemblyName.GetAssemblyName(rutaPlugin)
-                Catch ex As Exception
-                    Log(ex)
-                    Continue For
-                End Try
-                ' The match is on the assembly's simple name, not the file name, so a renamed DLL
-                ' is still found. The comparison is case-sensitive.
-                If nombreEnsamblado.Name = "ObmezaConectEurobits" Then
-                    bExisteEurobits = True
-                    Exit For
-                End If
-            Next
-            If bExisteEurobits Then
+            If ExisteConectorEurobits() Then
                 CUserFact.m_Configuracion.ExportarFacturaE = 1
                 chkFormatoFacturaE.Checked = True
                 chkFormatoFacturaE.Enabled = False
@@ -57,31 +34,35 @@ Partial Class FrmOpciones
 
     End Sub
 
+    ''' <summary>True when one of the associated connectors is the ObmezaConectEurobits assembly.</summary>
+    Private Function ExisteConectorEurobits() As Boolean
+        Dim cols = New ColItem
+        Dim it = New CItem
+        CUserFact.oGestorPlugins.ConectoresAsociados(cols)
+        For Each it In cols
+            Dim rutaPlugin As String = it.Valor.Ruta.ToString()
+            ' GetAssemblyName reads the file's identity without loading it into the process.
+            ' It throws if the path is missing or not a managed assembly.
+            Dim nombreEnsamblado As AssemblyName
+            Try
+                nombreEnsamblado = AssemblyName.GetAssemblyName(rutaPlugin)
+            Catch ex As Exception
+                Log(ex)
+                Continue For
+            End Try
+            ' The match is on the assembly's simple name, not the file name, so a renamed DLL
+            ' is still found. The comparison is case-sensitive.
+            If nombreEnsamblado.Name = "ObmezaConectEurobits" Then Return True
+        Next
+        Return False
+    End Function
+
     Private Sub chkExtenPlugins_CheckedChanged(sender As Object, e As EventArgs) Handles chkExtenPlugins.CheckedChanged
         If bInicializado Then
             If chkExtenPlugins.Checked Then
                 CUserFact.m_Configuracion.ExtenderPlugins = 1
 
-                Dim cols = New ColItem
-                Dim it = New CItem
-                CUserFact.oGestorPlugins.ConectoresAsociados(cols)
-                Dim bExisteEurobits As Boolean = False
-                For Each it In cols
-                    Dim rutaPlugin As String = it.Valor.Ruta.ToString()
-                    Dim nombreEnsamblado As AssemblyName
-                    Try
-                        nombreEnsamblado = AssemblyName.GetAssemblyName(rutaPlugin)
-                    Catch ex As Exception
-                        Log(ex)
-                        Continue For
-                    End Try
-                    If nombreEnsamblado.Name = "ObmezaConectEurobits" Then
-                        bExisteEurobits = True
-                        Exit For
-                    End If
-                Next
-
-                If bExisteEurobits Then
+                If ExisteConectorEurobits() Then
                     CUserFact.m_Configuracion.ExportarFacturaE = 1
                     chkFormatoFacturaE.Checked = True
                     chkFormatoFacturaE.Enabled = False
