@@ -401,11 +401,12 @@ Module M_GestorTransaccional
                                 rutaDestFinal = M_Arrays.CreaRuta(IO.Path.Combine(rutaDestFinal, Factura.Attributes("nifproveedor").Value))
                                 rutaDestFinal = M_Arrays.CreaRuta(IO.Path.Combine(rutaDestFinal, tipoDocumento))
 
-                                Dim nombreFacturaGen = IO.Path.Combine(rutaDestFinal, Format(Now, "yyyyMMddTHmssfff"))
+                                Dim baseFacturaGen = IO.Path.Combine(rutaDestFinal, Format(Now, "yyyyMMddTHmssfff"))
+                                Dim nombreFacturaGen = baseFacturaGen
                                 Dim sufijoGen As Integer = 0
                                 Do While IO.File.Exists(nombreFacturaGen)
                                     sufijoGen += 1
-                                    nombreFacturaGen = IO.Path.Combine(rutaDestFinal, Format(Now, "yyyyMMddTHmssfff") & "_" & sufijoGen)
+                                    nombreFacturaGen = baseFacturaGen & "_" & sufijoGen
                                 Loop
 
                                 'Copiamos los archivos modificados.
