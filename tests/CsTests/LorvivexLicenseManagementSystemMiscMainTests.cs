@@ -11,7 +11,7 @@ namespace CsTests
 {
     // The licence agent's Misc library (017): machine id, hashes, 3DES, serializer and the rules of
     // the licence file model.
-    public class LorvivexLicenseManagementSystemMTests
+    public class LorvivexLicenseManagementSystemMiscMainTests
     {
         [Fact]
         public void IdUniqueComputer_StableAndRebuiltFromItsParameters()

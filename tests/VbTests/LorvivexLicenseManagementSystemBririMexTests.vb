@@ -5,7 +5,7 @@ Imports Xunit
 
 ' The licence console ObmezaCommander (001), run through its Main as from the command line.
 <Collection("Licence agent")>
-Public Class LorvivexLicenseManagementSystemBTests
+Public Class LorvivexLicenseManagementSystemBririMexTests
 
     Shared Sub New()
         LicenceAgentEnvironment.Prepare()

@@ -6,7 +6,7 @@ using Xunit;
 
 namespace CsTests
 {
-    public class LorvivexDigiFactInHotFolderConfiTests
+    public class LorvivexDigiFactInHotFolderConfigTests
     {
         [Fact]
         public void Profile_IsSavedListedAndLoadedBack()

@@ -6,7 +6,7 @@ Imports Xunit
 ' The checks 043 runs on a PDF handed to it (arguments, token, file name, file data) before the licence answer, and
 ' the certification behind the licence checks (their state set as they would set it).
 <Collection("PriviTix")>
-Public Class LorvivexDigiFactInHotFolderCertiTests
+Public Class LorvivexDigiFactInHotFolderCertificarTests
     Implements IDisposable
 
     Private Const Clave As String = "HKEY_CURRENT_USER\Software\LorviVex\WebService"

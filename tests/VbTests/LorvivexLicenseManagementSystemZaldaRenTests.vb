@@ -8,7 +8,7 @@ Imports Xunit
 ' The licence agent (056) against the licence service stand-in, which refuses every call. No licence
 ' file exists: the jobs run up to the refusal, and the dialogs are tried from behind the check.
 <Collection("Licence agent")>
-Public Class LorvivexLicenseManagementSystemZTests
+Public Class LorvivexLicenseManagementSystemZaldaRenTests
 
     Shared Sub New()
         LicenceAgentEnvironment.Prepare()
