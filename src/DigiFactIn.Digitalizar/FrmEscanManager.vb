@@ -151,7 +151,7 @@ Public Class FrmEscanManager
         Me.Close()
     End Sub
 
-    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles bOpciones.Click
+    Private Sub bOpciones_Click(sender As Object, e As EventArgs) Handles bOpciones.Click
         DigiFactin.MostrarFormOpciones()
     End Sub
 
@@ -199,7 +199,7 @@ Public Class FrmEscanManager
         SetModeTypeVars()
     End Sub
 
-    Private Sub Button3_Click_1(sender As Object, e As EventArgs) Handles btnDocDigitizer.Click
+    Private Sub btnDocDigitizer_Click(sender As Object, e As EventArgs) Handles btnDocDigitizer.Click
         Dim frm As PriviTix.FrmDocDigitizer = New PriviTix.FrmDocDigitizer()
         frm.ShowDialog()
         frm.Dispose()

@@ -1,7 +1,7 @@
 Public Class FrmEsperaPlain
     Public Delegate Sub _generico()
     Public Shared EsperaPlain As FrmEsperaPlain
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FrmEsperaPlain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
     End Sub
     Public Sub New()

@@ -41,7 +41,7 @@ Public Class FrmGestUsuario
     ''' before the form is displayed. The dialog then opens and closes at once, with no plugins
     ''' listed.
     ''' </summary>
-    Private Sub FrmAddUsuario_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub FrmGestUsuario_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
         If bCerrarAplicacion = True Then
             Me.Close()
 

@@ -174,7 +174,7 @@ Public Class FrmOpcionesGestPlug
             btnConfPlugin.Visible = True ' Indicar que en el Item seleccionado el puede tener configuracion
         End If
     End Sub
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnConfPlugin.Click
+    Private Sub btnConfPlugin_Click(sender As Object, e As EventArgs) Handles btnConfPlugin.Click
         Try
             ' The plugin's type is created by full name from its path, so it needs a public
             ' parameterless constructor. MostrarConfigurador is called late bound, and any failure
