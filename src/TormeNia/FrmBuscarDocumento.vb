@@ -359,9 +359,9 @@ Public Class FrmBuscarDocumento
         ' Enabled must be set on the thread that created the form. From the worker thread, this
         ' method calls itself again through Invoke, which waits until the UI thread has run it.
         If Me.InvokeRequired Then
-            Dim Delgado As _generico
-            Delgado = New _generico(AddressOf habilitarForm)
-            Me.Invoke(Delgado)
+            Dim Delegado As _generico
+            Delegado = New _generico(AddressOf habilitarForm)
+            Me.Invoke(Delegado)
         Else
             Me.Enabled = True
         End If

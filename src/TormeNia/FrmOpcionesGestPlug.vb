@@ -143,13 +143,13 @@ Public Class FrmOpcionesGestPlug
         Try
             ' The help file is named after the form, e.g. "FrmOpcionesGestPlug.htm", under the
             ' common program files folder.
-            Dim Path1 As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonProgramFiles), "Lorvivex/Bin/Ayuda/" & Me.Name & ".htm")
-            If Not System.IO.File.Exists(Path1) Then
+            Dim rutaFichero As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonProgramFiles), "Lorvivex/Bin/Ayuda/" & Me.Name & ".htm")
+            If Not System.IO.File.Exists(rutaFichero) Then
                 MessageBox.Show("No se ha podido localizar el archivo de ayuda asociado a este formulario", "Lorvivex Gestión de Plugins", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
                 Exit Sub
             Else
                 ' Opens the page with the program associated with .htm files.
-                Process.Start(Path1)
+                Process.Start(rutaFichero)
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Excepcion " + Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
