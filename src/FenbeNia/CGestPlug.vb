@@ -115,13 +115,13 @@ Imports System.Reflection
     ''' the last message and gives 500.
     ''' </summary>
     Public Function CasoExcepcion(ByVal strExcepcion As String) As Integer
-        Dim esx As Integer
+        Dim Indice As Integer
         If String.IsNullOrEmpty(strExcepcion) Then
             Return 0
         Else
-            esx = Array.IndexOf(Excepciones, strExcepcion)
-            If esx > -1 Then
-                Return esx
+            Indice = Array.IndexOf(Excepciones, strExcepcion)
+            If Indice > -1 Then
+                Return Indice
             Else
                 m_UltimaExcepcion = strExcepcion
                 Return 500
@@ -530,10 +530,10 @@ Imports System.Reflection
     ''' <summary>
     ''' Plugin results follow this convention: greater than 0 is failure, less than 0 means it ran
     ''' with an error message, and 0 is success. Connectors with no stored user or no Tipo still
-    ''' count in num but in neither tally. An empty array gives num = retOk = 0 and returns 6.
+    ''' count in num but in neither tally. An empty array gives num = nFallos = 0 and returns 6.
     ''' </summary>
     Private Function LoginUsuario(ByVal Ensamblados() As CConector, ByVal CodUsuario As String) As Integer
-        Dim num As Integer, retOk As Integer, retKo As Integer
+        Dim num As Integer, nFallos As Integer, nAvisos As Integer
         Dim Conector As CConector
         Dim Usuario As String
         Dim Dominio As String
@@ -550,9 +550,9 @@ Imports System.Reflection
                                 BindingFlags.DeclaredOnly Or BindingFlags.Public, _
                                 Nothing, Conector.Objeto, Filtro)
                     If Conector.SalidaFuncion > 0 Then
-                        retOk += 1
+                        nFallos += 1
                     ElseIf Conector.SalidaFuncion < 0 Then
-                        retKo += 1
+                        nAvisos += 1
                     End If
                     ' A 0 or negative result marks the user as logged in. Connectors skipped above
                     ' keep their previous flag.
@@ -561,16 +561,16 @@ Imports System.Reflection
             End If
             num += 1
         Next
-        If retOk = num Then  'Fracasada la función en todos los casos
+        If nFallos = num Then  'Fracasada la función en todos los casos
             m_UltimaExcepcion = Excepciones(6)
             Return 6
-        ElseIf retOk > 0 Then   'Fracasada al menos en un caso
+        ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             m_UltimaExcepcion = Advertencias(3)
             Return -3
-        ElseIf retKo = num Then 'Ejecutada pero con mensaje de error en todos los casos
+        ElseIf nAvisos = num Then 'Ejecutada pero con mensaje de error en todos los casos
             m_UltimaExcepcion = Advertencias(4)
             Return -4
-        ElseIf retKo > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
+        ElseIf nAvisos > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
             m_UltimaExcepcion = Advertencias(5)
             Return -5
         Else
@@ -604,7 +604,7 @@ Imports System.Reflection
             m_UltimaExcepcion = Excepciones(8)
             Return 8
         Else
-            Dim retOk As Integer = 0, retKo As Integer = 0
+            Dim resultado As Integer = 0, nAvisos As Integer = 0
             If IsNothing(Conectores) OrElse Conectores.Count = 0 Then
                 Conectores_Sesion = Me.ConectoresCargados
             Else
@@ -627,10 +627,10 @@ Imports System.Reflection
                 Next
             End If
             If Not IsNothing(Conectores) AndAlso Conectores_Sesion.Length < Conectores.Count Then AvisoDev = 7
-            retOk = LoginUsuario(Conectores_Sesion, CodUsuario)
+            resultado = LoginUsuario(Conectores_Sesion, CodUsuario)
             ' A nonzero login result takes precedence over AvisoDev. When both are zero the
             ' function ends with the default 0.
-            If retOk Then Return retOk
+            If resultado Then Return resultado
             If AvisoDev Then Return AvisoDev
         End If
     End Function
@@ -640,7 +640,7 @@ Imports System.Reflection
     ''' leaves the connector marked logged in.
     ''' </summary>
     Private Function LogOut(ByVal Ensamblados() As CConector) As Integer
-        Dim num As Integer, retOk As Integer, retKo As Integer
+        Dim num As Integer, nFallos As Integer, nAvisos As Integer
         Dim Conector As CConector
         For Each Conector In Ensamblados
             If Not IsNothing(Conector) AndAlso Not IsNothing(Conector.Tipo) AndAlso Conector.bUsuarioLogeado Then
@@ -649,24 +649,24 @@ Imports System.Reflection
                                             BindingFlags.DeclaredOnly Or BindingFlags.Public, _
                                             Nothing, Conector.Objeto, Nothing)
                 If Conector.SalidaFuncion > 0 Then
-                    retOk += 1
+                    nFallos += 1
                 ElseIf Conector.SalidaFuncion < 0 Then
-                    retKo += 1
+                    nAvisos += 1
                 End If
                 Conector.bUsuarioLogeado = (Conector.SalidaFuncion > 0)
             End If
             num += 1
         Next
-        If retOk = num Then  'Fracasada la función en todos los casos
+        If nFallos = num Then  'Fracasada la función en todos los casos
             m_UltimaExcepcion = Excepciones(6)
             Return 6
-        ElseIf retOk > 0 Then   'Fracasada al menos en un caso
+        ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             m_UltimaExcepcion = Advertencias(3)
             Return -3
-        ElseIf retKo = num Then 'Ejecutada pero con mensaje de error en todos los casos
+        ElseIf nAvisos = num Then 'Ejecutada pero con mensaje de error en todos los casos
             m_UltimaExcepcion = Advertencias(4)
             Return -4
-        ElseIf retKo > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
+        ElseIf nAvisos > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
             m_UltimaExcepcion = Advertencias(5)
             Return -5
         Else : Return 0
@@ -696,7 +696,7 @@ Imports System.Reflection
             m_UltimaExcepcion = Excepciones(8)
             Return 8
         Else
-            Dim retOk As Integer = 0, retKo As Integer = 0
+            Dim resultado As Integer = 0, nAvisos As Integer = 0
             If IsNothing(Conectores) OrElse Conectores.Count = 0 Then
                 Conectores_Sesion = Me.ConectoresCargados
             Else
@@ -715,8 +715,8 @@ Imports System.Reflection
                 Next
             End If
             If Not IsNothing(Conectores) AndAlso Conectores_Sesion.Length < Conectores.Count Then AvisoDev = 7
-            retOk = LogOut(Conectores_Sesion)
-            If retOk Then Return retOk
+            resultado = LogOut(Conectores_Sesion)
+            If resultado Then Return resultado
             If AvisoDev Then Return AvisoDev
         End If
     End Function
@@ -747,7 +747,7 @@ Imports System.Reflection
         Catch
         End Try
         xEnvio = NodoDocumentoEnviado(args(0), ColAdjuntos)
-        Dim num As Integer = 0, retOk As Integer = 0, retKo As Integer = 0
+        Dim num As Integer = 0, nFallos As Integer = 0, nAvisos As Integer = 0
         For Each Conector As CConector In Conectores_Sesion
             If Not IsNothing(Conector) Then
                 ' Connectors not logged in are recorded as failed and counted without calling the
@@ -755,7 +755,7 @@ Imports System.Reflection
                 If Not Conector.bUsuarioLogeado Then
                     RegistrarEnvioDocumento(xEnvio, Conector.Ruta, False, _
                                             "No se ha podido logear este usuario para este plugin")
-                    retOk += 1
+                    nFallos += 1
                     num += 1
                     Continue For
                 End If
@@ -775,10 +775,10 @@ Imports System.Reflection
                                                 Nothing, Conector.Objeto, New Object() {Conector.SalidaFuncion})
                     RegistrarEnvioDocumento(xEnvio, Conector.Ruta, bExito, strExcepcion)
                     If Conector.SalidaFuncion > 0 Then
-                        retOk += 1
+                        nFallos += 1
                     End If
                     If Conector.SalidaFuncion < 0 Then
-                        retKo += 1
+                        nAvisos += 1
                     End If
                 End If
             End If
@@ -787,16 +787,16 @@ Imports System.Reflection
         ' Both "all" tests compare against num - 1, not num. With 3 connectors, 6 is returned when
         ' exactly 2 report failure, and 3 failures give -3. A single failing connector also gives
         ' -3.
-        If num > 1 AndAlso retOk = num - 1 Then  'Fracasada la función en todos los casos
+        If num > 1 AndAlso nFallos = num - 1 Then  'Fracasada la función en todos los casos
             m_UltimaExcepcion = Excepciones(6)
             Return 6
-        ElseIf retOk > 0 Then   'Fracasada al menos en un caso
+        ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             m_UltimaExcepcion = Advertencias(3)
             Return -3
-        ElseIf num > 1 AndAlso retKo = num - 1 Then 'Ejecutada pero con mensaje de error en todos los casos
+        ElseIf num > 1 AndAlso nAvisos = num - 1 Then 'Ejecutada pero con mensaje de error en todos los casos
             m_UltimaExcepcion = Advertencias(4)
             Return -4
-        ElseIf retKo > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
+        ElseIf nAvisos > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
             m_UltimaExcepcion = Advertencias(5)
             Return -5
         Else
@@ -832,7 +832,7 @@ Imports System.Reflection
             m_UltimaExcepcion = Excepciones(11)
             Return 11
         End If
-        Dim num As Integer = 0, retOk As Integer = 0, retKo As Integer = 0
+        Dim num As Integer = 0, nFallos As Integer = 0, nAvisos As Integer = 0
         For Each Conector As CConector In Conectores_Sesion
             If Not IsNothing(Conector) AndAlso Not IsNothing(Conector.Tipo) Then
                 Conector.SalidaFuncion = Conector.Tipo.InvokeMember("CargarCarpetaDocumentos", _
@@ -840,21 +840,21 @@ Imports System.Reflection
                                             BindingFlags.DeclaredOnly Or BindingFlags.Public, _
                                             Nothing, Conector.Objeto, args)
                 If Conector.SalidaFuncion > 0 Then
-                    retOk += 1
+                    nFallos += 1
                 End If
                 If Conector.SalidaFuncion < 0 Then
-                    retKo += 1
+                    nAvisos += 1
                 End If
             End If
             num += 1
         Next
-        If num > 1 AndAlso retOk = num - 1 Then  'Fracasada la función en todos los casos
+        If num > 1 AndAlso nFallos = num - 1 Then  'Fracasada la función en todos los casos
             Return 7
-        ElseIf retOk > 0 Then   'Fracasada al menos en un caso
+        ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             Return -3
-        ElseIf num > 1 AndAlso retKo = num - 1 Then 'Ejecutada pero con mensaje de error en todos los casos
+        ElseIf num > 1 AndAlso nAvisos = num - 1 Then 'Ejecutada pero con mensaje de error en todos los casos
             Return -4
-        ElseIf retKo > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
+        ElseIf nAvisos > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
             Return -5
         Else
             Return 0
@@ -888,17 +888,17 @@ Imports System.Reflection
             m_UltimaExcepcion = Advertencias(6)
             Return -6
         End If
-        Dim retOk As Integer = 0, retKo As Integer = 0
+        Dim nFallos As Integer = 0, nAvisos As Integer = 0
         If Not IsNothing(Conex) AndAlso Not IsNothing(Conex.Tipo) Then
             Conex.SalidaFuncion = Conex.Tipo.InvokeMember("OpcionesBusqueda", _
                                         BindingFlags.InvokeMethod Or BindingFlags.Instance Or _
                                         BindingFlags.DeclaredOnly Or BindingFlags.Public, _
                                         Nothing, Conex.Objeto, New Object() {Opciones})
             If Conex.SalidaFuncion > 0 Then
-                retOk += 1
+                nFallos += 1
             End If
             If Conex.SalidaFuncion < 0 Then
-                retKo += 1
+                nAvisos += 1
             End If
         End If
         Return 0
@@ -916,12 +916,12 @@ Imports System.Reflection
             m_UltimaExcepcion = Advertencias(6)
             Return -6
         End If
-        Dim num As Integer = 0, retOk As Integer = 0, retKo As Integer = 0
+        Dim num As Integer = 0, nFallos As Integer = 0, nAvisos As Integer = 0
         Dim Documentos As New ColItem
         For Each Conector As CConector In Conectores_Sesion
             If Not IsNothing(Conector) Then
                 If Not Conector.bUsuarioLogeado Then
-                    retOk += 1
+                    nFallos += 1
                     num += 1
                     Continue For
                 End If
@@ -931,10 +931,10 @@ Imports System.Reflection
                                                 BindingFlags.DeclaredOnly Or BindingFlags.Public, _
                                                 Nothing, Conector.Objeto, args)
                     If Conector.SalidaFuncion > 0 Then
-                        retOk += 1
+                        nFallos += 1
                     End If
                     If Conector.SalidaFuncion < 0 Then
-                        retKo += 1
+                        nAvisos += 1
                     End If
                     Dim ColCopia As New ColItem
                     ' Copies whatever the plugin left in the last argument, including a collection
@@ -948,13 +948,13 @@ Imports System.Reflection
             End If
             num += 1
         Next
-        If num > 1 AndAlso retOk = num - 1 Then  'Fracasada la función en todos los casos
+        If num > 1 AndAlso nFallos = num - 1 Then  'Fracasada la función en todos los casos
             Return 7
-        ElseIf retOk > 0 Then   'Fracasada al menos en un caso
+        ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             Return -3
-        ElseIf num > 1 AndAlso retKo = num - 1 Then 'Ejecutada pero con mensaje de error en todos los casos
+        ElseIf num > 1 AndAlso nAvisos = num - 1 Then 'Ejecutada pero con mensaje de error en todos los casos
             Return -4
-        ElseIf retKo > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
+        ElseIf nAvisos > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
             Return -5
         Else
             ' Only on success is the caller's collection replaced by one CItem per connector,
