@@ -514,9 +514,9 @@ Public Module M_UtlConfiguracion
             ' In integer mode only digits pass. Otherwise "-" and a character with Asc 63 are
             ' accepted only as the first kept character (cont = 0). Symbols are kept as "." and so
             ' can act as decimal marks.
-            Dim miLetra = If(Entero, Char.IsDigit(letra), Char.IsDigit(letra) OrElse (CType(letra, String) = "-" AndAlso cont = 0) OrElse CType(letra, String) = "," OrElse CType(letra, String) = "." OrElse Char.IsSymbol(letra) OrElse (Asc(letra) = 63 AndAlso cont = 0))
+            Dim esValido = If(Entero, Char.IsDigit(letra), Char.IsDigit(letra) OrElse (CType(letra, String) = "-" AndAlso cont = 0) OrElse CType(letra, String) = "," OrElse CType(letra, String) = "." OrElse Char.IsSymbol(letra) OrElse (Asc(letra) = 63 AndAlso cont = 0))
 
-            If miLetra Then
+            If esValido Then
                 If Char.IsSymbol(letra) Then
                     miDato &= "."
                     cont += 1
@@ -549,13 +549,13 @@ Public Module M_UtlConfiguracion
         ' "1,234,567,89" -> "1234567,89". The result always uses a comma as decimal mark, whatever
         ' the culture.
         miDato = miDato.Replace(".", ",")
-        Dim contador As Boolean
+        Dim coma As Boolean
         For i As Integer = miDato.Length - 1 To 0 Step -1
             If CType(miDato.Chars(i), String) = "," Then
-                If contador Then
+                If coma Then
                     miDato = miDato.Substring(0, i) + miDato.Substring(i + 1)
                 End If
-                contador = True
+                coma = True
             End If
         Next
 
