@@ -13,7 +13,7 @@ Public Class CertificarPdf
     ''' </summary>
     Public Sub ProcesarArchivoHotFolder(Token As String, RutaFile As String, ConfHotFolder As Lorvivex.DigiFactIn.HotFolder.Config.HotFolderConfig)
         _PDFDoc = New DocumentoPDF
-        Dim error1 As Boolean = False
+        Dim hayError As Boolean = False
         Dim mesError As String = String.Empty
         Try
             'Validar el token
@@ -50,7 +50,7 @@ Public Class CertificarPdf
             ' this Try.
             UsepriviTix.UseUserfact.ProcesarArchivoHilo(_PDFDoc)
         Catch ex As Exception
-            error1 = True
+            hayError = True
             mesError = "Error: " & ex.Message
             ' The first entry holds the short message and the second the full stack trace. Both go
             ' to the log beside the source file.
@@ -59,7 +59,7 @@ Public Class CertificarPdf
         Finally
             ' A failure to notify is only logged, so the Finally block never throws.
             Try
-                If error1 Then
+                If hayError Then
                     If My.Settings.NotificacionesNoProcesados Or My.Settings.NoProcesados Then
                         Dim MesSal As New GestionMensajesProcesamiento(_PDFDoc, mesError, False)
                         FormCert.UseFormCer.MostrarDocNoPorcesados(MesSal)

@@ -165,8 +165,8 @@ Public Class ntnUsepriviTix
         'Subimos los PDF si hay configuración.
         If listaArchivos.Count > 0 And (CUSerF.OpcionesSubirWebApi.FirmarWebApi Or CUSerF.OpcionesSubirWebApi.SubirWebApiFirmado) Then
             For Each ArchivoPdf As String In listaArchivos
-                Dim retu2 As Boolean = SubirUnDocumentoPDf(ArchivoPdf, carpetaServidor, ArchivoServidor)
-                If Not retu2 Then
+                Dim subido As Boolean = SubirUnDocumentoPDf(ArchivoPdf, carpetaServidor, ArchivoServidor)
+                If Not subido Then
                     ResultSalida = False
                     Dim ErrorS As String = "No se ha podido subir el documento a DigiFactIn.WEBAPI.: " & _cUSerF.UltimaExcepcion
                     AñadirLog(ErrorS, pdfdoc.RutaFile)
