@@ -51,11 +51,11 @@ Namespace My
                 ElseIf e.CommandLine.Count > 1 Then
 
                     'Es desde servicio web Interprocess? primer argumento: comando o nulo, segundo: token
-                    LogearApp.AñadirLog("Línea de comandos  primera instancia:  Numero Parametros =  " + e.CommandLine.Count.ToString + Chr(13) + Chr(10))
-                    LogearApp.AñadirLog("aRCHIVO:  =  " + e.CommandLine(1) + Chr(13) + Chr(10))
+                    LogearApp.AñadirLog("Línea de comandos  primera instancia:  Numero Parametros =  " + e.CommandLine.Count.ToString + vbCrLf)
+                    LogearApp.AñadirLog("aRCHIVO:  =  " + e.CommandLine(1) + vbCrLf)
 
                     Dim mToken As String = e.CommandLine(e.CommandLine.Count - 1).ToString.Trim
-                    LogearApp.AñadirLog("Token:  =  " + mToken + Chr(13) + Chr(10))
+                    LogearApp.AñadirLog("Token:  =  " + mToken + vbCrLf)
                     If Not (mToken.Contains("\token tornero.digitalizar") OrElse mToken.Contains("/token-tornero.digitalizar")) Then
                         MessageBox.Show(" Fallo 1.- El documento no se ha digitalizado en un proceso ininterrumpido desde un canal seguro homologado, no se puede certificar", "Error. Documento orígen no válido", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         e.Cancel = True
@@ -76,7 +76,7 @@ Namespace My
                         Exit Sub
                     End If
 
-                    LogearApp.AñadirLog("Validado Token. Nombre Canal Seguro=  " + mArgsToken(2) + Chr(13) + Chr(10))
+                    LogearApp.AñadirLog("Validado Token. Nombre Canal Seguro=  " + mArgsToken(2) + vbCrLf)
 
                     Dim mPaginaSeparadora As Boolean = False
                     Dim mPaginaSeparadoraFirma As Boolean = False
