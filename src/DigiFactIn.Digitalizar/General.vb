@@ -43,8 +43,7 @@ Module General
     Public Function calcularRutaPDFSalida(archivoEntrada As String) As String
         Dim directorio As String = Path.GetDirectoryName(archivoEntrada)
         Dim nombreArchivoSinExtension As String = Path.GetFileNameWithoutExtension(archivoEntrada)
-        Dim rutaArchivoSalidaPDF As String = Path.Combine(directorio, nombreArchivoSinExtension & ".pdf")
-        Return rutaArchivoSalidaPDF
+        Return Path.Combine(directorio, nombreArchivoSinExtension & ".pdf")
     End Function
     Private Function tratarPDF(rutaPDF As String, Optional carpetaDestino As String = "", Optional eliminarArchivoOrigen As Boolean = False,
     Optional moverArchivoOrigen As Boolean = False,
