@@ -21,7 +21,7 @@ Friend Class EstablecerConfiguracionFirma
 
     Private ctePasswordPerfiles As String = "<PDF_PROFILE_PASSWORD>"
 
-    Private CUserFact1 As New CConfiguracion()
+    Private Configuracion As New CConfiguracion()
 
     ''' <summary>
     ''' Each call replaces OFV and OENI with new instances, so earlier references keep the old
@@ -31,79 +31,79 @@ Friend Class EstablecerConfiguracionFirma
 
         LogearApp.AñadirLog("Establecer")
 
-        LogearApp.AñadirLog(CUserFact1.Certificado)
+        LogearApp.AñadirLog(Configuracion.Certificado)
         ''Certificado
-        RutaCarpetaNoProcesadas = CUserFact1.NoProcesadas
-        NumCertificado = CUserFact1.Certificado
+        RutaCarpetaNoProcesadas = Configuracion.NoProcesadas
+        NumCertificado = Configuracion.Certificado
 
         OFV = New PropiedadesFirma()
         OENI = New PropiedadesENI()
 
 
         OFV.pdf_pass = ctePasswordPerfiles
-        OFV.posicionFirmaVisible = CUserFact1.PosicionTamanorectanguloFirmaPersonalizado
+        OFV.posicionFirmaVisible = Configuracion.PosicionTamanorectanguloFirmaPersonalizado
 
         ' Size and coordinates are copied only for a custom position; otherwise they keep the new
         ' PropiedadesFirma's initial values.
         If (OFV.posicionFirmaVisible) Then
-            OFV.altoFV = Convert.ToInt32(CUserFact1.PosicionTamanoRectanguloCoordenadasDimensiones_DimensionAlto)
-            OFV.anchoFV = Convert.ToInt32(CUserFact1.PosicionTamanoRectanguloCoordenadasDimensiones_DimensionAncho)
+            OFV.altoFV = Convert.ToInt32(Configuracion.PosicionTamanoRectanguloCoordenadasDimensiones_DimensionAlto)
+            OFV.anchoFV = Convert.ToInt32(Configuracion.PosicionTamanoRectanguloCoordenadasDimensiones_DimensionAncho)
 
-            OFV.coordVFV = Convert.ToDouble(CUserFact1.PosicionTamanoRectanguloCoordenadasDimensiones_CoordenadaVertical)
-            OFV.coordHFV = Convert.ToDouble(CUserFact1.PosicionTamanoRectanguloCoordenadasDimensiones_CoordenaHorizontal)
+            OFV.coordVFV = Convert.ToDouble(Configuracion.PosicionTamanoRectanguloCoordenadasDimensiones_CoordenadaVertical)
+            OFV.coordHFV = Convert.ToDouble(Configuracion.PosicionTamanoRectanguloCoordenadasDimensiones_CoordenaHorizontal)
         End If
 
-        OFV.encriptar = CUserFact1.PdfEncriptar
-        OFV.encriptarAdministador = CUserFact1.PdfEncriptarContrasenaPropetario
-        OFV.encriptarUsuario = CUserFact1.PdfEncriptarContrasenaUsuario
+        OFV.encriptar = Configuracion.PdfEncriptar
+        OFV.encriptarAdministador = Configuracion.PdfEncriptarContrasenaPropetario
+        OFV.encriptarUsuario = Configuracion.PdfEncriptarContrasenaUsuario
 
         ' Any nonzero value turns timestamping on.
-        OFV.selladoTiempo = CUserFact1.SelladoTiempo <> 0
-        OFV.url_selladoTiempo = CUserFact1.WebSelladoTiempo
-        OFV.user_selladoTiempo = CUserFact1.UserSelladoTiempo
+        OFV.selladoTiempo = Configuracion.SelladoTiempo <> 0
+        OFV.url_selladoTiempo = Configuracion.WebSelladoTiempo
+        OFV.user_selladoTiempo = Configuracion.UserSelladoTiempo
         ' A missing password becomes an empty string, so password_selladoTiempo is never Nothing
         ' after this.
-        If CUserFact1.PasSelladoTiempo Is Nothing Then
+        If Configuracion.PasSelladoTiempo Is Nothing Then
             OFV.password_selladoTiempo = String.Empty
         Else
-            OFV.password_selladoTiempo = CUserFact1.PasSelladoTiempo
+            OFV.password_selladoTiempo = Configuracion.PasSelladoTiempo
         End If
 
         ' First page takes precedence over last page, which takes precedence over the explicit
         ' number; 1 means first and -1 means last.
-        If (CUserFact1.PaginaDondeDibujarFirmaPrimeraPagina) Then
+        If (Configuracion.PaginaDondeDibujarFirmaPrimeraPagina) Then
             OFV.pagFirmaVisible = 1
         Else
-            If (CUserFact1.PaginaDondeDibujarFirmaUltimaPagina) Then
+            If (Configuracion.PaginaDondeDibujarFirmaUltimaPagina) Then
                 OFV.pagFirmaVisible = -1
             Else
-                OFV.pagFirmaVisible = Convert.ToInt32(CUserFact1.NumeroPaginaDibujarFirma)
+                OFV.pagFirmaVisible = Convert.ToInt32(Configuracion.NumeroPaginaDibujarFirma)
             End If
         End If
 
-        OFV.IncluirInfoVisibleTodasPags = CUserFact1.IncluirInformacionVisibleFirmaTodasPaginas
+        OFV.IncluirInfoVisibleTodasPags = Configuracion.IncluirInformacionVisibleFirmaTodasPaginas
 
-        OFV.ocultarInfoValidez = CUserFact1.OcultarInformacionValidezEnfirmaVisible
+        OFV.ocultarInfoValidez = Configuracion.OcultarInformacionValidezEnfirmaVisible
 
-        OFV.textoPersonalizado = CUserFact1.TextoPersonalizadoFirmaVisible
-        OFV.txt_textoPersonalizado = CUserFact1.TextoPersonalizado
+        OFV.textoPersonalizado = Configuracion.TextoPersonalizadoFirmaVisible
+        OFV.txt_textoPersonalizado = Configuracion.TextoPersonalizado
 
-        OFV.convertirPDFA = CUserFact1.ConvertirPdftoPdfA
-        OFV.sha = CUserFact1.PdfSha
-        OFV.agnadirmetadatos = CUserFact1.PdfAddMetadatos
+        OFV.convertirPDFA = Configuracion.ConvertirPdftoPdfA
+        OFV.sha = Configuracion.PdfSha
+        OFV.agnadirmetadatos = Configuracion.PdfAddMetadatos
 
-        OFV.firmavisible = CUserFact1.HacerfirmaVisible
+        OFV.firmavisible = Configuracion.HacerfirmaVisible
         ' Always off here, whatever the configuration says.
         OFV.crearTIF = False
 
         ''Logo de la firma visible
-        OFV.rutaImagenFV = CUserFact1.ImagenFirmaPath
+        OFV.rutaImagenFV = Configuracion.ImagenFirmaPath
 
-        OFV.rutaIniMetadatos = CUserFact1.RutaArchivoMetadatos
+        OFV.rutaIniMetadatos = Configuracion.RutaArchivoMetadatos
 
-        OENI.ENI = CUserFact1.ENI
-        OENI.Organo = CUserFact1.ENI_Organo
-        OENI.TipoDocumental = CUserFact1.ENI_TipoDocumental
+        OENI.ENI = Configuracion.ENI
+        OENI.Organo = Configuracion.ENI_Organo
+        OENI.TipoDocumental = Configuracion.ENI_TipoDocumental
 
     End Sub
 
