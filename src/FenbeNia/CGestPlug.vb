@@ -544,11 +544,11 @@ Imports System.Reflection
                     ' The order Consumidor, Dominio, Usuario, Password must match the plugin's
                     ' LoginUsuario parameters. DeclaredOnly finds only methods declared on the
                     ' plugin type itself, not inherited ones.
-                    Dim Filtro As Object() = New Object() {Me.Consumidor, Dominio, Usuario, Password}
+                    Dim Argumentos As Object() = New Object() {Me.Consumidor, Dominio, Usuario, Password}
                     Conector.SalidaFuncion = Conector.Tipo.InvokeMember("LoginUsuario", _
                                 BindingFlags.InvokeMethod Or BindingFlags.Instance Or _
                                 BindingFlags.DeclaredOnly Or BindingFlags.Public, _
-                                Nothing, Conector.Objeto, Filtro)
+                                Nothing, Conector.Objeto, Argumentos)
                     If Conector.SalidaFuncion > 0 Then
                         nFallos += 1
                     ElseIf Conector.SalidaFuncion < 0 Then
