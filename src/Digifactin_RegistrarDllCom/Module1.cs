@@ -14,7 +14,7 @@ namespace Digifactin_RegistrarDllCom
         {
             string[] active_args = Environment.GetCommandLineArgs();
 
-            string[] exceptions = new string[]
+            string[] dllsToRegister = new string[]
             {
                 "ObmezaAgentWrapper20.dll",
                 "TormeNia.dll",
@@ -37,10 +37,10 @@ namespace Digifactin_RegistrarDllCom
                 string fileName = Path.GetFileName(file);
                 // File names are compared after lowering both sides, so a match ignores case; only
                 // files whose names are in the list are passed to the tool.
-                bool isException = exceptions.Any(x =>
+                bool mustRegister = dllsToRegister.Any(x =>
                     Operators.CompareString(x.ToLower(), fileName.ToLower(), TextCompare: false) == 0);
 
-                if (!isException)
+                if (!mustRegister)
                     continue;
 
                 var info = new ProcessStartInfo();
