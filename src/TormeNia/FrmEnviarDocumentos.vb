@@ -283,11 +283,11 @@ Public Class FrmEnviarDocumentos
     ''' <remarks></remarks>
     Private Sub btnCarpeta_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCarpeta.Click
 
-        Dim sfiles As New FolderBrowserDialog
-        sfiles.Description = "Seleccione la carpeta donde se encuentre los documentos"
-        sfiles.ShowNewFolderButton = False
-        If sfiles.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            txtCarpeta.Text = sfiles.SelectedPath
+        Dim dlgCarpeta As New FolderBrowserDialog
+        dlgCarpeta.Description = "Seleccione la carpeta donde se encuentre los documentos"
+        dlgCarpeta.ShowNewFolderButton = False
+        If dlgCarpeta.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            txtCarpeta.Text = dlgCarpeta.SelectedPath
         End If
 
     End Sub
