@@ -65,35 +65,34 @@ Public Class GestionCanalesSeguros
     End Function
 
     ''' <summary>
-    ''' EsCanalSeguroPdf here is a local variable, not a call to the function of that name.
     ''' KodakSmartTouch is the one channel giving True in EsCanalSeguroPdf but False here: signed
     ''' PDF without a password. A channel missing from the list gives False.
     ''' </summary>
     Public Function EsCanalSeguroPdfContrasenna() As Boolean
         'Se necesita introducir contraseña. Con firma GVA
-        Dim EsCanalSeguroPdf As Boolean = False
+        Dim Resultado As Boolean = False
 
         Select Case General.NomCanalSeguro
             Case EnumNombreCanalesSeguros.FujitsuScanSnap
-                EsCanalSeguroPdf = True
+                Resultado = True
             Case EnumNombreCanalesSeguros.FujitsuPsCapture
-                EsCanalSeguroPdf = False
+                Resultado = False
             Case EnumNombreCanalesSeguros.FujitsuPsCapturePro
-                EsCanalSeguroPdf = True
+                Resultado = True
             Case EnumNombreCanalesSeguros.KodakPro
-                EsCanalSeguroPdf = True
+                Resultado = True
             Case EnumNombreCanalesSeguros.KodakSmartTouch
-                EsCanalSeguroPdf = False
+                Resultado = False
             Case EnumNombreCanalesSeguros.KofaxPro
-                EsCanalSeguroPdf = True
+                Resultado = True
             Case EnumNombreCanalesSeguros.TokenPdf
-                EsCanalSeguroPdf = True
+                Resultado = True
             Case EnumNombreCanalesSeguros.TokenTiff
-                EsCanalSeguroPdf = False
+                Resultado = False
             Case EnumNombreCanalesSeguros.HotFolder
-                EsCanalSeguroPdf = True
+                Resultado = True
         End Select
 
-        Return EsCanalSeguroPdf
+        Return Resultado
     End Function
 End Class
