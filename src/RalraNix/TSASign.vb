@@ -131,9 +131,9 @@ Public Class TSASign
 
             Dim unsignedAtt As New DerSet(asn1Timestamp)
 
-            Dim aa As New Org.BouncyCastle.Asn1.Cms.Attribute(New DerObjectIdentifier(ID_TIME_STAMP_TOKEN), unsignedAtt)
+            Dim atributoSello As New Org.BouncyCastle.Asn1.Cms.Attribute(New DerObjectIdentifier(ID_TIME_STAMP_TOKEN), unsignedAtt)
 
-            unsignedAttributes.Add(aa.AttrType, aa)
+            unsignedAttributes.Add(atributoSello.AttrType, atributoSello)
 
             Dim attributeSigner As New AttributeTable(unsignedAttributes)
 
@@ -151,16 +151,16 @@ Public Class TSASign
 
     Public Shared Function GetTimeStampResponse(ByVal hash As Byte(), ByVal serverTimestampURL As String, ByVal user As String, ByVal password As String) As Byte()
 
-        Dim urito2 As New Uri(serverTimestampURL)
+        Dim uriServidor As New Uri(serverTimestampURL)
 
 
-        Dim request As HttpWebRequest = DirectCast(WebRequest.Create(urito2), HttpWebRequest)
+        Dim request As HttpWebRequest = DirectCast(WebRequest.Create(uriServidor), HttpWebRequest)
         request.ContentType = "application/timestamp-query"
         request.Method = "POST"
-        Dim myc As New CredentialCache()
-        myc.Add(urito2, "Basic", New NetworkCredential(user, password))
+        Dim credenciales As New CredentialCache()
+        credenciales.Add(uriServidor, "Basic", New NetworkCredential(user, password))
 
-        request.Credentials = myc
+        request.Credentials = credenciales
         Dim reqStream As Stream = request.GetRequestStream()
 
         'Create TSP (Timestamp protocol), request by help of BouncyCastle classes
