@@ -200,7 +200,7 @@ Partial Public Class PdfNet
 
                             Dim estimatedSize As Integer = 4000
                             Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
-                            exc(PdfName.CONTENTS) = CInt(estimatedSize * 2 + 2)
+                            exc(PdfName.CONTENTS) = estimatedSize * 2 + 2
                             appearance.PreClose(exc)
 
                             Dim sh1 As HashAlgorithm = New SHA1CryptoServiceProvider

@@ -52,7 +52,7 @@ Public Class TSASign
         Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
         ' Hex writing doubles the byte count, plus two for the angle brackets: 6000 bytes give
         ' 12002 characters.
-        exc(PdfName.CONTENTS) = CInt(contentEstimated * 2 + 2)
+        exc(PdfName.CONTENTS) = contentEstimated * 2 + 2
         sap.PreClose(exc)
 
         'Create the signature
