@@ -2655,7 +2655,7 @@ Public Class SignPdf
             'Se resetea la información, importantísimo.
             pdfStreamSignedAndTimeStamped.Position = 0
 
-            Dim sss() As Byte = pdfStreamSignedAndTimeStamped.ToArray
+            Dim bytesFirmados() As Byte = pdfStreamSignedAndTimeStamped.ToArray
 
             'Añadido para incluir la validación de la firma en los datos de validación del doc.
             Dim validationInfo As GemBox.Pdf.Forms.PdfSignatureValidationInfo = PDFdoc.SecurityStore.GetValidationInfo(DigitalID.Certificate)
@@ -2665,7 +2665,7 @@ Public Class SignPdf
 
             'Cerramos el fichero.
             PDFdoc.Close()
-            Return sss
+            Return bytesFirmados
 
         Catch ex As Exception
             LogearApp.AñadirLog("Error GEMBOX: " & ex.Message & If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ""), "")
