@@ -165,7 +165,7 @@ Public Module ntnUsePdfNet
     ''' the LocalMachine personal store.
     ''' </summary>
     Private Function obtenerHashCertificado(ByVal rutaCertificado As String, ByVal Password As String) As String
-        Dim cdr As Org.BouncyCastle.Pkcs.Pkcs12Store
+        Dim almacenPfx As Org.BouncyCastle.Pkcs.Pkcs12Store
         Dim bandera As Boolean = True
         Dim xcert2 As X509Certificates.X509Certificate2 = Nothing
         If Not File.Exists(rutaCertificado) Then
@@ -191,20 +191,20 @@ Public Module ntnUsePdfNet
 
         If bandera Then
             Dim fout As New FileStream(rutaCertificado, FileMode.Open, FileAccess.Read)
-            cdr = CrearPkcs12Store(fout, Password.ToCharArray)
+            almacenPfx = CrearPkcs12Store(fout, Password.ToCharArray)
         End If
 
         Try
             Dim strkey As String
             If bandera Then
                 ' The first alias holding a private key is used.
-                For Each strkey In cdr.Aliases
-                    If cdr.IsKeyEntry(strkey) Then
+                For Each strkey In almacenPfx.Aliases
+                    If almacenPfx.IsKeyEntry(strkey) Then
                         Exit For
                     End If
                 Next
-                Dim pvtkey As Org.BouncyCastle.Crypto.AsymmetricKeyParameter = cdr.GetKey(strkey).Key
-                Dim chain As Org.BouncyCastle.Pkcs.X509CertificateEntry() = cdr.GetCertificateChain(strkey)
+                Dim pvtkey As Org.BouncyCastle.Crypto.AsymmetricKeyParameter = almacenPfx.GetKey(strkey).Key
+                Dim chain As Org.BouncyCastle.Pkcs.X509CertificateEntry() = almacenPfx.GetCertificateChain(strkey)
                 Dim count As Integer = chain.Length - 1
                 Dim certs(count) As Org.BouncyCastle.X509.X509Certificate
                 For i As Integer = 0 To chain.Length - 1
