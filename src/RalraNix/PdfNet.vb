@@ -612,12 +612,12 @@ Partial Public Class PdfNet
                   Microsoft.Win32.Registry.LocalMachine.OpenSubKey(
                     "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\PDFConversor.exe").GetValue("").ToString
 
-                Dim Pconvertedor As New Process
-                Pconvertedor.StartInfo.Arguments = rutaPdf
-                Pconvertedor.StartInfo.FileName = strMyPath
+                Dim procesoConversor As New Process
+                procesoConversor.StartInfo.Arguments = rutaPdf
+                procesoConversor.StartInfo.FileName = strMyPath
                 ' True means only that the process started. It is not waited for, so the result
                 ' says nothing about whether the conversion succeeded.
-                Return Pconvertedor.Start()
+                Return procesoConversor.Start()
             Catch ex As Exception
                 Return False
             End Try
