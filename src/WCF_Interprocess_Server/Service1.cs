@@ -15,7 +15,7 @@ namespace WCF_Interprocess_Server
 {
     internal sealed class ServerModule
     {
-        public static EventWaitHandle hh = new EventWaitHandle(false, EventResetMode.AutoReset);
+        public static EventWaitHandle salidaServidor = new EventWaitHandle(false, EventResetMode.AutoReset);
 
 
         [STAThread]
@@ -44,7 +44,7 @@ namespace WCF_Interprocess_Server
             svrCore.AddServiceEndpoint(typeof(ITestServer), bind, pipeAdr);
 
             svrCore.Open();
-            hh.WaitOne();
+            salidaServidor.WaitOne();
         }
     }
 
@@ -67,13 +67,13 @@ namespace WCF_Interprocess_Server
             {
                 if (Environment.Is64BitProcess == true)
                 {
-                    SignPdf ClasePdffit = new SignPdf();
+                    SignPdf firmador = new SignPdf();
 
-                    bool Resultado_Fi = ClasePdffit.SignPDF(pdf_path, opcionesFV.pdf_pass, true, cert, opcionesFV.sha, outputpath, "", opcionesFV.textoPersonalizado, opcionesFV.txt_textoPersonalizado, opcionesFV.convertirPDFA, false, opcionesFV.encriptar, opcionesFV.encriptarAdministador, opcionesFV.encriptarUsuario, opcionesFV.firmavisible, opcionesFV.agnadirmetadatos, false, opcionesFV.pagFirmaVisible, opcionesFV.selladoTiempo, opcionesFV.url_selladoTiempo, opcionesFV.user_selladoTiempo, opcionesFV.password_selladoTiempo, opcionesFV.IncluirInfoVisibleTodasPags, opcionesFV.posicionFirmaVisible, opcionesFV.coordVFV, opcionesFV.coordHFV, opcionesFV.anchoFV, opcionesFV.altoFV, false, 0.0, opcionesFV.rutaImagenFV, opcionesFV.crearTIF, false, false, 0);
+                    bool Resultado_Fi = firmador.SignPDF(pdf_path, opcionesFV.pdf_pass, true, cert, opcionesFV.sha, outputpath, "", opcionesFV.textoPersonalizado, opcionesFV.txt_textoPersonalizado, opcionesFV.convertirPDFA, false, opcionesFV.encriptar, opcionesFV.encriptarAdministador, opcionesFV.encriptarUsuario, opcionesFV.firmavisible, opcionesFV.agnadirmetadatos, false, opcionesFV.pagFirmaVisible, opcionesFV.selladoTiempo, opcionesFV.url_selladoTiempo, opcionesFV.user_selladoTiempo, opcionesFV.password_selladoTiempo, opcionesFV.IncluirInfoVisibleTodasPags, opcionesFV.posicionFirmaVisible, opcionesFV.coordVFV, opcionesFV.coordHFV, opcionesFV.anchoFV, opcionesFV.altoFV, false, 0.0, opcionesFV.rutaImagenFV, opcionesFV.crearTIF, false, false, 0);
 
                     Console.WriteLine(Resultado_Fi);
                     Console.WriteLine(list.Count);
-                    Console.WriteLine(ClasePdffit.lastError);
+                    Console.WriteLine(firmador.lastError);
 
                     return (Resultado_Fi) ? 0 : -1;
                 }
@@ -95,19 +95,19 @@ namespace WCF_Interprocess_Server
         {
             try
             {
-                SignPdf ClasePdffit = new SignPdf();
+                SignPdf firmador = new SignPdf();
 
                 string cert_f = cert.ToUpper();
 
-                if (pdf == null) pdf = ClasePdffit.CombinarPdfs(list, -1, -1);
+                if (pdf == null) pdf = firmador.CombinarPdfs(list, -1, -1);
 
                 Console.Write("Se van a firmar " + list.Count + " paginas.");
 
-                bool Resultado_Fi = ClasePdffit.SignPDF(pdf, opcionesFV.pdf_pass, true, cert_f, opcionesFV.sha, outputPath, "", opcionesFV.textoPersonalizado, opcionesFV.txt_textoPersonalizado, opcionesFV.convertirPDFA, false, opcionesFV.encriptar, opcionesFV.encriptarAdministador, opcionesFV.encriptarUsuario, opcionesFV.firmavisible, opcionesFV.agnadirmetadatos, false, opcionesFV.pagFirmaVisible, opcionesFV.selladoTiempo, opcionesFV.url_selladoTiempo, opcionesFV.user_selladoTiempo, opcionesFV.password_selladoTiempo, opcionesFV.IncluirInfoVisibleTodasPags, opcionesFV.posicionFirmaVisible, opcionesFV.coordVFV, opcionesFV.coordHFV, opcionesFV.anchoFV, opcionesFV.altoFV, false, 0.0, opcionesFV.rutaImagenFV, opcionesFV.crearTIF, false, false, 0);
+                bool Resultado_Fi = firmador.SignPDF(pdf, opcionesFV.pdf_pass, true, cert_f, opcionesFV.sha, outputPath, "", opcionesFV.textoPersonalizado, opcionesFV.txt_textoPersonalizado, opcionesFV.convertirPDFA, false, opcionesFV.encriptar, opcionesFV.encriptarAdministador, opcionesFV.encriptarUsuario, opcionesFV.firmavisible, opcionesFV.agnadirmetadatos, false, opcionesFV.pagFirmaVisible, opcionesFV.selladoTiempo, opcionesFV.url_selladoTiempo, opcionesFV.user_selladoTiempo, opcionesFV.password_selladoTiempo, opcionesFV.IncluirInfoVisibleTodasPags, opcionesFV.posicionFirmaVisible, opcionesFV.coordVFV, opcionesFV.coordHFV, opcionesFV.anchoFV, opcionesFV.altoFV, false, 0.0, opcionesFV.rutaImagenFV, opcionesFV.crearTIF, false, false, 0);
 
 
                 Console.Write(Resultado_Fi);
-                Console.Write(ClasePdffit.lastError);
+                Console.Write(firmador.lastError);
 
                 return (Resultado_Fi) ? 0 : -1;
             }
@@ -157,7 +157,7 @@ namespace WCF_Interprocess_Server
 
         public void Quit()
         {
-            ServerModule.hh.Set();
+            ServerModule.salidaServidor.Set();
         }
 
         public void LimpiarLista()
