@@ -902,7 +902,7 @@ Partial Friend Class ProxyWnd
             If DescartarVacuos > 0 Then
                 Dim FMVacioDetecta As FIBITMAP
                 FMVacioDetecta = FreeImage.LoadFromStream(memorystream)
-                If FMVacioDetecta.IsNull = False AndAlso PaginaEbBlanco.EsPaginaEnBlanco(FMVacioDetecta, CInt(DescartarVacuos)) = True Then
+                If FMVacioDetecta.IsNull = False AndAlso PaginaEnBlanco.EsPaginaEnBlanco(FMVacioDetecta, CInt(DescartarVacuos)) = True Then
                     iterador -= 1
                     FreeImage.Unload(FMVacioDetecta)
                     System.Runtime.InteropServices.Marshal.FreeHGlobal(hImg)

@@ -4,7 +4,7 @@ Imports FreeImageAPI
 ''' Decides blankness by counting bytes that are not background colour across the whole pixel
 ''' buffer.
 ''' </summary>
-Public Class PaginaEbBlanco
+Public Class PaginaEnBlanco
     Friend Shared Function EsPaginaEnBlanco(fImg As FIBITMAP, PorcentajeConfianza As Integer) As Boolean
         Try
             EsPaginaEnBlanco = True
