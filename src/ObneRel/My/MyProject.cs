@@ -2,7 +2,7 @@ using Microsoft.VisualBasic.ApplicationServices;
 
 namespace ObneRel.My
 {
-	// The My.Application of the Visual Basic library this part was compiled from: CKitImagen reads its Info.
+	// My.Application as a Visual Basic project has it: CKitImagen reads its Info.
 	internal static class MyProject
 	{
 		private static readonly ApplicationBase application = new ApplicationBase();
