@@ -16,7 +16,7 @@ Public Class CertificarDoc
     ''' </summary>
     Private Delegate Function _TipoConSerie(ByVal numSerie As String, ByVal Entrada As Byte(), ByRef Salida As Byte()) As Integer
     Private Delegate Function _TipoSinSerie(ByVal Entrada As Byte(), ByRef Salida As Byte()) As Integer
-    Private Delegate Function _TipoVerifcar(ByVal Entrada As Byte(), ByRef Salida As Boolean) As Integer
+    Private Delegate Function _TipoVerificar(ByVal Entrada As Byte(), ByRef Salida As Boolean) As Integer
 
     ''' <summary>
     ''' Holds the message of the last failure. It is never cleared on success, so after a 0 it may
@@ -481,7 +481,7 @@ Public Class CertificarDoc
     End Function
     Private Function convertirFlujoABytes(ByVal flujoEntrada As Stream, ByRef flujosalida As Stream, Optional ByVal numSerie As String = Nothing,
                                         Optional ByVal funcion As _TipoConSerie = Nothing, Optional ByVal funcion2 As _TipoSinSerie = Nothing,
-                                        Optional ByRef bCorreccion As Boolean = False, Optional ByVal funcion3 As _TipoVerifcar = Nothing)
+                                        Optional ByRef bCorreccion As Boolean = False, Optional ByVal funcion3 As _TipoVerificar = Nothing)
         Dim arEntrada() As Byte = New Byte(0) {}
         Dim arSalida() As Byte
         Dim arResultado() As Byte
