@@ -404,7 +404,7 @@ Public Class CertificarDoc
     ''' <param name="Correcta">Si son correctos. En caso que error sera False</param>
     ''' <returns>0 OK y 500 si se prodruco alguna excepcion no controlada</returns>
     Public Function VerificarFirma(ByVal flujoEntrada As Stream, ByRef Correcta As Boolean) As Integer
-        ' The empty positions skip numSerie, funcion and funcion2. Correcta is passed ByRef, so
+        ' The empty positions skip numSerie, funcionConSerie and funcionSinSerie. Correcta is passed ByRef, so
         ' the result set by the callee reaches the caller.
         Return convertirFlujoABytes(flujoEntrada, Nothing, , , , Correcta, AddressOf Me.VerificarFirma)
     End Function
@@ -480,8 +480,8 @@ Public Class CertificarDoc
         Return Nothing
     End Function
     Private Function convertirFlujoABytes(ByVal flujoEntrada As Stream, ByRef flujosalida As Stream, Optional ByVal numSerie As String = Nothing,
-                                        Optional ByVal funcion As _TipoConSerie = Nothing, Optional ByVal funcion2 As _TipoSinSerie = Nothing,
-                                        Optional ByRef bCorreccion As Boolean = False, Optional ByVal funcion3 As _TipoVerificar = Nothing)
+                                        Optional ByVal funcionConSerie As _TipoConSerie = Nothing, Optional ByVal funcionSinSerie As _TipoSinSerie = Nothing,
+                                        Optional ByRef bCorreccion As Boolean = False, Optional ByVal funcionVerificar As _TipoVerificar = Nothing)
         Dim arEntrada() As Byte = New Byte(0) {}
         Dim arSalida() As Byte
         Dim arResultado() As Byte
@@ -501,13 +501,13 @@ Public Class CertificarDoc
             End While
             Dim iRes As Integer
             ' Exactly one delegate is expected. They are tried in this order, and when the first
-            ' two are Nothing, funcion3 is called.
-            If (funcion IsNot Nothing) Then
-                iRes = funcion(numSerie, arSalida, arResultado)
-            ElseIf funcion2 IsNot Nothing Then
-                iRes = funcion2(arSalida, arResultado)
+            ' two are Nothing, funcionVerificar is called.
+            If (funcionConSerie IsNot Nothing) Then
+                iRes = funcionConSerie(numSerie, arSalida, arResultado)
+            ElseIf funcionSinSerie IsNot Nothing Then
+                iRes = funcionSinSerie(arSalida, arResultado)
             Else
-                iRes = funcion3(arSalida, bCorreccion)
+                iRes = funcionVerificar(arSalida, bCorreccion)
             End If
             ' A nonzero code from the callee is passed on unchanged and nothing is written to the
             ' output stream.
