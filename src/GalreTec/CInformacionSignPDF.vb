@@ -112,11 +112,11 @@ Module Funciones
                            Not Char.IsNumber(dato.Chars(4)) OrElse dato.Substring(4, 1) = 1 OrElse CInt(dato.Substring(4, 1)) = 4 Then
 
 
-                            Dim salida1 As String = ""
-                            Dim salida2 As String = ""
-                            Dim salida3 As String = ""
+                            Dim dia As String = ""
+                            Dim mes As String = ""
+                            Dim anyo As String = ""
 
-                            Dim q1 As Int32 = 0
+                            Dim caracteresDia As Int32 = 0
                             Dim i As Int32 = 0
                             While i < 2
 
@@ -124,78 +124,78 @@ Module Funciones
                                 If Char.IsNumber(correc) Then
                                     ' Leading zeros are skipped, so "07" yields "7". "00" yields
                                     ' an empty day, and the rebuild is abandoned.
-                                    If salida1.Length <> 0 OrElse CInt(correc) <> 0 Then
-                                        salida1 &= correc
+                                    If dia.Length <> 0 OrElse CInt(correc) <> 0 Then
+                                        dia &= correc
                                     End If
                                 End If
-                                q1 = q1 + 1
+                                caracteresDia = caracteresDia + 1
                                 i += 1
                             End While
-                            If salida1.Length = 2 Then 'Comprobamos día
+                            If dia.Length = 2 Then 'Comprobamos día
                                 ' A day over 31 keeps only its second digit, so "45" becomes "5"
                                 ' and "32" becomes "2".
-                                If CInt(salida1.Substring(0, 1)) > 3 OrElse (CInt(salida1.Substring(0, 1)) = 3 AndAlso CInt(salida1.Substring(1, 1)) > 1) Then
-                                    salida1 = CStr(salida1.Chars(1))
+                                If CInt(dia.Substring(0, 1)) > 3 OrElse (CInt(dia.Substring(0, 1)) = 3 AndAlso CInt(dia.Substring(1, 1)) > 1) Then
+                                    dia = CStr(dia.Chars(1))
                                 End If
                             End If
-                            If Not String.IsNullOrEmpty(salida1) Then
+                            If Not String.IsNullOrEmpty(dia) Then
 
                                 ' Buscamos el mes
-                                Dim q2 As Int32 = 0
-                                i = q1 + 1
-                                While i <= q1 + 2
+                                Dim caracteresMes As Int32 = 0
+                                i = caracteresDia + 1
+                                While i <= caracteresDia + 2
 
                                     Dim correc As String = remplazarLetrasXNumeros(CStr(dato.Chars(i)))
                                     If Char.IsNumber(correc) Then
-                                        If salida2.Length <> 0 OrElse CInt(correc) <> 0 Then
-                                            salida2 &= correc
+                                        If mes.Length <> 0 OrElse CInt(correc) <> 0 Then
+                                            mes &= correc
                                         End If
                                     End If
-                                    q2 = q2 + 1
+                                    caracteresMes = caracteresMes + 1
                                     i += 1
                                 End While
-                                If salida2.Length = 2 Then 'Comprobamos mes
+                                If mes.Length = 2 Then 'Comprobamos mes
                                     ' A month over 12 keeps its second digit when that digit is 2,
                                     ' 3 or 5-9 and the first is not 4. Otherwise it keeps the
                                     ' first digit: "25" gives "5", "20" gives "2", "41" gives "4".
-                                    If (CInt(salida2.Substring(0, 1)) > 1) OrElse (CInt(salida2.Substring(0, 1)) = 1 AndAlso CInt(salida2.Substring(1, 1)) > 2) Then
-                                        If CInt(salida2.Substring(1, 1)) > 0 AndAlso
-                                            CInt(salida2.Substring(1, 1)) <> 1 AndAlso
-                                            CInt(salida2.Substring(1, 1)) <> 4 AndAlso
-                                            CInt(salida2.Substring(0, 1)) <> 4 Then
-                                            salida2 = CStr(salida2.Chars(1))
+                                    If (CInt(mes.Substring(0, 1)) > 1) OrElse (CInt(mes.Substring(0, 1)) = 1 AndAlso CInt(mes.Substring(1, 1)) > 2) Then
+                                        If CInt(mes.Substring(1, 1)) > 0 AndAlso
+                                            CInt(mes.Substring(1, 1)) <> 1 AndAlso
+                                            CInt(mes.Substring(1, 1)) <> 4 AndAlso
+                                            CInt(mes.Substring(0, 1)) <> 4 Then
+                                            mes = CStr(mes.Chars(1))
                                         Else
-                                            salida2 = CStr(salida2.Chars(0))
+                                            mes = CStr(mes.Chars(0))
                                         End If
                                     End If
                                 End If
                                 ' A month with no usable digit falls back to 1, so the check below
                                 ' always passes.
-                                If salida2.Length = 0 Then
-                                    salida2 = "1"
+                                If mes.Length = 0 Then
+                                    mes = "1"
                                 End If
-                                If Not String.IsNullOrEmpty(salida2) Then
-                                    For i = q1 + q2 + 2 To dato.Length - 1
+                                If Not String.IsNullOrEmpty(mes) Then
+                                    For i = caracteresDia + caracteresMes + 2 To dato.Length - 1
                                         Dim correc As String = remplazarLetrasXNumeros(CStr(dato.Chars(i)))
 
                                         If Char.IsNumber(correc) Then
-                                            salida3 &= correc
+                                            anyo &= correc
                                         End If
                                     Next
 
                                     ' A three-character year, or a four-character one not starting
                                     ' with 19 or 20, loses its first two characters: "2023" is
                                     ' kept and "023" becomes "3".
-                                    If (salida3.Length = 4) AndAlso (CInt(salida3.Substring(0, 2)) <> 19 AndAlso CInt(salida3.Substring(0, 2)) <> 20) OrElse (salida3.Length = 3) Then
-                                        salida3 = salida3.Substring(2, salida3.Length - 2)
+                                    If (anyo.Length = 4) AndAlso (CInt(anyo.Substring(0, 2)) <> 19 AndAlso CInt(anyo.Substring(0, 2)) <> 20) OrElse (anyo.Length = 3) Then
+                                        anyo = anyo.Substring(2, anyo.Length - 2)
                                     End If
 
-                                    If Not String.IsNullOrEmpty(salida3) Then
+                                    If Not String.IsNullOrEmpty(anyo) Then
                                         'corrección último día por si está erroenamente puesto en el documento
-                                        If (CInt(salida1) > DateTime.DaysInMonth(CInt(salida3), CInt(salida2))) Then
-                                            salida1 = System.DateTime.DaysInMonth(CInt(salida3), CInt(salida2))
+                                        If (CInt(dia) > DateTime.DaysInMonth(CInt(anyo), CInt(mes))) Then
+                                            dia = System.DateTime.DaysInMonth(CInt(anyo), CInt(mes))
                                         End If
-                                        dato = salida1 & "/" & salida2 & "/" & salida3
+                                        dato = dia & "/" & mes & "/" & anyo
                                     End If
                                 End If
                             End If
@@ -251,65 +251,65 @@ Module Funciones
         Select Case res1.Length
             Case 5 To 8
 
-                Dim salida1 As String = ""
-                Dim salida2 As String = ""
-                Dim salida3 As String = ""
+                Dim dia As String = ""
+                Dim mes As String = ""
+                Dim anyo As String = ""
 
                 For i As Int32 = 0 To 1
                     If Char.IsNumber(res1.Chars(i)) Then
-                        If salida1.Length <> 0 OrElse CInt(res1.Substring(i, 1)) <> 0 Then
-                            salida1 &= res1.Chars(i)
+                        If dia.Length <> 0 OrElse CInt(res1.Substring(i, 1)) <> 0 Then
+                            dia &= res1.Chars(i)
                         End If
                     End If
 
                 Next
-                If salida1.Length = 2 Then 'Comprobamos día
-                    If CInt(salida1.Substring(0, 1)) > 3 Then
-                        salida1 = CStr(salida1.Chars(1))
+                If dia.Length = 2 Then 'Comprobamos día
+                    If CInt(dia.Substring(0, 1)) > 3 Then
+                        dia = CStr(dia.Chars(1))
                     End If
                 End If
 
-                If Not String.IsNullOrEmpty(salida1) Then
+                If Not String.IsNullOrEmpty(dia) Then
 
                     ' Buscamos el mes
                     For i As Int32 = 2 To 3
                         If Char.IsNumber(res1.Chars(i)) Then
-                            If salida2.Length <> 0 OrElse CInt(res1.Substring(i, 1)) <> 0 Then
-                                salida2 &= res1.Chars(i)
+                            If mes.Length <> 0 OrElse CInt(res1.Substring(i, 1)) <> 0 Then
+                                mes &= res1.Chars(i)
                             End If
                         End If
                     Next
-                    If salida2.Length = 2 Then 'Comprobamos mes
-                        If (CInt(salida2.Substring(0, 1)) > 1) OrElse (CInt(salida2.Substring(0, 1)) = 1 AndAlso CInt(salida2.Substring(1, 1)) > 2) Then
-                            If CInt(salida2.Substring(1, 1)) > 0 Then
-                                salida2 = CStr(salida2.Chars(1))
+                    If mes.Length = 2 Then 'Comprobamos mes
+                        If (CInt(mes.Substring(0, 1)) > 1) OrElse (CInt(mes.Substring(0, 1)) = 1 AndAlso CInt(mes.Substring(1, 1)) > 2) Then
+                            If CInt(mes.Substring(1, 1)) > 0 Then
+                                mes = CStr(mes.Chars(1))
                             Else
-                                salida2 = CStr(salida2.Chars(0))
+                                mes = CStr(mes.Chars(0))
                             End If
                         End If
                     End If
-                    If Not String.IsNullOrEmpty(salida2) Then
+                    If Not String.IsNullOrEmpty(mes) Then
                         For i As Int32 = 4 To res1.Length - 1
                             If Char.IsNumber(res1.Chars(i)) Then
-                                salida3 &= CStr(res1.Chars(i))
+                                anyo &= CStr(res1.Chars(i))
                             End If
                         Next
 
-                        If (salida3.Length = 4) AndAlso (CInt(salida3.Substring(0, 2)) <> 19 AndAlso CInt(salida3.Substring(0, 2)) <> 20) OrElse (salida3.Length = 3) Then
-                            salida3 = salida3.Substring(2, salida3.Length - 2)
+                        If (anyo.Length = 4) AndAlso (CInt(anyo.Substring(0, 2)) <> 19 AndAlso CInt(anyo.Substring(0, 2)) <> 20) OrElse (anyo.Length = 3) Then
+                            anyo = anyo.Substring(2, anyo.Length - 2)
                         End If
 
                         ' A year made only of zeros is read as 2000.
-                        If CInt(salida3) = 0 Then
-                            salida3 = "2000"
+                        If CInt(anyo) = 0 Then
+                            anyo = "2000"
                         End If
 
-                        If Not String.IsNullOrEmpty(salida3) Then
+                        If Not String.IsNullOrEmpty(anyo) Then
                             'corrección último día por si está erroenamente puesto en el documento
-                            If (CInt(salida1) > DateTime.DaysInMonth(CInt(salida3), CInt(salida2))) Then
-                                salida1 = System.DateTime.DaysInMonth(CInt(salida3), CInt(salida2))
+                            If (CInt(dia) > DateTime.DaysInMonth(CInt(anyo), CInt(mes))) Then
+                                dia = System.DateTime.DaysInMonth(CInt(anyo), CInt(mes))
                             End If
-                            res1 = salida1 & "/" & salida2 & "/" & salida3
+                            res1 = dia & "/" & mes & "/" & anyo
 
                             Try
                                 If DateTime.TryParse(res1, fechaResult) Then
