@@ -74,13 +74,13 @@ Friend Class CCajaControlesDato
         Me.Height = 25
         Me.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         Select Case Me.DatoRef.Tipo.idTipoDato
-            Case 17, 22
+            Case CDatoFactura.ETipoDato.CCC, CDatoFactura.ETipoDato.Centro_Administrativo
                 Me.CajaCombinada = New ComboBox()
                 Me.CajaCombinada.Size = New System.Drawing.Size(141, 22)
                 Me.cntrl = CajaCombinada
-                If DatoRef.Tipo.idTipoDato = 22 Then
+                If DatoRef.Tipo.idTipoDato = CDatoFactura.ETipoDato.Centro_Administrativo Then
                     recargarCentrosAdm()
-                ElseIf DatoRef.Tipo.idTipoDato = 17 Then
+                ElseIf DatoRef.Tipo.idTipoDato = CDatoFactura.ETipoDato.CCC Then
                     recargarCCC()
                 End If
                 If Not DatoRef.ColDatos.Factura Is Nothing Then
@@ -88,7 +88,7 @@ Friend Class CCajaControlesDato
                         Me.CajaCombinada.Enabled = False
                     End If
                 End If
-            Case 24
+            Case CDatoFactura.ETipoDato.PeriodoLiquidacion
                 Me.cmbMesesPeriodo = New System.Windows.Forms.ComboBox()
                 Me.cmbMesesPeriodo.Size = New System.Drawing.Size(85, 22)
                 Me.cmbMesesPeriodo.AutoCompleteMode = Windows.Forms.AutoCompleteMode.SuggestAppend
@@ -167,7 +167,7 @@ Friend Class CCajaControlesDato
         End If
         ' Type 19 must use a TextBox editor, because it is cast to one here. It sits 10 pixels in,
         ' under the label at y = 1 + 22 + 1 = 24, is 235x100, and the row grows to 135.
-        If Me.DatoRef.Tipo.idTipoDato = 19 Then
+        If Me.DatoRef.Tipo.idTipoDato = CDatoFactura.ETipoDato.Conceptos Then
             Me.cntrl.Size = New System.Drawing.Size(235, 100)
             CType(Me.cntrl, TextBox).Multiline = True
             CType(Me.cntrl, TextBox).ScrollBars = ScrollBars.Vertical
@@ -208,10 +208,10 @@ Friend Class CCajaControlesDato
         Me.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         ' The Format menu is offered for type 4, and for type 0 unless VersionNotasDeDespacho is
         ' set.
-        If (Me.ZonaRef.Dato.Tipo.idTipoDato = 0 AndAlso EstadoLicencia.VersionNotasDeDespacho = False) Or Me.ZonaRef.Dato.Tipo.idTipoDato = 4 Then
+        If (Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Numero AndAlso EstadoLicencia.VersionNotasDeDespacho = False) Or Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Fecha Then
             Me.tsmnFormato.Visible = True
         End If
-        If Me.ZonaRef.Dato.Tipo.idTipoDato = 43 Then
+        If Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.LineasDetalle Then
             Me.tsmnModificarTipo.Visible = False
             Me.LineasDetalleCajaControles = Nothing
         ElseIf Me.ZonaRef.Dato.Tipo.idTipoDato > 36 And Not Me.ZonaRef.Dato.Tipo.Usado Then
@@ -219,16 +219,16 @@ Friend Class CCajaControlesDato
         End If
 
         Select Case Me.ZonaRef.Dato.Tipo.idTipoDato
-            Case 17, 22
+            Case CDatoFactura.ETipoDato.CCC, CDatoFactura.ETipoDato.Centro_Administrativo
                 Me.CajaCombinada = New ComboBox()
                 Me.CajaCombinada.Size = New System.Drawing.Size(141, 22)
                 Me.cntrl = CajaCombinada
-                If ZonaRef.Dato.Tipo.idTipoDato = 22 Then
+                If ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Centro_Administrativo Then
                     recargarCentrosAdm()
-                ElseIf ZonaRef.Dato.Tipo.idTipoDato = 17 Then
+                ElseIf ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.CCC Then
                     recargarCCC()
                 End If
-            Case 24
+            Case CDatoFactura.ETipoDato.PeriodoLiquidacion
                 Me.cmbMesesPeriodo = New System.Windows.Forms.ComboBox()
                 Me.cmbMesesPeriodo.Size = New System.Drawing.Size(85, 22)
                 Me.cmbMesesPeriodo.AutoCompleteMode = Windows.Forms.AutoCompleteMode.SuggestAppend
@@ -278,7 +278,7 @@ Friend Class CCajaControlesDato
         If Not Me.ZonaRef.Dato.Valor Is Nothing Then
             cambiarTexto()
         End If
-        If Me.ZonaRef.Dato.Tipo.idTipoDato = 19 Then
+        If Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Conceptos Then
             Me.cntrl.Size = New System.Drawing.Size(235, 100)
             CType(Me.cntrl, TextBox).Multiline = True
             CType(Me.cntrl, TextBox).ScrollBars = ScrollBars.Vertical
@@ -358,7 +358,7 @@ Friend Class CCajaControlesDato
                 ReescribirMesesPeriodo()
             End If
             Try
-                If ncontrol.Tipo.idTipoDato = 22 Then
+                If ncontrol.Tipo.idTipoDato = CDatoFactura.ETipoDato.Centro_Administrativo Then
                     If (TypeOf (ncontrol.Valor) Is CCuentaExplotacion.CCentro) Then
                         ' Clearing the index first makes the combo re-evaluate even when the same
                         ' item is set again.
@@ -472,7 +472,7 @@ Friend Class CCajaControlesDato
                 texto = valor.Valor
             End If
             ' Type 15 gets the euro sign even when its value type is not Moneda.
-            If valor.Tipo.idTipoDato = 15 OrElse valor.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda Then
+            If valor.Tipo.idTipoDato = CDatoFactura.ETipoDato.Total OrElse valor.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda Then
                 texto &= "€"
             ElseIf valor.Tipo.tipoValor = CTipoDato.ETipoValor.Porcentaje Then
                 texto &= "%"
@@ -555,7 +555,7 @@ Friend Class CCajaControlesDato
                 End If
                 ' For type 17 the account was already stored by SelectedIndexChanged unless the
                 ' user typed text. bYaCambiado decides which of the two is kept.
-                If ncontrol.Tipo.idTipoDato = 17 Then
+                If ncontrol.Tipo.idTipoDato = CDatoFactura.ETipoDato.CCC Then
                     If Not Me.bYaCambiado Then
                         Try
                             Me.NoCambiar = True
@@ -573,7 +573,7 @@ Friend Class CCajaControlesDato
                 End If
                 ' Type 22 text is always written back on focus loss, whether it was typed or
                 ' picked.
-                If ncontrol.Tipo.idTipoDato = 22 Then
+                If ncontrol.Tipo.idTipoDato = CDatoFactura.ETipoDato.Centro_Administrativo Then
                     Try
                         Me.NoCambiar = True
                         If m_TipoCaja = ETipoCaja.CajaZona Then
@@ -605,7 +605,7 @@ Friend Class CCajaControlesDato
             Try
                 ' The synonym offer applies only when the stored value is a real read text, not
                 ' empty and not the placeholder, and the user picks an actual centre.
-                If ncontrol.Tipo.idTipoDato = 22 AndAlso Not ncontrol.Valor Is Nothing AndAlso Not String.IsNullOrEmpty(ncontrol.Valor.ToString.Trim()) AndAlso
+                If ncontrol.Tipo.idTipoDato = CDatoFactura.ETipoDato.Centro_Administrativo AndAlso Not ncontrol.Valor Is Nothing AndAlso Not String.IsNullOrEmpty(ncontrol.Valor.ToString.Trim()) AndAlso
                     Not ncontrol.Valor.ToString = "No Asignado" Then
                     If Not Me.CajaCombinada.SelectedItem Is Nothing AndAlso Not Me.CajaCombinada.SelectedItem.ToString = "No Asignado" Then
                         If Not Cuenta Is Nothing Then
@@ -678,7 +678,7 @@ Friend Class CCajaControlesDato
             Catch
             End Try
             Try
-                If ncontrol.Tipo.idTipoDato = 17 Then
+                If ncontrol.Tipo.idTipoDato = CDatoFactura.ETipoDato.CCC Then
                     If TypeOf (Me.CajaCombinada.SelectedItem) Is CProveedor.CCodigoCuentaCliente Then
                         Try
                             Me.NoCambiar = True
@@ -722,11 +722,11 @@ Friend Class CCajaControlesDato
         ' When no datum of the chosen type exists yet and the zone is of type 0, 4, 23, 24 or 43,
         ' the current zone is turned into a manual one. A new OCR zone then takes over its OCR
         ' mark and page.
-        If zona Is Nothing AndAlso (Me.ZonaRef.Dato.Tipo.idTipoDato = 0 OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 4 OrElse
-                                    Me.ZonaRef.Dato.Tipo.idTipoDato = 23 OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 24 OrElse
-                                    Me.ZonaRef.Dato.Tipo.idTipoDato = 43) Then
+        If zona Is Nothing AndAlso (Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Numero OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Fecha OrElse
+                                    Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.NumeroRegistroIVA OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion OrElse
+                                    Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.LineasDetalle) Then
             Me.ZonaRef.CambiarTipo(CZona.ETipoZona.ZonaManual)
-            If tipo.idTipoDato = 19 Then
+            If tipo.idTipoDato = CDatoFactura.ETipoDato.Conceptos Then
                 Me.ZonaRef.Plantilla.Terminada = False
             End If
             Me.ZonaRef.Plantilla.AddZona(CZona.ETipoZona.ZonaOCR, tipo, iva, Me.ZonaRef.OrdOCR, Me.ZonaRef.Pagina)
@@ -768,11 +768,11 @@ Friend Class CCajaControlesDato
                     Me.tsmnCambiarZona.Visible = True
                     Me.tsmnReLeerCampo.Visible = False
                     ' Types 23, 24 and 43 can never be deleted or reassigned from this menu.
-                    If Me.ZonaRef.Dato.Tipo.idTipoDato = 23 OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 24 OrElse
-                        Me.ZonaRef.Dato.Tipo.idTipoDato = 43 Then
+                    If Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.NumeroRegistroIVA OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion OrElse
+                        Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.LineasDetalle Then
                         Me.tsmnBorrar.Visible = False
                         Me.tsmnCambiarZona.Visible = False
-                    ElseIf Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 15 Then
+                    ElseIf Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Total Then
                         Me.tsmnCalcular.Visible = True
                     End If
                 Case CZona.ETipoZona.ZonaOCR
@@ -782,10 +782,10 @@ Friend Class CCajaControlesDato
                 Case CZona.ETipoZona.ZonaAutomatica
                     Me.tsmnBorrar.Visible = True
             End Select
-            If (Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere AndAlso Not Me.ZonaRef.Tipo = CZona.ETipoZona.ZonaAutomatica) OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = 15 Then
+            If (Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere AndAlso Not Me.ZonaRef.Tipo = CZona.ETipoZona.ZonaAutomatica) OrElse Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Total Then
                 Me.tsmnCalcular.Visible = True
             End If
-            If Me.ZonaRef.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Cadena AndAlso Not Me.ZonaRef.Dato.Tipo.idTipoDato = 24 Then
+            If Me.ZonaRef.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Cadena AndAlso Not Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion Then
                 Me.tsmnAmpliarZona.Visible = True
             End If
         Else
@@ -797,16 +797,16 @@ Friend Class CCajaControlesDato
             Else
                 Me.tsmnAmpliarZona.Visible = True
             End If
-            If Me.DatoRef.Tipo.idTipoDato = 23 OrElse Me.DatoRef.Tipo.idTipoDato = 24 OrElse
-                Me.DatoRef.Tipo.idTipoDato = 43 Then
+            If Me.DatoRef.Tipo.idTipoDato = CDatoFactura.ETipoDato.NumeroRegistroIVA OrElse Me.DatoRef.Tipo.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion OrElse
+                Me.DatoRef.Tipo.idTipoDato = CDatoFactura.ETipoDato.LineasDetalle Then
                 Me.tsmnBorrar.Visible = False
                 Me.tsmnCambiarZona.Visible = False
-            ElseIf Me.DatoRef.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse Me.DatoRef.Tipo.idTipoDato = 15 Then
+            ElseIf Me.DatoRef.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse Me.DatoRef.Tipo.idTipoDato = CDatoFactura.ETipoDato.Total Then
                 If Me.DatoRef.ColDatos.Factura Is Nothing OrElse Not Me.DatoRef.ColDatos.Factura.bFacturaFirmada Then
                     Me.tsmnCalcular.Visible = True
                 End If
             End If
-            If Me.DatoRef.Tipo.tipoValor = CTipoDato.ETipoValor.Cadena AndAlso Not Me.DatoRef.Tipo.idTipoDato = 24 Then
+            If Me.DatoRef.Tipo.tipoValor = CTipoDato.ETipoValor.Cadena AndAlso Not Me.DatoRef.Tipo.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion Then
                 Me.tsmnAmpliarZona.Visible = True
             End If
         End If
@@ -820,7 +820,7 @@ Friend Class CCajaControlesDato
             ' The OCR viewer is moved to the zone's page before its mark is selected or read.
             Me.ZonaRef.Plantilla.CtrlEdImg.IrA(Me.ZonaRef.Pagina, True)
             Me.ZonaRef.Plantilla.ZonaReleerCampo = Me.ZonaRef
-            If Me.ZonaRef.Dato.Tipo.idTipoDato = 19 Then
+            If Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Conceptos Then
                 Try
                     Me.ZonaRef.Plantilla.ReleerConceptos()
                     Me.ZonaRef.Plantilla.SimularOCRCompleto(0)
@@ -840,10 +840,10 @@ Friend Class CCajaControlesDato
                         If Not IsNothing(Me.ZonaRef.Plantilla.CtrlEdImg.ResultJsonOCRCompleto) AndAlso Me.ZonaRef.Plantilla.CtrlEdImg.ResultJsonOCRCompleto.Count > 0 Then
                             oResultado.Texto = Me.ZonaRef.Plantilla.CtrlEdImg.CurrentResultQueryJsonOcrCompleto.LeerTextoZona(Me.ZonaRef.Plantilla.CtrlEdImg.EditImageWpf.GetZonaSelectedIndex(0))
                         End If
-                        If String.IsNullOrEmpty(oResultado.Texto) OrElse (Me.ZonaRef.Dato.Tipo.idTipoDato = 4 AndAlso Not IsDate(oResultado.Texto)) Then
+                        If String.IsNullOrEmpty(oResultado.Texto) OrElse (Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Fecha AndAlso Not IsDate(oResultado.Texto)) Then
                             Dim ocrCognitivo As New usezalvaLin
                             oResultado.Texto = ocrCognitivo.ProcesarOcrBMP(Me.ZonaRef.Plantilla.CtrlEdImg.EditImageWpf.GetBitmapZonaSelectedIndex(0))
-                            If String.IsNullOrEmpty(oResultado.Texto) OrElse (Me.ZonaRef.Dato.Tipo.idTipoDato = 4 AndAlso Not IsDate(oResultado.Texto)) Then
+                            If String.IsNullOrEmpty(oResultado.Texto) OrElse (Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Fecha AndAlso Not IsDate(oResultado.Texto)) Then
                                 oResultado = Me.ZonaRef.Plantilla.StarOCRReleerCampo(Me.ZonaRef.Plantilla.CtrlEdImg.EditImageWpf.GetBitmapZonaSelectedIndex(0), Me.ZonaRef.OrdOCR)
                             End If
                         End If
@@ -913,7 +913,7 @@ Friend Class CCajaControlesDato
                     Me.ZonaRef.Plantilla.CtrlEdImg.IrA(Numpagina, True)
                     If Not Me.ZonaRef.Dato.Tipo Is Nothing Then
                         If Me.ZonaRef.Dato.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere OrElse
-                            Me.ZonaRef.Dato.Tipo.idTipoDato = 15 Then
+                            Me.ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Total Then
                             Me.ZonaRef.Plantilla.CtrlEdImg.ScrollMitadImagen()
                         Else
                             Me.ZonaRef.Plantilla.CtrlEdImg.ScrollInicioImagen()
@@ -1076,7 +1076,7 @@ Friend Class CCajaControlesDato
                 anch += 17
             End If
             Me.Width = Me.Parent.Width - anch
-            If (Not ZonaRef Is Nothing AndAlso ZonaRef.Dato.Tipo.idTipoDato = 19) OrElse (Not DatoRef Is Nothing AndAlso DatoRef.Tipo.idTipoDato = 19) Then
+            If (Not ZonaRef Is Nothing AndAlso ZonaRef.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Conceptos) OrElse (Not DatoRef Is Nothing AndAlso DatoRef.Tipo.idTipoDato = CDatoFactura.ETipoDato.Conceptos) Then
                 ' Type 19 fills the parent's height below its own top, less 20. For example, a
                 ' parent 400 high with Top 50 gives h = 330 and an editor 295 high. Nothing is
                 ' resized when h is 0 or less.
@@ -1333,7 +1333,7 @@ Friend Class CCajaControlesDato
             Else
                 dat = Me.DatoRef
             End If
-            If dat.Tipo.idTipoDato = 4 Then
+            If dat.Tipo.idTipoDato = CDatoFactura.ETipoDato.Fecha Then
                 Dim ftemp As String = dat.Formato
                 Dim FrmFormato As FrmFormatoFecha
                 ' The supplier's default date format is offered when some "Fecha" zone of the

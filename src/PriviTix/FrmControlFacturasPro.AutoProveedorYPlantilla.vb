@@ -271,7 +271,7 @@ Partial Friend Class FrmControlFacturasPro
                     ' Only the first zone of type 4 is used. If its value is Nothing, the current
                     ' month and year are kept. The result is written to the first zone of type 24
                     ' only.
-                    If z IsNot Nothing AndAlso z.Dato IsNot Nothing AndAlso z.Dato.Tipo IsNot Nothing AndAlso z.Dato.Tipo.idTipoDato = 4 Then
+                    If z IsNot Nothing AndAlso z.Dato IsNot Nothing AndAlso z.Dato.Tipo IsNot Nothing AndAlso z.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.Fecha Then
                         If z.Dato.Valor IsNot Nothing Then
 
                             FechaReferenciaIva = CType(z.Dato.Valor, Date)
@@ -280,7 +280,7 @@ Partial Friend Class FrmControlFacturasPro
 
 
                         For Each zGrupo As CZona In Plantilla.m_Zonas
-                            If zGrupo IsNot Nothing AndAlso zGrupo.Dato IsNot Nothing AndAlso zGrupo.Dato.Tipo IsNot Nothing AndAlso zGrupo.Dato.Tipo.idTipoDato = 24 Then
+                            If zGrupo IsNot Nothing AndAlso zGrupo.Dato IsNot Nothing AndAlso zGrupo.Dato.Tipo IsNot Nothing AndAlso zGrupo.Dato.Tipo.idTipoDato = CDatoFactura.ETipoDato.PeriodoLiquidacion Then
                                 zGrupo.Dato.cambiarValor(FechaPla, CDatoFactura.ETipoIntroduccion.Automatico)
                                 Exit For
                             End If
@@ -382,7 +382,7 @@ Partial Friend Class FrmControlFacturasPro
 
                     'detectar si queremos meter los conceptos (clase Item) y sino meter solo el tipo dato, (ejemplo el importe)
                     If Not (Not TypeOf frmSel.TipoDatoSeleccionado Is Item AndAlso _
-                    (Not TypeOf frmSel.TipoDatoSeleccionado Is CTipoDato OrElse CType(frmSel.TipoDatoSeleccionado, CTipoDato).idTipoDato = 19)) OrElse _
+                    (Not TypeOf frmSel.TipoDatoSeleccionado Is CTipoDato OrElse CType(frmSel.TipoDatoSeleccionado, CTipoDato).idTipoDato = CDatoFactura.ETipoDato.Conceptos)) OrElse _
                     MessageBox.Show("Los campos conceptos se marcan como los últimos de la plantilla" & vbNewLine & vbNewLine & _
                                 "Si ya ha marcado todos los demás campos de la plantilla, " & vbNewLine & "puede continuar marcando los distintos campos conceptos" & vbNewLine & vbNewLine & _
                                 "si no es así pulse cancelar para marcar todos los demás campos antes", "DigiFactIn", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.OK Then

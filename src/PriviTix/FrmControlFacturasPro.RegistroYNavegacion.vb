@@ -80,26 +80,26 @@ Partial Class FrmControlFacturasPro
                 ' Type id 0 is the field reported as Num_Bastidor_Inexistente, and type id 4 is
                 ' the one reported as Num_Factura_Inexistente. A blank value in either blocks
                 ' registration outright.
-                If zo.Dato.Valor Is Nothing AndAlso zo.Dato.Tipo.idTipoDato = 0 Then
+                If zo.Dato.Valor Is Nothing AndAlso zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Numero Then
                     DLLCOM.CUserFact.MensajesError = "No se puede registrar el Documento debido a: " & vbCrLf & _
                                                             Factura.Datos.CasoExcepcion(DatosAInterpretar.ECaso.Num_Bastidor_Inexistente) & vbCrLf & _
                                                             DLLCOM.CUserFact.MensajesError
                     MostrarErrores()
                     Exit Sub
-                ElseIf EstadoLicencia.VersionNotasDeDespacho AndAlso zo.Dato.Tipo.idTipoDato = 0 AndAlso _
+                ElseIf EstadoLicencia.VersionNotasDeDespacho AndAlso zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Numero AndAlso _
                     (Not Len(zo.Dato.Valor) = 17 Or Not IsNumeric(Strings.Right(CStr(zo.Dato.Valor), 5))) Then
                     Dim errorNumBast As Boolean = False
                     errorNumBast = MsgBox("El Número de Bastidor parece incorrecto. ¿Desea Continuar?", MsgBoxStyle.Information Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "¿Desea Continuar?") = MsgBoxResult.No
                     If errorNumBast Then
                         Exit Sub
                     End If
-                ElseIf zo.Dato.Valor Is Nothing AndAlso zo.Dato.Tipo.idTipoDato = 4 Then
+                ElseIf zo.Dato.Valor Is Nothing AndAlso zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Fecha Then
                     DLLCOM.CUserFact.MensajesError = "No se puede registrar el Documento debido a: " & vbCrLf & _
                                                             Factura.Datos.CasoExcepcion(DatosAInterpretar.ECaso.Num_Factura_Inexistente) & vbCrLf & _
                                                             DLLCOM.CUserFact.MensajesError
                     MostrarErrores()
                     Exit Sub
-                ElseIf zo.Dato.Valor Is Nothing AndAlso Not zo.Dato.Tipo.idTipoDato = 0 AndAlso Not zo.Dato.Tipo.idTipoDato = 4 AndAlso Not zo.Dato.Tipo.idTipoDato = 24 AndAlso Not zo.Dato.Tipo.idTipoDato = 23 Then
+                ElseIf zo.Dato.Valor Is Nothing AndAlso Not zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Numero AndAlso Not zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Fecha AndAlso Not zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.PeriodoLiquidacion AndAlso Not zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.NumeroRegistroIVA Then
                     If zo.Dato.Tipo.tipoValor = DLLCOM.CTipoDato.ETipoValor.Moneda OrElse zo.Dato.Tipo.tipoValor = DLLCOM.CTipoDato.ETipoValor.Porcentaje Then
                         k = zo.Dato.cambiarValor(0.0, DLLCOM.CDatoFactura.ETipoIntroduccion.Calculo)
                         If k > 0 Then

@@ -155,7 +155,7 @@ Partial Friend Class FrmControlFacturasPro
                     ' Item selections and every data type except id 19 go straight through; OrElse
                     ' means the warning is shown only for id 19 or a selection of any other type,
                     ' and its default button is Cancel. Cancelling deletes the mark just drawn.
-                    If TypeOf f.TipoDatoSeleccionado Is [Item] OrElse (TypeOf f.TipoDatoSeleccionado Is DLLCOM.CTipoDato AndAlso DirectCast(f.TipoDatoSeleccionado, DLLCOM.CTipoDato).idTipoDato <> 19) OrElse MessageBox.Show("Los campos conceptos se marcan como los últimos de la plantilla" + vbCrLf + vbCrLf + "Si ya ha marcado todos los demás campos de la plantilla, " + vbCrLf + "puede continuar marcando los distintos campos conceptos" + vbCrLf + vbCrLf + "si no es así pulse cancelar para marcar todos los demás campos antes", "DigiFactIn", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.OK Then
+                    If TypeOf f.TipoDatoSeleccionado Is [Item] OrElse (TypeOf f.TipoDatoSeleccionado Is DLLCOM.CTipoDato AndAlso DirectCast(f.TipoDatoSeleccionado, DLLCOM.CTipoDato).idTipoDato <> DLLCOM.CDatoFactura.ETipoDato.Conceptos) OrElse MessageBox.Show("Los campos conceptos se marcan como los últimos de la plantilla" + vbCrLf + vbCrLf + "Si ya ha marcado todos los demás campos de la plantilla, " + vbCrLf + "puede continuar marcando los distintos campos conceptos" + vbCrLf + vbCrLf + "si no es así pulse cancelar para marcar todos los demás campos antes", "DigiFactIn", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.OK Then
                         Try
                             ' Mark number and page are read before AddZona, so the zone points at
                             ' the mark just drawn.
@@ -172,7 +172,7 @@ Partial Friend Class FrmControlFacturasPro
                                 ' Type 0 opens the number format dialog and type 4 the date format
                                 ' dialog. When VersionNotasDeDespacho is True neither dialog is
                                 ' shown and the format stays as AddZona left it.
-                                If (z.Dato.Tipo.idTipoDato = 0) Then
+                                If (z.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Numero) Then
                                     If EstadoLicencia.VersionNotasDeDespacho = False Then
                                         'TENEMOS PRIMERO QUE BUSCAR SI SE HA PUESTO YA EL NUMERO DE FACTURA PARA PONER EL MISMO FORMATO
                                         If z.Plantilla.Proveedor.FactFormatoNumero <> "" Then
@@ -192,7 +192,7 @@ Partial Friend Class FrmControlFacturasPro
                                         Dim f1 As New FrmFormato(z.Dato)
                                         f1.ShowDialog()
                                     End If
-                                ElseIf (z.Dato.Tipo.idTipoDato = 4) Then
+                                ElseIf (z.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Fecha) Then
                                     ' Starts from the zone's own format and is replaced by the
                                     ' supplier's date format when a matching "Fecha" zone is
                                     ' found. The dialog's result always overwrites m_Formato.
@@ -361,7 +361,7 @@ Partial Friend Class FrmControlFacturasPro
                 If f.ShowDialog <> Windows.Forms.DialogResult.OK Then
                     cntrlEdImg.BorrarMarcaOCR(cntrlEdImg.UltimaMarcaOCR())
                 Else
-                    If TypeOf f.TipoDatoSeleccionado Is [Item] OrElse (TypeOf f.TipoDatoSeleccionado Is DLLCOM.CTipoDato AndAlso DirectCast(f.TipoDatoSeleccionado, DLLCOM.CTipoDato).idTipoDato <> 19) OrElse MessageBox.Show("Los campos conceptos se marcan como los últimos de la plantilla" + vbCrLf + vbCrLf + "Si ya ha marcado todos los demás campos de la plantilla, " + vbCrLf + "puede continuar marcando los distintos campos conceptos" + vbCrLf + vbCrLf + "si no es así pulse cancelar para marcar todos los demás campos antes", "DigiFactIn", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.OK Then
+                    If TypeOf f.TipoDatoSeleccionado Is [Item] OrElse (TypeOf f.TipoDatoSeleccionado Is DLLCOM.CTipoDato AndAlso DirectCast(f.TipoDatoSeleccionado, DLLCOM.CTipoDato).idTipoDato <> DLLCOM.CDatoFactura.ETipoDato.Conceptos) OrElse MessageBox.Show("Los campos conceptos se marcan como los últimos de la plantilla" + vbCrLf + vbCrLf + "Si ya ha marcado todos los demás campos de la plantilla, " + vbCrLf + "puede continuar marcando los distintos campos conceptos" + vbCrLf + vbCrLf + "si no es así pulse cancelar para marcar todos los demás campos antes", "DigiFactIn", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.OK Then
                         Try
                             Dim nMarcaOCR As Short = cntrlEdImg.UltimaMarcaOCR
                             Dim nPagina As Integer = cntrlEdImg.PaginaActual
@@ -371,7 +371,7 @@ Partial Friend Class FrmControlFacturasPro
                                 Plantilla.AddZona(CZona.ETipoZona.ZonaOCR, td, Iva, nMarcaOCR, nPagina)
                             Else
                                 Dim z As CZona = Plantilla.AddZona(CZona.ETipoZona.ZonaOCR, CType(f.TipoDatoSeleccionado, DLLCOM.CTipoDato), nMarcaOCR, nPagina)
-                                If (z.Dato.Tipo.idTipoDato = 0) Then
+                                If (z.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Numero) Then
                                     If EstadoLicencia.VersionNotasDeDespacho = False Then
                                         'TENEMOS PRIMERO QUE BUSCAR SI SE HA PUESTO YA EL NUMERO DE FACTURA PARA PONER EL MISMO FORMATO
                                         If z.Plantilla.Proveedor.FactFormatoNumero <> "" Then
@@ -387,7 +387,7 @@ Partial Friend Class FrmControlFacturasPro
                                         Dim f1 As New FrmFormato(z.Dato)
                                         f1.ShowDialog()
                                     End If
-                                ElseIf (z.Dato.Tipo.idTipoDato = 4) Then
+                                ElseIf (z.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Fecha) Then
                                     Dim fechaFormato As String = z.Dato.Formato
                                     If EstadoLicencia.VersionNotasDeDespacho = False Then
                                         'TENEMOS PRIMERO QUE BUSCAR SI SE HA PUESTO YA LA FECHA PARA PONER EL MISMO FORMATO
