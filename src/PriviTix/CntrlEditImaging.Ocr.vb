@@ -293,7 +293,7 @@ Partial Friend Class CntrlEditImaging
                     Res = New TorneTra.ResultadoOcr()
                     Res.Texto = Me.TextoPDF
                 Else
-                    Res = FactoriaOcr.PorcesarOcrBMPConFiltro(Me.EditImageWpf.CurrentBitmap, FiltroOCR, OtrosResultados, HacerRestoFiltros)
+                    Res = FactoriaOcr.ProcesarOcrBMPConFiltro(Me.EditImageWpf.CurrentBitmap, FiltroOCR, OtrosResultados, HacerRestoFiltros)
                 End If
 
                 _ResultadoOCRCompleto = Res.Texto
@@ -612,7 +612,7 @@ Partial Friend Class CntrlEditImaging
                 If bFail Then
                     ' The CurrentBitmap here is page Pag only if the cognitive attempt ran,
                     ' because that attempt calls seleccionarImagen first.
-                    Res = FactoriaOcr.PorcesarOcrBMPConFiltro(Me.EditImageWpf.CurrentBitmap, FiltroOCR, OtrosResultados, HacerRestoFiltros)
+                    Res = FactoriaOcr.ProcesarOcrBMPConFiltro(Me.EditImageWpf.CurrentBitmap, FiltroOCR, OtrosResultados, HacerRestoFiltros)
 
                     _ResultadoOCRCompleto = Res.Texto
 
@@ -624,7 +624,7 @@ Partial Friend Class CntrlEditImaging
                 End If
 
                 If bFailBitmap Then
-                    Res = FactoriaOcr.PorcesarOcrBMPConFiltro(bitmap, FiltroOCR, OtrosResultados, HacerRestoFiltros)
+                    Res = FactoriaOcr.ProcesarOcrBMPConFiltro(bitmap, FiltroOCR, OtrosResultados, HacerRestoFiltros)
 
                     _ResultadoOCRCompleto = Res.Texto
 

@@ -138,7 +138,7 @@ Partial Friend Class CntrlEditImaging
 
                             YaseHechoOCRCognitivoPorZonas = 2
                             Dim otsZalvaLin As New usezalvaLin
-                            lResultadoOCR = otsZalvaLin.PorcesarOcrListaBMP(EditImageWpf.ListaZonasBitmap)
+                            lResultadoOCR = otsZalvaLin.ProcesarOcrListaBMP(EditImageWpf.ListaZonasBitmap)
                         End If
                     Else
                         Dim ListoriginalRelacionConjuntoFiltrosEstandar As List(Of OCRMultiple.RelacionConjuntoFiltrosEstandar) = Nothing
@@ -168,7 +168,7 @@ Partial Friend Class CntrlEditImaging
                                 pla.ZonasPuntoCorte.Add(OCRMultiple.RelacionConjuntoFiltrosEstandar.Inferior)
                             Next
                         End If
-                        resultadosOcrLocal = FactoriaOcr.PorcesarOcrListaBMPConFiltros(EditImageWpf.ListaZonasBitmap, pla.ZonasPuntoCorte,
+                        resultadosOcrLocal = FactoriaOcr.ProcesarOcrListaBMPConFiltros(EditImageWpf.ListaZonasBitmap, pla.ZonasPuntoCorte,
                                                                    OtrosResultados)
 
                         If Not ListoriginalRelacionConjuntoFiltrosEstandar Is Nothing Then
@@ -218,7 +218,7 @@ Partial Friend Class CntrlEditImaging
 
                     If String.IsNullOrEmpty(lResultadoOCR(i)) Then
 
-                        lResultadoOCR(i) = FactoriaOcr.PorcesarOcrUnSoloBMP(EditImageWpf.ListaZonasBitmap(i)).Texto
+                        lResultadoOCR(i) = FactoriaOcr.ProcesarOcrUnSoloBMP(EditImageWpf.ListaZonasBitmap(i)).Texto
 
                     End If
 

@@ -56,25 +56,25 @@ Friend Class FactoriaOcr
         Return doOcr(img, Nothing, intPagina, OCRMultiple.RelacionConjuntoFiltrosEstandar.FiltroSencilloCeo).Texto
     End Function
 
-    Public Shared Function PorcesarOcrUnaSolaPaginaVariasZonasDeInteres(imagePath As String, numeroDePagina As Integer, listaZonaDeInteres As List(Of Rectangle)) As List(Of ResultadoOcr)
+    Public Shared Function ProcesarOcrUnaSolaPaginaVariasZonasDeInteres(imagePath As String, numeroDePagina As Integer, listaZonaDeInteres As List(Of Rectangle)) As List(Of ResultadoOcr)
         ' Image.FromFile keeps the file locked while the image lives, so the source is disposed at
         ' once and only the clone is processed.
         Dim source = Drawing.Image.FromFile(imagePath)
         Dim imagedlg = CType(source.Clone(), Drawing.Bitmap)
         source.Dispose()
 
-        Dim res = PorcesarOcrUnaSolaPaginaVariasZonasDeInteres(imagedlg, numeroDePagina, listaZonaDeInteres)
+        Dim res = ProcesarOcrUnaSolaPaginaVariasZonasDeInteres(imagedlg, numeroDePagina, listaZonaDeInteres)
         ' The clone is disposed once every zone has been read.
         imagedlg.Dispose()
         Return res
     End Function
 
-    Public Shared Function PorcesarOcrUnSoloBMP(BMPimage As Bitmap) As ResultadoOcr
+    Public Shared Function ProcesarOcrUnSoloBMP(BMPimage As Bitmap) As ResultadoOcr
         Return doOcr(BMPimage, Nothing)
     End Function
 
 
-    Public Shared Function PorcesarOcrUnaSolaPaginaVariasZonasDeInteres(BMPimage As Bitmap, numeroDePagina As Integer, listaZonaDeInteres As List(Of Rectangle)) As List(Of ResultadoOcr)
+    Public Shared Function ProcesarOcrUnaSolaPaginaVariasZonasDeInteres(BMPimage As Bitmap, numeroDePagina As Integer, listaZonaDeInteres As List(Of Rectangle)) As List(Of ResultadoOcr)
         Dim resultados As New List(Of ResultadoOcr)()
 
         For Each rect As Rectangle In listaZonaDeInteres
@@ -85,7 +85,7 @@ Friend Class FactoriaOcr
     End Function
 
 
-    Public Shared Function PorcesarOcrListaBMPConFiltros(BMPimages As List(Of Bitmap), ByRef listaZonaFiltros As List(Of OCRMultiple.RelacionConjuntoFiltrosEstandar), ByRef res As List(Of List(Of ResultadoOcr))) As List(Of ResultadoOcr)
+    Public Shared Function ProcesarOcrListaBMPConFiltros(BMPimages As List(Of Bitmap), ByRef listaZonaFiltros As List(Of OCRMultiple.RelacionConjuntoFiltrosEstandar), ByRef res As List(Of List(Of ResultadoOcr))) As List(Of ResultadoOcr)
         Dim resultados As New List(Of ResultadoOcr)()
         Dim resOtros As List(Of ResultadoOcr)
         ' listaZonaFiltros must have at least BMPimages.Count items, paired by index. res gets one
@@ -102,7 +102,7 @@ Friend Class FactoriaOcr
     End Function
 
 
-    Public Shared Function PorcesarOcrBMPConFiltro(BMPimage As Bitmap, ByRef conjuntoFiltros As OCRMultiple.RelacionConjuntoFiltrosEstandar, ByRef OtrosRes As List(Of ResultadoOcr), Optional HacerRestoFiltros As Boolean = False) As ResultadoOcr
+    Public Shared Function ProcesarOcrBMPConFiltro(BMPimage As Bitmap, ByRef conjuntoFiltros As OCRMultiple.RelacionConjuntoFiltrosEstandar, ByRef OtrosRes As List(Of ResultadoOcr), Optional HacerRestoFiltros As Boolean = False) As ResultadoOcr
         Return doOcrPag(BMPimage, conjuntoFiltros, OtrosRes, HacerRestoFiltros)
     End Function
 

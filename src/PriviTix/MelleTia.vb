@@ -116,7 +116,7 @@ Friend Class usezalvaLin
     ''' than the input and positions may not match. An exception stops the loop and returns what was
     ''' collected so far.
     ''' </summary>
-    Public Function PorcesarOcrListaBMP(BMPimages As List(Of Bitmap)) As List(Of String)
+    Public Function ProcesarOcrListaBMP(BMPimages As List(Of Bitmap)) As List(Of String)
         Dim ListaOCr As New List(Of String)
         Try
             For i = 0 To BMPimages.Count - 1

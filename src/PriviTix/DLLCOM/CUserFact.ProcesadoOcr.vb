@@ -259,7 +259,7 @@ Partial Public Class CUserFact
                         LFiltros.Add(OCRMultiple.RelacionConjuntoFiltrosEstandar.Indeterminado)
                     Next
 
-                    resultado = (FactoriaOcr.PorcesarOcrListaBMPConFiltros(Lbmps, LFiltros, ColFiltros))
+                    resultado = (FactoriaOcr.ProcesarOcrListaBMPConFiltros(Lbmps, LFiltros, ColFiltros))
 
                     If IsNothing(ColResultadoOcr) Then
                         ' The first page's list becomes the accumulator itself; later pages are
