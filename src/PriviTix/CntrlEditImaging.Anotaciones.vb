@@ -245,7 +245,7 @@ Partial Friend Class CntrlEditImaging
 
     Private Sub EditImageWpf_LeerZonaRecSeleccionado(ZonaRect As Rectangle)
         Try
-            Dim ThOCR As New System.Threading.Thread(AddressOf LeerZonaRecSeleccionadoCongnitivo)
+            Dim ThOCR As New System.Threading.Thread(AddressOf LeerZonaRecSeleccionadoCognitivo)
             ThOCR.IsBackground = True
             ThOCR.SetApartmentState(ApartmentState.STA)
             ThOCR.Start(ZonaRect)
@@ -255,7 +255,7 @@ Partial Friend Class CntrlEditImaging
     End Sub
 
 
-    Private Sub LeerZonaRecSeleccionadoCongnitivo(ZonaRect As Rectangle)
+    Private Sub LeerZonaRecSeleccionadoCognitivo(ZonaRect As Rectangle)
         Try
             'Se prioriza el formRecognition
             If DLLCOM.CUserFact.ResultadoFormRecognition IsNot Nothing Then

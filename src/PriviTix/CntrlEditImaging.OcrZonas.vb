@@ -361,10 +361,10 @@ Partial Friend Class CntrlEditImaging
 
                 nAnotacionesOCR += 1
                 SeleccionarMarcaOCR(nAnotacionesOCR)
-                ' ReIniciarOCRConcpetos calls back into OcrCompleteReleerConceptos, so the marks
+                ' ReIniciarOCRConceptos calls back into OcrCompleteReleerConceptos, so the marks
                 ' are walked by recursion until nAnotacionesOCR reaches UltimaMarcaOCR(). Only the
                 ' innermost level runs OCRCompletado; outer levels return right after the call.
-                ReIniciarOCRConcpetos()
+                ReIniciarOCRConceptos()
                 Return True
 
             End If
@@ -386,7 +386,7 @@ Partial Friend Class CntrlEditImaging
     End Function
 
 
-    Private Sub ReIniciarOCRConcpetos()
+    Private Sub ReIniciarOCRConceptos()
 
 
         Clipboard.Clear()

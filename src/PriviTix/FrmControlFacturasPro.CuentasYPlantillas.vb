@@ -244,7 +244,7 @@ Partial Friend Class FrmControlFacturasPro
             Dim objValue As Object = New Object() {Proveedor, False}
             ' Prevents opening a second provider editor while one is active.
             If bEditandoProveedor Then Return
-            EditarProoveedores(objValue)
+            EditarProveedores(objValue)
         Catch ex As Exception
             M_Global.Log(ex)
             MessageBox.Show("Error: " & ex.Message, "Panel de Control DigiFactIn", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -511,7 +511,7 @@ Partial Friend Class FrmControlFacturasPro
                     Exit Sub
                 Else
                     ' Registration starts from the typed name.
-                    EditarProoveedores(cmbProveedor.Text)
+                    EditarProveedores(cmbProveedor.Text)
                 End If
             Else
                 If String.IsNullOrEmpty(cmbProveedor.Text) Then
@@ -605,7 +605,7 @@ Partial Friend Class FrmControlFacturasPro
                     Exit Sub
                 Else
                     ' Registration starts from the typed NIF.
-                    EditarProoveedores(New Object() {cmbProveedorNIF.Text, True, True})
+                    EditarProveedores(New Object() {cmbProveedorNIF.Text, True, True})
                 End If
 
 

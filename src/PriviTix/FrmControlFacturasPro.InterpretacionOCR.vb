@@ -161,7 +161,7 @@ Partial Class FrmControlFacturasPro
                         ElseIf CUserFact.m_Proveedores.Count = 0 Then
                             MessageBox.Show("No se han registrado proveedores" & vbCrLf & "Para poder registrar los documentos es obligatorio tener registrado el proveedor " & vbCrLf & "Para ello, simplemente vaya rellenando la información en el siguiente Formulario", "Proveedores", MessageBoxButtons.OK)
                         End If
-                        EditarProoveedores(Nothing)
+                        EditarProveedores(Nothing)
                     Else
                         If Plantilla Is Nothing OrElse cmbPlantillas.SelectedIndex = -1 Then
                             cargarComboPlantillas()
@@ -451,7 +451,7 @@ Partial Class FrmControlFacturasPro
         End Try
     End Sub
 
-    Private Sub EditarProoveedores(NuevoProv As Object)
+    Private Sub EditarProveedores(NuevoProv As Object)
         ' Windows Forms windows need an STA thread. As a background thread it does not keep the
         ' process alive, and this method returns before the editor closes.
         Dim thrEdt As New Thread(New ParameterizedThreadStart(AddressOf ElegirProveedor))

@@ -35,7 +35,7 @@ Partial Friend Class FrmControlFacturasPro
             ' With no supplier the mark is left on the image and bContinuaMarcando records that
             ' marking stopped early. This is the only path that sets it to True.
             If IsNothing(Proveedor) Then
-                EditarProoveedores(Nothing)
+                EditarProveedores(Nothing)
                 bContinuaMarcando = True
                 Exit Sub
             End If
@@ -253,7 +253,7 @@ Partial Friend Class FrmControlFacturasPro
             bContinuaMarcando = False
 
             If IsNothing(Proveedor) Then
-                EditarProoveedores(Nothing)
+                EditarProveedores(Nothing)
                 bContinuaMarcando = True
                 Exit Sub
             End If

@@ -57,7 +57,7 @@ Friend Class ResZonasOcrDoc
 
 
     'Recalcula los rectangulos desplazandoles el X0,Y0 hasta la primera pulsacion
-    Private Sub ReCalularRectangulos()
+    Private Sub ReCalcularRectangulos()
 
         Dim DesplazamientoSiY As Integer = 30
         Dim DesplazamientoNoY As Integer = 70
@@ -141,7 +141,7 @@ Friend Class ResZonasOcrDoc
         End If
 
         'Tenemos que recalcualar los rectangulos segun la posicion actual del documento
-        ReCalularRectangulos()
+        ReCalcularRectangulos()
         QuararelLog.LogServidor("--Zonas ajustadas--")
         Return True
 
