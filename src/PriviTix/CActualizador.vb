@@ -163,7 +163,7 @@ Class CActualizador
                 If Not usuarioEsAdministradorDeWindows() Then
                     MsgBox("A continuación, para actualizar " & Me.NombrePrograma & " debe introducir la contraseña de un usuario Administrador", MsgBoxStyle.Exclamation, "Actualización de " & Me.NombrePrograma)
                 End If
-                Process.Start(RutaActualizador, Chr(34) & System.IO.Path.Combine(DirectorioDescarga, IO.Path.GetFileName(Actualizacion.Fichero)) & Chr(34) & " " & Chr(34) & Actualizacion.EsperarTerminar & Chr(34) & " " & Chr(34) & reiniciar & Chr(34) & " " & Chr(34) & mostrarProgreso & Chr(34))
+                Process.Start(RutaActualizador, ControlChars.Quote & System.IO.Path.Combine(DirectorioDescarga, IO.Path.GetFileName(Actualizacion.Fichero)) & ControlChars.Quote & " " & ControlChars.Quote & Actualizacion.EsperarTerminar & ControlChars.Quote & " " & ControlChars.Quote & reiniciar & ControlChars.Quote & " " & ControlChars.Quote & mostrarProgreso & ControlChars.Quote)
                 If Actualizacion.EsperarTerminar Then
                     MessageBox.Show("Para continuar con la actualización es necesario cerrar el programa", "Actualización de " & Me.NombrePrograma, MessageBoxButtons.OK)
                 End If

@@ -573,7 +573,7 @@ Partial Friend Class CPanelDatos
             ' the accepted text.
             Do While Not M_Utilidades.comprobarNombreArchivo(Nombre)
                 MsgBox("El nombre de la plantilla no es válido, porque es igual al nombre de un dispositivo de " & _
-                       "Windows " & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "Introduzca otro nombre para la " & _
+                       "Windows " & ControlChars.Cr & ControlChars.Lf & ControlChars.Cr & ControlChars.Lf & "Introduzca otro nombre para la " & _
                        "plantilla", MsgBoxStyle.Exclamation, "Nombre de plantilla no válido")
                 tx.Dispose()
                 tx = New FrmInputBox(My.Resources.Cadenas.TextoPlantillas, My.Resources.Cadenas.TituloPlantilas)
@@ -682,7 +682,7 @@ Partial Friend Class CPanelDatos
                                        MessageBoxDefaultButton.Button2)
             Else
                 mres = MessageBox.Show("El OCR minucioso, realiza por cada campo definido, varios OCR con distintos " & _
-                                       "filtros y se intenta quedar con el mejor para cada uno de ellos." & Chr(13) & _
+                                       "filtros y se intenta quedar con el mejor para cada uno de ellos." & ControlChars.Cr & _
                                        "Si se tiene activada la opción 'Leer importes' realiza un OCR de la " & _
                                        "página completa para intentar leer la fecha y número de Factura, en caso " & _
                                        "de que no se hayan podido leer los datos de la zona. " & vbCrLf & _

@@ -252,10 +252,10 @@ End Property
                             Dim iini = 0
                             ' If every piece is empty, the index runs past the array and the
                             ' exception goes to the general Catch.
-                            While String.IsNullOrEmpty(fila.Split(Chr(9))(iini))
+                            While String.IsNullOrEmpty(fila.Split(ControlChars.Tab)(iini))
                                 iini = iini + 1
                             End While
-                            m_NCentroDestino = fila.Split(Chr(9))(iini)
+                            m_NCentroDestino = fila.Split(ControlChars.Tab)(iini)
                             i = 11
                             Exit For
                         End If

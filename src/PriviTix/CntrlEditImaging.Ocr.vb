@@ -348,14 +348,14 @@ Partial Friend Class CntrlEditImaging
                     ' Each message box is wrapped so that a failure to show it still leaves a log
                     ' entry.
                     Try
-                        System.Windows.Forms.MessageBox.Show("Error en el servicio de O.C.R. cognitivo:" & OcrCognitivo.ProcesarOCr.ResponseMensajeError & Chr(13) & "Solucione el problema en el servicio, o abra las opciones y deshabilite en las opciones su uso." & Chr(13) & "Para este documento se realizará el O.C.R. DigiFactIn", "Error en el servicio de O.C.R Cognitivo", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        System.Windows.Forms.MessageBox.Show("Error en el servicio de O.C.R. cognitivo:" & OcrCognitivo.ProcesarOCr.ResponseMensajeError & ControlChars.Cr & "Solucione el problema en el servicio, o abra las opciones y deshabilite en las opciones su uso." & ControlChars.Cr & "Para este documento se realizará el O.C.R. DigiFactIn", "Error en el servicio de O.C.R Cognitivo", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Catch ex As Exception
                         M_Global.Log("Error en el servicio de O.C.R. cognitivo:" & OcrCognitivo.ProcesarOCr.ResponseMensajeError)
                     End Try
 
                 ElseIf OcrCognitivo.OcrIsSuccesfull = usezalvaLin.EnumResultOCRCognitive.NoLeido Then
                     Try
-                        System.Windows.Forms.MessageBox.Show("Error en el documento. El servicio de O.C.R. cognitivo, no es capaz de leerlo. Revise el dispositivo de digitalización" & Chr(13) & "Para este documento se realizará el O.C.R. DigiFactIn", "Error en la lectura del documento por O.C.R Cognitivo", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        System.Windows.Forms.MessageBox.Show("Error en el documento. El servicio de O.C.R. cognitivo, no es capaz de leerlo. Revise el dispositivo de digitalización" & ControlChars.Cr & "Para este documento se realizará el O.C.R. DigiFactIn", "Error en la lectura del documento por O.C.R Cognitivo", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Catch ex As Exception
                         M_Global.Log("Error en el documento. El servicio de O.C.R. cognitivo, no es capaz de leerlo. Revise el dispositivo de digitalización")
                     End Try

@@ -371,7 +371,7 @@ Partial Friend Class FrmControlFacturasPro
                 tsstabpOCR.Visible = False
 
             ElseIf resIniciarOCR = 1 Then
-                Advertencia("Esta plantilla se ha marcado como " & Chr(34) & "Sin OCR" & Chr(34))
+                Advertencia("Esta plantilla se ha marcado como " & ControlChars.Quote & "Sin OCR" & ControlChars.Quote)
 
             Else
 

@@ -386,7 +386,7 @@ Partial Class FrmControlFacturasPro
                 ' Electrónica". Yes hands off to btnSaltarDoc_Click, and Exit Sub keeps this image
                 ' from being loaded here.
                 If (CertificadoPDF Is Nothing OrElse CertificadoPDF.Length <= itImagenes OrElse CertificadoPDF(itImagenes) Is Nothing) AndAlso (TipoDoc = "Factura Certificada" OrElse TipoDoc = "Nota de Gasto Certificada") Then
-                    Select Case MessageBox.Show("Atención, está procesando documentos certificados, pero el documento a cargar a continuación no ha sido digitalizado correctamente." & Chr(13) & ImagenesTIFF(itImagenes) & Chr(13) & Chr(13) & "¿Desea Descartar el documento?" & Chr(13) & "Pulse Sí, para descartar el documento" & Chr(13) & "Pulse No, para continuar con el siguiente documento.", "ATENCIÓN DOCUMENTO NO CERTIFICADO", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                    Select Case MessageBox.Show("Atención, está procesando documentos certificados, pero el documento a cargar a continuación no ha sido digitalizado correctamente." & ControlChars.Cr & ImagenesTIFF(itImagenes) & ControlChars.Cr & ControlChars.Cr & "¿Desea Descartar el documento?" & ControlChars.Cr & "Pulse Sí, para descartar el documento" & ControlChars.Cr & "Pulse No, para continuar con el siguiente documento.", "ATENCIÓN DOCUMENTO NO CERTIFICADO", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                         Case Windows.Forms.DialogResult.Yes
                             btnSaltarDoc_Click(Nothing, Nothing)
                         Case Windows.Forms.DialogResult.No

@@ -26,7 +26,7 @@ Partial Friend Class FrmControlFacturasPro
                 HabilitarControlesObtenerImagen()
 
             Else
-                If MsgBox("¿Está seguro de descartar este Documento?" + Chr(13) + "Se descartará el procesamiento del Documento actual," + vbCrLf +
+                If MsgBox("¿Está seguro de descartar este Documento?" + ControlChars.Cr + "Se descartará el procesamiento del Documento actual," + vbCrLf +
                                  " y se moverá el archivo de imagen a la carpeta de Descartados.",
                            MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2,
                            "¿Desea Descartar sin eliminar este Documento?") = MsgBoxResult.Yes Then
@@ -98,7 +98,7 @@ Partial Friend Class FrmControlFacturasPro
             If String.IsNullOrEmpty(cntrlEdImg.Imagen) Then
                 MsgBox("No tiene abierto ningún documento que procesar.", MsgBoxStyle.Information, "Ningún Documento Abierto")
             Else
-                If MsgBox("¿Está seguro de eliminar este Documento?" + Chr(13) + "Se descartará el reconocimiento del Documento actual," + vbCrLf +
+                If MsgBox("¿Está seguro de eliminar este Documento?" + ControlChars.Cr + "Se descartará el reconocimiento del Documento actual," + vbCrLf +
                                  " y se eliminará el archivo de imagen actual.",
                            MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2,
                            "¿Desea Eliminar este Documento ?") = MsgBoxResult.Yes Then
