@@ -49,8 +49,7 @@ Friend Class CTimeStamp
         Dim tsr As TimeStampResponse = getTSResponse(HashBytes, user, password, DLLCOM.CUserFact.m_Configuracion.WebSelladoTiempo)
 
         If tsr IsNot Nothing Then
-            Dim res As New CSelloTiempo(tsr.TimeStampToken.TimeStampInfo.GenTime, Convert.ToBase64String(tsr.TimeStampToken.GetEncoded))
-            Return res
+            Return New CSelloTiempo(tsr.TimeStampToken.TimeStampInfo.GenTime, Convert.ToBase64String(tsr.TimeStampToken.GetEncoded))
         Else
             Return Nothing
         End If
@@ -73,8 +72,7 @@ Friend Class CTimeStamp
         Dim tsr As TimeStampResponse = getTSResponse(GartaRia.CalcularValoresHash.HashString_B(mensaje.OuterXml, GartaRia.CalcularValoresHash.Algorithm.SHA1), user, password, DLLCOM.CUserFact.m_Configuracion.WebSelladoTiempo)
 
         If tsr IsNot Nothing Then
-            Dim res As New CSelloTiempo(tsr.TimeStampToken.TimeStampInfo.GenTime, Convert.ToBase64String(tsr.TimeStampToken.GetEncoded))
-            Return res
+            Return New CSelloTiempo(tsr.TimeStampToken.TimeStampInfo.GenTime, Convert.ToBase64String(tsr.TimeStampToken.GetEncoded))
         Else
             Return Nothing
         End If
