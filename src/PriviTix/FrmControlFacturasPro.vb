@@ -96,10 +96,9 @@ Partial Friend Class FrmControlFacturasPro
 
     Private bCopiaPPRapida As Boolean       ' Para establecer el modo de copia rápida de plantillas
     ''' <summary>
-    ''' Despite its prefix, this field is an Integer. Its -1 and zone-number states are set by code,
-    ''' not by this declaration.
+    ''' Its -1 and zone-number states are set by code, not by this declaration.
     ''' </summary>
-    Private bZonaCopiaRapida As Integer     ' -1 Habilitamos este modo de funcionamiento, > -1 guardamos la zona gráfica que estamos utilizando para la copia
+    Private nZonaCopiaRapida As Integer     ' -1 Habilitamos este modo de funcionamiento, > -1 guardamos la zona gráfica que estamos utilizando para la copia
 
     ''' <summary>
     ''' These arrays are Nothing until assigned or ReDim'd, so indexing them or calling UBound on
