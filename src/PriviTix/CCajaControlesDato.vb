@@ -496,10 +496,9 @@ Friend Class CCajaControlesDato
     End Sub
 
     ''' <summary>
-    ''' Despite its name, this handles only CajaTexto.TextChanged. Any user edit is shown bold
-    ''' black, the same style cambiarTexto uses for Manual entries.
+    ''' Any user edit is shown bold black, the same style cambiarTexto uses for Manual entries.
     ''' </summary>
-    Private Sub cntrl_TextChanged(sender As Object, e As EventArgs) Handles CajaTexto.TextChanged
+    Private Sub CajaTexto_TextChanged(sender As Object, e As EventArgs) Handles CajaTexto.TextChanged
         If Not Me.NoCambiar Then
             Me.cntrl.Font = New Font("Verdana", 9, FontStyle.Bold)
             Me.cntrl.ForeColor = Color.Black
@@ -870,9 +869,9 @@ Friend Class CCajaControlesDato
     End Sub
 
     ''' <summary>
-    ''' Handles GotFocus, not Click. It does nothing while the zoom marquee is active.
+    ''' It does nothing while the zoom marquee is active.
     ''' </summary>
-    Private Sub cntrl_Click(sender As Object, e As EventArgs) Handles CajaCombinada.GotFocus, dtpCajaFecha.GotFocus,
+    Private Sub cntrl_GotFocus(sender As Object, e As EventArgs) Handles CajaCombinada.GotFocus, dtpCajaFecha.GotFocus,
         cmbMesesPeriodo.GotFocus, ndAgnoPeriodo.GotFocus, cntrl.GotFocus
         If MarquesinaZoom = True Then
             Exit Sub
