@@ -30,7 +30,7 @@ Public Class ArchivosAdicionalesTask
     Protected Overrides Sub DoRealWork()
 
         Dim ftp As New Lorvivex.Actualizar.LibreriaBase.ClsFtp()
-        Dim NetUnit As New ClsNetworkUtility()
+        Dim netUtl As New ClsNetworkUtility()
 
         Dim destinationFile As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, System.Guid.NewGuid().ToString + ".xml")
         Dim message As String = String.Empty
@@ -38,7 +38,7 @@ Public Class ArchivosAdicionalesTask
 
 
         'Nos aseguramos que existe el directorio de archivos adicionales
-        Dim archivosAdicionalesDirPath = NetUnit.TransformToUnc(_confUtl.CarpetaArchivosAdicionales)
+        Dim archivosAdicionalesDirPath = netUtl.TransformToUnc(_confUtl.CarpetaArchivosAdicionales)
         ' The task is switched off and no next execution time is set, so it stays off until
         ' something enables it again.
         If Not IO.Directory.Exists(archivosAdicionalesDirPath) Then
@@ -77,7 +77,7 @@ Public Class ArchivosAdicionalesTask
     Public Sub DoRealWorkWithDownloadedXmLFile(xmlListFilePath As String, archivosAdicionalesDirPath As String)
 
         Dim updaterConf As New Lorvivex.Actualizar.LibreriaBase.QuameTraConfig()
-        Dim ClsHS As New ClsHash
+        Dim hashUtl As New ClsHash
 
         'Obtenemos la lista de archivos adicionales
         Dim archivosAdicionales = Me.ObtenerListaArchivosAdicionales(xmlListFilePath, archivosAdicionalesDirPath)
@@ -115,7 +115,7 @@ Public Class ArchivosAdicionalesTask
                                 Dim fileSha1 As String = String.Empty
 
                                 Log(String.Format("Calculando SHA1 de {0}", archivoAdicional.FilePath))
-                                fileSha1 = ClsHS.ComputeSha1(archivoAdicional.FilePath)
+                                fileSha1 = hashUtl.ComputeSha1(archivoAdicional.FilePath)
 
                                 ' Under Option Compare Text this comparison ignores case, so
                                 ' upper- and lower-case hex digests compare equal.
@@ -151,7 +151,7 @@ Public Class ArchivosAdicionalesTask
                                     Log(String.Format("Archivo descargado. Calculando SHA1 del archivo recién descargado {0}", archivoAdicional.FilePath))
 
                                     'Calculamos el Sha1 del archivo recien descargado
-                                    Dim fileSha1 As String = ClsHS.ComputeSha1(archivoAdicional.FilePath)
+                                    Dim fileSha1 As String = hashUtl.ComputeSha1(archivoAdicional.FilePath)
 
                                     'Si coinciden los hashes 
                                     If fileSha1 = archivoAdicional.Hash Then
