@@ -208,11 +208,11 @@ Public Class CargaMasivaDniTask : Inherits LorvivexTaskBase
     End Function
 
     Private Sub BorrarMdbEnProgramasLorvivex(strFileName As String)
-        Dim pathsDelBombazo = {Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Programas Lorvivex"),
+        Dim rutasEscritorio = {Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Programas Lorvivex"),
                                Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "Programas Lorvivex"),
                                Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonDesktopDirectory), "Programas Lorvivex")}
 
-        For Each spath In pathsDelBombazo
+        For Each spath In rutasEscritorio
             If Directory.Exists(spath) Then
                 Dim filePath As String = Path.Combine(spath, strFileName)
                 If File.Exists(filePath) Then
