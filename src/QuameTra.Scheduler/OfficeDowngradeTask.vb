@@ -146,14 +146,14 @@ Public Class OfficeDowngradeTask
     Public Function GetOfficeClickToRunInfo() As List(Of KeyValuePair(Of String, String))
         Dim items As New List(Of KeyValuePair(Of String, String))
 
-        Dim rgVw32 As New Dictionary(Of String, Microsoft.Win32.RegistryView) From {{"x86", Microsoft.Win32.RegistryView.Registry32}}
+        Dim registryViews As New Dictionary(Of String, Microsoft.Win32.RegistryView) From {{"x86", Microsoft.Win32.RegistryView.Registry32}}
 
 
         ' On 64-bit systems both registry views are read and appended, so a value may appear
         ' twice; lookups take the first match.
-        If Environment.Is64BitOperatingSystem Then rgVw32.Add("x64", Microsoft.Win32.RegistryView.Registry64)
+        If Environment.Is64BitOperatingSystem Then registryViews.Add("x64", Microsoft.Win32.RegistryView.Registry64)
 
-        For Each rgVw In rgVw32
+        For Each rgVw In registryViews
             Using hklm As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, rgVw.Value)
                 Dim officeClickToRunConfigPath As String = "SOFTWARE\Microsoft\Office\ClickToRun\Configuration"
                 Using officeClickToRunConfigKey = hklm.OpenSubKey(officeClickToRunConfigPath, False)
