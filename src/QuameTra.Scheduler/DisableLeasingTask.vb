@@ -52,12 +52,12 @@ Public Class DisableLeasingTask
                 SimpleLog.Log(String.Format("Tomando {0} como primero disponible {1}", strFileName, fvi.ProductVersion))
                 strFileNameToExec = strFileName
             Else
-                Dim itm1 As New Lorvivex.Actualizar.LibreriaBase.ClsVersionString
+                Dim versionComparer As New Lorvivex.Actualizar.LibreriaBase.ClsVersionString
                 Dim fvi1 = FileVersionInfo.GetVersionInfo(strFileNameToExec)
                 Dim fvi2 = FileVersionInfo.GetVersionInfo(strFileName)
                 ' A later candidate replaces the current choice only when MenorQue reports the
                 ' current ProductVersion as lower. Otherwise the earlier candidate is kept.
-                If itm1.MenorQue(fvi1.ProductVersion, fvi2.ProductVersion) Then
+                If versionComparer.MenorQue(fvi1.ProductVersion, fvi2.ProductVersion) Then
                     SimpleLog.Log(String.Format("La versión de {0} ({1}) es mayor que la seleccionada",
                                                 strFileName,
                                                 fvi2.ProductVersion))
