@@ -753,8 +753,8 @@ Public Class MainUpdater
         Dim msg As String = String.Empty
         ' False here means the check itself failed, not that there are no updates.
         ' HayActualizaciones answers that.
-        Dim updatesFound As Boolean = Main.MainObject.Productos.Updater.ComprobarActualizaciones(updaterInfo, msg)
-        If Not updatesFound Then
+        Dim checkSucceeded As Boolean = Main.MainObject.Productos.Updater.ComprobarActualizaciones(updaterInfo, msg)
+        If Not checkSucceeded Then
             'Error al comprobar actualizaciones
             checkResult.ErrorCode = CheckDownloadinstallResultEnum.ErrorComprobandoActualizaciones
             checkResult.ErrorMessage = msg
