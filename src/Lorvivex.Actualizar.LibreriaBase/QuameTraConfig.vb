@@ -77,7 +77,7 @@ Public Class QuameTraConfig
         Dim waitingControl As New Random
         ' Counts attempts. After the fifth failed write the function returns False, so there
         ' are at most four waits.
-        Dim maxTries As Integer = 1
+        Dim nTry As Integer = 1
 
         ' Existence is rechecked on every pass, so a file written meanwhile by another process
         ' also ends the loop with True.
@@ -99,25 +99,25 @@ Public Class QuameTraConfig
                 SimpleLog.Log(ex.ToString())
             End Try
 
-            maxTries += 1
+            nTry += 1
 
-            If maxTries > 5 Then
+            If nTry > 5 Then
                 Return False
             End If
 
             ' The value is in milliseconds, from 500 to 999, since Next excludes its upper
             ' bound.
-            Dim secsToWait As Integer = waitingControl.Next(500, 1000)
+            Dim msToWait As Integer = waitingControl.Next(500, 1000)
             'Si está en modo debug, hay que reducir los tiempos
             If Debugger.IsAttached Then
                 ' Integer division gives 0 for anything below 10000, for example 750 \ 10000 =
                 ' 0, so there is no wait.
-                secsToWait = secsToWait \ 10000
+                msToWait = msToWait \ 10000
             End If
-            Dim nextTime As DateTime = Now.AddMilliseconds(secsToWait)
+            Dim nextTime As DateTime = Now.AddMilliseconds(msToWait)
             ' Shown in seconds, so 750 ms is logged as 0.75.
-            SimpleLog.Log("Esperando " & (secsToWait / 1000) & " segundos. Se volverá a comprobar a las " & nextTime)
-            Threading.Thread.Sleep(secsToWait)
+            SimpleLog.Log("Esperando " & (msToWait / 1000) & " segundos. Se volverá a comprobar a las " & nextTime)
+            Threading.Thread.Sleep(msToWait)
         End While
         Return True
     End Function
