@@ -247,14 +247,14 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
                 object oConfiguracion = NewLateBinding.LateGet(Interaction.CreateObject("Lorvivex.DigiIdentidad.Core.ntnFactoria", ""), null, "CrearIConfiguracionCOM", new object[0], null, null, null);
                 // All three values are read from the same custom section; the integration counts
                 // as on only if each one matches.
-                string strInProcServer32Path = Conversions.ToString(NewLateBinding.LateGet(oConfiguracion, null, "LeerClavePersonalizada", new object[] { "NtnDocumentoIdentidadExternalProcessing", "FilenameWithoutPath" }, null, null, null));
+                string strFilenameWithoutPath = Conversions.ToString(NewLateBinding.LateGet(oConfiguracion, null, "LeerClavePersonalizada", new object[] { "NtnDocumentoIdentidadExternalProcessing", "FilenameWithoutPath" }, null, null, null));
                 string strProgID = Conversions.ToString(NewLateBinding.LateGet(oConfiguracion, null, "LeerClavePersonalizada", new object[] { "NtnDocumentoIdentidadExternalProcessing", "ClassName" }, null, null, null));
                 string strActivado = Conversions.ToString(NewLateBinding.LateGet(oConfiguracion, null, "LeerClavePersonalizada", new object[] { "NtnDocumentoIdentidadExternalProcessing", "Activated" }, null, null, null));
 
                  // Each check ignores case; an empty or missing value fails its check and gives
                  // false.
                  bool bRet = true;
-                if (Strings.StrComp(strInProcServer32Path, "Lorvivex.DigiIdentidad.Integracion.EscanIdentidad.dll", Microsoft.VisualBasic.CompareMethod.Text) != 0)
+                if (Strings.StrComp(strFilenameWithoutPath, "Lorvivex.DigiIdentidad.Integracion.EscanIdentidad.dll", Microsoft.VisualBasic.CompareMethod.Text) != 0)
                     bRet = false;
                 else if (Strings.StrComp(strProgID, "Lorvivex.DigiIdentidad.Integracion.EscanIdentidad.NtnDocumentoIdentidadExternalProcessing", Microsoft.VisualBasic.CompareMethod.Text) != 0)
                     bRet = false;
