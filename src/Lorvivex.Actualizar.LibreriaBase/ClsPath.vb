@@ -154,11 +154,11 @@ Public Class ClsPath
 
     Public ReadOnly Property RutaMsAccessExe As String
         Get
-            Dim strWordPath As String
-            strWordPath = ExePathFromApplicationClass("Access.Application")
-            If Not String.IsNullOrEmpty(strWordPath) Then Return strWordPath
-            strWordPath = ExePathFromExeName("MSACCESS.EXE")
-            If Not String.IsNullOrEmpty(strWordPath) Then Return strWordPath
+            Dim strAccessPath As String
+            strAccessPath = ExePathFromApplicationClass("Access.Application")
+            If Not String.IsNullOrEmpty(strAccessPath) Then Return strAccessPath
+            strAccessPath = ExePathFromExeName("MSACCESS.EXE")
+            If Not String.IsNullOrEmpty(strAccessPath) Then Return strAccessPath
             Return String.Empty
         End Get
     End Property
