@@ -138,9 +138,7 @@ Public Class OfficeDowngradeTask
 
         ' The highest priority wins; OrderByDescending is stable, so among equal priorities the
         ' override listed first in the XML wins.
-        Dim candidatoCorrecto = merecedoresDelUpdate.OrderByDescending(Function(f) f.Key).FirstOrDefault().Value
-
-        Return candidatoCorrecto
+        Return merecedoresDelUpdate.OrderByDescending(Function(f) f.Key).FirstOrDefault().Value
     End Function
 
     Public Function GetOfficeClickToRunInfo() As List(Of KeyValuePair(Of String, String))
