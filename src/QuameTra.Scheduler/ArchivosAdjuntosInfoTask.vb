@@ -148,9 +148,7 @@ Partial Public Class ArchivosAdjuntosInfoTask
         Dim mensajeroClient As New IntnMensajeroClient(baseHttpWsBinding, endpointAddress)
 
         Try
-            Dim result As Boolean = mensajeroClient.EnviarMensajeSync(msg)
-
-            Return result
+            Return mensajeroClient.EnviarMensajeSync(msg)
         Finally
             Try
                 mensajeroClient.Close()
