@@ -852,7 +852,6 @@ Public Class MainUpdater
             End If
         Next
         SimpleLog.Log("Actualizaciones descargadas")
-        Dim bufferFund As Boolean = Not Me.Visible
         Dim listaParaInstalar As New List(Of IActualizarLibLorvivex)
         For Each item In listaSiDescargados
             ' Re-read after downloading. Only products that still report updates are candidates
