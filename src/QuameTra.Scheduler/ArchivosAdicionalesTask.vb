@@ -17,7 +17,7 @@ Public Class ArchivosAdicionalesTask
     ''' <summary>
     ''' To allow public access to DoRealWork, for debug purpose
     ''' </summary>
-    Friend Sub Do1()
+    Friend Sub DoRealWorkForDebug()
         Me.DoRealWork()
     End Sub
 
