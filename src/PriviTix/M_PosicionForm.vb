@@ -5,13 +5,13 @@ Module M_PosicionForm
     ''' <param name="Alto">Alto del formulario a mostrar o mover</param>
     ''' <returns>Posicion teniendo en cuenta los limites del area de trabajo</returns>
     Public Function mousePosicionTop(ByVal Alto As Integer) As Integer
-        Dim anchoform As Integer = Alto
+        Dim altoForm As Integer = Alto
         Dim posy As Integer = Cursor.Position.Y
         ' The top edge sits 100 px above the cursor and is pulled up when the form would pass the
         ' primary screen's working-area height. Cursor 700, form 500, area 1040 gives 540. The
         ' result can be negative.
-        If posy - 100 + anchoform - Screen.PrimaryScreen.WorkingArea.Height > 0 Then
-            Return posy - 100 - (posy - 100 + anchoform - Screen.PrimaryScreen.WorkingArea.Height)
+        If posy - 100 + altoForm - Screen.PrimaryScreen.WorkingArea.Height > 0 Then
+            Return posy - 100 - (posy - 100 + altoForm - Screen.PrimaryScreen.WorkingArea.Height)
         Else
             Return posy - 100
         End If
