@@ -159,15 +159,15 @@ Friend Class FrmBuscarProveedor
     End Sub
 
     Private Sub FrmBuscarProveedor_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim m As String = PathDigiFactIn()
+        Dim rutaDigiFactIn As String = PathDigiFactIn()
         Try
             ' A bad icon path or colour string is only logged, and the designer defaults stay.
-            Dim file As String = IO.Path.Combine(m, DLLCOM.CUserFact.m_Configuracion.Icono)
-            Dim irisTransparent As New Icon(file)
+            Dim file As String = IO.Path.Combine(rutaDigiFactIn, DLLCOM.CUserFact.m_Configuracion.Icono)
+            Dim icono As New Icon(file)
             ' Set the Icon property of the Form using the Icon object
-            Me.Icon = irisTransparent
-            Dim nd As New ColorConverter
-            Me.BackColor = CType(nd.ConvertFromString(DLLCOM.CUserFact.m_Configuracion.ColorDeFondo), Color)
+            Me.Icon = icono
+            Dim conversorColor As New ColorConverter
+            Me.BackColor = CType(conversorColor.ConvertFromString(DLLCOM.CUserFact.m_Configuracion.ColorDeFondo), Color)
         Catch ex As Exception
             Log(ex)
         End Try
