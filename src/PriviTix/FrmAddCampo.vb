@@ -147,11 +147,11 @@ Class FrmAddCampo
     End Sub
 
     Private Sub txtNombreCampo_TextChanged(sender As Object, e As EventArgs) Handles txtNombreCampo.TextChanged
-        Dim vss As String = txtNombreCampo.Text
+        Dim nombreCampo As String = txtNombreCampo.Text
 
         ' The abbreviation copies the name only up to 11 characters. For "Importe Total" it stays
         ' "Importe Tot". Any manual abbreviation is overwritten while the name is short.
-        If vss.Length < txtAbreviatura.MaxLength Then
+        If nombreCampo.Length < txtAbreviatura.MaxLength Then
             txtAbreviatura.Text = txtNombreCampo.Text
         End If
     End Sub
