@@ -61,7 +61,7 @@ Friend Class FrmFormatoFecha
         ' The standard list is written with "a", so the comparison below needs the same form.
         If Not IsNothing(formato) Then formato = formato.Replace("y", "a")
 
-        Dim aa As Integer = 0
+        Dim indice As Integer = 0
 
         ' Index 0 ("Otro formato") stays selected when no item matches exactly.
         CBFormatosEstandar.SelectedIndex = 0
@@ -69,11 +69,11 @@ Friend Class FrmFormatoFecha
         For Each valor As String In CBFormatosEstandar.Items
 
             If valor = formato Then
-                CBFormatosEstandar.SelectedIndex = aa
+                CBFormatosEstandar.SelectedIndex = indice
                 Exit For
             End If
 
-            aa += 1
+            indice += 1
 
         Next
 
