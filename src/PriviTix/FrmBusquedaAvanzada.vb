@@ -365,12 +365,12 @@ Friend Class FrmBusquedaAvanzada
             Dim _SetDelegado As New _SacarNif_Proveedor(AddressOf sacarImporteIVA)
             Return tbTipoIva.Invoke(_SetDelegado)
         Else
-            Dim k1 As Double
-            ' A rate counts as a filter only when 0 < k1 < 100.01. Empty, unparsable or zero text
+            Dim tipoIva As Double
+            ' A rate counts as a filter only when 0 < tipoIva < 100.01. Empty, unparsable or zero text
             ' returns Nothing, so no rate filter applies; this holds even though
             ' tbTipoIva_LostFocus accepts 0.
-            If Not String.IsNullOrEmpty(tbTipoIva.Text) AndAlso Double.TryParse(M_Utilidades.EsNumero(tbTipoIva.Text, False), k1) Then
-                If k1 > 0 AndAlso k1 < 100.01 Then Return k1
+            If Not String.IsNullOrEmpty(tbTipoIva.Text) AndAlso Double.TryParse(M_Utilidades.EsNumero(tbTipoIva.Text, False), tipoIva) Then
+                If tipoIva > 0 AndAlso tipoIva < 100.01 Then Return tipoIva
             End If
             Return Nothing
         End If
