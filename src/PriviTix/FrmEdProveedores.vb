@@ -153,17 +153,17 @@ Friend Class FrmEdProveedores
         proveliminados = New ColProveedores
 
         Try
-            Dim XD As New Xml.XmlDocument
+            Dim xmlPaises As New Xml.XmlDocument
             ' On first use the embedded country list is copied to the user configuration folder.
             ' After that the copy there is read, so edits to it take effect and later changes to
             ' the resource do not reach it.
             If Not IO.File.Exists(Path.Combine(DirectorioConfiguracionUsuario, "codigopaises.xml")) Then
-                XD.LoadXml(My.Resources.codigopaises)
-                XD.Save(Path.Combine(DirectorioConfiguracionUsuario, "codigopaises.xml"))
+                xmlPaises.LoadXml(My.Resources.codigopaises)
+                xmlPaises.Save(Path.Combine(DirectorioConfiguracionUsuario, "codigopaises.xml"))
             Else
-                XD.Load(Path.Combine(DirectorioConfiguracionUsuario, "codigopaises.xml"))
+                xmlPaises.Load(Path.Combine(DirectorioConfiguracionUsuario, "codigopaises.xml"))
             End If
-            For Each xn As XmlNode In XD.DocumentElement.ChildNodes
+            For Each xn As XmlNode In xmlPaises.DocumentElement.ChildNodes
                 ' Every node needs both the codigo and nombre attributes. A missing one throws,
                 ' the error is logged, and only the countries read before it stay in the list.
                 ' Text and value are both "code - name", which is the form stored in Pais and
@@ -1598,7 +1598,7 @@ FinDeMismoNombre:
             Exit Sub
         End If
 
-        Dim Old As String = prov.NIF
+        Dim nifAnterior As String = prov.NIF
         Dim bCambiado As Boolean = False
 
         ' The comparison ignores case, so a change of case alone does nothing.
@@ -1623,7 +1623,7 @@ FinDeMismoNombre:
                     Else
                         ' Restoring the old text re-enters this handler, which returns because the
                         ' text equals prov.NIF.
-                        txtNif.Text = Old
+                        txtNif.Text = nifAnterior
                         If Not bCargandoProveedores Then
                             prov.Modificado = 0
                         End If
@@ -1636,7 +1636,7 @@ FinDeMismoNombre:
                 ' then selected.
                 If bCambiado Then
                     For Each otroprov As CProveedor In CUserFact.m_Proveedores
-                        If otroprov.NIF = Old Then
+                        If otroprov.NIF = nifAnterior Then
                             cmbProveedores.Items.Add(otroprov)
                             cmbProveedoresNombre.Items.Add(New ItemEmpresa(otroprov, Color.Black))
                             Exit For
