@@ -1540,12 +1540,12 @@ Friend Class FrmEdCuentasExplotacion
         'Importar desde archivo de configuración de Cuentas de Explotación
         Dim config As DLLCOM.CUserFact
         Dim bCambios As Boolean = False
-        Dim cv As New OpenFileDialog
-        cv.Filter = "Archivos XML (*.xml)|*.xml|Todos los archivos (*.*)|*.*"
-        cv.Title = "Seleccionar archivo para importar "
-        If cv.ShowDialog() = Windows.Forms.DialogResult.OK Then
+        Dim ofd As New OpenFileDialog
+        ofd.Filter = "Archivos XML (*.xml)|*.xml|Todos los archivos (*.*)|*.*"
+        ofd.Title = "Seleccionar archivo para importar "
+        If ofd.ShowDialog() = Windows.Forms.DialogResult.OK Then
             config = New DLLCOM.CUserFact
-            If config.RecuperarDatosCuentasExplotacionERP(cv.FileName) > 0 Then
+            If config.RecuperarDatosCuentasExplotacionERP(ofd.FileName) > 0 Then
                 M_Global.Advertencia(config.UltimaExcepcion)
                 Exit Sub
             End If
@@ -1621,8 +1621,8 @@ Friend Class FrmEdCuentasExplotacion
         Try
             Dim topmosted As Boolean = Me.TopMost
             TopMost = False
-            Dim ssp As Object = CreateObject("TormeNia.CAxGestPlug")
-            ssp.MostrarFormGestUsuario(DLLCOM.CUserFact.oGestorPlugins, CuentaSeleccionada.NIF)
+            Dim oCAxGestPlug As Object = CreateObject("TormeNia.CAxGestPlug")
+            oCAxGestPlug.MostrarFormGestUsuario(DLLCOM.CUserFact.oGestorPlugins, CuentaSeleccionada.NIF)
             TopMost = topmosted
         Catch
         End Try
