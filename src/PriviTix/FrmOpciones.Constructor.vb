@@ -174,12 +174,12 @@ Partial Friend Class FrmOpciones
                 Dim bExiteConector = False
                 For Each cit In col
 
-                    Dim assembl = cit.Valor.Ruta.ToString
+                    Dim rutaDll = cit.Valor.Ruta.ToString
                     ' GetAssemblyName throws if the path is missing or is not a .NET assembly.
                     ' The error is logged and that connector is skipped.
                     Dim name As System.Reflection.AssemblyName = Nothing
                     Try
-                        name = System.Reflection.AssemblyName.GetAssemblyName(assembl)
+                        name = System.Reflection.AssemblyName.GetAssemblyName(rutaDll)
                     Catch ex As Exception
                         Log(ex)
                     End Try
