@@ -129,7 +129,7 @@ Friend Class FrmBuscarProveedor
     End Sub
 
     Private Sub txtPatternProv_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtPatternProv.KeyPress
-        If e.KeyChar = Chr(13) Then
+        If e.KeyChar = ControlChars.Cr Then
             btnBuscar_Click(btnBuscar, New System.EventArgs)
         End If
     End Sub

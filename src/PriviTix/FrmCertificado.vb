@@ -86,7 +86,7 @@ Friend Class FrmCertificado
 
     Private Sub lnlbManual_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnlbManual.LinkClicked
         ' The path is quoted because the manual's file name contains spaces.
-        System.Diagnostics.Process.Start(Chr(34) + System.IO.Path.Combine(PathDigiFactIn(), "Manuales/Obtención de certificado.pdf") + Chr(34))
+        System.Diagnostics.Process.Start(ControlChars.Quote + System.IO.Path.Combine(PathDigiFactIn(), "Manuales/Obtención de certificado.pdf") + ControlChars.Quote)
 
     End Sub
 

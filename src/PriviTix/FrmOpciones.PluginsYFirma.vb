@@ -111,7 +111,7 @@ Partial Class FrmOpciones
         Dim hoja As String = System.IO.Path.Combine(PathDigiFactIn(), "PaginaSeparadora.pdf")
 
         If Not IO.File.Exists(hoja) Then
-            MessageBox.Show("No se ha encontrado el documento: " & Chr(13) & hoja, "Hoja Separadora no encontrada", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("No se ha encontrado el documento: " & ControlChars.Cr & hoja, "Hoja Separadora no encontrada", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
 
