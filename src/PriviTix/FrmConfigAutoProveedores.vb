@@ -735,16 +735,16 @@ Friend Class FrmConfigAutoProveedores
     ''' Signature used to marshal the reassign routines back to the UI thread.
     ''' </summary>
     Private Delegate Sub _generico(obj As Object)
-    Private Sub _reAsignarCuenta_(fdlg0 As Object)
+    Private Sub _reAsignarCuenta_(fdlg As Object)
         ' Called from the editor thread. Invoke re-enters this method on the UI thread, which owns
         ' the combos.
         If cmbProveedores.InvokeRequired Then
             Dim c As New _generico(AddressOf _reAsignarCuenta_)
-            Me.Invoke(c, New Object() {fdlg0})
+            Me.Invoke(c, New Object() {fdlg})
         Else
             ' The editor's combo is found by the name "cmbCuentasExplotacion", so renaming it
             ' there breaks this. Nothing changes when no account, or the same one, is selected.
-            If fdlg0.Controls("cmbCuentasExplotacion").SelectedItem Is Nothing OrElse fdlg0.Controls("cmbCuentasExplotacion").SelectedItem = cmbProveedores.SelectedItem Then Exit Sub
+            If fdlg.Controls("cmbCuentasExplotacion").SelectedItem Is Nothing OrElse fdlg.Controls("cmbCuentasExplotacion").SelectedItem = cmbProveedores.SelectedItem Then Exit Sub
 
             ' Both lists are rebuilt from the shared collection, not from the editor's list.
             cmbProveedores.Items.Clear()
@@ -756,7 +756,7 @@ Friend Class FrmConfigAutoProveedores
             Next
 
             ' Raises CambiaProveedor, which syncs the name combo and reloads the dictionary.
-            cmbProveedores.SelectedItem = fdlg0.Controls("cmbCuentasExplotacion").SelectedItem
+            cmbProveedores.SelectedItem = fdlg.Controls("cmbCuentasExplotacion").SelectedItem
 
             If WindowState = FormWindowState.Minimized Then WindowState = FormWindowState.Normal
             Me.BringToFront()
@@ -794,13 +794,13 @@ Friend Class FrmConfigAutoProveedores
         End Try
     End Sub
 
-    Private Sub _reAsignarProv_(fdlg0 As Object)
+    Private Sub _reAsignarProv_(fdlg As Object)
         If cmbProveedores.InvokeRequired Then
             Dim c As New _generico(AddressOf _reAsignarProv_)
-            Me.Invoke(c, New Object() {fdlg0})
+            Me.Invoke(c, New Object() {fdlg})
         Else
             ' Same by-name dependency, here on the editor's "cmbProveedores" control.
-            If fdlg0.Controls("cmbProveedores").SelectedItem Is Nothing OrElse fdlg0.Controls("cmbProveedores").SelectedItem = cmbProveedores.SelectedItem Then Exit Sub
+            If fdlg.Controls("cmbProveedores").SelectedItem Is Nothing OrElse fdlg.Controls("cmbProveedores").SelectedItem = cmbProveedores.SelectedItem Then Exit Sub
             cmbProveedores.Items.Clear()
             cmbProveedoresNombre.Items.Clear()
             If DLLCOM.CUserFact.ProveedoresSesion IsNot Nothing Then
@@ -817,7 +817,7 @@ Friend Class FrmConfigAutoProveedores
                 Next
             End If
 
-            cmbProveedores.SelectedItem = fdlg0.Controls("cmbProveedores").SelectedItem
+            cmbProveedores.SelectedItem = fdlg.Controls("cmbProveedores").SelectedItem
 
             If WindowState = FormWindowState.Minimized Then WindowState = FormWindowState.Normal
             Me.BringToFront()
