@@ -88,8 +88,8 @@ Public Class FrmDocEnviado
         For Each oIt In OPlugins
             Valor = oIt.Valor
             Ruta = Valor.Ruta.ToString
-            Dim ad As System.Reflection.AssemblyName = System.Reflection.AssemblyName.GetAssemblyName(Ruta)
-            If ad.Name = "ObmezaConectEurobits" Then
+            Dim assemblyName As System.Reflection.AssemblyName = System.Reflection.AssemblyName.GetAssemblyName(Ruta)
+            If assemblyName.Name = "ObmezaConectEurobits" Then
                 bEnviarEurobits = True
                 Exit For
             End If
