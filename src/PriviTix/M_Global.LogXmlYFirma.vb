@@ -143,8 +143,8 @@ Partial Module M_Global
 
                     ' ImportNode copies the returned Signature element into xmlDoc so that it can
                     ' be appended there.
-                    Dim y As XmlNode = FirmarXML(xmlDoc, Key, x509, stTime, True)
-                    xmlDoc.DocumentElement.AppendChild(xmlDoc.ImportNode(y, True))
+                    Dim nodoFirma As XmlNode = FirmarXML(xmlDoc, Key, x509, stTime, True)
+                    xmlDoc.DocumentElement.AppendChild(xmlDoc.ImportNode(nodoFirma, True))
 
                     ' The file is saved only when the new signature verifies. Otherwise the new
                     ' entry is discarded and the file on disk is left unchanged.
