@@ -510,18 +510,18 @@ Public Class FrmGestionPeriodosCerrados
         'Comprobar si el documento a importar tiene fecha dentro del periodo.
         Dim fechafactura As String = nodo.Attributes("fecha").Value
         Dim fechaFactura_Date = CargaGeneralLic.FechaADate(fechafactura)
-        Dim fechaPeriodo = periodo.Split("-")(0)
+        Dim agnoPeriodo = periodo.Split("-")(0)
         ' Period folder names are year, "-", month for a monthly account, or year, "-", start
         ' month, "--", end month for a quarterly one. For example, "AAAA-01--03" gives the range
         ' from day 1 of month 01 to the last day of month 03, and "AAAA-05" the whole of month 05:
         ' the start month follows the first "-" and the end month the last one.
         Dim mesPeriodo = periodo.Split("-")(1)
-        Dim olPeriodo = periodo.Substring(periodo.LastIndexOf("-") + 1)
+        Dim mesFinalPeriodo = periodo.Substring(periodo.LastIndexOf("-") + 1)
         ' DaysInMonth with the year and the end month gives that month's last day, so a period
         ' ending in February ends on the 29th in leap years.
-        Dim agnoBisiesto = Date.DaysInMonth(fechaPeriodo, olPeriodo).ToString("D2")
-        Dim fechaInicialPeriodo As Date = Date.Parse($"{fechaPeriodo}-{mesPeriodo}-01")
-        Dim fechaFinalPeriodo As Date = Date.Parse($"{fechaPeriodo}-{olPeriodo}-{agnoBisiesto}")
+        Dim ultimoDiaMes = Date.DaysInMonth(agnoPeriodo, mesFinalPeriodo).ToString("D2")
+        Dim fechaInicialPeriodo As Date = Date.Parse($"{agnoPeriodo}-{mesPeriodo}-01")
+        Dim fechaFinalPeriodo As Date = Date.Parse($"{agnoPeriodo}-{mesFinalPeriodo}-{ultimoDiaMes}")
 
         ' Both bounds are inclusive, and the end bound is midnight at the start of the last day.
         If CDate(fechaFactura_Date) >= fechaInicialPeriodo And CDate(fechaFactura_Date) <= fechaFinalPeriodo Then
