@@ -117,8 +117,8 @@ Friend Class FrmEdProveedores
     ''' depending on the session state.
     ''' </summary>
     Private Sub inicializacion()
-        Dim a As Integer
-        Dim b As Integer
+        Dim anchoPantalla As Integer
+        Dim altoPantalla As Integer
 
         Dim maxancho As Integer
         Dim maxalto As Integer
@@ -126,10 +126,10 @@ Friend Class FrmEdProveedores
         ' Places the form at the bottom right of the primary screen's working area, with a 20 px
         ' margin. For example, with a 1920x1040 area and a 600x500 form the location is (1300,
         ' 520).
-        a = Screen.PrimaryScreen.WorkingArea.Width
-        b = Screen.PrimaryScreen.WorkingArea.Height
-        maxancho = a - 20
-        maxalto = b - 20
+        anchoPantalla = Screen.PrimaryScreen.WorkingArea.Width
+        altoPantalla = Screen.PrimaryScreen.WorkingArea.Height
+        maxancho = anchoPantalla - 20
+        maxalto = altoPantalla - 20
 
         Dim NuevaPosicion As New Point(maxancho, maxalto)
         NuevaPosicion.X = NuevaPosicion.X - Me.Width
