@@ -3055,7 +3055,7 @@ Friend Class CPlantillaOCR
 
                         End If
                         ' ZONA_OCR_FIN
-                        Dim ffa As Boolean = False
+                        Dim bLecturaFallida As Boolean = False
                         Dim contErr As Integer = 0
                         Dim numLineasLeidas As Integer = 0
                         DatoNumero = Nothing
@@ -3308,31 +3308,31 @@ Friend Class CPlantillaOCR
                                 CUserFact.MensajesError = "Se han dejado zonas OCR en blanco. " & ControlChars.NewLine & "Puede que los datos leídos por OCR sean incorrectos. " & ControlChars.NewLine & CUserFact.MensajesError ' Le concateno MensajesError para que me escriba, si los  hay, los errores del OCR.
                                 M_Global.MostrarErrores()
                             End If
-                            ffa = True
+                            bLecturaFallida = True
                         ElseIf Not IsNothing(NumeroFactLeidoOCR) AndAlso Not String.IsNullOrEmpty(NumeroFactLeidoOCR) _
                             AndAlso Not IsNothing(Me.DatoFecha) AndAlso Not IsNothing(Me.DatoFecha.Valor) AndAlso Not String.IsNullOrEmpty(Me.DatoFecha.Valor.ToString) Then ' Si fecha Leido es correcta y Número Leido, también está correcta
-                            ' ffa ends as the result of ComprobarFactura(False, False): no errors
+                            ' bLecturaFallida ends as the result of ComprobarFactura(False, False): no errors
                             ' make the run good, whatever the date check just above decided.
                             If Not Me.DatoNumero Is Nothing Then
                                 If Not Me.DatoNumero.Valor Is Nothing Then
                                     If IsNothing(DatoFecha) OrElse (DatoFecha.Tipo.Texto = "Fecha" AndAlso Not IsDate(DatoFecha.Valor)) Then
-                                        ffa = True
+                                        bLecturaFallida = True
                                     End If
                                     Dim errNum As Integer = 0
                                     errNum = Me.ColDatos.ComprobarFactura(False, False)
                                     If errNum > 0 Then
-                                        ffa = True
+                                        bLecturaFallida = True
                                     Else
-                                        ffa = False
+                                        bLecturaFallida = False
                                     End If
                                 End If
                             Else
-                                ffa = True
+                                bLecturaFallida = True
                             End If
                         ElseIf Not IsNothing(NumeroFactLeidoOCR) AndAlso Not String.IsNullOrEmpty(NumeroFactLeidoOCR) Then
-                            ffa = False
+                            bLecturaFallida = False
                         Else
-                            ffa = True
+                            bLecturaFallida = True
                         End If
                         ' The number and date state is cleared before the full check so the next
                         ' document starts from nothing. The values themselves stay in ColDatos.
@@ -3344,7 +3344,7 @@ Friend Class CPlantillaOCR
                         ' With blank zones in matrix OCR and form recognition or cognitive OCR
                         ' enabled, the run fails even when the checks above passed.
                         If contErr > 0 AndAlso (CUserFact.opcUsarFormRecognition OrElse CUserFact.opcUsarOCRCognitivo) AndAlso m_OCRMatricial Then
-                            ffa = True
+                            bLecturaFallida = True
                         End If
                         If CUserFact.m_Configuracion.AdvertenciasOCR = 1 Then
                             ' The check result is reported only for codes 1 to 4 and for 6. A
@@ -3361,7 +3361,7 @@ Friend Class CPlantillaOCR
                         If Me.bFalloOCRAutomatic Then
                             Me.bFalloOCRAutomatic = False
                         End If
-                        If ffa Then
+                        If bLecturaFallida Then
                             Return resultado
                         End If
                         resultado = True
