@@ -708,27 +708,27 @@ Partial Public Class CDatoFactura
                         ' part is stored first, so "2024-3" becomes "3,2024"; equal lengths keep
                         ' their order. No separator or a non-integer part returns False and leaves
                         ' the value unchanged.
-                        Dim strAsa As String = DirectCast(nuevoValor, String).Trim
+                        Dim strPeriodo As String = DirectCast(nuevoValor, String).Trim
                         Dim strSeparadores As String = "-\/?*_:!""#|~&%()=, " & vbTab
                         ' "A" is not in the separator list, so it marks "no separator found".
                         Dim cSeparador As Char = "A"c
                         For Each cs As Char In strSeparadores
-                            If strAsa.Contains(cs) Then
+                            If strPeriodo.Contains(cs) Then
                                 cSeparador = cs
                                 Exit For
                             End If
                         Next
                         If cSeparador = "A" Then Return False
-                        Dim ados() As String = strAsa.Split(cSeparador)
-                        If Not ados.Length = 2 Then Return False
-                        For Each s As String In ados
+                        Dim partes() As String = strPeriodo.Split(cSeparador)
+                        If Not partes.Length = 2 Then Return False
+                        For Each s As String In partes
                             Dim n As Integer
                             If Not Integer.TryParse(s, n) Then Return False
                         Next
-                        If ados(0).Length > ados(1).Length Then
-                            m_Valor = ados(1) & "," & ados(0)
+                        If partes(0).Length > partes(1).Length Then
+                            m_Valor = partes(1) & "," & partes(0)
                         Else
-                            m_Valor = ados(0) & "," & ados(1)
+                            m_Valor = partes(0) & "," & partes(1)
                         End If
                         Return True
                     Else
