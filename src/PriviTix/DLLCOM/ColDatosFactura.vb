@@ -365,8 +365,8 @@ Namespace DLLCOM
             ' Empty text maps to 0, and text found in Excepciones maps to its index. Any other
             ' text is kept and mapped to 500.
             If String.IsNullOrEmpty(strExcepcion) Then Return 0
-            Dim tslnEx As Integer = Array.IndexOf(Excepciones, strExcepcion)
-            If tslnEx > -1 Then Return tslnEx
+            Dim indiceExcepcion As Integer = Array.IndexOf(Excepciones, strExcepcion)
+            If indiceExcepcion > -1 Then Return indiceExcepcion
             m_UltimaExcepcion = strExcepcion
             Return 500
         End Function
