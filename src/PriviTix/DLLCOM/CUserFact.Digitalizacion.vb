@@ -514,21 +514,18 @@ Namespace DLLCOM
         ''' Wraps the name in a CTipoDocumento and uses the default results folder.
         ''' </summary>
         Public Function DigitalizarFacturas(ByVal TipoFactura As String) As Integer Implements _CUserFact.DigitalizarFacturas
-            Dim Resultado As Integer = DigitalizarFacturas(New CTipoDocumento(TipoFactura), Nothing, False)
-            Return Resultado
+            Return DigitalizarFacturas(New CTipoDocumento(TipoFactura), Nothing, False)
         End Function
 
         Public Function DigitalizarFacturas(ByVal TipoFactura As String, ByVal CarpetaResultados As String) As Integer Implements _CUserFact.DigitalizarFacturas
-            Dim Resultado As Integer = DigitalizarFacturas(New CTipoDocumento(TipoFactura), CarpetaResultados, False)
-            Return Resultado
+            Return DigitalizarFacturas(New CTipoDocumento(TipoFactura), CarpetaResultados, False)
         End Function
 
         ''' <summary>
         ''' No type and no folder, so the user picks the type and results go to NoProcesadas.
         ''' </summary>
         Public Function DigitalizarFacturas() As Integer Implements _CUserFact.DigitalizarFacturas
-            Dim Resultado As Integer = DigitalizarFacturas(Nothing, Nothing, False)
-            Return Resultado
+            Return DigitalizarFacturas(Nothing, Nothing, False)
         End Function
 
         ''' <summary>

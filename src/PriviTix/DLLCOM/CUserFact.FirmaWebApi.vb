@@ -548,8 +548,7 @@ Namespace DLLCOM
             ' Signing from a file path always clears Homologado, so the byte overload called next
             ' never requests the homologation metadata.
             Homologado = False
-            Dim resultado As Boolean = FirmarPdf(stream, pdfpass, rutaDestinoPdf, firmaVisible)
-            Return resultado
+            Return FirmarPdf(stream, pdfpass, rutaDestinoPdf, firmaVisible)
         End Function
 
         ''' <summary>
