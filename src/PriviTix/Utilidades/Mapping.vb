@@ -66,7 +66,7 @@ Public Module Mapping
         Dim lst As New List(Of Y)
         For Each objFrom As T In lstFrom.AsParallel().AsOrdered()
             Dim item As Y = Activator.CreateInstance(Of Y)()
-            item = GenericMapping(objFrom, CType(item, Object))
+            item = GenericMapping(objFrom, item)
             lst.Add(item)
         Next
         Return lst
