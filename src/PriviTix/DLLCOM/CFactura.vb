@@ -2468,10 +2468,10 @@ Namespace DLLCOM
 
                     End If
                 Else
-                    If oPeriodoLiq.Estado = 1 Then
+                    If oPeriodoLiq.Estado = EstadoPeriodo.Verificado Then
                         CUserFact.MensajesError = "El periodo en el que intenta registrar esta factura está cerrado"
                         Return False
-                    ElseIf oPeriodoLiq.Estado = -1 Then
+                    ElseIf oPeriodoLiq.Estado = EstadoPeriodo.Recerrar Then
                         XmlLog("Inserción de Factura: " & NumeroFactura & " en el Período cerrado " & Fecha & " de la cuenta: " & m_CuentaExplotacion.Nombre, "", "Se añade factura a un período cerrado", "")
 
                     End If
