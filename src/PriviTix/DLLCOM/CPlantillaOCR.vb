@@ -1852,44 +1852,44 @@ Friend Class CPlantillaOCR
             Dim ConfianzaList As New List(Of Double)
 
             Dim res = (From f As ResultadoOcr In resultado Where Not String.IsNullOrEmpty(f.Texto))
-            Dim CErr As Integer = 0
-            Dim jLog As String = ""
+            Dim indiceResultado As Integer = 0
+            Dim valorLeido As String = ""
             For Each r As ResultadoOcr In res
                 QuararelLog.LogServidor(r.Texto)
 
                 ' Each accepted reading overwrites zona.Dato. The final cambiarValor below is what
                 ' leaves the winner in place.
                 If plantillaProveedor.ObtenerDatosOCR(r.Texto, resultadoPagTotal, FormatoFecha, FormatoNumero, orden) Then
-                    jLog = zona.Dato.Valor.ToString
+                    valorLeido = zona.Dato.Valor.ToString
                     Dim contResul As Integer = 0
                     Dim euros As Boolean = False
                     If zona.Dato.Tipo.tipoValor = CTipoDato.ETipoValor.Moneda Then
-                        Dim partes() As String = jLog.Split(",")
+                        Dim partes() As String = valorLeido.Split(",")
                         ' A currency reading "0,xx" counts as agreeing with any earlier value with
                         ' the same decimals: "0,50" votes for "120,50". It is not stored as a
                         ' value of its own.
                         If partes(0) = "0" AndAlso partes.Length = 2 Then
                             For Each valCalc As String In ValoresCoincidentes
-                                If Not jLog = valCalc AndAlso valCalc.EndsWith(partes(1)) Then
+                                If Not valorLeido = valCalc AndAlso valCalc.EndsWith(partes(1)) Then
                                     If contResul < contadorCoincidencia.Count Then
                                         contadorCoincidencia(contResul) += 1
                                     Else
                                         contadorCoincidencia.Add(1)
                                     End If
                                     If contResul < ConfianzaList.Count Then
-                                        If ConfianzaList(contResul) < res(CErr).Confianza Then
-                                            ConfianzaList(contResul) = res(CErr).Confianza
+                                        If ConfianzaList(contResul) < res(indiceResultado).Confianza Then
+                                            ConfianzaList(contResul) = res(indiceResultado).Confianza
                                         End If
                                     Else
-                                        ConfianzaList.Add(res(CErr).Confianza)
+                                        ConfianzaList.Add(res(indiceResultado).Confianza)
                                     End If
-                                    OrdenOCRMultiple.Add(CErr)
+                                    OrdenOCRMultiple.Add(indiceResultado)
                                     euros = True
                                 End If
                                 contResul += 1
                             Next
                             If euros Then
-                                CErr += 1
+                                indiceResultado += 1
                                 Continue For
                             End If
                         End If
@@ -1903,18 +1903,18 @@ Friend Class CPlantillaOCR
                                 contadorCoincidencia.Add(1)
                             End If
                             If contResul < ConfianzaList.Count Then
-                                If ConfianzaList(contResul) < res(CErr).Confianza Then
-                                    ConfianzaList(contResul) = res(CErr).Confianza
+                                If ConfianzaList(contResul) < res(indiceResultado).Confianza Then
+                                    ConfianzaList(contResul) = res(indiceResultado).Confianza
                                 End If
                             Else
-                                ConfianzaList.Add(res(CErr).Confianza)
+                                ConfianzaList.Add(res(indiceResultado).Confianza)
                             End If
-                            OrdenOCRMultiple.Add(CErr)
+                            OrdenOCRMultiple.Add(indiceResultado)
                         End If
                         contResul += 1
                     Next
                 End If
-                CErr += 1
+                indiceResultado += 1
             Next
             If ConfianzaList.Count > 0 Then
                 Dim contA As Integer = 0
@@ -1931,7 +1931,7 @@ Friend Class CPlantillaOCR
                     contConfia += 1
                 Next
                 zona.Dato.cambiarValor(ValoresCoincidentes(contA), CDatoFactura.ETipoIntroduccion.OCR)
-                jLog = ValoresCoincidentes(contA)
+                valorLeido = ValoresCoincidentes(contA)
                 newFiltro = res(OrdenOCRMultiple(contA)).ConjuntoDeFiltrosUsado
                 Return True
             End If
