@@ -539,7 +539,7 @@ Namespace DLLCOM
             For Each p As XmlNode In lp
                 ' Only periods in state 0 or 1 are changed. The attribute text is compared with
                 ' integers through VB conversion.
-                If p.Attributes("estado").Value = 1 Or p.Attributes("estado").Value = 0 Then
+                If p.Attributes("estado").Value = EstadoPeriodo.Verificado Or p.Attributes("estado").Value = EstadoPeriodo.Abierto Then
                     p.Attributes("estado").Value = value.ToString()
                     ' A PERIODO without a "rutaxml" attribute throws, and that error is ignored on
                     ' purpose so the state change still applies.

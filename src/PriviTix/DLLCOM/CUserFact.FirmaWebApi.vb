@@ -145,7 +145,7 @@ Namespace DLLCOM
                 ' NullReferenceException. With Option Strict Off, the text is converted for the
                 ' comparison, so a non-numeric value throws too. Only periods with estado 1 are
                 ' returned.
-                If nodo.Attributes("estado").Value = 1 Then col.Add(New CPeriodoLiquidacion(nodo))
+                If nodo.Attributes("estado").Value = EstadoPeriodo.Verificado Then col.Add(New CPeriodoLiquidacion(nodo))
             Next
             Return col
         End Function
@@ -171,7 +171,7 @@ Namespace DLLCOM
             xd.Load(ruta)
 
             For Each nodo As XmlNode In xd.DocumentElement.SelectNodes("PERIODOS/PERIODO")
-                If nodo.Attributes("estado").Value = 1 Then col.Add(New CPeriodoLiquidacion(nodo))
+                If nodo.Attributes("estado").Value = EstadoPeriodo.Verificado Then col.Add(New CPeriodoLiquidacion(nodo))
             Next
             Return col
         End Function

@@ -406,7 +406,7 @@ Partial Public Class CUserFact
                 ' With Option Strict Off, the attribute text is converted to a number for the
                 ' comparison. A PERIODO without estado throws NullReferenceException, and
                 ' non-numeric text throws InvalidCastException. Open periods are marked 0.
-                If _Periodo.Attributes("estado").Value = 0 Then
+                If _Periodo.Attributes("estado").Value = EstadoPeriodo.Abierto Then
                     periodos.Add(New CPeriodoLiquidacion(_Periodo))
                 End If
             Next
@@ -441,7 +441,7 @@ Partial Public Class CUserFact
             For Each _Periodo As XmlNode In xdoc.DocumentElement.SelectNodes("PERIODOS/PERIODO")
                 ' Semi-closed periods are marked -1, with the same conversion and
                 ' missing-attribute behaviour as the open-period filter.
-                If _Periodo.Attributes("estado").Value = -1 Then
+                If _Periodo.Attributes("estado").Value = EstadoPeriodo.Recerrar Then
                     periodos.Add(New CPeriodoLiquidacion(_Periodo))
                 End If
             Next
