@@ -855,16 +855,16 @@ Friend Class CPlantillaOCR
 
         Me.cargarConfiguracion()
         Me.ConfiguracionXML.Save(dirArchPla)
-        Dim PP As Integer = CtrlEdImg.EditImageWpf.PaginaActual
+        Dim paginaInicial As Integer = CtrlEdImg.EditImageWpf.PaginaActual
         Dim totPage As Integer = CtrlEdImg.TotalPaginas
-        ' Every page is visited to save its annotations, then the editor returns to page PP.
+        ' Every page is visited to save its annotations, then the editor returns to page paginaInicial.
         For i = 1 To totPage
             CtrlEdImg.IrA(i, False)
             CtrlEdImg.GuardarAnotaciones(i, True)
         Next
         ' ANOTACIONES TRAS GUARDAR PLANTILLA
         Me.m_AnotacionesImagen = Me.CtrlEdImg.Anotaciones
-        CtrlEdImg.IrA(PP, False)
+        CtrlEdImg.IrA(paginaInicial, False)
         Me.Guardada = True ' OJO PUEDE QUE EL GUARDAR ANOTACIONES ME PONGA GUARDADA = FALSE
         RaiseEvent SeHaGuardadoComo(NombreArchivo)
         Return Nothing
