@@ -934,7 +934,7 @@ Namespace DLLCOM
 
                     ' The loaded Clase Doc and Ejercicio are remembered so AsignarDatos can tell
                     ' when they change; the SAP PDF name depends on them.
-                    If CUserFact.m_Configuracion.IntegracionSap = 1 Then
+                    If CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.Sap Then
                         If tipo.Texto = "Clase Doc" Then
                             m_ClaseDocRec = nodDatoFactura.InnerText.Trim
                         ElseIf tipo.Texto = "Ejercicio" Then
@@ -991,7 +991,7 @@ Namespace DLLCOM
                                     ' file therefore marks the PDF to be moved. The check only
                                     ' runs after a reload (bFacturaReCargada), so the first
                                     ' assignment inside a constructor never sets it.
-                                    If CUserFact.m_Configuracion.IntegracionSap = 0 Then
+                                    If CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.ninguna Then
                                         If bFacturaReCargada Then
                                             If m_NumeroFacturaRec <> DatoFact.Valor Then
                                                 bTrasladoPDF = True
@@ -1140,7 +1140,7 @@ Namespace DLLCOM
                             ' With SAP integration the PDF name is built from Clase Doc and
                             ' Ejercicio (see RegistroDocumento). A change in either after a reload
                             ' therefore marks the PDF to be moved.
-                            If CUserFact.m_Configuracion.IntegracionSap = 1 Then
+                            If CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.Sap Then
                                 If bFacturaReCargada Then
                                     If DatoFact.Tipo.Texto = "Clase Doc" Then
                                         If DatoFact.Valor.ToString <> m_ClaseDocRec Then
@@ -1311,7 +1311,7 @@ Namespace DLLCOM
                         Try
                             ' With SAP integration the first page of the filed TIFF is removed. A
                             ' failure there is only logged and registration still succeeds.
-                            If CUserFact.m_Configuracion.IntegracionSap = 1 Then
+                            If CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.Sap Then
                                 Dim kitImg As New CKitImagen
                                 kitImg.QuitarPrimeraPagina(m_RutaDocumento)
                             End If
@@ -2521,7 +2521,7 @@ Namespace DLLCOM
                         End If
 
                         'Generamos el nombre de la factura
-                        If CUserFact.m_Configuracion.IntegracionSap = 1 Then
+                        If CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.Sap Then
                             ' NombrePDF is only built while it is empty. Once an invoice has a SAP
                             ' name, later registrations of the same instance keep it even if
                             ' Ejercicio or Clase Doc change. When either of those items is

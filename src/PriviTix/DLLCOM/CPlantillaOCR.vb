@@ -369,7 +369,7 @@ Friend Class CPlantillaOCR
             Else
                 If archPlantilla.Contains(Path.DirectorySeparatorChar) AndAlso Path.IsPathRooted(archPlantilla) Then
                     Nombre = GartaRia.M_Arrays.convNombreFicheroAStr(Path.GetFileNameWithoutExtension(archPlantilla))
-                    If archPlantilla.EndsWith("4") = False AndAlso CUserFact.m_Configuracion.IntegracionSap = 0 Then
+                    If archPlantilla.EndsWith("4") = False AndAlso CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.ninguna Then
                         Nombre &= "Ant"
                     End If
                     direccionArchivoPla = archPlantilla
@@ -630,7 +630,7 @@ Friend Class CPlantillaOCR
                 ' Without SAP integration, templates missing NumeroRegistroIVA, PeriodoLiquidacion
                 ' or (with form recognition) LineasDetalle get them appended as manual zones at
                 ' the end.
-                If CUserFact.m_Configuracion.IntegracionSap = 0 Then
+                If CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.ninguna Then
                     If Zonas IsNot Nothing Then
                         Dim encontrada As Boolean
                         Dim a As CZona
@@ -2730,7 +2730,7 @@ Friend Class CPlantillaOCR
         ' known supplier or creates a new one, Fisica for a NIF and Juridica for a CIF.
         ' m_Proveedor is set directly, so the Proveedor setter's reload does not run;
         ' CambioProveedor is raised instead.
-        If CUserFact.m_Configuracion.IntegracionSap = 1 Then
+        If CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.Sap Then
             Dim zoNIF As CZona = obZona(CUserFact.m_TiposDatos.Item("Prov. NIF"), Nothing)
             Dim zoNomEmpresa As CZona = obZona(CUserFact.m_TiposDatos.Item("Prov. Nombre"), Nothing)
             If zoNIF IsNot Nothing AndAlso zoNomEmpresa IsNot Nothing Then
@@ -2924,7 +2924,7 @@ Friend Class CPlantillaOCR
                 If Me.m_AnotacionesImagen IsNot Nothing AndAlso Me.CtrlEdImg.Anotaciones IsNot Nothing AndAlso Me.m_AnotacionesImagen Is Me.CtrlEdImg.Anotaciones Then
                     Try
                         ' Acualizar Valores Web
-                        If Me.ZonaReleerCampo Is Nothing AndAlso CUserFact.m_Configuracion.IntegracionSap = 1 AndAlso Not bFalloOCRAutomatic Then
+                        If Me.ZonaReleerCampo Is Nothing AndAlso CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.Sap AndAlso Not bFalloOCRAutomatic Then
                             ' The OCR text of the first annotation is split into nine fields. Each
                             ' field is stored in the page-1 zone whose OCR order equals its index:
                             ' 0 NCentroDestino, 1 NFactura, 2 FechaFactura, 3 NSAP, 4 Ejercio, 5

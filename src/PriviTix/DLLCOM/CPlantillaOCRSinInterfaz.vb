@@ -453,7 +453,7 @@ Namespace DLLCOM
                 CargarZonasXmlPla()
 
                 Try
-                    If CUserFact.m_Configuracion.IntegracionSap = 0 Then
+                    If CUserFact.m_Configuracion.IntegracionSap = EIntegracionSap.ninguna Then
                         If Not Zonas Is Nothing Then
                             zonaConceptosEncontrado = False
                             For Each z As CZona In Me.Zonas
