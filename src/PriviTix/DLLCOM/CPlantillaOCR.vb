@@ -2682,7 +2682,7 @@ Friend Class CPlantillaOCR
         ' accounting zone exists and LeerImporte is 1. AddZona reuses the zone of the same type
         ' and IVA, so repeated calls update values instead of adding zones.
         If Not ContieneZonasContables() Then
-            If CUserFact.m_Configuracion.LeerImporte = 1 Then
+            If CUserFact.m_Configuracion.LeerImporte = EImportesAutomaticosOCR.Permite_la_lectura Then
                 If Not M_Global.obDatosFactura Is Nothing Then
                     If CUserFact.m_TiposDatos Is Nothing Then
                         CUserFact.m_TiposDatos = New ColTiposDatos

@@ -647,7 +647,7 @@ Partial Public Class CUserFact
 
             Filtro = proveedor.FiltroOCR
 
-            If (m_Configuracion.LeerImporte = 1) And (pagina = 1) Then
+            If (m_Configuracion.LeerImporte = EImportesAutomaticosOCR.Permite_la_lectura) And (pagina = 1) Then
                 If ResOCR <> String.Empty Then
                     resultadoOCR = ResOCR
                     resOCR_DetectarDatosProveedor = New TorneTra.ResultadoOcr : resOCR_DetectarDatosProveedor.Texto = ResOCR
@@ -655,7 +655,7 @@ Partial Public Class CUserFact
                     resOCR_DetectarDatosProveedor = FactoriaOcr.ProcesarOcrConjuntoDeFiltrosEspecifico(imagen, Nothing, CType(proveedor.FiltroOCR, RelacionConjuntoFiltrosEstandar), pagina)
                     resultadoOCR = resOCR_DetectarDatosProveedor.Texto
                 End If
-            ElseIf (m_Configuracion.LeerImporte = 1) And (pagina <> 1) And (pagina = PaginaTotal) Then
+            ElseIf (m_Configuracion.LeerImporte = EImportesAutomaticosOCR.Permite_la_lectura) And (pagina <> 1) And (pagina = PaginaTotal) Then
                 'En la última página
                 resOCR_DetectarDatosProveedor = FactoriaOcr.ProcesarOcrConjuntoDeFiltrosEspecifico(imagen, Nothing, CType(proveedor.FiltroOCR, RelacionConjuntoFiltrosEstandar), pagina)
                 resultadoOCR = resOCR_DetectarDatosProveedor.Texto
