@@ -1148,7 +1148,7 @@ Public Class CPeriodoLiquidacion
                 Dim archivos() As String
                 ' Time synchronisation runs only when time sealing is configured. A failure
                 ' returns 2, and the Finally still releases the lock.
-                If CUserFact.m_Configuracion.SelladoTiempo = SiONo.Yes Then
+                If CUserFact.m_Configuracion.SelladoTiempo = E_TipoSellado.SincronizacionROA Then
                     If M_Global.SincronizarConROA <> SalidaFuncion.Satisfactorio Then
                         m_UltimaExcepcion = Excepciones(2)
                         Return 2

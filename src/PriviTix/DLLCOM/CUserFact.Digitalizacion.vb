@@ -252,7 +252,7 @@ Namespace DLLCOM
 
                     ' Time-stamping needs the clock synchronised first. A failed sync returns 2
                     ' before anything is scanned.
-                    If m_Configuracion.SelladoTiempo = 1 Then
+                    If m_Configuracion.SelladoTiempo = E_TipoSellado.SincronizacionROA Then
                         ' Sincronizar el equipo con el reloj del ROA
                         If (SincronizarConROA() <> 0) Then
                             m_UltimaExcepcion = Excepciones(2)
