@@ -1362,13 +1362,13 @@ Namespace DLLCOM
                                         ' as Chr(0).
                                         contAnyo += 1
                                         If contAnyo = 4 Then
-                                            Resultado(i - 3) = CStr(anyo)(0)
-                                            Resultado(i - 2) = CStr(anyo)(1)
-                                            Resultado(i - 1) = CStr(anyo)(2)
-                                            Resultado(i) = CStr(anyo)(3)
+                                            Resultado(i - 3) = anyo(0)
+                                            Resultado(i - 2) = anyo(1)
+                                            Resultado(i - 1) = anyo(2)
+                                            Resultado(i) = anyo(3)
                                         ElseIf contAnyo = 2 Then
-                                            Resultado(i - 1) = CStr(anyo)(2)
-                                            Resultado(i) = CStr(anyo)(3)
+                                            Resultado(i - 1) = anyo(2)
+                                            Resultado(i) = anyo(3)
                                         End If
                                     Case "*"c
                                         Dim sNum As String = M_Utilidades.EsNumero(c, True, True)
