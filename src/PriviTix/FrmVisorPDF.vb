@@ -44,7 +44,7 @@ Partial Friend Class FrmVisorPDF
         Dim valor As String
         Dim fecha As String
         Dim numregiva As String
-        Dim bi As String
+        Dim total As String
         Dim idCExFact As String
 
 
@@ -106,9 +106,9 @@ Partial Friend Class FrmVisorPDF
         End Try
 
         Try
-            bi = nodfactura("TOTAL").InnerText
+            total = nodfactura("TOTAL").InnerText
         Catch ex As Exception
-            bi = nodfactura.Attributes("total").Value
+            total = nodfactura.Attributes("total").Value
         End Try
 
         Try
@@ -207,8 +207,8 @@ Partial Friend Class FrmVisorPDF
 
             ColDatosFac1.Add(DLLCOM.CDatoFactura.ETipoDato.NumeroRegistroIVA, DLLCOM.CDatoFactura.ETipoIntroduccion.ATravesERP, numregiva)
 
-            If Not String.IsNullOrEmpty(bi) AndAlso Not String.IsNullOrEmpty(bi) Then
-                ColDatosFac1.Add(DLLCOM.CDatoFactura.ETipoDato.Total, DLLCOM.CDatoFactura.ETipoIntroduccion.ATravesERP, bi)
+            If Not String.IsNullOrEmpty(total) AndAlso Not String.IsNullOrEmpty(total) Then
+                ColDatosFac1.Add(DLLCOM.CDatoFactura.ETipoDato.Total, DLLCOM.CDatoFactura.ETipoIntroduccion.ATravesERP, total)
             End If
 
             'tambien añadimos el registro iva 
@@ -310,7 +310,7 @@ Partial Friend Class FrmVisorPDF
     Public Sub New(indx As String, bPeriodoCerrado As Boolean, tipoDocumento As String)
         Dim idProv As String
         Dim idCEx As String
-        Dim nombreProv As String
+        Dim nifProv As String
 
         InitializeComponent()
 
@@ -554,7 +554,7 @@ Partial Friend Class FrmVisorPDF
             'Obtenemos los datos a primera vista
             If DLLCOM.CUserFact.m_Configuracion.GestionPeriodosCerrados = 0 Then
                 idCEx = indexac.DocumentElement.SelectSingleNode("//CABECERA/RECEPTOR").InnerText
-                nombreProv = indexac.DocumentElement.SelectSingleNode("//FACTURA/EMISOR/NIF").InnerText
+                nifProv = indexac.DocumentElement.SelectSingleNode("//FACTURA/EMISOR/NIF").InnerText
                 PDFFirmado = indexac.DocumentElement.SelectSingleNode("//FACTURA/PDF_FIRMADO").InnerText
             Else
                 If PeriodoCerrado Then
@@ -565,7 +565,7 @@ Partial Friend Class FrmVisorPDF
                     Dim nodoFactura As XmlNode = indexac.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numfac & "']")
                     PDFFirmado = nodoFactura.Attributes("pdffirmado").Value
                     idCEx = nodoFactura.SelectSingleNode("CUENTAEXPLOTACION").Attributes("nif").Value
-                    nombreProv = nodoFactura.SelectSingleNode("PROVEEDOR").Attributes("nif").Value
+                    nifProv = nodoFactura.SelectSingleNode("PROVEEDOR").Attributes("nif").Value
                 End If
             End If
             If Not IO.File.Exists(PDFFirmado) Then
@@ -584,14 +584,14 @@ Partial Friend Class FrmVisorPDF
                 'Cargamos los datos del combo proveedores
                 If DLLCOM.CUserFact.ProveedoresSesion IsNot Nothing Then
                     For Each prov In DLLCOM.CUserFact.ProveedoresSesion
-                        If prov.NIF = nombreProv Then
+                        If prov.NIF = nifProv Then
                             Proveedor = prov
                             Exit For
                         End If
                     Next
                 Else
                     For Each prov In DLLCOM.CUserFact.m_Proveedores
-                        If prov.NIF = nombreProv Then
+                        If prov.NIF = nifProv Then
                             Proveedor = prov
                             Exit For
                         End If
