@@ -65,9 +65,9 @@ Friend Class FrmMetadatos
     End Sub
 
     Private Sub FrmMetadatos_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim strPathWordDigiFact = M_Utilidades.PathDigiFactIn()
+        Dim strPathDigiFactIn = M_Utilidades.PathDigiFactIn()
         Try
-            Dim fullPath As String = System.IO.Path.Combine(strPathWordDigiFact, DLLCOM.CUserFact.m_Configuracion.Icono)
+            Dim fullPath As String = System.IO.Path.Combine(strPathDigiFactIn, DLLCOM.CUserFact.m_Configuracion.Icono)
             Dim NewIcon As Icon = New Icon(fullPath)
             Me.Icon = NewIcon
             Dim c As ColorConverter = New ColorConverter()

@@ -89,10 +89,10 @@ Friend Class FrmVisorFacturas
     Private Sub FrmVisorFacturas_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = DLLCOM.CUserFact.m_Configuracion.NombrePrograma & " Visor Documentos"
 
-        Dim strPathWordDigiFact = M_Utilidades.PathDigiFactIn()
+        Dim strPathDigiFactIn = M_Utilidades.PathDigiFactIn()
         Try
             ' As in the metadata window, a bad icon path or colour name is only logged.
-            Dim fullPath As String = System.IO.Path.Combine(strPathWordDigiFact, DLLCOM.CUserFact.m_Configuracion.Icono)
+            Dim fullPath As String = System.IO.Path.Combine(strPathDigiFactIn, DLLCOM.CUserFact.m_Configuracion.Icono)
             Dim NewIcon As Icon = New Icon(fullPath)
             Me.Icon = NewIcon
             Dim c As ColorConverter = New ColorConverter()
