@@ -3,7 +3,7 @@ Imports DigiFactIn.DatosAInterpretar
 
 Partial Friend Class FrmPanel
 
-    Public Delegate Sub _HablitarControl(cntrl As Control, habil As Boolean)
+    Public Delegate Sub _HabilitarControl(cntrl As Control, habil As Boolean)
     Public Delegate Sub _HabilitarItem(cntrl As ToolStripMenuItem, habil As Boolean)
     Public Delegate Sub _VolverAMostrarPanel()
 
@@ -13,7 +13,7 @@ Partial Friend Class FrmPanel
     ''' </summary>
     Public Sub HabilitarControl(cntrl As Control, habil As Boolean)
         If cntrl.InvokeRequired Then
-            Dim hc As _HablitarControl = AddressOf HabilitarControl
+            Dim hc As _HabilitarControl = AddressOf HabilitarControl
             cntrl.Invoke(hc, New Object() {cntrl, habil})
         Else
             cntrl.Enabled = habil
