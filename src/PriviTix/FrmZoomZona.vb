@@ -28,9 +28,9 @@ Public Class FrmZoomZona
                 Me.PictureBox1.Width = Me.PictureBox1.Width * 1.5
             End If
 
-        Catch zz As Exception
+        Catch ex As Exception
             ' The image is still shown if resizing fails.
-            Log(zz)
+            Log(ex)
         End Try
 
         Me.PictureBox1.Image = m_ImgZoom
