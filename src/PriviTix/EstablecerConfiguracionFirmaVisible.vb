@@ -22,14 +22,14 @@ Public Class EstablecerConfiguracionFirmaVisible
         End If
         ' SelladoTiempo acts as a mode. 2 sets the timestamp server and its credentials, 1 sets
         ' sincROA instead, and any other value sets neither.
-        If DLLCOM.CUserFact.m_Configuracion.SelladoTiempo = 2 Then
+        If DLLCOM.CUserFact.m_Configuracion.SelladoTiempo = E_TipoSellado.TimeStamping Then
             scan.OpcionesFV.selladoTiempo = True
             scan.OpcionesFV.url_selladoTiempo = DLLCOM.CUserFact.m_Configuracion.WebSelladoTiempo
             scan.OpcionesFV.user_selladoTiempo = DLLCOM.CUserFact.m_Configuracion.UserSelladoTiempo
             scan.OpcionesFV.password_selladoTiempo = DLLCOM.CUserFact.m_Configuracion.PasSelladoTiempo
 
         End If
-        If DLLCOM.CUserFact.m_Configuracion.SelladoTiempo = 1 Then
+        If DLLCOM.CUserFact.m_Configuracion.SelladoTiempo = E_TipoSellado.SincronizacionROA Then
 
             scan.OpcionesFV.sincROA = True
         End If

@@ -157,7 +157,7 @@ Friend Class FrmPeriodosLiquidacion
                 cmbCuentasExplotacion.SelectedIndex = 0
             End If
             ' With TipoGestion 0 the user cannot change the account.
-            If CUserFact.m_Configuracion.TipoGestion = 0 Then
+            If CUserFact.m_Configuracion.TipoGestion = ETipoGestion.UsuarioFirmante Then
                 cmbCuentasExplotacion.Enabled = False
             End If
         End If

@@ -112,7 +112,7 @@ Partial Friend Class FrmVerificacionPeriodos
             Thread.Sleep(250)
             ' Only periods with Estado 1 are shown.
             For Each Periodo In Periodos
-                If Periodo.Estado = 1 Then
+                If Periodo.Estado = EstadoPeriodo.Verificado Then
                     AddPeriodo(Periodo)
                     ' Each added period waits 250 ms, on top of 750 ms of fixed pauses, so 20
                     ' closed periods take at least 5.75 s to list.
