@@ -1539,7 +1539,6 @@ Partial Friend Class FrmVisorPDF
             n = 0
             ' Only the first control inside pnZonas is scanned: the data panel added by the
             ' constructor or by a combo handler.
-            Dim a = pnZonas.Controls(0).Controls
             For Each CaCo As Windows.Forms.Control In pnZonas.Controls(0).Controls
                 If TypeOf (CaCo) Is CCajaControlesDato AndAlso CType(CaCo, CCajaControlesDato).DatoRef.Tipo.idTipoDato = PriviTix.DLLCOM.CDatoFactura.ETipoDato.Base_Imponible Then
                     ' Empty bases and VAT amounts are set to 0 before the counts are compared, so

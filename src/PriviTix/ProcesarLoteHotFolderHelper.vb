@@ -13,7 +13,6 @@ Friend Class ProcesarLoteHotFolderHelper
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function ConvertirPdfToTif(ByVal pdfstream As Byte(), ByVal strRutaPdf As String, ByVal pwd As String) As String
-        Dim strRutaTif As String = ""
         'Crear el stream del tif
         Dim m_SignPdfObj As New GalreTec.SignPdf()
         ' The license is validated before any conversion.
@@ -25,8 +24,7 @@ Friend Class ProcesarLoteHotFolderHelper
             snomTif = snomTif.Replace(".tif", Format$(Now, "yyyy-MM-ddThh_m_ss_fff") + ".tif")
         End If
         m_SignPdfObj.crearTifDesdePDF(strRutaPdf, snomTif, pwd, 1)
-        strRutaTif = snomTif
-        Return strRutaTif
+        Return snomTif
     End Function
 
 End Class
