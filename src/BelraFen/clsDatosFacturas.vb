@@ -635,13 +635,12 @@ L1:
             mColeccionItemsTelefono = ObtenerColeccionItemTelefono(strcad, False)
         End If
         Dim NIteminicioTelefono As Integer = 1
-        Dim intLongitudTelefono As Integer
+        Dim intPrimerDigito As Integer
         For Each varItem In mColeccionItemsTelefono
 
-            ' intLongitudTelefono holds the first digit of the item, not its length.
-            intLongitudTelefono = Val(Left(varItem, 1))
+            intPrimerDigito = Val(Left(varItem, 1))
             If Len(varItem) = 9 And Not Val(Left(varItem, 2)) = 99 And Not Val(Left(varItem, 2)) = 89 And Not Val(Left(varItem, 2)) = 80 Then
-                If intLongitudTelefono = 8 Then
+                If intPrimerDigito = 8 Then
                     If TestNifJuridica("B", Mid(varItem, 2, 7), Right(varItem, 1), "") Then
                         m_colTelefonosCIF.Add(varItem)
                         m_colTelefonosCIF.Add("B" & Right(varItem, 8))
@@ -655,14 +654,14 @@ L1:
                 Else
                     ' Here a 9-digit item that does not start with 8 is kept only when it starts
                     ' with 6 or 9. This is stricter than the regular-expression pass above.
-                    If intLongitudTelefono = 6 Or intLongitudTelefono = 9 Then
+                    If intPrimerDigito = 6 Or intPrimerDigito = 9 Then
                         m_colTelefonos.Add(varItem)
                         bIsTelefono = True
                         bIsDatoEmpresa = True
                     End If
                 End If
             Else
-                If Len(varItem) = 11 And intLongitudTelefono = 3 Then
+                If Len(varItem) = 11 And intPrimerDigito = 3 Then
                     bIsTelefono = True
                     m_colTelefonos.Add(varItem)
                     bIsDatoEmpresa = True
