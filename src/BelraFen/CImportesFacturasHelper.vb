@@ -5,50 +5,37 @@
 Module CImportesFacturasHelper
 	Public Function CalculoImporteIvaSoloConTotal(ByVal Total As Double, ByVal PorcentajeIva As Double) As Double
 		'1ºRedondeo.
-		Dim dResultado As Double
 		' At 21%, total 121: 121 / 1.21 = 100, and 100 * 0.21 = 21.
-		dResultado = Math.Round((Total / (1 + (PorcentajeIva / 100))) * (PorcentajeIva / 100), 2)
-		Return dResultado
+		Return Math.Round((Total / (1 + (PorcentajeIva / 100))) * (PorcentajeIva / 100), 2)
 	End Function
 
 	Public Function CalculoImporteIvaSoloconBase(ByVal BaseImpo As Double, ByVal PorcentajeIva As Double) As Double
-		Dim dResultado As Double
 		' At 21%, base 100 gives 21.
-		dResultado = Math.Round(BaseImpo * (PorcentajeIva / 100), 2)
-		Return dResultado
+		Return Math.Round(BaseImpo * (PorcentajeIva / 100), 2)
 
 	End Function
 
 	Public Function CalculoBaseImponibleSoloconTotal(ByVal Total As Double, ByVal PorcentajeIva As Double) As Double
-		Dim dResultado As Double
 		' At 21%, total 121 gives 100.
-		dResultado = Math.Round(Total / (1 + (PorcentajeIva / 100)), 2)
-		Return dResultado
+		Return Math.Round(Total / (1 + (PorcentajeIva / 100)), 2)
 	End Function
 
 	Public Function CalculoBaseImponibleSoloconIva(ByVal PImporteIVa As Double, ByVal PorcentajeIva As Double) As Double
-		Dim dResultado As Double
 		' A rate of 0 gives Infinity or NaN, not an exception. At
 		' 21%, VAT 21 gives 21*100/21 = 100.
-		dResultado = Math.Round(PImporteIVa * 100 / PorcentajeIva, 2)
-		Return dResultado
+		Return Math.Round(PImporteIVa * 100 / PorcentajeIva, 2)
 	End Function
 
 	Public Function CalculoTotalSoloconBase(ByVal BaseImpo As Double, ByVal PorcentajeIva As Double) As Double
-		Dim dResultado As Double
 		' The base plus its rounded VAT: at 21%, 100 gives 121.
-		dResultado = BaseImpo + Math.Round(BaseImpo * (PorcentajeIva / 100), 2)
-
-		Return dResultado
+		Return BaseImpo + Math.Round(BaseImpo * (PorcentajeIva / 100), 2)
 	End Function
 
 	Public Function CalculoTotalSoloconIva(ByVal ImporteIva As Double, ByVal PorcentajeIva As Double) As Double
-		Dim dResultado As Double
 		Dim dBaseImponible As Double
 		dBaseImponible = CalculoBaseImponibleSoloconIva(ImporteIva, PorcentajeIva)
 		' At 21%, VAT 21 gives base 100 and total 121.
-		dResultado = dBaseImponible + ImporteIva
-		Return dResultado
+		Return dBaseImponible + ImporteIva
 	End Function
 
 	''' <summary>
