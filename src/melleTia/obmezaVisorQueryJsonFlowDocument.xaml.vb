@@ -93,19 +93,19 @@ Public Class obmezaVisorQueryJsonFlowDocument
 
 
     Private Sub cmdOpen_Click(sender As Object, e As RoutedEventArgs)
-        Dim saveFileDialog As New Microsoft.Win32.OpenFileDialog()
-        saveFileDialog.Filter = "RichText Files (*.rtf)|*.rtf|XAML Files (*.xaml)|*.xaml|All Files (*.*)|*.*"
+        Dim openFileDialog As New Microsoft.Win32.OpenFileDialog()
+        openFileDialog.Filter = "RichText Files (*.rtf)|*.rtf|XAML Files (*.xaml)|*.xaml|All Files (*.*)|*.*"
 
-        Dim result As Boolean? = saveFileDialog.ShowDialog()
+        Dim result As Boolean? = openFileDialog.ShowDialog()
 
         If result.GetValueOrDefault Then
             ' Loading into a range that spans the whole document replaces all existing content.
             Dim range As New TextRange(richTextBox.Document.ContentStart, richTextBox.Document.ContentEnd)
-            Using stream = IO.File.Open(saveFileDialog.FileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
+            Using stream = IO.File.Open(openFileDialog.FileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
                 ' The extension check ignores case. Every other extension, including files picked
                 ' under All Files, is parsed as XAML, as the save writes it; content that is not
                 ' XAML is loaded as plain text.
-                If IO.Path.GetExtension(saveFileDialog.FileName).ToLower() = ".rtf" Then
+                If IO.Path.GetExtension(openFileDialog.FileName).ToLower() = ".rtf" Then
                     range.Load(stream, DataFormats.Rtf)
                 Else
                     Try
