@@ -56,9 +56,9 @@ Public Class obmezaConsultas
     ''' </summary>
     Public Function TodasLasPalabaras() As String()
         Try
-            Dim amb = _ResultadoJson.regions.SelectMany(Function(x) x.lines).SelectMany(Function(y) y.words).Select(Function(x) x.text).ToArray
+            Dim palabras = _ResultadoJson.regions.SelectMany(Function(x) x.lines).SelectMany(Function(y) y.words).Select(Function(x) x.text).ToArray
             _IsResultOK = True
-            Return amb
+            Return palabras
         Catch ex As Exception
             _MensajeError = ex.Message
             _IsResultOK = False
