@@ -102,8 +102,7 @@ Public Class obmezaConsultas
     ''' </summary>
     Private Function createBoundingFromString(str As String) As Rectangle
         Dim strArray() As String = str.Split(",")
-        Dim rectResult As Rectangle = New Rectangle(CInt(strArray(0)), CInt(strArray(1)), CInt(strArray(2)), CInt(strArray(3)))
-        Return rectResult
+        Return New Rectangle(CInt(strArray(0)), CInt(strArray(1)), CInt(strArray(2)), CInt(strArray(3)))
     End Function
     Public Function GetListLineTextIncludedInRectangle(Rect As Rectangle) As List(Of String)
 
