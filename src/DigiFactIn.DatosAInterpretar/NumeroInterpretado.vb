@@ -391,7 +391,7 @@ Public Class NumeroInterpretado
             End If
             Dim contadorForm = 0
             Dim contadorForm2 = 0
-            Dim integer2 As String = ""
+            Dim numeroLeido As String = ""
             'En este bucle comprobamos el formato dl número
             For Each sinEspacio In SoloPalabras
                 contadorForm = 0
@@ -429,21 +429,21 @@ Public Class NumeroInterpretado
                 ' with a numeric piece marks the invoice found.
                 If formato.Contains("*") Then
                     facturaHallada = False
-                    integer2 = sinEspacio
+                    numeroLeido = sinEspacio
                     If formato = "!*" AndAlso IsNumeric(sinEspacio) Then
                         facturaHallada = True
                     End If
                     If palabraFactura Then
-                        guardarNumero(posicion, integer2, 0)
+                        guardarNumero(posicion, numeroLeido, 0)
                     Else
-                        guardarNumero(posicion, integer2, 1)
+                        guardarNumero(posicion, numeroLeido, 1)
                     End If
 
                 ElseIf sinEspacio.Length = formato.Length Then
                     'pasamos a cambiar el vaor formateado inicial con los posibles caracteres mal detectados 
                     'y mal traducidos del número ya formateado
 
-                    integer2 = sinEspacio
+                    numeroLeido = sinEspacio
 
                     ' For equal lengths, every character must fit its pattern position, and
                     ' the first mismatch clears the count and stops. With pattern "A-!!!!",
@@ -471,10 +471,10 @@ Public Class NumeroInterpretado
                     If contadorForm2 = formato.Length And formato.Length > 0 Then
                         If palabraFactura Then
                             facturaHallada = True
-                            guardarNumero(posicion, integer2, 0)
+                            guardarNumero(posicion, numeroLeido, 0)
                             Exit For
                         Else
-                            guardarNumero(posicion, integer2, 1)
+                            guardarNumero(posicion, numeroLeido, 1)
                             Exit For
                         End If
                     Else
@@ -490,7 +490,7 @@ Public Class NumeroInterpretado
                     Dim Inicio As Boolean = False
                     Dim contadorFormIgual As Integer = 0
                     Dim contadorSinEspacio As Integer = 0
-                    integer2 = ""
+                    numeroLeido = ""
                     For Each caracter As Char In sinEspacio
                         recomponerPalabraConFormatoNumeroIndice(formato, sinEspacio, "0"c, "O"c, contadorFormIgual, contadorSinEspacio)
                         caracter = sinEspacio(contadorSinEspacio)
@@ -511,10 +511,10 @@ Public Class NumeroInterpretado
                             Inicio = True
                         End If
                         If Inicio = True Then
-                            If integer2 = "" Then
-                                integer2 = caracter
+                            If numeroLeido = "" Then
+                                numeroLeido = caracter
                             Else
-                                integer2 = integer2 & caracter
+                                numeroLeido = numeroLeido & caracter
                             End If
                             contadorFormIgual = contadorFormIgual + 1
                         End If
@@ -524,13 +524,13 @@ Public Class NumeroInterpretado
                     ' the current entry's pieces, not the outer loop.
                     If contadorForm2 = formato.Length And formato.Length > 0 Then
                         If palabraFactura Or haySoloPalabra = 1 Then
-                            guardarNumero(posicion, integer2, 0)
+                            guardarNumero(posicion, numeroLeido, 0)
                             haySoloPalabra = 2
                             Exit For
                         ElseIf palabraFactura Then
                             Exit For
                         Else
-                            guardarNumero(posicion, integer2, 1)
+                            guardarNumero(posicion, numeroLeido, 1)
                             Exit For
                         End If
                     Else
