@@ -367,7 +367,7 @@ Public Class NumeroInterpretado
     ''' </summary>
     Private Sub comprobarFormatoNumero(ByRef facturaHallada As Boolean, ByVal PalabraSinEspacio() As String, ByVal formato As String, ByVal palabraFactura As Boolean)
         Dim SoloPalabras() As String
-        Dim caracteresEspacioburbujas As Integer = 0
+        Dim indiceEntrada As Integer = 0
         Dim facturaPrevia As Boolean = facturaHallada
         For Each palabra As String In PalabraSinEspacio
             'Esta parte solo buscará dinámicamente si la anterior no ha llegado a la longitud buscada 
@@ -375,8 +375,8 @@ Public Class NumeroInterpretado
             ' A piece shorter than the pattern is extended by appending the entries that
             ' follow it in the array, without spaces, until it reaches the pattern length or
             ' the entries run out.
-            While palabra.Length < formato.Length And caracteresEspacioburbujas + j < PalabraSinEspacio.Length
-                palabra = palabra & PalabraSinEspacio(caracteresEspacioburbujas + j)
+            While palabra.Length < formato.Length And indiceEntrada + j < PalabraSinEspacio.Length
+                palabra = palabra & PalabraSinEspacio(indiceEntrada + j)
                 j = j + 1
             End While
 
@@ -542,7 +542,7 @@ Public Class NumeroInterpretado
             If facturaHallada Then
                 Exit For
             End If
-            caracteresEspacioburbujas = caracteresEspacioburbujas + 1
+            indiceEntrada = indiceEntrada + 1
         Next
         If facturaPrevia Then facturaHallada = True
     End Sub
