@@ -306,13 +306,13 @@ namespace TorneTra
                 using (Page mPage = mtesseractengine.Process(img))
                 {
                     mResultadoOcr.Texto = limpiarSalidaDeTexto(mPage.GetText());
-                    int byWordCount = 0;
+                    int wordCount = 0;
                     // Spaces are the only separator, so words split by line breaks count as one.
-                    byWordCount = mResultadoOcr.Texto.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).Count();
+                    wordCount = mResultadoOcr.Texto.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).Count();
                     // The score adds the word count to the mean confidence to favor longer
                     // readings. For example, a mean of 0.8 with 12 words gives 12.8, so the word
                     // count outweighs the confidence fraction.
-                    mResultadoOcr.Confianza = mPage.GetMeanConfidence() + byWordCount;
+                    mResultadoOcr.Confianza = mPage.GetMeanConfidence() + wordCount;
                     mResultadoOcr.Imagen = bitmap;
                 }
             }
