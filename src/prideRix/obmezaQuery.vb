@@ -239,21 +239,21 @@ Public Class obmezaQuery
         sb.AppendLine("<html>")
         sb.AppendLine("<head><meta charset=""UTF-8""></head>")
         sb.AppendLine(String.Format("{0}<body>", vbTab))
-        Dim maxchar As Integer = 0
+        Dim maxTop As Integer = 0
         Dim incremento As Integer = 0
         For Each page As Pagina In _ResultadoDatos.FormRecognizerJsonPaginas
             For Each line As Pagina.Line In page.Lines
                 Dim rect As Rectangle = createRectFromListBounding(line.BoundingPolygon)
-                ' The offset pushes each page below the earlier ones. maxchar is never reset
+                ' The offset pushes each page below the earlier ones. maxTop is never reset
                 ' between pages, so it holds the largest shifted top seen so far.
                 Dim newtop As Integer = rect.Top + incremento
-                If newtop > maxchar Then maxchar = newtop
+                If newtop > maxTop Then maxTop = newtop
                 sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px"">{5}</div>", vbTab, vbTab, newtop, rect.Left, rect.Height, System.Net.WebUtility.HtmlEncode(line.Content)))
             Next
             ' Example for page 1 with a lowest line top of 900: the offset becomes 910, the page
             ' label goes at 910, and the next page starts at 915. The label and the extra 5 are
             ' added only when there is more than one page.
-            incremento += maxchar + 10
+            incremento += maxTop + 10
             If _ResultadoDatos.FormRecognizerJsonPaginas.Count > 1 Then
                 sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px""> PÁGINA {5}</div>", vbTab, vbTab, incremento, 20, 18, page.PageNumber))
                 incremento += 5
@@ -288,16 +288,16 @@ Public Class obmezaQuery
         sb.AppendLine("<html>")
         sb.AppendLine("<head><meta charset=""UTF-8""></head>")
         sb.AppendLine(String.Format("{0}<body>", vbTab))
-        Dim maxchar As Integer = 0
+        Dim maxTop As Integer = 0
         Dim incremento As Integer = 0
         For Each page As Pagina In _ResultadoDatos.FormRecognizerJsonPaginas
             For Each palabra As Pagina.Word In page.Words
                 Dim rect As Rectangle = createRectFromListBounding(palabra.BoundingPolygon)
                 Dim newtop As Integer = rect.Top + incremento
-                If newtop > maxchar Then maxchar = newtop
+                If newtop > maxTop Then maxTop = newtop
                 sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2} ;left:{3};font-size:{4}px"">{5}</div>", vbTab, vbTab, newtop, rect.Left, rect.Height, System.Net.WebUtility.HtmlEncode(palabra.Content)))
             Next
-            incremento += maxchar + 10
+            incremento += maxTop + 10
             If _ResultadoDatos.FormRecognizerJsonPaginas.Count > 1 Then
                 sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px""> PÁGINA {5}</div>", vbTab, vbTab, incremento, 20, 18, page.PageNumber))
                 incremento += 5
@@ -368,7 +368,7 @@ Public Class obmezaQuery
         Try
             Dim oResult As String = ""
             For Each page As Pagina In _ResultadoDatos.FormRecognizerJsonPaginas
-                Dim maxchar As Integer = 0
+                Dim ultimaY As Integer = 0
                 oResult = ""
                 For Each palabra As Pagina.Word In page.Words
                     Dim rectpalabr As Rectangle = createRectFromListBounding(palabra.BoundingPolygon)
@@ -379,9 +379,9 @@ Public Class obmezaQuery
                         ' A line break goes in when this word sits lower than the last matched
                         ' word by more than its own height. Last Y 100, this Y 130 and height 20
                         ' give a gap of 30, which is over 20, so a new line starts.
-                        If maxchar > 0 AndAlso rectpalabr.Y - maxchar > rectpalabr.Height Then oResult += vbCrLf & vbCr
+                        If ultimaY > 0 AndAlso rectpalabr.Y - ultimaY > rectpalabr.Height Then oResult += vbCrLf & vbCr
                         oResult += palabra.Content + " "
-                        maxchar = rectpalabr.Y
+                        ultimaY = rectpalabr.Y
                     End If
                 Next
                 ' Each page with at least one match adds one trimmed string. Pages with no match
