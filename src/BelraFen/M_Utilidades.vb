@@ -460,8 +460,8 @@ Module M_Utilidades
         Try
             Dim c, letra, validarLetra As String
             Dim PosI, PosQ, PosD, Suma2, SumaMul As Integer
-            Dim Digito As Char
-            Digito = valor.Chars(0) : c = valor.Substring(1, valor.Length - 2)
+            Dim letraInicial As Char
+            letraInicial = valor.Chars(0) : c = valor.Substring(1, valor.Length - 2)
             letra = Right(valor, 1)
             Suma2 = 0
             For PosQ = 2 To 6 Step 2
@@ -477,17 +477,17 @@ Module M_Utilidades
             PosQ = Suma2 + SumaMul : PosD = (10 - (PosQ Mod 10)) Mod 10
 
             ' Cálculo del dígito de control
-            If Digito = "" Then
+            If letraInicial = "" Then
                 validarLetra = PosD
                 Return letra = validarLetra
 
-            ElseIf InStr(1, "PQSKN", Digito) > 0 Then
+            ElseIf InStr(1, "PQSKN", letraInicial) > 0 Then
                 ' A control value of 0 maps to letter "J".
                 If PosD = 0 Then PosD = 10
                 validarLetra = Chr(64 + PosD) ' Con letra
                 Return letra = validarLetra
 
-            ElseIf Digito = "A" Or Digito = "B" Or Digito = "G" Then
+            ElseIf letraInicial = "A" Or letraInicial = "B" Or letraInicial = "G" Then
                 If PosD = 0 Then PosD = 10
                 validarLetra = Chr(64 + PosD) ' Doble
                 If letra <> validarLetra Then
