@@ -385,10 +385,10 @@ Module M_Utilidades
             If Len(strA) = 0 Then
                 CalculaNIF = "" : Exit Function
             End If
-            Dim vp1 As Integer
-            For vp1 = 0 To strA.Length - 1
-                If "0123456789".IndexOf(strA.Chars(vp1)) > -1 Then
-                    SBSalida.Append(strA.Chars(vp1))
+            Dim i As Integer
+            For i = 0 To strA.Length - 1
+                If "0123456789".IndexOf(strA.Chars(i)) > -1 Then
+                    SBSalida.Append(strA.Chars(i))
                 End If
             Next
 
