@@ -186,15 +186,15 @@ L1:
         'eliminar letra por letra de una cadena, una cadena
         If cad Is Nothing Then Return ""
         If cad = "" Then Return ""
-        Dim nada As Object
+        Dim resto As Object
 
         If Left(cad, 1) = caracter Then
-            nada = Mid(cad, 2, Len(cad) - 1)
-            Return quitar_caracter(nada, caracter)
+            resto = Mid(cad, 2, Len(cad) - 1)
+            Return quitar_caracter(resto, caracter)
         Else
             Dim a As String = Left(cad, 1)
-            nada = Mid(cad, 2, Len(cad) - 1)
-            Return a & quitar_caracter(nada, caracter)
+            resto = Mid(cad, 2, Len(cad) - 1)
+            Return a & quitar_caracter(resto, caracter)
         End If
     End Function
 
