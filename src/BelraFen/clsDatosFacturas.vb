@@ -634,7 +634,7 @@ L1:
         Else
             mColeccionItemsTelefono = ObtenerColeccionItemTelefono(strcad, False)
         End If
-        Dim NIteminicioTelefono As Integer = 1
+        Dim nPosItem As Integer = 1
         Dim intPrimerDigito As Integer
         For Each varItem In mColeccionItemsTelefono
 
@@ -687,7 +687,7 @@ L1:
             Next
         End If
 
-        ' NIteminicioTelefono is the 1-based position of the current token in ColItems, a VB
+        ' nPosItem is the 1-based position of the current token in ColItems, a VB
         ' Collection. It is used to read the tokens before and after the current one, and it
         ' advances for every token, empty ones included.
         For Each varItem In ColItems
@@ -763,17 +763,17 @@ L1:
                                     ' Otherwise it is the token after that, joined with the next
                                     ' one when the next one is not a number. The position guards
                                     ' keep both lookups inside ColItems.
-                                    If ColItems.Count >= 2 And NIteminicioTelefono < ColItems.Count Then
-                                        If Len(ColItems(NIteminicioTelefono + 1)) > 3 And Not EsNumeroObmeza(ColItems(NIteminicioTelefono + 1)) And Not EsSimboloMonedaObmeza(ColItems(NIteminicioTelefono + 1)) Then
-                                            Me.colMunicipios.Add(CorregirNombresOCR(ColItems(NIteminicioTelefono + 1)))
+                                    If ColItems.Count >= 2 And nPosItem < ColItems.Count Then
+                                        If Len(ColItems(nPosItem + 1)) > 3 And Not EsNumeroObmeza(ColItems(nPosItem + 1)) And Not EsSimboloMonedaObmeza(ColItems(nPosItem + 1)) Then
+                                            Me.colMunicipios.Add(CorregirNombresOCR(ColItems(nPosItem + 1)))
                                         Else
-                                            If NIteminicioTelefono < ColItems.Count - 1 Then
+                                            If nPosItem < ColItems.Count - 1 Then
 
-                                                If Len(ColItems(NIteminicioTelefono + 2)) > 3 And Not EsNumeroObmeza(ColItems(NIteminicioTelefono + 2)) And Not EsSimboloMonedaObmeza(ColItems(NIteminicioTelefono + 2)) Then
-                                                    If Not EsNumeroObmeza(ColItems(NIteminicioTelefono + 1)) Then
-                                                        Me.colMunicipios.Add(CorregirNombresOCR(ColItems(NIteminicioTelefono + 1)) & " " & CorregirNombresOCR(ColItems(NIteminicioTelefono + 2)))
+                                                If Len(ColItems(nPosItem + 2)) > 3 And Not EsNumeroObmeza(ColItems(nPosItem + 2)) And Not EsSimboloMonedaObmeza(ColItems(nPosItem + 2)) Then
+                                                    If Not EsNumeroObmeza(ColItems(nPosItem + 1)) Then
+                                                        Me.colMunicipios.Add(CorregirNombresOCR(ColItems(nPosItem + 1)) & " " & CorregirNombresOCR(ColItems(nPosItem + 2)))
                                                     Else
-                                                        Me.colMunicipios.Add(CorregirNombresOCR(ColItems(NIteminicioTelefono + 2)))
+                                                        Me.colMunicipios.Add(CorregirNombresOCR(ColItems(nPosItem + 2)))
                                                     End If
                                                 End If
                                             End If
@@ -786,11 +786,11 @@ L1:
                                     ' (8 − length + 2), and the joined text must be 9 characters
                                     ' long and pass ComprobarNumDoc.
                                     If Len(StrCadenaSinPuntos) = 8 Or Len(StrCadenaSinPuntos) = 7 Then
-                                        If NIteminicioTelefono > 1 Then
+                                        If nPosItem > 1 Then
                                             Dim mNumeroCIF As String
-                                            mNumeroCIF = ColItems(NIteminicioTelefono - 1)
-                                            If Len(ColItems(NIteminicioTelefono - 1)) = 8 - Len(StrCadenaSinPuntos) + 2 Then
-                                                mNumeroCIF = CorregirNumeroDI(Trim(QuitarSignosSeparacionNumeros(ColItems(NIteminicioTelefono - 1))))
+                                            mNumeroCIF = ColItems(nPosItem - 1)
+                                            If Len(ColItems(nPosItem - 1)) = 8 - Len(StrCadenaSinPuntos) + 2 Then
+                                                mNumeroCIF = CorregirNumeroDI(Trim(QuitarSignosSeparacionNumeros(ColItems(nPosItem - 1))))
                                                 If mNumeroCIF <> "" Then
                                                     mNumeroCIF = mNumeroCIF & StrCadenaSinPuntos
                                                     If ComprobarNumDoc(mNumeroCIF, "") And Len(mNumeroCIF) = 9 Then
@@ -870,8 +870,8 @@ L1:
                                         Else
                                             ' A lone currency symbol makes the previous token an
                                             ' amount. Example: "125,50 €".
-                                            If EsSimboloMonedaObmeza(StrNumero) And NIteminicioTelefono > 1 Then
-                                                strNumSinGuion = Trim(QUITARCARACTERESNOIMPRIMIBLES(ColItems(NIteminicioTelefono - 1)))
+                                            If EsSimboloMonedaObmeza(StrNumero) And nPosItem > 1 Then
+                                                strNumSinGuion = Trim(QUITARCARACTERESNOIMPRIMIBLES(ColItems(nPosItem - 1)))
                                                 If strNumSinGuion <> "" Then
                                                     StrImpSinPuntos = Replace(strNumSinGuion, ".", "")
                                                     StrImpSinPuntos = Replace(StrImpSinPuntos, ",", "")
@@ -886,8 +886,8 @@ L1:
                                             Else
                                                 ' A lone "%" makes the previous token a percentage,
                                                 ' again only for 7, 16 or 4.
-                                                If StrNumero = "%" And NIteminicioTelefono > 1 And bIsDatoEmpresa = False Then
-                                                    strNumSinGuion = Trim(QUITARCARACTERESNOIMPRIMIBLES(ColItems(NIteminicioTelefono - 1)))
+                                                If StrNumero = "%" And nPosItem > 1 And bIsDatoEmpresa = False Then
+                                                    strNumSinGuion = Trim(QUITARCARACTERESNOIMPRIMIBLES(ColItems(nPosItem - 1)))
                                                     StrImpSinPuntos = Replace(strNumSinGuion, ".", "")
                                                     StrImpSinPuntos = Replace(StrImpSinPuntos, ",", "")
                                                     If EsNumeroObmeza(StrImpSinPuntos) Then
@@ -907,13 +907,13 @@ L1:
                                                     Dim mNumeroCIF As String = CorregirNumeroDI(StrNumero)
                                                     If InStr(1, varItem, "@") > 0 And InStr(1, varItem, ".") > 0 Then
                                                         If Left(varItem, 1) = "@" Then
-                                                            If NIteminicioTelefono > 1 Then
-                                                                varItem = ColItems(NIteminicioTelefono - 1) & varItem
+                                                            If nPosItem > 1 Then
+                                                                varItem = ColItems(nPosItem - 1) & varItem
                                                             End If
                                                         End If
                                                         If Right(varItem, 1) = "." Then
-                                                            If NIteminicioTelefono < ColItems.Count Then
-                                                                varItem = varItem & ColItems(NIteminicioTelefono + 1)
+                                                            If nPosItem < ColItems.Count Then
+                                                                varItem = varItem & ColItems(nPosItem + 1)
                                                             End If
                                                         End If
                                                         bIsTelefono = True
@@ -1019,7 +1019,7 @@ L1:
 
                 End If
             End If
-            NIteminicioTelefono = NIteminicioTelefono + 1
+            nPosItem = nPosItem + 1
         Next
         StrNumero = Trim(QUITARCARACTERESNOIMPRIMIBLES(strcad))
         StrNumero = QuitarCaracteresNOAlfabeticosPrincipioFinal(StrNumero)
