@@ -212,15 +212,15 @@ Public Class obmezaVisorQueryJsonFlowDocument
                     ' Columns are 70-unit steps capped at 9, and the previous word is taken to end
                     ' 12 units per character after its X. With lastX 100, 4 characters and X 400,
                     ' the columns are 2 and 5, so 3 tabs.
-                    Dim ultimoen As Integer = Int(bb.X / 10 / 7)
-                    If ultimoen > 9 Then
-                        ultimoen = 9
+                    Dim columnaActual As Integer = Int(bb.X / 10 / 7)
+                    If columnaActual > 9 Then
+                        columnaActual = 9
                     End If
-                    Dim ultimost As Integer = Int(((lastX + (longlastword * 12)) / 10 / 7))
-                    If ultimost > 9 Then
-                        ultimost = 9
+                    Dim columnaFinUltima As Integer = Int(((lastX + (longlastword * 12)) / 10 / 7))
+                    If columnaFinUltima > 9 Then
+                        columnaFinUltima = 9
                     End If
-                    Dim cantst As Integer = ultimoen - ultimost
+                    Dim cantst As Integer = columnaActual - columnaFinUltima
                     ' At least one tab is added, even when both columns hit the cap of 9.
                     If cantst <= 0 Then
                         cantst = 1
