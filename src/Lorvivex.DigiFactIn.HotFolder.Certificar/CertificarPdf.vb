@@ -62,7 +62,7 @@ Public Class CertificarPdf
                 If hayError Then
                     If My.Settings.NotificacionesNoProcesados Or My.Settings.NoProcesados Then
                         Dim MesSal As New GestionMensajesProcesamiento(_PDFDoc, mesError, False)
-                        FormCert.UseFormCer.MostrarDocNoPorcesados(MesSal)
+                        FormCert.UseFormCer.MostrarDocNoProcesados(MesSal)
                     End If
                 End If
             Catch exE As Exception

@@ -185,7 +185,7 @@ Public Class FormCertificar
     ''' <param name="mensaje"></param>
     ''' <remarks> Muestra la noficación de el documento no procesados</remarks>
 
-    Public Sub MostrarDocNoPorcesados(mensaje As GestionMensajesProcesamiento)
+    Public Sub MostrarDocNoProcesados(mensaje As GestionMensajesProcesamiento)
         ' Called from outside the form. The notification is independent of the list option, and
         ' the message is kept only when the list is shown, which keeps both indices aligned.
         Try
@@ -203,7 +203,7 @@ Public Class FormCertificar
                 lbContadorNoProcesados.Text = ListMensajesNoProcesado.Count
             End If
         Catch ex As Exception
-            LogearApp.AñadirLog("Error MostrarDocNoPorcesados: " & ex.Message, "")
+            LogearApp.AñadirLog("Error MostrarDocNoProcesados: " & ex.Message, "")
         End Try
     End Sub
 
@@ -212,7 +212,7 @@ Public Class FormCertificar
     ''' </summary>
     ''' <param name="mensaje"></param>
     ''' <remarks></remarks>
-    Public Sub MostrarDocProccesados(mensaje As GestionMensajesProcesamiento)
+    Public Sub MostrarDocProcesados(mensaje As GestionMensajesProcesamiento)
         Try
             ' Mesaje en la barra de notificación
             If chkNotificaciones.Checked Then
@@ -229,7 +229,7 @@ Public Class FormCertificar
 
         Catch ex As Exception
 
-            AñadirLog("Error MostrarDocProccesados: " & ex.Message, "")
+            AñadirLog("Error MostrarDocProcesados: " & ex.Message, "")
 
         End Try
     End Sub

@@ -58,7 +58,7 @@ Public Class ntnUsepriviTix
             LogearApp.AñadirLog(_cUSerF.UltimaExcepcion, PdfDoc.RutaFile)
             If My.Settings.NotificacionesNoProcesados Or My.Settings.NoProcesados Then
                 Dim MesSal As New GestionMensajesProcesamiento(PdfDoc, "Error al certificar: " & _cUSerF.UltimaExcepcion, False)
-                FormCert.UseFormCer.MostrarDocNoPorcesados(MesSal)
+                FormCert.UseFormCer.MostrarDocNoProcesados(MesSal)
             End If
         Else
             Dim Listasubir = New List(Of String)
@@ -71,12 +71,12 @@ Public Class ntnUsepriviTix
                     LogearApp.AñadirLog(MensajeSalProces, PdfDoc.RutaFile)
                     If My.Settings.NotificacionesNoProcesados Or My.Settings.NoProcesados Then
                         Dim MesSal As New GestionMensajesProcesamiento(PdfDoc, MensajeSalProces, True)
-                        FormCert.UseFormCer.MostrarDocNoPorcesados(MesSal)
+                        FormCert.UseFormCer.MostrarDocNoProcesados(MesSal)
                     End If
                 Else
                     If My.Settings.NotificacionesProcesados Or My.Settings.Procesados Then
                         Dim MesSal As New GestionMensajesProcesamiento(PdfDoc, "Procesado correctamente: ", True, MensajeSalProces)
-                        FormCert.UseFormCer.MostrarDocProccesados(MesSal)
+                        FormCert.UseFormCer.MostrarDocProcesados(MesSal)
                     End If
                     Listasubir.Add(MensajeSalProces)
                 End If
@@ -125,7 +125,7 @@ Public Class ntnUsepriviTix
         AñadirLog("Error ProcesarArchivoHilo: " & ex.ToString, pdfdoc.RutaFile)
         If My.Settings.NotificacionesNoProcesados Or My.Settings.NoProcesados Then
             Dim MesSal As New GestionMensajesProcesamiento(pdfdoc, "Error al procesar " & ex.Message, False)
-            FormCert.UseFormCer.MostrarDocNoPorcesados(MesSal)
+            FormCert.UseFormCer.MostrarDocNoProcesados(MesSal)
         End If
     End Sub
 
