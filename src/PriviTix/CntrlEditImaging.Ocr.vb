@@ -10,7 +10,7 @@ Partial Friend Class CntrlEditImaging
             Me.EditImageWpf.MostrarSinZoonZonaIndex(index)
             If DLLCOM.CUserFact.m_Configuracion.MostrarCuadroZoomDatos Then
                 bmfuente = Me.EditImageWpf.GetBitmapZonaIndex(index)
-                M_Global.HazdvertenciaImagen(bmfuente, PointControl)
+                M_Global.HazAdvertenciaImagen(bmfuente, PointControl)
             End If
 
             nMarcaCercada = index
@@ -30,7 +30,7 @@ Partial Friend Class CntrlEditImaging
     Public Sub AcercarImagenAviso(ByVal RutaImagen As Bitmap, ByVal PointControl As Point)
         Try
             If DLLCOM.CUserFact.m_Configuracion.MostrarCuadroZoomDatos Then
-                M_Global.HazdvertenciaImagen(RutaImagen, PointControl)
+                M_Global.HazAdvertenciaImagen(RutaImagen, PointControl)
 
             End If
 

@@ -319,15 +319,15 @@ Partial Class FrmControlFacturasPro
             frmAbDoc = New FrmSeleccionarArchivo(TipoDoc)
             If frmAbDoc.ShowDialog() = DialogResult.OK Then
                 'ControlArchivoOrigenPorTipoDocumento
-                If Path.GetExtension(frmAbDoc.rutaImagneTiff).ToUpper().Contains(".TIF") Then
-                    If ControlArchivoOrigenPorTipoDocumento.ExistePDFdelTIFF(frmAbDoc.rutaImagneTiff) Then
+                If Path.GetExtension(frmAbDoc.rutaImagenTiff).ToUpper().Contains(".TIF") Then
+                    If ControlArchivoOrigenPorTipoDocumento.ExistePDFdelTIFF(frmAbDoc.rutaImagenTiff) Then
                         If TipoDoc = "Factura Certificada" OrElse TipoDoc = "Factura Electrónica" OrElse TipoDoc = "Nota de Gasto Certificada" Then
 
 
                             ' For the certified types, the array is cut down to one entry holding
                             ' the PDF found beside this TIFF.
                             ReDim Preserve CertificadoPDF(0)
-                            CertificadoPDF(0) = ControlArchivoOrigenPorTipoDocumento.GetRutaPDFdesdeTIFF(frmAbDoc.rutaImagneTiff)
+                            CertificadoPDF(0) = ControlArchivoOrigenPorTipoDocumento.GetRutaPDFdesdeTIFF(frmAbDoc.rutaImagenTiff)
                         End If
                     Else
                         If TipoDoc = "Factura Certificada" OrElse TipoDoc = "Factura Electrónica" OrElse TipoDoc = "Nota de Gasto Certificada" Then
@@ -340,7 +340,7 @@ Partial Class FrmControlFacturasPro
                 ' A single document replaces the whole list with one entry, and itImagenes points
                 ' at it.
                 ReDim Preserve ImagenesTIFF(0)
-                ImagenesTIFF(0) = frmAbDoc.rutaImagneTiff
+                ImagenesTIFF(0) = frmAbDoc.rutaImagenTiff
                 itImagenes = 0
                 'Forzamos el resultad de formrecognizer para se tenga que analizar de nuevo.
                 DLLCOM.CUserFact.ResultadoFormRecognition = Nothing

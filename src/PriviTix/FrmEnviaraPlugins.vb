@@ -387,7 +387,7 @@ Public Class FrmEnviaraPlugins
                         ' Set before the animation threads start, otherwise their loops would exit
                         ' at once.
                         continuar = True
-                        Dim th As New System.Threading.Thread(AddressOf PonerImagene)
+                        Dim th As New System.Threading.Thread(AddressOf PonerImagen)
                         th.IsBackground = True
                         th.Start()
 
@@ -426,7 +426,7 @@ Public Class FrmEnviaraPlugins
     ''' <summary>
     ''' Cycles the 18 frames at 83 ms each, which is 18×83 = 1494 ms per turn.
     ''' </summary>
-    Public Sub PonerImagene()
+    Public Sub PonerImagen()
         Dim ContImage As Integer = 0
         While continuar
             ' Wrap before indexing keeps ContImage within 0..17.

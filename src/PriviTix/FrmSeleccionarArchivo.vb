@@ -5,7 +5,7 @@ Friend Class FrmSeleccionarArchivo
     ''' Result read by the caller after DialogResult.OK. For PDF document types it holds the
     ''' converted TIFF path, never the PDF, which is why CmdAceptar only accepts TIF extensions.
     ''' </summary>
-    Public rutaImagneTiff As String
+    Public rutaImagenTiff As String
     Public pcarpetaorigen As String
     Private strDirArchiSeleccionado As String
     Private bSeleccionRectangulo As Boolean
@@ -79,7 +79,7 @@ Friend Class FrmSeleccionarArchivo
 
         Try
             'Comprueba que se haya seleccionado un archivo
-            Dim archivo = If(rutaImagneTiff, "").ToUpper
+            Dim archivo = If(rutaImagenTiff, "").ToUpper
             If archivo = "" Then
                 MsgBox("No ha seleccionado ningún Archivo válido", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "No ha seleccionado ningún archivo.")
                 Exit Sub
@@ -174,7 +174,7 @@ Friend Class FrmSeleccionarArchivo
             ' Solo hace algo si el archivo es de los admitidos
             Dim extension As String = System.IO.Path.GetExtension(archivo).ToUpper
             ' A directory path normally has no extension, so this exits without touching
-            ' rutaImagneTiff or the viewer, and the previous selection stays in place.
+            ' rutaImagenTiff or the viewer, and the previous selection stays in place.
             If String.IsNullOrEmpty(extension) Then
                 Exit Sub
             End If
@@ -222,11 +222,11 @@ Friend Class FrmSeleccionarArchivo
                     ' strDirArchiSeleccionado itself keeps the PDF path.
                     archivo = ControlArchivoOrigenPorTipoDocumento.GetRutaTIFdesdePDF(archivo)
                 End If
-                rutaImagneTiff = archivo
+                rutaImagenTiff = archivo
                 CntrlEditImaging1.asignarArchivo(archivo)
 
             Else
-                rutaImagneTiff = ""
+                rutaImagenTiff = ""
                 CntrlEditImaging1.LimpiarImagen()
             End If
 
@@ -238,8 +238,8 @@ Friend Class FrmSeleccionarArchivo
 
     Private Sub CmdSalir_Click(eventSender As Object, eventArgs As EventArgs) Handles CmdSalir.Click
         Try
-            ' Cleared so a caller reading rutaImagneTiff after cancel gets an empty path.
-            rutaImagneTiff = ""
+            ' Cleared so a caller reading rutaImagenTiff after cancel gets an empty path.
+            rutaImagenTiff = ""
             Me.Close()
         Catch ex As Exception
             Log(ex)

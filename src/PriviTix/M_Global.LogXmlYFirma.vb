@@ -547,7 +547,7 @@ Partial Module M_Global
             Application.Run(Frm)
         End If
     End Sub
-    Public Sub HazdvertenciaImagen(ByVal bmp As Bitmap, ByVal PointControl As Point)
+    Public Sub HazAdvertenciaImagen(ByVal bmp As Bitmap, ByVal PointControl As Point)
         Try
             MarquesinaZoom = True
             ' Only one zoom window exists at a time. MarquesinaZoom is set even when one is

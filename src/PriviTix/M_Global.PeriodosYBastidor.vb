@@ -128,7 +128,7 @@ Partial Module M_Global
         End Try
     End Function
 
-    Public Sub EnviarDocPorPuligins(bEnviarTodos As Boolean, Facturas As DLLCOM.ColFacturas)
+    Public Sub EnviarDocPorPlugins(bEnviarTodos As Boolean, Facturas As DLLCOM.ColFacturas)
         Try
 
             Dim FacturasRecibidas As New ColFacturas

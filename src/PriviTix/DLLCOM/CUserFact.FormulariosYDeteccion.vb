@@ -504,7 +504,7 @@ Partial Public Class CUserFact
                 If d.TipoDocumento = C_FacturaCertificada Then coldocs.Add(d.Factura_Certificada)
             Next
 
-            EnviarDocPorPuligins(bTodos, coldocs)
+            EnviarDocPorPlugins(bTodos, coldocs)
             Return True
         Catch ex As Exception
             m_UltimaExcepcion = ex.Message
