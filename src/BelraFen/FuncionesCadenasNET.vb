@@ -586,7 +586,7 @@ L1:
         rdni = Replace(rdni, "&", "")
         rdni = Replace(rdni, "!", "1")
         rdni = Replace(rdni, "¡", "1")
-        rdni = Replace(rdni, (Chr(34)), "")
+        rdni = Replace(rdni, (ControlChars.Quote), "")
         rdni = Replace(rdni, "~", "")
         rdni = Replace(rdni, (Chr(149)), "")
         rdni = UCase(Replace(rdni, "--", ""))

@@ -85,7 +85,7 @@ Public Module M_Arrays
                         newStr &= "_a_"
                     Case "?"
                         newStr &= "_p_"
-                    Case Chr(34)  '"
+                    Case ControlChars.Quote  '"
                         newStr &= "_co_"
                     Case "<"
                         newStr &= "_me_"
@@ -127,7 +127,7 @@ Public Module M_Arrays
                             If str(i + 2) = "b" Then
                                 newStr &= "\"
                             Else
-                                newStr &= Chr(34)
+                                newStr &= ControlChars.Quote
                             End If
                             ' "_cb_" and "_co_" are both 4 characters long, hence 3 + 1.
                             i += 3
@@ -151,7 +151,7 @@ Public Module M_Arrays
                             newStr &= "|"
                             i += 2
                         Case "t"
-                            newStr &= Chr(9)
+                            newStr &= ControlChars.Tab
                             i += 2
                         Case "_"
                             newStr &= "_"

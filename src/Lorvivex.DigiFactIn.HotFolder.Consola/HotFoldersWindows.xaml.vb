@@ -281,7 +281,7 @@ Public Class HotFoldersWindows
         End If
         ' The path is wrapped in double quotes so a path with spaces reaches the processor as one
         ' argument.
-        Process.Start(strPath, Chr(34) & _ArchConfiguracionSeleccionado.RutaFileConfigHotFolder & Chr(34))
+        Process.Start(strPath, ControlChars.Quote & _ArchConfiguracionSeleccionado.RutaFileConfigHotFolder & ControlChars.Quote)
 
     End Sub
     Private Sub Cerrar_Click(sender As Object, e As RoutedEventArgs)
@@ -314,7 +314,7 @@ Public Class HotFoldersWindows
             ' Configurar el acceso directo
             objAccesoDirecto.IconLocation = strPath & ", 0"
             objAccesoDirecto.TargetPath = strPath ' Ruta del ejecutable
-            objAccesoDirecto.Arguments = Chr(34) & _ArchConfiguracionSeleccionado.RutaFileConfigHotFolder & Chr(34) ' Argumentos opcionales
+            objAccesoDirecto.Arguments = ControlChars.Quote & _ArchConfiguracionSeleccionado.RutaFileConfigHotFolder & ControlChars.Quote ' Argumentos opcionales
             ' 1 is the WScript value for a normal window.
             objAccesoDirecto.WindowStyle = 1  ' Tipo de ventana (normal)
             objAccesoDirecto.Description = "DigiFactIn.HotFolder: " & _ArchConfiguracionSeleccionado.NombreHotFolder

@@ -414,7 +414,7 @@ Partial Friend Class FrmTiposIVA
     ''' <remarks></remarks>
     Private Sub btnEliminar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnEliminar.Click
         If cmbTiposIva.SelectedItem IsNot Nothing Then
-            If MessageBox.Show("Esta seguro de Eliminar la Colección de Impuestos: """ & ColeTiposIva.Seleccion & Chr(34), "DigiFactIn", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
+            If MessageBox.Show("Esta seguro de Eliminar la Colección de Impuestos: """ & ColeTiposIva.Seleccion & ControlChars.Quote, "DigiFactIn", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
                 'primera pasada
                 Dim iInd As Integer = Array.IndexOf(CUserFact.ColTiposIVA, ColeTiposIva)
 

@@ -157,16 +157,16 @@ Public Class obmezaQuery
             For Each myDtPagin As FormRecognizerJsonPaginas.Pagina In datosFacturaFormRecognizer.FormRecognizerJsonPaginas
                 result += "PAGINA Nª: " + myDtPagin.PageNumber.ToString() + "- Ancho: " + myDtPagin.Width.ToString + " - Alto: " + myDtPagin.Height.ToString + " -Lineas:  " + myDtPagin.Lines.Count.ToString() + " -Palabras:  " + myDtPagin.Words.Count.ToString + " -Angulo:  " + myDtPagin.Angle.ToString
                 result += vbCrLf & vbCr + "*************** LINEAS *******************" + vbCrLf & vbCr
-                result += vbTab + "Confianza" + vbTab + "X" + vbTab + "Y" + vbTab + "Content" + Chr(13)
+                result += vbTab + "Confianza" + vbTab + "X" + vbTab + "Y" + vbTab + "Content" + ControlChars.Cr
                 For Each myLine As Pagina.Line In myDtPagin.Lines
                     ' X and Y are the first polygon point. An empty polygon throws, and the catch
                     ' then returns Nothing for the whole report.
                     result += vbTab + myLine.Confidence.ToString() + vbTab + myLine.BoundingPolygon(0).X.ToString() + vbTab + myLine.BoundingPolygon(0).Y.ToString() + vbTab + myLine.Content + vbCrLf & vbCr
                 Next
                 result += vbCrLf & vbCr + "*************** PALABRAS *******************" + vbCrLf & vbCr
-                result += vbTab + "Confianza" + vbTab + "X" + vbTab + "Y" + vbTab + "Content" + Chr(13)
+                result += vbTab + "Confianza" + vbTab + "X" + vbTab + "Y" + vbTab + "Content" + ControlChars.Cr
                 For Each myPalabra As Pagina.Word In myDtPagin.Words
-                    result += myPalabra.Confidence.ToString() + Chr(9) + myPalabra.BoundingPolygon(0).X.ToString() + vbTab + myPalabra.BoundingPolygon(0).Y.ToString() + vbTab + myPalabra.Content + vbCrLf & vbCr
+                    result += myPalabra.Confidence.ToString() + ControlChars.Tab + myPalabra.BoundingPolygon(0).X.ToString() + vbTab + myPalabra.BoundingPolygon(0).Y.ToString() + vbTab + myPalabra.Content + vbCrLf & vbCr
                 Next
             Next
 

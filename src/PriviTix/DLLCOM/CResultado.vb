@@ -360,7 +360,7 @@ Namespace DLLCOM
                     ' ends the load with RutaArchivo unset.
                     sr = New System.IO.StreamReader(indexPath)
 
-                    acontenido = sr.ReadToEnd.Split(Chr(13))
+                    acontenido = sr.ReadToEnd.Split(ControlChars.Cr)
 
                     sr.Close()
                 Catch ex As Exception
@@ -535,7 +535,7 @@ Namespace DLLCOM
                 Try
                     Dim aSR As String()
                     sr = New StreamReader(fi)
-                    aSR = sr.ReadToEnd.Split(Chr(13))
+                    aSR = sr.ReadToEnd.Split(ControlChars.Cr)
                     fi = aSR(0).Split({"="c}, 2)(1)
                 Finally
                     Try
@@ -764,7 +764,7 @@ Namespace DLLCOM
                             Try
                                 Dim aSR As String()
                                 sr = New StreamReader(rutaIndx)
-                                aSR = sr.ReadToEnd.Split(Chr(13))
+                                aSR = sr.ReadToEnd.Split(ControlChars.Cr)
                                 sLinea = aSR(0).Split({"="c}, 2)(1)
                             Finally
                                 Try
@@ -1138,7 +1138,7 @@ Namespace DLLCOM
 
                 Try
                     sr = New StreamReader(siFact)
-                    aSR = sr.ReadToEnd.Split(Chr(13))
+                    aSR = sr.ReadToEnd.Split(ControlChars.Cr)
                 Finally
                     sr.Close()
                 End Try
@@ -1403,7 +1403,7 @@ Namespace DLLCOM
                     Dim aContenido As String(), dFecha As Date
                     Try
                         sr = New StreamReader(indexFileName)
-                        aContenido = sr.ReadToEnd.Split(Chr(13))
+                        aContenido = sr.ReadToEnd.Split(ControlChars.Cr)
                         sLinea = aContenido(0).Split({"="c}, 2)(1)
                         ' The second index line must carry a parsable date after '='.
                         dFecha = Date.Parse(aContenido(1).Split("="c)(1))
@@ -1578,7 +1578,7 @@ Namespace DLLCOM
 
                         Try
                             sr = New StreamReader(indexFileName)
-                            aContenido = sr.ReadToEnd.Split(Chr(13))
+                            aContenido = sr.ReadToEnd.Split(ControlChars.Cr)
                             sLinea = aContenido(0).Split({"="c}, 2)(1)
                             dFecha = Date.Parse(aContenido(1).Split("="c)(1))
                         Finally
@@ -1750,7 +1750,7 @@ Namespace DLLCOM
                 Try
                     sr = New StreamReader(indxFileName)
 
-                    acontenido = sr.ReadToEnd.Split(Chr(13))
+                    acontenido = sr.ReadToEnd.Split(ControlChars.Cr)
                 Finally
                     If Not IsNothing(sr) Then sr.Close()
                 End Try

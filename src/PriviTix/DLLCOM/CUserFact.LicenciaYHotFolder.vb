@@ -432,14 +432,14 @@ Partial Public Class CUserFact
             Eni_TipoDocumental = m_Configuracion.ENI_TipoDocumental
             If String.IsNullOrEmpty(Eni_TipoDocumental) Then
                 ok = False
-                Throw New Exception("Error Metadato ENI. No se ha podido indicado el Tipo Documental ni en el nombre del documento, ni en las opciones de DigiFactIn" & Chr(13) & "Revise la configuración.")
+                Throw New Exception("Error Metadato ENI. No se ha podido indicado el Tipo Documental ni en el nombre del documento, ni en las opciones de DigiFactIn" & ControlChars.Cr & "Revise la configuración.")
             End If
         ElseIf IsNumeric(Eni_TipoDocumental) Then
             'Es un codigo
             Eni_TipoDocumental = ENI_ObtenerTipoDocumental(Eni_TipoDocumental)
             If String.IsNullOrEmpty(Eni_TipoDocumental) Then
                 ok = False
-                Throw New Exception("Error Metadato ENI. No se ha podido encontrar el Tipo Documental correspondiente al código indicado en el nombre del documento" & Chr(13) & "Revise el archivo de configuración ENI_TipoDoc.XML")
+                Throw New Exception("Error Metadato ENI. No se ha podido encontrar el Tipo Documental correspondiente al código indicado en el nombre del documento" & ControlChars.Cr & "Revise el archivo de configuración ENI_TipoDoc.XML")
             End If
         Else
             'Es un id oficio o un null
@@ -458,12 +458,12 @@ Partial Public Class CUserFact
             Unidad = m_Configuracion.ENI_Organo
             eni_Organo = ENI_ObtenerCodigoOrgano(Unidad)
             If eni_Organo = "" Then
-                Throw New Exception("Error Metadato ENI. No se ha podido encontrar el Codigo Organo de la unidad: " + Unidad + Chr(13) + "Revise el archivo de configuración ENI_Organos.XML y las opciones de configuración.")
+                Throw New Exception("Error Metadato ENI. No se ha podido encontrar el Codigo Organo de la unidad: " + Unidad + ControlChars.Cr + "Revise el archivo de configuración ENI_Organos.XML y las opciones de configuración.")
             End If
         Else
             Unidad = ENI_ObtenerUnidadOrgano(eni_Organo)
             If String.IsNullOrEmpty(Unidad) Then
-                Throw New Exception("Error Metadato ENI. No se ha podido encontrar la Unidad correspondienete al Organo: " + eni_Organo + Chr(13) + "Revise el archivo de configuración ENI_Organos.XML")
+                Throw New Exception("Error Metadato ENI. No se ha podido encontrar la Unidad correspondienete al Organo: " + eni_Organo + ControlChars.Cr + "Revise el archivo de configuración ENI_Organos.XML")
             End If
         End If
 

@@ -404,12 +404,12 @@ Namespace DLLCOM
                                     Dim pdfnet = New PdfNet
                                     pdfnet.ValidarLicencia(ControlLicencia._VersionId, ControlLicencia._MayorVersion, ControlLicencia._ModeId, ControlLicencia._ProductName)
                                     If pdfnet.LeerMetadatos(PdfFirmado, metadatos) > 0 Then
-                                        MensajesError &= vbCrLf & "El Pdf: " & Chr(34) & PdfFirmado & Chr(34) & " no ha sido realizado por DigiFactIn" & vbCrLf
+                                        MensajesError &= vbCrLf & "El Pdf: " & ControlChars.Quote & PdfFirmado & ControlChars.Quote & " no ha sido realizado por DigiFactIn" & vbCrLf
                                         ignorarCarpeta = True
                                     End If
                                     If (metadatos("Referencia de Homologacion") Is Nothing OrElse metadatos("Referencia de Homologacion") <> "0520A319F218D85C") OrElse
                                        (metadatos("Software+Version") Is Nothing OrElse Not metadatos("Software+Version").ToString.StartsWith(My.Resources.ResourceManager.GetString("C_APPLICATION_NAME_CONFIG"))) Then
-                                        MensajesError &= vbCrLf & "El Pdf: " & Chr(34) & PdfFirmado & Chr(34) & " no ha sido realizado por DigiFactIn" & vbCrLf
+                                        MensajesError &= vbCrLf & "El Pdf: " & ControlChars.Quote & PdfFirmado & ControlChars.Quote & " no ha sido realizado por DigiFactIn" & vbCrLf
                                         ignorarCarpeta = True
                                     End If
                                 End If
