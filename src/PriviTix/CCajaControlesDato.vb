@@ -883,7 +883,7 @@ Friend Class CCajaControlesDato
                     topcontrol = New Point
                     ' The warning and zoom are placed at the parent's left screen edge and at the
                     ' mouse's current height.
-                    topcontrol.X = CType(Me.Parent, System.Windows.Forms.Control).AccessibilityObject.Bounds.Left
+                    topcontrol.X = Me.Parent.AccessibilityObject.Bounds.Left
                     topcontrol.Y = System.Windows.Forms.Control.MousePosition.Y
                     ' A zone whose page is beyond the loaded page count gets a not-found warning
                     ' instead of navigation.

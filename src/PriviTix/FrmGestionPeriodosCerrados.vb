@@ -1455,7 +1455,7 @@ Public Class FrmGestionPeriodosCerrados
 
 
                 If Not IsNothing(binaryData) Then
-                    Dim converterStream As System.IO.MemoryStream = CType(binaryData, System.IO.MemoryStream)
+                    Dim converterStream As System.IO.MemoryStream = binaryData
                     Dim buffer As Byte()
                     Using ms = New IO.MemoryStream()
                         ' CopyTo copies from the current position, so the stream is rewound first.

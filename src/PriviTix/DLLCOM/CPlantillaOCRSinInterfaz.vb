@@ -1314,7 +1314,7 @@ Namespace DLLCOM
                                     Resultado(i) = CChar(sNum)
                                 Else
                                     ReDim Preserve Resultado(i)
-                                    Resultado(i) = CChar(c)
+                                    Resultado(i) = c
                                 End If
                             Else
                                 If i >= formato.Length Then Exit For
