@@ -604,7 +604,7 @@ Imports System.Reflection
             m_UltimaExcepcion = Excepciones(8)
             Return 8
         Else
-            Dim resultado As Integer = 0, nAvisos As Integer = 0
+            Dim resultado As Integer = 0
             If IsNothing(Conectores) OrElse Conectores.Count = 0 Then
                 Conectores_Sesion = Me.ConectoresCargados
             Else
@@ -696,7 +696,7 @@ Imports System.Reflection
             m_UltimaExcepcion = Excepciones(8)
             Return 8
         Else
-            Dim resultado As Integer = 0, nAvisos As Integer = 0
+            Dim resultado As Integer = 0
             If IsNothing(Conectores) OrElse Conectores.Count = 0 Then
                 Conectores_Sesion = Me.ConectoresCargados
             Else

@@ -149,7 +149,6 @@ Partial Friend Class CntrlEditImaging
     ''' </summary>
     Public Function IniciarOCR(ByVal bMatricial As Boolean, ByVal bPortaPapeles As Boolean, ByVal bOCRTodasAnotaciones As Boolean, ByVal Paginas As String, bFalloOCRAutomaticoSAP As Boolean, ByVal bEliminarZonasOCR As Boolean, Archivo As String, Optional FiltroOCR As Integer = -1) As Boolean
         Dim bRes As Boolean = False
-        Dim Anotacion As CAnotacion
         QuararelLog.LogServidor("Iniciar OCR")
         Try
             RaiseEvent ProgresoOCR(1)
@@ -325,7 +324,6 @@ Partial Friend Class CntrlEditImaging
         QuararelLog.LogServidor("Iniciar OCR Pagina Completa: " & Paginas.ToString)
         Try
             Me.Cursor = Cursors.WaitCursor
-            Dim bFail As Boolean
             RaiseEvent ProgresoOCR(1)
             bAtravesArchivo = True
             RaiseEvent ProgresoOCR(10)

@@ -42,7 +42,6 @@ Friend Class FrmBuscarProveedor
     Public Sub buscar()
         CambiarEstiloBarraProgreso(True)
         Try
-            Dim a As Integer = 0
             ' Without any "*", the text only has to be a prefix of the name (no full match is
             ' needed). An empty box or a lone "*" lists every entry. Matching ignores case.
             Dim arrs() = txtPatternProv.Text.Split("*"c)

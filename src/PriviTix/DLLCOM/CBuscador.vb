@@ -3069,7 +3069,6 @@ Public Class CBuscador
             End If
 
             Dim xpath As String = "//FACTURAS/FACTURA"
-            Dim primero As Boolean
 
             'proveedores
             xpath += ConfigureXpath(proveedor, TipoDocumento, TipoIva, NumeroDocumento, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, Fecha, FechaDesde, FechaHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Total, TotalDesde, TotalHasta, CentroAdministrativo, NRegistroIVA, sDirDondeBuscar)

@@ -18,7 +18,6 @@ Namespace DLLCOM
             Try
                 Dim sCarpetaIndx As String = IO.Path.Combine(m_Configuracion.Procesadas, "indx")
                 Dim lArchivosIndx As New List(Of String)
-                Dim sArchivoIndice As String
 
                 ' Only the indx folder and its direct subfolders are read, and deeper levels are
                 ' ignored.
