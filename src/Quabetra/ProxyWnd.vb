@@ -120,8 +120,8 @@ Partial Friend Class ProxyWnd
     Private deboCerrarArchivo As Boolean = False
     Private ListaStreamActuales As New List(Of System.IO.Stream)
     Friend EsprimeraPaginaDigitalizada As Boolean = True
-    Friend DPIHorizontal As Double
-    Friend DPIVertical As Double
+    Friend PuntosPorMetroHorizontal As Double
+    Friend PuntosPorMetroVertical As Double
     Private FMultiPagina As FIMULTIBITMAP
     Private cierrame As Boolean = False
 
@@ -894,8 +894,8 @@ Partial Friend Class ProxyWnd
             memorystream = New MemoryStream(byteArray)
             memorystream.Position = 0
 
-            DPIHorizontal = ImgInf.XResolution.Whole * C_PULGADAXMETRO
-            DPIVertical = ImgInf.YResolution.Whole * C_PULGADAXMETRO
+            PuntosPorMetroHorizontal = ImgInf.XResolution.Whole * C_PULGADAXMETRO
+            PuntosPorMetroVertical = ImgInf.YResolution.Whole * C_PULGADAXMETRO
 
             Dim bmp As Bitmap
             'Detecta si la imagen esta en blanco 

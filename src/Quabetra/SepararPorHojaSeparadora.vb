@@ -24,7 +24,7 @@ Class SepararPorHojaSeparadora
 
         PaginaFImg = FreeImage.LoadFromStream(PaginaStream, FREE_IMAGE_FORMAT.FIF_BMP)
 
-        Dim patronEncontrado As Boolean = EsPatronSeparador(PaginaFImg, _meProxy.DPIHorizontal)
+        Dim patronEncontrado As Boolean = EsPatronSeparador(PaginaFImg, _meProxy.PuntosPorMetroHorizontal)
 
         ' The batch must start with a separator. The first-page flag is cleared only after this
         ' check, so after a rejection the next page is still checked as the first one.
