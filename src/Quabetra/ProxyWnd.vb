@@ -884,7 +884,7 @@ Partial Friend Class ProxyWnd
 
     Public Sub Procesar(ByVal hImg As IntPtr, ByVal ImgInf As TWAIN.TW_IMAGEINFO, ByVal ImagenesPendientes As Integer)
         Dim fibImage As FIBITMAP
-        Dim line As Integer
+        Dim indiceBitmap As Integer
         If Not hImg = IntPtr.Zero Then
             Dim size As Integer = 0
             Dim byteArray() As Byte = m_twain.NativeToByteArray(hImg, True, size)
@@ -919,9 +919,9 @@ Partial Friend Class ProxyWnd
                     bmp = Image.FromStream(memorystream)
                     bmp.SetResolution(ImgInf.XResolution.Whole, ImgInf.YResolution.Whole)
 
-                    If Not oBitmaps Is Nothing Then line = oBitmaps.Length
-                    ReDim Preserve oBitmaps(line)
-                    oBitmaps(line) = bmp
+                    If Not oBitmaps Is Nothing Then indiceBitmap = oBitmaps.Length
+                    ReDim Preserve oBitmaps(indiceBitmap)
+                    oBitmaps(indiceBitmap) = bmp
                 Case EnPeticiones.AdquirirArchivo
                     Select Case IO.Path.GetExtension(NombreArchivo).ToLower
                         Case ".tif", ".tiff"
