@@ -1146,15 +1146,15 @@ Partial Friend Class ProxyWnd
         End If
         For Each DatosMemoria As System.IO.Stream In ListFimgStream
             DatosMemoria.Position = 0
-            Dim ic As Byte() = oPdf.ConvertirStreamAPDF(DatosMemoria, False)
+            Dim bytesPdf As Byte() = oPdf.ConvertirStreamAPDF(DatosMemoria, False)
 
             For i As Integer = 50 To 250 Step 50
-                If IsNothing(ic) = False Then Exit For
+                If IsNothing(bytesPdf) = False Then Exit For
                 Threading.Thread.Sleep(i)
-                ic = oPdf.ConvertirStreamAPDF(DatosMemoria, False)
+                bytesPdf = oPdf.ConvertirStreamAPDF(DatosMemoria, False)
             Next
-            If Not IsNothing(ic) Then
-                listPdfBytes.Add(ic)
+            If Not IsNothing(bytesPdf) Then
+                listPdfBytes.Add(bytesPdf)
 
             Else
                 ScanDoc.Log(itPgCertAdd.ToString & ". No se ha convertido el PDF " & PDFCertificados.Last & "." & oPdf.UltimoError)
@@ -1420,18 +1420,18 @@ Partial Friend Class ProxyWnd
             For Each DatosMemoria As System.IO.Stream In ListFimgStream
                 If (page >= ListFimgStream.Count - nSeparacionDocumentos AndAlso nSeparacionDocumentos <> -1) Or nSeparacionDocumentos = -1 Or paginaSeparacionCodigoDeBarras Then
                     DatosMemoria.Position = 0
-                    Dim ic As Byte()
-                    Dim Sds As New PrileZo.SecureDoc
-                    ic = Sds.SecurePDF(oPdf.ConvertirStreamAPDF(DatosMemoria, True), "")
+                    Dim bytesPdf As Byte()
+                    Dim ocSecure As New PrileZo.SecureDoc
+                    bytesPdf = ocSecure.SecurePDF(oPdf.ConvertirStreamAPDF(DatosMemoria, True), "")
 
                     For i As Integer = 50 To 200 Step 50
-                        If IsNothing(ic) = False Then Exit For
+                        If IsNothing(bytesPdf) = False Then Exit For
                         Threading.Thread.Sleep(i)
-                        ic = Sds.SecurePDF(oPdf.ConvertirStreamAPDF(DatosMemoria, False), "")
+                        bytesPdf = ocSecure.SecurePDF(oPdf.ConvertirStreamAPDF(DatosMemoria, False), "")
                     Next
 
-                    If Not IsNothing(ic) Then
-                        listPdfBytes.Add(ic)
+                    If Not IsNothing(bytesPdf) Then
+                        listPdfBytes.Add(bytesPdf)
 
                     Else
                         ScanDoc.Log(itPgCertAdd.ToString & ". No se ha convertido el PDF ")
