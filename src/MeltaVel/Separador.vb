@@ -312,12 +312,12 @@ Public Class Separador
         ' The total page count is appended to the caller's list so the last group runs to the end.
         listPagesSeparator.Add(System.Drawing.Image.FromStream(imageStream).GetFrameCount(FrameDimension.Page))
 
-        Dim page_enc As Integer = 0
+        Dim separadorAnterior As Integer = 0
         For Each page_max In listPagesSeparator
             encoder = New TiffBitmapEncoder()
 
             Dim decoderFilter As TiffBitmapDecoder
-            For i As Integer = page_enc + delta To page_max - 1
+            For i As Integer = separadorAnterior + delta To page_max - 1
 
                 imageStream.Position = 0
                 ' Each frame is taken from a fresh decoder over the rewound stream.
@@ -389,7 +389,7 @@ Public Class Separador
                 pdf = Nothing
             End If
             tiffAdded.Dispose()
-            page_enc = page_max
+            separadorAnterior = page_max
         Next
         Return result
     End Function
@@ -540,14 +540,14 @@ Public Class Separador
             For page As Integer = 0 To totalPages - 1
 
                 Dim temporary As BitmapSource = decoder.Frames(page)
-                Dim page_enc As FIBITMAP = FreeImage.LockPage(img, page)
-                If Not page_enc.IsNull Then
+                Dim paginaBloqueada As FIBITMAP = FreeImage.LockPage(img, page)
+                If Not paginaBloqueada.IsNull Then
                     ' xpm is dots per metre (7874 for 200 dpi), the scale EsPatronSeparador
                     ' applies to its millimetre settings.
-                    xpm = FreeImage.GetDotsPerMeterX(page_enc)
-                    FreeImage.SetDotsPerMeterX(page_enc, xpm)
-                    FreeImage.SetDotsPerMeterY(page_enc, xpm)
-                    If EsPatronSeparador(page_enc, xpm) Then ' es separador
+                    xpm = FreeImage.GetDotsPerMeterX(paginaBloqueada)
+                    FreeImage.SetDotsPerMeterX(paginaBloqueada, xpm)
+                    FreeImage.SetDotsPerMeterY(paginaBloqueada, xpm)
+                    If EsPatronSeparador(paginaBloqueada, xpm) Then ' es separador
                         GuardarArchivo(result, tiffAdded, OpcionesFirma, firmar, encoder, archivoOriginal, facturas, ENI, ENIOrgano, ENITipoDocumental, MetadataAdicional)
                         paginaSeparadoraEncontrada = True
                         paginaInicial = page + 1
@@ -562,7 +562,7 @@ Public Class Separador
                     End If
                     ' The page is unlocked as changed on a writable multi-bitmap, so FreeImage may
                     ' write it back into the source TIFF on close.
-                    FreeImage.UnlockPage(img, page_enc, True)
+                    FreeImage.UnlockPage(img, paginaBloqueada, True)
                 End If
             Next
             GuardarArchivo(result, tiffAdded, OpcionesFirma, firmar, encoder, archivoOriginal, facturas, ENI, ENIOrgano, ENITipoDocumental)
@@ -997,12 +997,12 @@ Public Class Separador
 
             For page As Integer = 0 To totalPages - 1
                 Dim temporary As BitmapSource = decoder.Frames(page)
-                Dim page_enc As FIBITMAP = FreeImage.LockPage(img, page)
-                If Not page_enc.IsNull Then
-                    resolucion = CInt(FreeImage.GetDotsPerMeterX(page_enc))
-                    FreeImage.SetDotsPerMeterX(page_enc, CUInt(resolucion))
-                    FreeImage.SetDotsPerMeterY(page_enc, CUInt(resolucion))
-                    If EsPatronSeparador(page_enc, resolucion) Then
+                Dim paginaBloqueada As FIBITMAP = FreeImage.LockPage(img, page)
+                If Not paginaBloqueada.IsNull Then
+                    resolucion = CInt(FreeImage.GetDotsPerMeterX(paginaBloqueada))
+                    FreeImage.SetDotsPerMeterX(paginaBloqueada, CUInt(resolucion))
+                    FreeImage.SetDotsPerMeterY(paginaBloqueada, CUInt(resolucion))
+                    If EsPatronSeparador(paginaBloqueada, resolucion) Then
                         paginaSeparadoraEncontrada = True
                         paginaActual = page + 1
                         result.Add(paginaActual)
@@ -1012,7 +1012,7 @@ Public Class Separador
                             End If
                         End If
                     End If
-                    FreeImage.UnlockPage(img, page_enc, True)
+                    FreeImage.UnlockPage(img, paginaBloqueada, True)
                 End If
             Next
 
