@@ -527,7 +527,7 @@ Public Class Separador
         Dim decoder As New TiffBitmapDecoder(ms, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.Default)
 
         If Not img.IsNull Then
-            Dim xpm As Integer
+            Dim dpm As Integer
             Dim result As New List(Of String)
             Dim encoder As TiffBitmapEncoder
             encoder = New TiffBitmapEncoder()
@@ -542,12 +542,12 @@ Public Class Separador
                 Dim temporary As BitmapSource = decoder.Frames(page)
                 Dim paginaBloqueada As FIBITMAP = FreeImage.LockPage(img, page)
                 If Not paginaBloqueada.IsNull Then
-                    ' xpm is dots per metre (7874 for 200 dpi), the scale EsPatronSeparador
+                    ' dpm is dots per metre (7874 for 200 dpi), the scale EsPatronSeparador
                     ' applies to its millimetre settings.
-                    xpm = FreeImage.GetDotsPerMeterX(paginaBloqueada)
-                    FreeImage.SetDotsPerMeterX(paginaBloqueada, xpm)
-                    FreeImage.SetDotsPerMeterY(paginaBloqueada, xpm)
-                    If EsPatronSeparador(paginaBloqueada, xpm) Then ' es separador
+                    dpm = FreeImage.GetDotsPerMeterX(paginaBloqueada)
+                    FreeImage.SetDotsPerMeterX(paginaBloqueada, dpm)
+                    FreeImage.SetDotsPerMeterY(paginaBloqueada, dpm)
+                    If EsPatronSeparador(paginaBloqueada, dpm) Then ' es separador
                         GuardarArchivo(result, tiffAdded, OpcionesFirma, firmar, encoder, archivoOriginal, facturas, ENI, ENIOrgano, ENITipoDocumental, MetadataAdicional)
                         paginaSeparadoraEncontrada = True
                         paginaInicial = page + 1
