@@ -485,13 +485,13 @@ Public Class Separador
                 img.SelectActiveFrame(FrameDimension.Page, page)
                 Dim frame As New MemoryStream : img.Save(frame, ImageFormat.Png)
                 Dim ximg As XImage = XImage.FromStream(frame)
-                Dim pagprueba As New PdfPage
+                Dim pagina As New PdfPage
                 If ximg.Width > ximg.Height Then
-                    pagprueba.Orientation = PageOrientation.Landscape
+                    pagina.Orientation = PageOrientation.Landscape
                 Else
-                    pagprueba.Orientation = PageOrientation.Portrait
+                    pagina.Orientation = PageOrientation.Portrait
                 End If
-                document.Pages.Add(pagprueba)
+                document.Pages.Add(pagina)
                 Dim xgr As XGraphics = XGraphics.FromPdfPage(document.Pages(page))
                 xgr.DrawImage(ximg, 0, 0)
             Next
