@@ -581,8 +581,8 @@ Public Class Separador
     ''' Tells whether a rendered page is a separator sheet by comparing it with a template image.
     ''' </summary>
     Public Function BuscarPatron(sourceImage As System.Drawing.Bitmap) As Boolean
-        Dim count_b As Integer = 0
-        Dim count As Integer = 0
+        Dim negrosPatron As Integer = 0
+        Dim negrosPagina As Integer = 0
         Dim result As Boolean
         Dim encontrado As Boolean
         Dim trozos As Integer = 7
@@ -631,10 +631,10 @@ Public Class Separador
                     Dim cTmp As Color = bmp_1.GetPixel(x, y)
                     Dim cTmpPatron As Color = bmpPatron_1.GetPixel(x, y)
                     If cTmp.ToArgb = Color.Black.ToArgb Then
-                        count += 1
+                        negrosPagina += 1
                     End If
                     If cTmpPatron.ToArgb() = Color.Black.ToArgb() Then
-                        count_b += 1
+                        negrosPatron += 1
                     End If
                 Next
             Next
@@ -643,7 +643,7 @@ Public Class Separador
         ' template gives 0.95 and a match, and more black than the template also matches. If the
         ' template strip has no black, any black on the page gives Infinity (a match) and none
         ' gives NaN (no match).
-        encontrado = (count / count_b) > 0.9
+        encontrado = (negrosPagina / negrosPatron) > 0.9
         If encontrado Then
             result = True
         End If
