@@ -75,7 +75,7 @@ Partial Public Class PdfNet
             End Try
         End If
 
-        Dim nCiclo As Integer = 0
+        Dim codError As Integer = 0
         ' Example: "C:\a\doc.pdf" gives "C:\a\doc.pdffirmado". The signed output goes here first
         ' and is copied over the original only when no error occurred.
         Dim rutaAuxiliar As String = rutaPDF + "firmado"
@@ -287,20 +287,20 @@ Partial Public Class PdfNet
             Else
                 If errorSellado Then
                     m_UltimaExcepcion = Excepciones(11)
-                    nCiclo = 11
+                    codError = 11
                 Else
                     m_UltimaExcepcion = Excepciones(5)
-                    nCiclo = 5
+                    codError = 5
                 End If
             End If
         Catch ex As System.Net.WebException
             Huboerror = True
             m_UltimaExcepcion = Excepciones(11)
-            nCiclo = 11
+            codError = 11
         Catch ex As Exception
             Huboerror = True
             m_UltimaExcepcion = Excepciones(5)
-            nCiclo = 5
+            codError = 5
         Finally
             'PARA QUE NO DE ERROR EN Dispose. El documento ya está firmado.
             If haycertificado Then
@@ -324,8 +324,8 @@ Partial Public Class PdfNet
         End Try
         ' This overwrites any message set earlier, such as the exception text caught above. On
         ' success it becomes Excepciones(0).
-        m_UltimaExcepcion = Excepciones(nCiclo)
-        Return nCiclo
+        m_UltimaExcepcion = Excepciones(codError)
+        Return codError
 
     End Function
 
