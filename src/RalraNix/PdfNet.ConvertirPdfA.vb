@@ -295,7 +295,7 @@ Partial Public Class PdfNet
 
         Dim codRetorno As Integer = 0
 
-        Dim Errores() As String
+        Dim textoPaginas() As String
 
         ' This code is kept as the result unless a later step overrides it. Conversion continues
         ' whatever ResolverRuta returns.
@@ -415,13 +415,13 @@ Partial Public Class PdfNet
                     salto = vbCrLf
                 End If
 
-                ReDim Errores(0)
+                ReDim textoPaginas(0)
                 For Each Linea As String In Lineas
                     ' Blank lines are dropped and do not count toward the lines per page.
                     Linea = quitarBasura(Linea).Trim
                     If Not String.IsNullOrEmpty(Linea) Then
 
-                        Errores(contPagina) &= Linea & salto
+                        textoPaginas(contPagina) &= Linea & salto
                         contLinea += 1
 
                     End If
@@ -429,10 +429,10 @@ Partial Public Class PdfNet
                     ' Text moves to the next page block only while there are image pages left. The
                     ' last page therefore receives every remaining line, however many there are.
                     If intNumPaginasTiff > 1 AndAlso contPagina < intNumPaginasTiff - 1 Then
-                        If contLinea > 0 AndAlso Not Errores(contPagina) Is Nothing Then
+                        If contLinea > 0 AndAlso Not textoPaginas(contPagina) Is Nothing Then
                             If contLinea Mod lineasPorPagina = 0 Then
                                 contPagina += 1
-                                ReDim Preserve Errores(contPagina)
+                                ReDim Preserve textoPaginas(contPagina)
 
                             End If
                         End If
@@ -506,11 +506,11 @@ Partial Public Class PdfNet
 
                         ' The text list can be shorter than the page count, so pages without a
                         ' text block get only the image.
-                        If i < Errores.Length Then
+                        If i < textoPaginas.Length Then
                             ' The image is drawn at an absolute position and this paragraph goes
                             ' into the document flow, so the text is laid over the top of the page
                             ' image.
-                            document.Add(New Paragraph(Errores(i), ArialUniBig))
+                            document.Add(New Paragraph(textoPaginas(i), ArialUniBig))
                         End If
 
                         If fic.IsNull Then
