@@ -368,7 +368,7 @@ Partial Public Class PdfNet
                 ' CRLF and lone LF line endings are turned into CR first, so every line ending
                 ' gives one segment.
                 Dim OTemp As String() = txtTemp.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr).Split(ControlChars.Cr)
-                Dim LineasArray As Integer = 0
+                Dim contLinea As Integer = 0
                 Dim TextoTemp As String()
 
                 Dim paginaActual As Integer = 0
@@ -392,7 +392,7 @@ Partial Public Class PdfNet
                     row = row.Trim
                     If String.IsNullOrEmpty(row) = False Then
                         TextoTemp(paginaActual) &= row & Guion
-                        LineasArray += 1
+                        contLinea += 1
                     End If
 
                     If numPaginas > 1 Then
@@ -400,7 +400,7 @@ Partial Public Class PdfNet
                             ' After every corte-th non-empty line, text moves on to the next page.
                             ' It never moves past the last image page, so the last page collects
                             ' all remaining lines.
-                            If (LineasArray > 0 AndAlso Not TextoTemp(paginaActual) Is Nothing AndAlso (LineasArray Mod corte = 0)) Then
+                            If (contLinea > 0 AndAlso Not TextoTemp(paginaActual) Is Nothing AndAlso (contLinea Mod corte = 0)) Then
                                 paginaActual += 1
                                 ReDim Preserve TextoTemp(paginaActual)
                             End If
