@@ -50,9 +50,9 @@ Partial Public Class PdfNet
                 Try
                     store = New X509Store()
                     store.Open(OpenFlags.ReadOnly)
-                    Dim iCertificadosNoValidos As Integer = SeleccionarCertificado(certificate)
+                    Dim codSeleccion As Integer = SeleccionarCertificado(certificate)
 
-                    If iCertificadosNoValidos > 0 Then firmaFallida = True
+                    If codSeleccion > 0 Then firmaFallida = True
                 Catch ex As System.Exception
                     m_UltimaExcepcion = ex.Message
                     Return False
@@ -340,9 +340,9 @@ Partial Public Class PdfNet
                 Try
                     store = New X509Store()
                     store.Open(OpenFlags.ReadOnly)
-                    Dim iCertificadosNoValidos As Integer = SeleccionarCertificado(certificate)
+                    Dim codSeleccion As Integer = SeleccionarCertificado(certificate)
 
-                    If iCertificadosNoValidos > 0 Then firmaFallida = True
+                    If codSeleccion > 0 Then firmaFallida = True
                 Catch ex As System.Exception
                     m_UltimaExcepcion = ex.Message
                     Return False
