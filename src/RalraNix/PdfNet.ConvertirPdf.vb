@@ -72,12 +72,12 @@ Partial Public Class PdfNet
                             End Try
                         Case ".bmp", ".jpg", ".jpeg", ".png"
                             Dim bmp As System.Drawing.Bitmap = New System.Drawing.Bitmap(nodo)
-                            Dim strLoc As MemoryStream = New MemoryStream
+                            Dim msPng As MemoryStream = New MemoryStream
                             Dim img As iTextSharp.text.Image
                             Try
                                 ' The bitmap is re-encoded as PNG so iText receives it as bytes.
-                                bmp.Save(strLoc, ImageFormat.Png)
-                                img = Image.GetInstance(strLoc.ToArray())
+                                bmp.Save(msPng, ImageFormat.Png)
+                                img = Image.GetInstance(msPng.ToArray())
                                 ' Page size in points is pixels × 72 / dpi, as in the TIFF case.
                                 documento.SetPageSize(New Rectangle(72 * bmp.Width / bmp.HorizontalResolution, 72 * bmp.Height / bmp.VerticalResolution))
                                 documento.NewPage()
