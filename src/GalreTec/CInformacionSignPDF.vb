@@ -354,8 +354,8 @@ Module Funciones
         Dim res As String
 
         dato = dato.Trim
-        Dim AdmitidosPrincipio As String = "!¡"
-        While dato.Length > 0 AndAlso (Char.IsPunctuation(dato.Chars(dato.Length - 1))) AndAlso Not AdmitidosPrincipio.Contains(Char.ToLower(dato.Chars(dato.Length - 1)))
+        Dim AdmitidosFinal As String = "!¡"
+        While dato.Length > 0 AndAlso (Char.IsPunctuation(dato.Chars(dato.Length - 1))) AndAlso Not AdmitidosFinal.Contains(Char.ToLower(dato.Chars(dato.Length - 1)))
             dato = dato.Substring(0, dato.Length - 1)
         End While
 
@@ -453,8 +453,8 @@ Module Funciones
         Dim res As String
 
         dato = dato.Trim
-        Dim AdmitidosPrincipio As String = "!¡"
-        While dato.Length > 0 AndAlso (Char.IsPunctuation(dato.Chars(dato.Length - 1))) AndAlso Not AdmitidosPrincipio.Contains(Char.ToLower(dato.Chars(dato.Length - 1)))
+        Dim AdmitidosFinal As String = "!¡"
+        While dato.Length > 0 AndAlso (Char.IsPunctuation(dato.Chars(dato.Length - 1))) AndAlso Not AdmitidosFinal.Contains(Char.ToLower(dato.Chars(dato.Length - 1)))
             dato = dato.Substring(0, dato.Length - 1)
         End While
 
