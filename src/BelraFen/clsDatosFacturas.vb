@@ -1023,21 +1023,21 @@ L1:
         Next
         StrNumero = Trim(QUITARCARACTERESNOIMPRIMIBLES(strcad))
         StrNumero = QuitarCaracteresNOAlfabeticosPrincipioFinal(StrNumero)
-        Dim decimales As Integer = -1
+        Dim mitad As Integer = -1
         Dim strcad1 As String = String.Empty
         Dim strcad2 As String = String.Empty
         ' Lines over 100 characters are stored as two halves. Example: 120 characters give 60
         ' characters from index 0 and 59 characters from index 61.
         If StrNumero.Length > 100 Then
-            decimales = Int(StrNumero.Length / 2)
-            strcad1 = StrNumero.Substring(0, decimales)
-            strcad2 = StrNumero.Substring(decimales + 1, decimales - 1)
+            mitad = Int(StrNumero.Length / 2)
+            strcad1 = StrNumero.Substring(0, mitad)
+            strcad2 = StrNumero.Substring(mitad + 1, mitad - 1)
         End If
         ' A registry-inscription line goes to both addresses and descriptions, whatever else it
         ' holds.
         If bIsInscritoRegistro Then
             Me.colDirecciones.Add(QuitarDosoMasEspacios(StrNumero))
-            If Not decimales = -1 Then
+            If Not mitad = -1 Then
                 Me.colFrasesDescriptivas.Add(QuitarDosoMasEspacios(strcad1))
                 Me.colFrasesDescriptivas.Add(QuitarDosoMasEspacios(strcad2))
             Else
@@ -1061,7 +1061,7 @@ L1:
 
                     ' Este no se descartar si cumple alguna condicion de las anteriores 
                     If ColItems.Count >= 2 And Len(strcad) > 10 And Not EsNumeroObmeza(StrNumero) And Not bIsTelefono And Not bCodigoPostal Then
-                        If Not decimales = -1 Then
+                        If Not mitad = -1 Then
                             Me.colFrasesDescriptivas.Add(QuitarDosoMasEspacios(strcad1))
                             Me.colFrasesDescriptivas.Add(QuitarDosoMasEspacios(strcad2))
                         Else
