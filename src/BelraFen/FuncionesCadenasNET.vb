@@ -818,7 +818,7 @@ L0:
     Function ColToSTRntn(varColection As Collection, strCarSeparador As String, Optional NumVecesCarSeparador As Int16 = 1) As String
         'COMVERTIR COLECTION A CADENAS SIN CORTES DE CARACTERES
         On Error GoTo L1
-        Dim colocl As String = ""
+        Dim cadena As String = ""
         If varColection Is Nothing Then
             GoTo L0
         ElseIf varColection.Count = 0 Then
@@ -828,19 +828,19 @@ L0:
         Dim vi As Int16
         For Each varitem In varColection
             If NumVecesCarSeparador = 1 Then
-                colocl = colocl & varitem & strCarSeparador
+                cadena = cadena & varitem & strCarSeparador
             Else
-                colocl = colocl & varitem
+                cadena = cadena & varitem
                 For vi = 1 To NumVecesCarSeparador
-                    colocl = colocl & strCarSeparador
+                    cadena = cadena & strCarSeparador
                 Next
             End If
         Next
 
-        colocl = Left(colocl, Len(colocl) - 1)
+        cadena = Left(cadena, Len(cadena) - 1)
 L0:
         On Error Resume Next
-        ColToSTRntn = colocl
+        ColToSTRntn = cadena
         Exit Function
 L1:
         Resume
