@@ -2330,21 +2330,21 @@ Public Class CBuscador
                 ' missing, Load throws, the Catch at the end logs it, and the folder gives no
                 ' results.
                 sArchivo = Path.Combine(sDirDondeBuscar, "indFacturas.xml")
-                Dim gestPerCerrados As Object
+                Dim buscarConXPath As Object
 
-                ' gestPerCerrados True selects the XPath search. It becomes False only when a
+                ' buscarConXPath True selects the XPath search. It becomes False only when a
                 ' closed-period file was found.
-                gestPerCerrados = True
+                buscarConXPath = True
 
                 If TipoDocumento = "Factura Certificada" And IO.File.Exists(IO.Path.Combine(sDirDondeBuscar, "PeriodoCerrado.xml")) Then
                     sArchivo = IO.Path.Combine(sDirDondeBuscar, "PeriodoCerrado.xml")
-                    gestPerCerrados = False
+                    buscarConXPath = False
                 ElseIf TipoDocumento = "Nota de Gasto Certificada" And IO.File.Exists(IO.Path.Combine(sDirDondeBuscar, "PeriodoCerradoNotas.xml")) Then
                     sArchivo = IO.Path.Combine(sDirDondeBuscar, "PeriodoCerradoNotas.xml")
-                    gestPerCerrados = False
+                    buscarConXPath = False
                 ElseIf TipoDocumento = "Factura Electrónica" And IO.File.Exists(IO.Path.Combine(sDirDondeBuscar, "PeriodoCerradoElectronica.xml")) Then
                     sArchivo = IO.Path.Combine(sDirDondeBuscar, "PeriodoCerradoElectronica.xml")
-                    gestPerCerrados = False
+                    buscarConXPath = False
                 End If
 
                 If Not String.IsNullOrEmpty(sArchivo) Then
@@ -2379,7 +2379,7 @@ Public Class CBuscador
                         ' and the outer Finally, so it ends even when loading or matching throws.
                         ComenzarEsperaPlain("Buscando " & TipoDocumento)
 
-                        If Not gestPerCerrados Then
+                        If Not buscarConXPath Then
                             'Búsqueda sin XPath
 
                             For Each nodo As XmlNode In xml.DocumentElement.SelectNodes(xpath)
@@ -2480,7 +2480,7 @@ Public Class CBuscador
                             xpath = xpath & ConfigureXpathGestionPeriodos(proveedor, TipoDocumento, TipoIva, NumeroDocumento, BaseImponible, BaseImponibleDesde, BaseImponibleHasta, Fecha, FechaDesde, FechaHasta, ImporteIva, ImporteIvaDesde, ImporteIvaHasta, Total, TotalDesde, TotalHasta, CentroAdministrativo, NRegistroIVA, sDirDondeBuscar)
                         End If
 
-                        If gestPerCerrados Then
+                        If buscarConXPath Then
                             For Each nodo As XmlNode In xml.DocumentElement.SelectNodes(xpath)
                                 Try
                                     Dim resultado As New CResultado(cabecera, IO.Path.GetFileName(sDirDondeBuscar), TipoDocumento, nodo, UsuarioWeb)
