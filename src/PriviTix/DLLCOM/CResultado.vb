@@ -208,7 +208,7 @@ Namespace DLLCOM
         ''' </summary>
         Friend Sub New(ByVal direFisica As String)
             Dim partidas(5) As String
-            Dim m_Error As Boolean
+            Dim bPDF As Boolean
             Dim nCont, k As Integer
 
             HacerCopiaSeguridad = False
@@ -226,7 +226,7 @@ Namespace DLLCOM
                 If k = 4 Then
                     If direFisica.Substring(nCont).IndexOf(Path.DirectorySeparatorChar) > -1 Then
                         partidas(k) = direFisica.Substring(nCont, direFisica.Substring(nCont).IndexOf(Path.DirectorySeparatorChar))
-                        m_Error = True
+                        bPDF = True
                     Else
                         partidas(k) = direFisica.Substring(nCont)
                         Exit For
@@ -255,7 +255,7 @@ Namespace DLLCOM
             End If
             ' Both branches take the number from the file name alone, so the extra folder level
             ' does not change it.
-            If m_Error = True Then
+            If bPDF = True Then
                 m_NumeroDocumento = M_Arrays.convNombreFicheroAStr(Path.GetFileNameWithoutExtension(direFisica))
             Else
                 m_NumeroDocumento = M_Arrays.convNombreFicheroAStr(Path.GetFileNameWithoutExtension(direFisica))
