@@ -306,14 +306,14 @@ Namespace DLLCOM
             Try
                 Dim sr As StreamReader
                 Dim indexPath As String
-                Dim indexFileName As Object
+                Dim carpetaIndice As Object
                 Dim acontenido As String()
                 Dim sLinea As String
 
                 Dim xmlDoc As XmlDocument
                 Dim cantidadReintentos As Integer
 
-                indexFileName = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indx")
+                carpetaIndice = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indx")
                 Dim lindx As Long
                 Try
                     If Long.TryParse(indx, lindx) Then
@@ -322,13 +322,13 @@ Namespace DLLCOM
                         ' 25000 gives 2.5, truncated to 2, so folder "1". 9999 stays in the root
                         ' and 10000 goes to folder "0".
                         If Math.Truncate(lindx / 10000) > 0 Then
-                            indexFileName = Path.Combine(CStr(indexFileName), CStr(Math.Truncate(lindx / 10000) - 1))
+                            carpetaIndice = Path.Combine(CStr(carpetaIndice), CStr(Math.Truncate(lindx / 10000) - 1))
                         End If
                     End If
                 Catch
                 End Try
 
-                indexPath = Path.Combine(CStr(indexFileName), indx)
+                indexPath = Path.Combine(CStr(carpetaIndice), indx)
 
                 ' A missing index file is rebuilt through dexIndexarFact for this account and
                 ' period before reading. Failures are logged and reading proceeds.
@@ -512,17 +512,17 @@ Namespace DLLCOM
                     End If
                 End If
 
-                Dim indexFileName As String = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indx")
+                Dim carpetaIndice As String = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indx")
 
                 If TipoDocumento = "Nota de Gasto Certificada" Then
-                    indexFileName = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indxNotas")
+                    carpetaIndice = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indxNotas")
                 ElseIf TipoDocumento = "Factura Electrónica" Then
-                    indexFileName = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indxElectronica")
+                    carpetaIndice = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indxElectronica")
                 End If
 
                 ' Same grouping of 10000 per folder, so 25000 reads from subfolder "1".
-                If bCarpetasPartir Then indexFileName = Path.Combine(indexFileName, CStr(Math.Truncate(F_Total / 10000) - 1))
-                fi = Path.Combine(indexFileName, sFact)
+                If bCarpetasPartir Then carpetaIndice = Path.Combine(carpetaIndice, CStr(Math.Truncate(F_Total / 10000) - 1))
+                fi = Path.Combine(carpetaIndice, sFact)
 
                 If Not File.Exists(fi) Then
                     m_UltimaExcepcion = Excepciones(9)
@@ -1112,11 +1112,11 @@ Namespace DLLCOM
             Try
                 Dim siFact As String
                 Dim sr As StreamReader
-                Dim indxFileName As String = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indx")
+                Dim carpetaIndice As String = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indx")
                 If TipoDocumento = "Nota de Gasto Certificada" Then
-                    indxFileName = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indxNotas")
+                    carpetaIndice = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indxNotas")
                 ElseIf TipoDocumento = "Factura Electrónica" Then
-                    indxFileName = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indxElectronica")
+                    carpetaIndice = Path.Combine(CUserFact.m_Configuracion.Procesadas, "indxElectronica")
                 End If
 
                 Dim aSR As String()
@@ -1127,14 +1127,14 @@ Namespace DLLCOM
                 Try
                     If Long.TryParse(indx, lindx) Then
                         If Math.Truncate(lindx / 10000) > 0 Then
-                            indxFileName = Path.Combine(indxFileName, CStr(Math.Truncate(lindx / 10000) - 1))
+                            carpetaIndice = Path.Combine(carpetaIndice, CStr(Math.Truncate(lindx / 10000) - 1))
                         End If
                     End If
                 Catch
 
                 End Try
 
-                siFact = Path.Combine(indxFileName, indx)
+                siFact = Path.Combine(carpetaIndice, indx)
 
                 Try
                     sr = New StreamReader(siFact)
