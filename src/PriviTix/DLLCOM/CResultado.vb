@@ -501,13 +501,13 @@ Namespace DLLCOM
                 '--- Decide si realmente es una factura del numero mayor de factura
                 '--- Por ejemplo la 0000918000002887 es una que esta en el indice 9180000
                 Dim sFact As String = Format(IndiceDigiFactIn, "000000000000")
-                Dim F_Total As Long
+                Dim lindx As Long
 
                 Dim bCarpetasPartir As Boolean
 
 
-                If Long.TryParse(sFact, F_Total) Then
-                    If Math.Truncate(F_Total / 10000) > 0 Then
+                If Long.TryParse(sFact, lindx) Then
+                    If Math.Truncate(lindx / 10000) > 0 Then
                         bCarpetasPartir = True
                     End If
                 End If
@@ -521,7 +521,7 @@ Namespace DLLCOM
                 End If
 
                 ' Same grouping of 10000 per folder, so 25000 reads from subfolder "1".
-                If bCarpetasPartir Then carpetaIndice = Path.Combine(carpetaIndice, CStr(Math.Truncate(F_Total / 10000) - 1))
+                If bCarpetasPartir Then carpetaIndice = Path.Combine(carpetaIndice, CStr(Math.Truncate(lindx / 10000) - 1))
                 fi = Path.Combine(carpetaIndice, sFact)
 
                 If Not File.Exists(fi) Then
