@@ -2236,14 +2236,14 @@ Namespace DLLCOM
             Dim rutaServidorFile As String = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, sShared), NumOrden & ".mod")
 
             Dim nFich As Long
-            Dim contador As Boolean
+            Dim bCarpetasPartir As Boolean
 
             If Long.TryParse(NumOrden, nFich) Then
                 ' Order numbers of 10000 and above use a subfolder named Truncate(n / 10000) - 1.
                 ' For 25000 that is folder "1", for 10000 to 19999 it is folder "0", and below
                 ' 10000 the file goes straight into the index folder.
                 If Math.Truncate(nFich / 10000) > 0 Then
-                    contador = True
+                    bCarpetasPartir = True
                     rutaServidorFile = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, sShared), Math.Truncate(nFich / 10000) - 1), NumOrden & ".mod")
                 End If
             End If
@@ -3010,11 +3010,11 @@ Namespace DLLCOM
             Dim rutaServidorFile As String = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, sShared), NumOrden & ".mod")
 
             Dim nFich As Long
-            Dim contador As Boolean
+            Dim bCarpetasPartir As Boolean
 
             If Long.TryParse(NumOrden, nFich) Then
                 If Math.Truncate(nFich / 10000) > 0 Then
-                    contador = True
+                    bCarpetasPartir = True
                     rutaServidorFile = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, sShared), Math.Truncate(nFich / 10000) - 1), NumOrden & ".mod")
                 End If
             End If

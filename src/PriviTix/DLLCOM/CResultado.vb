@@ -714,7 +714,7 @@ Namespace DLLCOM
             If bEliminar Then
                 Dim carpetaIndx As String
                 Dim sr As StreamReader
-                Dim bShared As Boolean
+                Dim bCarpetasPartir As Boolean
 
                 carpetaIndx = "indx"
                 ' FacturasONotas = 0 forces the notes index folder and also overwrites the
@@ -737,7 +737,7 @@ Namespace DLLCOM
                     Dim lindx As Long
                     If Long.TryParse(indx, lindx) Then
                         If Math.Truncate(lindx / 10000) > 0 Then
-                            bShared = True
+                            bCarpetasPartir = True
                             findx = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), CStr(Math.Truncate(lindx / 10000) - 1)), indx + ".open")
 
                         End If
@@ -754,7 +754,7 @@ Namespace DLLCOM
                             Dim xmlDoc2 As New XmlDocument
 
                             Dim nDirectory As String = Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx)
-                            If bShared Then
+                            If bCarpetasPartir Then
                                 nDirectory = Path.Combine(nDirectory, CStr(Math.Truncate(lindx / 10000) - 1))
                             End If
                             Dim rutaIndx As String = Path.Combine(nDirectory, indx)
@@ -987,7 +987,7 @@ Namespace DLLCOM
             ' no lock.
             Dim carpetaIndx As String
             Dim lindx As Long
-            Dim bShared As Boolean
+            Dim bCarpetasPartir As Boolean
             Dim indxfile As String
             Dim flock As FileStream
             Dim thr As System.Threading.Thread
@@ -1010,7 +1010,7 @@ Namespace DLLCOM
                 indxfile = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), indx + ".open")
                 If Long.TryParse(indx, lindx) Then
                     If Math.Truncate(lindx / 10000) > 0 Then
-                        bShared = True
+                        bCarpetasPartir = True
                         indxfile = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), CStr(Math.Truncate(lindx / 10000) - 1)), indx + ".open")
                     End If
                 End If
@@ -1341,11 +1341,11 @@ Namespace DLLCOM
             End If
 
             Dim findx As String = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), indx + ".open")
-            Dim bShared As Boolean
+            Dim bCarpetasPartir As Boolean
             Dim lindx As Long
             If Long.TryParse(indx, lindx) Then
                 If Math.Truncate(lindx / 10000) > 0 Then
-                    bShared = True
+                    bCarpetasPartir = True
                     findx = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), CStr(Math.Truncate(lindx / 10000) - 1)), indx + ".open")
                 End If
             End If
@@ -1520,11 +1520,11 @@ Namespace DLLCOM
                 End If
 
                 findx = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), indx + ".open")
-                Dim bShared As Boolean
+                Dim bCarpetasPartir As Boolean
                 Dim lindx As Long
                 If Long.TryParse(indx, lindx) Then
                     If Math.Truncate(lindx / 10000) > 0 Then
-                        bShared = True
+                        bCarpetasPartir = True
                         findx = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), CStr(Math.Truncate(lindx / 10000) - 1)), indx + ".open")
                     End If
                 End If
@@ -1984,7 +1984,7 @@ Namespace DLLCOM
                                        Optional ByVal periodoSeleccionado As String = Nothing, Optional ByVal numeroFactura As String = Nothing) As Integer
             Dim carpetaIndx As String
             Dim lindx As Long
-            Dim bShared As Boolean
+            Dim bCarpetasPartir As Boolean
             Dim indxfile As String
             Dim flock As FileStream
             Dim thr As System.Threading.Thread
@@ -2011,7 +2011,7 @@ Namespace DLLCOM
                     indxfile = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), indx + ".open")
                     If Long.TryParse(indx, lindx) Then
                         If Math.Truncate(lindx / 10000) > 0 Then
-                            bShared = True
+                            bCarpetasPartir = True
                             indxfile = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), CStr(Math.Truncate(lindx / 10000) - 1)), indx + ".open")
                         End If
                     End If
