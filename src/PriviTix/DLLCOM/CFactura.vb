@@ -2227,13 +2227,13 @@ Namespace DLLCOM
         ''' Finally.
         ''' </summary>
         Private Function CambiarDatos(oCuentaExplotacion As CCuentaExplotacion, oProveedor As CProveedor, oColRegistrosIva As ColRegistrosIVA, oColDatos As ColDatosFactura, strRutaPDF As String) As Boolean
-            Dim sShared As String = "indx"
+            Dim carpetaIndx As String = "indx"
             If TipoDocumento = "Nota de Gasto Certificada" Then
-                sShared = "indxNotas"
+                carpetaIndx = "indxNotas"
             ElseIf (TipoDocumento = "Factura Electrónica") Then
-                sShared = "indxElectronica"
+                carpetaIndx = "indxElectronica"
             End If
-            Dim rutaServidorFile As String = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, sShared), NumOrden & ".mod")
+            Dim rutaServidorFile As String = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), NumOrden & ".mod")
 
             Dim nFich As Long
             Dim bCarpetasPartir As Boolean
@@ -2244,7 +2244,7 @@ Namespace DLLCOM
                 ' 10000 the file goes straight into the index folder.
                 If Math.Truncate(nFich / 10000) > 0 Then
                     bCarpetasPartir = True
-                    rutaServidorFile = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, sShared), Math.Truncate(nFich / 10000) - 1), NumOrden & ".mod")
+                    rutaServidorFile = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), Math.Truncate(nFich / 10000) - 1), NumOrden & ".mod")
                 End If
             End If
             Dim file As System.IO.FileStream = Nothing
@@ -3001,13 +3001,13 @@ Namespace DLLCOM
         ''' File.Open throw to the caller.
         ''' </summary>
         Public Function CambiarRegistroIVA(sRegIVA As String) As Boolean
-            Dim sShared As String = "indx"
+            Dim carpetaIndx As String = "indx"
             If TipoDocumento = "Nota de Gasto Certificada" Then
-                sShared = "indxNotas"
+                carpetaIndx = "indxNotas"
             ElseIf (TipoDocumento = "Factura Electrónica") Then
-                sShared = "indxElectronica"
+                carpetaIndx = "indxElectronica"
             End If
-            Dim rutaServidorFile As String = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, sShared), NumOrden & ".mod")
+            Dim rutaServidorFile As String = Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), NumOrden & ".mod")
 
             Dim nFich As Long
             Dim bCarpetasPartir As Boolean
@@ -3015,7 +3015,7 @@ Namespace DLLCOM
             If Long.TryParse(NumOrden, nFich) Then
                 If Math.Truncate(nFich / 10000) > 0 Then
                     bCarpetasPartir = True
-                    rutaServidorFile = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, sShared), Math.Truncate(nFich / 10000) - 1), NumOrden & ".mod")
+                    rutaServidorFile = Path.Combine(Path.Combine(Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx), Math.Truncate(nFich / 10000) - 1), NumOrden & ".mod")
                 End If
             End If
             Dim file As System.IO.FileStream = Nothing
