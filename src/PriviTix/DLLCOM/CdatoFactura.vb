@@ -763,9 +763,9 @@ Partial Public Class CDatoFactura
                 ' Returns True only when the parsed number differs from the stored one.
                 ' Unparseable text leaves the value unchanged and returns False.
                 Case CTipoDato.ETipoValor.Numero, CTipoDato.ETipoValor.Porcentaje
-                    Dim strAsa As String = M_Utilidades.EsNumero(CStr(nuevoValor))
+                    Dim strNumero As String = M_Utilidades.EsNumero(CStr(nuevoValor))
                     Dim nValor As Object
-                    If Double.TryParse(strAsa, nValor) Then
+                    If Double.TryParse(strNumero, nValor) Then
                         If m_Valor Is Nothing OrElse nValor <> m_Valor Then
                             m_Valor = nValor
                             Return True
@@ -774,18 +774,18 @@ Partial Public Class CDatoFactura
 
 
                 Case CTipoDato.ETipoValor.NumeroEntero
-                    Dim strAsa As String = M_Utilidades.EsNumeroEnteroConSigno(CStr(nuevoValor))
+                    Dim strNumero As String = M_Utilidades.EsNumeroEnteroConSigno(CStr(nuevoValor))
                     Dim nValor As Object
-                    If Long.TryParse(strAsa, nValor) Then
+                    If Long.TryParse(strNumero, nValor) Then
                         If m_Valor Is Nothing OrElse nValor <> m_Valor Then
                             m_Valor = nValor
                             Return True
                         End If
                     End If
                 Case CTipoDato.ETipoValor.Moneda
-                    Dim strAsa As String = M_Utilidades.EsMoneda(CStr(nuevoValor))
+                    Dim strNumero As String = M_Utilidades.EsMoneda(CStr(nuevoValor))
                     Dim nValor As Object
-                    If Double.TryParse(strAsa, nValor) Then
+                    If Double.TryParse(strNumero, nValor) Then
                         If m_Valor Is Nothing OrElse nValor <> m_Valor Then
                             m_Valor = nValor
                             Return True
