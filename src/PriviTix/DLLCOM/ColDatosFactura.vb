@@ -719,7 +719,7 @@ Namespace DLLCOM
             ' Skipped under the same settings as HaCambiadoValor, but here it makes no difference
             ' how the total was entered.
             If Not bActivaAutoCorreccion OrElse (CUserFact.m_Configuracion.LeerImporte = 1 AndAlso CUserFact.m_Configuracion.AnyoCurso > 0) Then Exit Sub
-            Dim strBasesTotales As Double = 0
+            Dim dBasesTotales As Double = 0
             Dim oDTotal As CDatoFactura
             Dim bBasesManuales As Boolean
             Dim bHayBase As Boolean
@@ -737,7 +737,7 @@ Namespace DLLCOM
                         bBasesManuales = True
                         Exit For
                     End If
-                    strBasesTotales += (oDF.TipoIva.Valor(dFechaFactura) + 100)
+                    dBasesTotales += (oDF.TipoIva.Valor(dFechaFactura) + 100)
                     bHayBase = True
                 ElseIf (oDF.Tipo.idTipoDato = 36 AndAlso oDF.TipoIntroduccion = CDatoFactura.ETipoIntroduccion.Manual) _
                 OrElse (oDF.Tipo.tipoComprobacion <> CTipoDato.ETipoComprobacion.NoInterfiere AndAlso oDF.TipoIva Is Nothing) Then
@@ -757,10 +757,10 @@ Namespace DLLCOM
                                 Dim dNBase As Double = 0
                                 Try
                                     ' The rate factor cancels, so each base becomes Total × 100 /
-                                    ' strBasesTotales. A second base stops the loop above, so
-                                    ' strBasesTotales is a single (rate + 100). For example, a
+                                    ' dBasesTotales. A second base stops the loop above, so
+                                    ' dBasesTotales is a single (rate + 100). For example, a
                                     ' total of 121 at rate 21 gives 121 × 100 / 121 = 100.
-                                    dNBase = ((((oDF.TipoIva.Valor(dFechaFactura) + 100) * oDTotal.Valor) / strBasesTotales) * 100) / (oDF.TipoIva.Valor(dFechaFactura) + 100)
+                                    dNBase = ((((oDF.TipoIva.Valor(dFechaFactura) + 100) * oDTotal.Valor) / dBasesTotales) * 100) / (oDF.TipoIva.Valor(dFechaFactura) + 100)
                                     Dim dValorActual As Double
                                     ' A base is rewritten only if it is empty, is not numeric, or
                                     ' lies more than 0.05 from the new figure. Rounding
