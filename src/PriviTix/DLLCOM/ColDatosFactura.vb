@@ -724,7 +724,7 @@ Namespace DLLCOM
             Dim bBasesManuales As Boolean
             Dim bHayBase As Boolean
             Dim dFechaFactura As Date = FechaFactura()
-            Dim bOCROFF As Boolean = bRealizandoOCR
+            Dim bOCRYaEnCurso As Boolean = bRealizandoOCR
             For Each oDF As CDatoFactura In m_ArrayDatosFactura
                 If oDF.Tipo.idTipoDato = 15 Then
                     oDTotal = oDF
@@ -767,10 +767,10 @@ Namespace DLLCOM
                                     ' differences therefore fire no change events.
                                     If oDF.Valor Is Nothing OrElse Not Double.TryParse(oDF.Valor, dValorActual) OrElse System.Math.Abs(dNBase - Double.Parse(oDF.Valor)) > 0.05 Then
                                         Try
-                                            If Not bOCROFF Then
+                                            If Not bOCRYaEnCurso Then
                                                 ' Raising bRealizandoOCR while the base changes
                                                 ' keeps HaCambiadoValor from running a full check
-                                                ' for it. bOCROFF restores the earlier state, so an
+                                                ' for it. bOCRYaEnCurso restores the earlier state, so an
                                                 ' OCR pass already running keeps its flag. A single
                                                 ' check follows after the loop.
                                                 bRealizandoOCR = True
@@ -778,7 +778,7 @@ Namespace DLLCOM
                                             oDF.cambiarValor(dNBase, CDatoFactura.ETipoIntroduccion.Calculo)
                                         Catch
                                         Finally
-                                            If Not bOCROFF Then
+                                            If Not bOCRYaEnCurso Then
                                                 bRealizandoOCR = False
                                             End If
                                         End Try
