@@ -1059,12 +1059,12 @@ Namespace DLLCOM
                         Return 0
                     Else
                         Dim dOT As Double = 0
-                        Dim IvaBloqueado As Double = 0
+                        Dim dTolerancia As Double = 0
                         If Not oDatoTotal.TipoIntroduccion = CDatoFactura.ETipoIntroduccion.Calculo Then
                             ' Tolerance is 0.02 when the total was read or typed, and zero when it
                             ' was calculated. For example, a total of 121.00 against a sum of
                             ' 120.99 passes unless the total is Calculo.
-                            IvaBloqueado = 0.02
+                            dTolerancia = 0.02
                         End If
                         Double.TryParse(oDatoTotal.Valor, dOT)
                         ' Only when exactly one amount in a manual zone is empty is it
@@ -1105,7 +1105,7 @@ Namespace DLLCOM
 
                         End If
                         If bComprobaciones Then
-                            If Math.Abs(dOT - dSumatorio) > IvaBloqueado Then
+                            If Math.Abs(dOT - dSumatorio) > dTolerancia Then
 
                                 ' This reduces to: bForzarCambios is set, or the total is already
                                 ' Calculo, or the total came neither by hand nor through the ERP
