@@ -754,20 +754,20 @@ Public Class CPeriodoLiquidacion
         Try
             Dim docIndexFacts As New XmlDocument
             Dim docIndexPeriodos As New XmlDocument
-            Dim carpetaIndFacturas As String
-            Dim carpetaIndPeriodos As String = "indPeriodos.xml"
+            Dim archivoIndFacturas As String
+            Dim archivoIndPeriodos As String = "indPeriodos.xml"
             If Not IsNothing(tipoDocumento) AndAlso tipoDocumento = "Nota de Gasto Certificada" Then
-                carpetaIndFacturas = IO.Path.Combine(CreaRuta(Me.Directorio), "indNotas.xml")
-                carpetaIndPeriodos = "indPeriodosNotas.xml"
+                archivoIndFacturas = IO.Path.Combine(CreaRuta(Me.Directorio), "indNotas.xml")
+                archivoIndPeriodos = "indPeriodosNotas.xml"
             Else
-                carpetaIndFacturas = IO.Path.Combine(CreaRuta(Me.Directorio), "indFacturas.xml")
+                archivoIndFacturas = IO.Path.Combine(CreaRuta(Me.Directorio), "indFacturas.xml")
             End If
             If tipoDocumento = "Factura Electrónica" Then
-                carpetaIndFacturas = IO.Path.Combine(CreaRuta(Me.Directorio), "indElectronica.xml")
-                carpetaIndPeriodos = "indPeriodosElectronica.xml"
+                archivoIndFacturas = IO.Path.Combine(CreaRuta(Me.Directorio), "indElectronica.xml")
+                archivoIndPeriodos = "indPeriodosElectronica.xml"
             End If
-            docIndexFacts.Load(carpetaIndFacturas)
-            docIndexPeriodos.Load(System.IO.Path.Combine(IO.Path.GetDirectoryName(Directorio), carpetaIndPeriodos))
+            docIndexFacts.Load(archivoIndFacturas)
+            docIndexPeriodos.Load(System.IO.Path.Combine(IO.Path.GetDirectoryName(Directorio), archivoIndPeriodos))
 
             'Tratamos de obtener el nodo Factura del docIndexFacts
             Dim nodIndFactura As XmlNode = _
@@ -807,13 +807,13 @@ Public Class CPeriodoLiquidacion
                 Else
 
                     Try
-                        File.Delete(carpetaIndFacturas)
+                        File.Delete(archivoIndFacturas)
                     Catch
                     End Try
-                    ' With no entries left, the emptied index is saved at carpetaIndFacturas after
+                    ' With no entries left, the emptied index is saved at archivoIndFacturas after
                     ' the delete, and the period's node is then removed from the period index.
                     ' When no period remains, that file is deleted.
-                    docIndexFacts.Save(carpetaIndFacturas)
+                    docIndexFacts.Save(archivoIndFacturas)
                     deleteFile = True
                 End If
                
@@ -832,18 +832,18 @@ Public Class CPeriodoLiquidacion
                             Next
 
                             docIndexPeriodos.DocumentElement("CABECERA")("TOTALFACTURAS").InnerText = accTotalFacturas
-                            docIndexPeriodos.Save(System.IO.Path.Combine(IO.Path.GetDirectoryName(Directorio), carpetaIndPeriodos))
+                            docIndexPeriodos.Save(System.IO.Path.Combine(IO.Path.GetDirectoryName(Directorio), archivoIndPeriodos))
                         Else
                             Try
-                                File.Delete(System.IO.Path.Combine(IO.Path.GetDirectoryName(Directorio), carpetaIndPeriodos))
+                                File.Delete(System.IO.Path.Combine(IO.Path.GetDirectoryName(Directorio), archivoIndPeriodos))
                             Catch
                             End Try
                         End If
                     End If
                 Else
                     'Guardar el archivo de información de períodos
-                    docIndexPeriodos.Save(System.IO.Path.Combine(IO.Path.GetDirectoryName(Directorio), carpetaIndPeriodos))
-                    docIndexFacts.Save(carpetaIndFacturas)
+                    docIndexPeriodos.Save(System.IO.Path.Combine(IO.Path.GetDirectoryName(Directorio), archivoIndPeriodos))
+                    docIndexFacts.Save(archivoIndFacturas)
                 End If
             End If
         Catch ex As Exception
