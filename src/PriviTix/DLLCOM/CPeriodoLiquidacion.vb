@@ -1250,7 +1250,7 @@ Public Class CPeriodoLiquidacion
                         Try
                             Dim strmr As StreamReader
                             Dim cntMod() As String
-                            Dim rutaIndx As String
+                            Dim rutaXmlFactura As String
                             'Si el archivo de índice no existe se continua la ejecución
                             Try
                                 strmr = New StreamReader(ruta)
@@ -1262,15 +1262,15 @@ Public Class CPeriodoLiquidacion
                             ' The split is limited to two parts so that an "=" inside the path is
                             ' kept. A relative path, as written by indexarFact, is resolved
                             ' against Procesadas.
-                            rutaIndx = cntMod(0).Split(New Char() {"="}, 2)(1)
-                            If Not File.Exists(rutaIndx) Then rutaIndx = IO.Path.Combine(CUserFact.m_Configuracion.Procesadas, rutaIndx)
+                            rutaXmlFactura = cntMod(0).Split(New Char() {"="}, 2)(1)
+                            If Not File.Exists(rutaXmlFactura) Then rutaXmlFactura = IO.Path.Combine(CUserFact.m_Configuracion.Procesadas, rutaXmlFactura)
 
                             Dim xmlDocIndFacTemp As New XmlDocument
-                            xmlDocIndFacTemp.Load(rutaIndx)
-                            Dim xmlCuentaExplot As XmlNode = xmlDocIndFacTemp.DocumentElement.SelectSingleNode("FACTURA/EMISOR")
-                            Dim tipo1 As String = xmlDocIndFacTemp.DocumentElement.SelectSingleNode("FACTURA/PDF_FIRMADO").InnerText
-                            tipo1 = xmlCuentaExplot("NIF").InnerText & "\" & tipoDocumento & "\" & tipo1
-                            xmlDocIndFacTemp.DocumentElement.SelectSingleNode("FACTURA/PDF_FIRMADO").InnerText = tipo1
+                            xmlDocIndFacTemp.Load(rutaXmlFactura)
+                            Dim xmlEmisor As XmlNode = xmlDocIndFacTemp.DocumentElement.SelectSingleNode("FACTURA/EMISOR")
+                            Dim rutaPdfFirmado As String = xmlDocIndFacTemp.DocumentElement.SelectSingleNode("FACTURA/PDF_FIRMADO").InnerText
+                            rutaPdfFirmado = xmlEmisor("NIF").InnerText & "\" & tipoDocumento & "\" & rutaPdfFirmado
+                            xmlDocIndFacTemp.DocumentElement.SelectSingleNode("FACTURA/PDF_FIRMADO").InnerText = rutaPdfFirmado
 
                             nodCierre("FACTURAS").AppendChild(xmlPeriodoCerrado.ImportNode(xmlDocIndFacTemp.DocumentElement("FACTURA"), True))
 
@@ -1288,7 +1288,7 @@ Public Class CPeriodoLiquidacion
                             ReDim Preserve docsTransaccionales(indDoc)
                             docsTransaccionales(indDoc) = New CDocTransaccional
                             docsTransaccionales(indDoc).NewDoc = xPathX
-                            docsTransaccionales(indDoc).OldDoc = rutaIndx.Replace(CUserFact.m_Configuracion.Procesadas & "\", "")
+                            docsTransaccionales(indDoc).OldDoc = rutaXmlFactura.Replace(CUserFact.m_Configuracion.Procesadas & "\", "")
                             docsTransaccionales(indDoc).IndxDoc = ruta
                         Catch ex As Exception
                             M_Global.Log(ex)
