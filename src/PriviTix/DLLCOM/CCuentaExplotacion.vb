@@ -574,20 +574,20 @@ Namespace DLLCOM
                 ' If a processed-invoice folder still exists under the old NIF, a separate account
                 ' for the old NIF is added to the stored list, named with "(Anterior)".
                 If bMoverFacturaProcesada AndAlso System.IO.Directory.Exists(System.IO.Path.Combine(CUserFact.m_Configuracion.Procesadas, sNifAnterior)) Then
-                    Dim plantAnt As CCuentaExplotacion
+                    Dim cuentaAnterior As CCuentaExplotacion
                     ' The old account is rebuilt from datoscuentaexplotacion.xml in that folder
                     ' when the file exists. If the file is missing or fails to load, it is copied
                     ' from the current fields instead, with Pais reset to the default.
                     If Not System.IO.File.Exists(System.IO.Path.Combine(System.IO.Path.Combine(CUserFact.m_Configuracion.Procesadas, sNifAnterior), "datoscuentaexplotacion.xml")) Then
-                        plantAnt = New CCuentaExplotacion(Me.Tipo, Me.PeriodoTributario, sNifAnterior, Me.m_Nombre & "(Anterior)", Me.Direccion, Me.codPostal, Me.Ciudad, Me.Provincia)
+                        cuentaAnterior = New CCuentaExplotacion(Me.Tipo, Me.PeriodoTributario, sNifAnterior, Me.m_Nombre & "(Anterior)", Me.Direccion, Me.codPostal, Me.Ciudad, Me.Provincia)
                     Else
                         Try
                             Dim docXML As New XmlDocument
                             docXML.Load(System.IO.Path.Combine(System.IO.Path.Combine(CUserFact.m_Configuracion.Procesadas, sNifAnterior), "datoscuentaexplotacion.xml"))
 
-                            plantAnt = New CCuentaExplotacion(docXML.DocumentElement.FirstChild)
+                            cuentaAnterior = New CCuentaExplotacion(docXML.DocumentElement.FirstChild)
                         Catch
-                            plantAnt = New CCuentaExplotacion(Me.Tipo, Me.PeriodoTributario, sNifAnterior, Me.m_Nombre & "(Anterior)", Me.Direccion, Me.codPostal, Me.Ciudad, Me.Provincia)
+                            cuentaAnterior = New CCuentaExplotacion(Me.Tipo, Me.PeriodoTributario, sNifAnterior, Me.m_Nombre & "(Anterior)", Me.Direccion, Me.codPostal, Me.Ciudad, Me.Provincia)
                         End Try
                     End If
 
@@ -606,7 +606,7 @@ Namespace DLLCOM
                     End If
 
                     ' Added without a duplicate check.
-                    CUserFact.m_CuentasExplotacion.Add(plantAnt)
+                    CUserFact.m_CuentasExplotacion.Add(cuentaAnterior)
                     M_Utilidades.GuardarCuentasExplotacion(CUserFact.m_CuentasExplotacion)
                 Else
                     Dim nuevasCuentas As ColCuentasExplotacion
