@@ -612,10 +612,10 @@ Namespace DLLCOM
                     Dim nuevasCuentas As ColCuentasExplotacion
                     If CUserFact.m_CuentasExplotacion IsNot Nothing Then
                         nuevasCuentas = CUserFact.m_CuentasExplotacion
-                        Dim cmps = M_Utilidades.ObtenerCuentasExplotacion
-                        For Each pl In cmps
-                            If Not nuevasCuentas.Contains(pl.NIF) AndAlso Not M_Utilidades.ColeccionContieneCuentaExplotacionConNombre(nuevasCuentas, pl.Nombre) Then
-                                nuevasCuentas.Add(pl)
+                        Dim cuentasGuardadas = M_Utilidades.ObtenerCuentasExplotacion
+                        For Each cuentaGuardada In cuentasGuardadas
+                            If Not nuevasCuentas.Contains(cuentaGuardada.NIF) AndAlso Not M_Utilidades.ColeccionContieneCuentaExplotacionConNombre(nuevasCuentas, cuentaGuardada.Nombre) Then
+                                nuevasCuentas.Add(cuentaGuardada)
                             End If
                         Next
                     Else
