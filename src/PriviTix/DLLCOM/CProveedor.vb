@@ -1072,11 +1072,11 @@ Public Class CProveedor
                             ' Here it must also differ from the new copy in both NIF and name, so
                             ' the copy added below is not also pulled in from the database.
                             Dim cProvBAse As ColProveedores = M_Utilidades.ObtenerProveedores
-                            For Each col As CProveedor In cProvBAse
-                                If Not CUserFact.m_Proveedores.Contains(col.NIF) AndAlso Not M_Utilidades.ColeccionContieneProveedorConNombre(CUserFact.m_Proveedores, col.Nombre) Then
+                            For Each prov As CProveedor In cProvBAse
+                                If Not CUserFact.m_Proveedores.Contains(prov.NIF) AndAlso Not M_Utilidades.ColeccionContieneProveedorConNombre(CUserFact.m_Proveedores, prov.Nombre) Then
 
-                                    If Not String.Equals(col.NIF, emisor.NIF) AndAlso Not String.Equals(col.Nombre, emisor.Nombre) Then
-                                        CUserFact.m_Proveedores.Add(col)
+                                    If Not String.Equals(prov.NIF, emisor.NIF) AndAlso Not String.Equals(prov.Nombre, emisor.Nombre) Then
+                                        CUserFact.m_Proveedores.Add(prov)
                                     End If
                                 End If
                             Next
@@ -1090,9 +1090,9 @@ Public Class CProveedor
                             CUserFact.m_Proveedores = M_Utilidades.ObtenerProveedores
                         Else
                             Dim cProvBAse As ColProveedores = M_Utilidades.ObtenerProveedores
-                            For Each col As CProveedor In cProvBAse
-                                If Not CUserFact.m_Proveedores.Contains(col.NIF) AndAlso Not M_Utilidades.ColeccionContieneProveedorConNombre(CUserFact.m_Proveedores, col.Nombre) Then
-                                    CUserFact.m_Proveedores.Add(col)
+                            For Each prov As CProveedor In cProvBAse
+                                If Not CUserFact.m_Proveedores.Contains(prov.NIF) AndAlso Not M_Utilidades.ColeccionContieneProveedorConNombre(CUserFact.m_Proveedores, prov.Nombre) Then
+                                    CUserFact.m_Proveedores.Add(prov)
                                 End If
                             Next
                         End If
@@ -1107,9 +1107,9 @@ Public Class CProveedor
                             End If
                         Next
                         If CUserFact.ProveedoresSesion IsNot Nothing Then
-                            For Each col As CProveedor In CUserFact.ProveedoresSesion
-                                If col.NIF = m_NIF AndAlso col.Nombre <> Me.Nombre Then
-                                    CUserFact.ProveedoresSesion.Remove(col)
+                            For Each prov As CProveedor In CUserFact.ProveedoresSesion
+                                If prov.NIF = m_NIF AndAlso prov.Nombre <> Me.Nombre Then
+                                    CUserFact.ProveedoresSesion.Remove(prov)
                                 End If
                             Next
                         End If
