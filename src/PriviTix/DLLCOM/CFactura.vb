@@ -651,11 +651,11 @@ Namespace DLLCOM
                     ' Part 1 of the "periodo" attribute goes first and part 0 second, so "A-M"
                     ' becomes "M,A", the same month,year form used elsewhere. Unlike the other
                     ' branches, there is no Integer conversion here, so leading zeros are kept.
-                    Dim periodoA As String = nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("periodo").Value.Split("-")(1)
-                    Dim periodoM As String = nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("periodo").Value.Split("-")(0)
-                    m_Datos.Add(CDatoFactura.ETipoDato.PeriodoLiquidacion, CDatoFactura.ETipoIntroduccion.Manual, periodoA & "," & periodoM)
-                    m_PeriodoLiquidacion = periodoA & "," & periodoM
-                    m_PeriodoLiquidacionRec = periodoA & "," & periodoM
+                    Dim periodoMes As String = nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("periodo").Value.Split("-")(1)
+                    Dim periodoAnyo As String = nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("periodo").Value.Split("-")(0)
+                    m_Datos.Add(CDatoFactura.ETipoDato.PeriodoLiquidacion, CDatoFactura.ETipoIntroduccion.Manual, periodoMes & "," & periodoAnyo)
+                    m_PeriodoLiquidacion = periodoMes & "," & periodoAnyo
+                    m_PeriodoLiquidacionRec = periodoMes & "," & periodoAnyo
 
                     ' In this list form the numeroregistro attribute is the VAT register number.
                     m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.NumeroRegistroIVA), CDatoFactura.ETipoIntroduccion.Automatico, nodoXml.DocumentElement.SelectSingleNode("//FACTURAS/FACTURA[@numerofactura='" & numeroFactura & "']").Attributes("numeroregistro").Value)
