@@ -1023,25 +1023,25 @@ Namespace DLLCOM
 
                     Try
                         'Compruebo si existe el archivo indx como comprobación previa. Si no existe compruebo si la factura está con el nuevo tipo de estructura
-                        Dim nAplicarPath As Object = Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx)
+                        Dim carpetaIndice As Object = Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx)
 
                         Try
                             Dim lindxFile As Long
                             If Long.TryParse(indx, lindxFile) Then
                                 If Math.Truncate(lindx / 10000) > 0 Then
 
-                                    nAplicarPath = Path.Combine(CStr(nAplicarPath), CStr(Math.Truncate(lindxFile / 10000) - 1))
+                                    carpetaIndice = Path.Combine(CStr(carpetaIndice), CStr(Math.Truncate(lindxFile / 10000) - 1))
                                 End If
                             End If
                         Catch
 
                         End Try
 
-                        Dim nIndexAPath As String = Path.Combine(CStr(nAplicarPath), indx)
+                        Dim rutaIndice As String = Path.Combine(CStr(carpetaIndice), indx)
 
                         ' When the index file is missing, the period entry is force-removed and
                         ' the document file at RutaArchivo is deleted before returning 4.
-                        If Not File.Exists(nIndexAPath) Then
+                        If Not File.Exists(rutaIndice) Then
 
                             Try
                                 Dim proceso As CPeriodoLiquidacion
@@ -2030,19 +2030,19 @@ Namespace DLLCOM
 
                         Try
                             'Compruebo si existe el archivo indx como comprobación previa. Si no existe compruebo si la factura está con el nuevo tipo de estructura
-                            Dim nAplicarPath As Object = Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx)
+                            Dim carpetaIndice As Object = Path.Combine(CUserFact.m_Configuracion.Procesadas, carpetaIndx)
                             Dim indexOtro As Long
                             Try
                                 If Long.TryParse(indx, indexOtro) Then
                                     If Math.Truncate(lindx / 10000) > 0 Then
-                                        nAplicarPath = Path.Combine(CStr(nAplicarPath), CStr(Math.Truncate(indexOtro / 10000) - 1))
+                                        carpetaIndice = Path.Combine(CStr(carpetaIndice), CStr(Math.Truncate(indexOtro / 10000) - 1))
                                     End If
                                 End If
                             Catch
 
                             End Try
 
-                            Dim indexPath As String = Path.Combine(CStr(nAplicarPath), indx)
+                            Dim indexPath As String = Path.Combine(CStr(carpetaIndice), indx)
 
                             If Not File.Exists(indexPath) Then
                                 Try
