@@ -101,11 +101,11 @@ Partial Public Class CUserFact
             filtroUltimo += 1
         Next
 
-        Dim indConf As Integer = -1
+        Dim indTotal As Integer = -1
         Dim indNum As Integer = -1
         Dim indFech As Integer = -1
 
-        Dim numVecesRepetidaConf As Integer = 0
+        Dim numVecesRepetidaTotal As Integer = 0
         Dim numVecesRepetidaNum As Integer = 0
         Dim numVecesRepetidaFech As Integer = 0
         Dim ind As Integer = 0
@@ -118,7 +118,7 @@ Partial Public Class CUserFact
         End If
         Dim indVecesRepetidaNum As Integer = -1
         Dim indVecesRepetidaFech As Integer = -1
-        Dim indVecesRepetidaConf As Integer = -1
+        Dim indVecesRepetidaTotal As Integer = -1
 
 
         ' A position wins only when its repeat count beats the best confident count so far and its
@@ -141,12 +141,12 @@ Partial Public Class CUserFact
                 numVecesRepetidaFech = colFecha_Vecesrepetida.Item(ind)
             End If
 
-            If numVecesRepetidaConf < colTotal_Vecesrepetida.Item(ind) Then
-                indVecesRepetidaConf = ind
+            If numVecesRepetidaTotal < colTotal_Vecesrepetida.Item(ind) Then
+                indVecesRepetidaTotal = ind
             End If
-            If Not IsNothing(ConfMax) And numVecesRepetidaConf < colTotal_Vecesrepetida.Item(ind) And ConfMax = colConfianza(ind) Then
-                indConf = ind
-                numVecesRepetidaConf = colTotal_Vecesrepetida.Item(ind)
+            If Not IsNothing(ConfMax) And numVecesRepetidaTotal < colTotal_Vecesrepetida.Item(ind) And ConfMax = colConfianza(ind) Then
+                indTotal = ind
+                numVecesRepetidaTotal = colTotal_Vecesrepetida.Item(ind)
             End If
         Next
         Dim filtroIndice As Integer = 0
@@ -176,15 +176,15 @@ Partial Public Class CUserFact
                 filtroMasVecesRepetido = colFecha_Vecesrepetida.Item(indVecesRepetidaFech)
             End If
         End If
-        If colTotal.Count > 0 And indConf <> -1 And indConf >= indVecesRepetidaConf Then
-            Total = colTotal.Item(indConf)
-            If filtroMasVecesRepetido < colTotal_Vecesrepetida.Item(indConf) Then
-                filtroIndice = indConf
+        If colTotal.Count > 0 And indTotal <> -1 And indTotal >= indVecesRepetidaTotal Then
+            Total = colTotal.Item(indTotal)
+            If filtroMasVecesRepetido < colTotal_Vecesrepetida.Item(indTotal) Then
+                filtroIndice = indTotal
             End If
-        ElseIf Not indVecesRepetidaConf = -1 Then
-            Total = colTotal.Item(indVecesRepetidaConf)
-            If filtroMasVecesRepetido < colTotal_Vecesrepetida.Item(indVecesRepetidaConf) Then
-                filtroIndice = indVecesRepetidaConf
+        ElseIf Not indVecesRepetidaTotal = -1 Then
+            Total = colTotal.Item(indVecesRepetidaTotal)
+            If filtroMasVecesRepetido < colTotal_Vecesrepetida.Item(indVecesRepetidaTotal) Then
+                filtroIndice = indVecesRepetidaTotal
             End If
         End If
         If colFiltro.Count > 0 Then
