@@ -217,7 +217,7 @@ Partial Public Class CUserFact
         Next
         Dim pagActual As Integer
         pagActual = 1
-        Dim pagLeida As Integer = 0
+        Dim zonasLeidas As Integer = 0
         Dim cont As Integer = 0
         Dim contNumFactLeida As Integer = -1
         Dim numfactLeidoOCR As String = String.Empty
@@ -238,9 +238,9 @@ Partial Public Class CUserFact
             imgfactura.Add(Image.FromStream(memStream))
         Next
         Try
-            While pagLeida < plantillaProveedor.Zonas.Length
+            While zonasLeidas < plantillaProveedor.Zonas.Length
                 Dim num_zonas_en_pagina As Integer
-                If Not IsNothing(plantillaProveedor.Zonas(pagLeida)) AndAlso pagActual = plantillaProveedor.Zonas(pagLeida).Pagina Then
+                If Not IsNothing(plantillaProveedor.Zonas(zonasLeidas)) AndAlso pagActual = plantillaProveedor.Zonas(zonasLeidas).Pagina Then
 
                     Dim Lbmps = New List(Of Bitmap)
                     Dim LFiltros = New List(Of OCRMultiple.RelacionConjuntoFiltrosEstandar)
@@ -272,7 +272,7 @@ Partial Public Class CUserFact
                     End If
                     num_zonas_en_pagina = 0
 
-                    For ind = pagLeida To plantillaProveedor.Zonas.Length - 1
+                    For ind = zonasLeidas To plantillaProveedor.Zonas.Length - 1
                         Dim cntrlImagen As New CntrlEditImaging
                         Dim nPlantillaOcr As New CPlantillaOCR(cntrlImagen, rutaPlantilla, NTipoDocumento, plantillaProveedor.Proveedor)
                         nPlantillaOcr.m_Zonas = plantillaProveedor.Zonas
@@ -355,7 +355,7 @@ Partial Public Class CUserFact
                                     End If
                                     QuararelLog.LogServidor("Leido: " & resultado(zonaOcr).Texto)
                                 ElseIf nZona.Pagina = -1 Then
-                                    pagLeida = pagLeida + 1
+                                    zonasLeidas = zonasLeidas + 1
                                 End If
                                 ' The period zone gets the value passed in, whether or not it lies
                                 ' on the current page.
@@ -367,10 +367,10 @@ Partial Public Class CUserFact
                         End If
                     Next
                     pagActual = pagActual + 1
-                    ' pagLeida moves past as many Zonas entries as crops were read on this page.
-                    pagLeida = pagLeida + resultado.Count
+                    ' zonasLeidas moves past as many Zonas entries as crops were read on this page.
+                    zonasLeidas = zonasLeidas + resultado.Count
                 Else
-                    pagLeida = pagLeida + 1
+                    zonasLeidas = zonasLeidas + 1
                 End If
             End While
         Catch ex As Exception
@@ -391,7 +391,7 @@ Partial Public Class CUserFact
 
         ' At most a fifth of the zones may stay empty. Example: 10 zones give 2.0, so the check
         ' passes with 0 or 1 empty zones; 7 zones give 1.4 and allow one.
-        Dim totalDatosAReconocer As Double = Math.Round(pagLeida * 0.2, 2)
+        Dim totalDatosAReconocer As Double = Math.Round(zonasLeidas * 0.2, 2)
 
         ' Besides that limit, success needs a number read by OCR and a non-empty date value.
         If cont < totalDatosAReconocer AndAlso
