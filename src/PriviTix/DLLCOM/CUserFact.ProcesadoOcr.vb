@@ -221,20 +221,20 @@ Partial Public Class CUserFact
         Dim cont As Integer = 0
         Dim contNumFactLeida As Integer = -1
         Dim numfactLeidoOCR As String = String.Empty
-        Dim rutainstanciaImagen As New Bitmap(rutaFactura)
+        Dim imagenFactura As New Bitmap(rutaFactura)
         Dim imgfactura As New List(Of Bitmap)
 
         Dim ColFiltros As New List(Of List(Of ResultadoOcr))
-        Dim numPaginas As Integer = rutainstanciaImagen.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)
+        Dim numPaginas As Integer = imagenFactura.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)
         For indPag = 0 To numPaginas - 1
 
-            rutainstanciaImagen.SelectActiveFrame(
+            imagenFactura.SelectActiveFrame(
               System.Drawing.Imaging.FrameDimension.Page,
               indPag)
             ' The stream stays open because an image made by Image.FromStream needs its stream for
             ' as long as the image is used.
             Dim memStream As New MemoryStream()
-            rutainstanciaImagen.Save(memStream, System.Drawing.Imaging.ImageFormat.Tiff)
+            imagenFactura.Save(memStream, System.Drawing.Imaging.ImageFormat.Tiff)
             imgfactura.Add(Image.FromStream(memStream))
         Next
         Try
@@ -382,7 +382,7 @@ Partial Public Class CUserFact
                 img.Dispose()
             Next
             imgfactura = Nothing
-            rutainstanciaImagen.Dispose()
+            imagenFactura.Dispose()
             resultado = ColResultadoOcr
             Return False
         End Try
@@ -424,18 +424,18 @@ Partial Public Class CUserFact
                     img.Dispose()
                 Next
                 imgfactura = Nothing
-                rutainstanciaImagen.Dispose()
+                imagenFactura.Dispose()
                 Return False
             Else
                 imgfactura = Nothing
-                rutainstanciaImagen.Dispose()
+                imagenFactura.Dispose()
                 Return True
             End If
 
 
         End If
         imgfactura = Nothing
-        rutainstanciaImagen.Dispose()
+        imagenFactura.Dispose()
 
 
         Return False
