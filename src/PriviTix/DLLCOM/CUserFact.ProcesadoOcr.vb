@@ -407,10 +407,10 @@ Partial Public Class CUserFact
                     If IsNothing(plantillaProveedor.DatoFecha.Valor) OrElse Not IsDate(plantillaProveedor.DatoFecha.Valor) Then
                         pasoTodoBien = False
                     End If
-                    Dim cont_fact_leida_ocr As Integer = 0
+                    Dim estadoComprobacion As Integer = 0
                     ' ComprobarFactura(True, False) returning more than 0 makes the invoice fail.
-                    cont_fact_leida_ocr = plantillaProveedor.ColDatos.ComprobarFactura(True, False)
-                    If cont_fact_leida_ocr > 0 Then
+                    estadoComprobacion = plantillaProveedor.ColDatos.ComprobarFactura(True, False)
+                    If estadoComprobacion > 0 Then
                         pasoTodoBien = False
                     End If
 
