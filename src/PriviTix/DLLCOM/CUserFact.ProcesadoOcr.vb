@@ -448,7 +448,7 @@ Partial Public Class CUserFact
         Dim resultado As List(Of ResultadoOcr)
 
         resultado = FactoriaOcr.ProcesarOcrMultiple(Imagen)
-        Dim col_MaxValorNum = New List(Of String)
+        Dim colValoresLeidos = New List(Of String)
         Dim colVecesRepetida = New List(Of Integer)
         Dim colConfianza = New List(Of Double)
         Dim resultadosConTexto = resultado.Where(Function(f) Not String.IsNullOrEmpty(f.Texto))
@@ -458,10 +458,10 @@ Partial Public Class CUserFact
             ' The date format goes before the number format. The value is read back from zona.Dato
             ' after a successful parse.
             If plantillaProveedor.ObtenerDatosOCR(result.Texto, resultadoPagTotal, FormatoFecha, FormatoNumero) Then
-                col_MaxValorNum.Add(zona.Dato.Valor.ToString)
+                colValoresLeidos.Add(zona.Dato.Valor.ToString)
                 Dim ind = 0
-                For Each Valor In col_MaxValorNum
-                    If Valor = col_MaxValorNum(col_MaxValorNum.Count - 1) Then
+                For Each Valor In colValoresLeidos
+                    If Valor = colValoresLeidos(colValoresLeidos.Count - 1) Then
                         If ind < colVecesRepetida.Count Then
                             colVecesRepetida.Item(ind) = colVecesRepetida.Item(ind) + 1
                         Else
@@ -493,7 +493,7 @@ Partial Public Class CUserFact
                 End If
                 ind = ind + 1
             Next
-            zona.Dato.cambiarValor(col_MaxValorNum(indice), CDatoFactura.ETipoIntroduccion.OCR)
+            zona.Dato.cambiarValor(colValoresLeidos(indice), CDatoFactura.ETipoIntroduccion.OCR)
         End If
     End Sub
 
