@@ -1917,22 +1917,22 @@ Friend Class CPlantillaOCR
                 indiceResultado += 1
             Next
             If ConfianzaList.Count > 0 Then
-                Dim contA As Integer = 0
-                Dim cont As Integer = 0
+                Dim indice As Integer = 0
+                Dim maxVeces As Integer = 0
                 Dim contConfia As Integer = 0
-                Dim cA As Double = ConfianzaList.Max()
+                Dim ConfMax As Double = ConfianzaList.Max()
                 For Each h As Integer In contadorCoincidencia
                     ' Only entries whose confidence equals the maximum compete. Among them the
                     ' highest count wins, and the first one wins a tie.
-                    If cont < h And cA = ConfianzaList(contConfia) Then
-                        contA = contConfia
-                        cont = h
+                    If maxVeces < h And ConfMax = ConfianzaList(contConfia) Then
+                        indice = contConfia
+                        maxVeces = h
                     End If
                     contConfia += 1
                 Next
-                zona.Dato.cambiarValor(ValoresCoincidentes(contA), CDatoFactura.ETipoIntroduccion.OCR)
-                valorLeido = ValoresCoincidentes(contA)
-                newFiltro = res(OrdenOCRMultiple(contA)).ConjuntoDeFiltrosUsado
+                zona.Dato.cambiarValor(ValoresCoincidentes(indice), CDatoFactura.ETipoIntroduccion.OCR)
+                valorLeido = ValoresCoincidentes(indice)
+                newFiltro = res(OrdenOCRMultiple(indice)).ConjuntoDeFiltrosUsado
                 Return True
             End If
             Return Nothing
