@@ -1316,15 +1316,15 @@ Friend Class CPlantillaOCR
         Return ObtenerDatosOCR(txtOCR:=txtOCR, Pag:=1, formatoFecha:=Nothing, formatoNumero:=Nothing, orden:=0)
     End Function
     Private Function NumeroZonasOCRPag(ByVal pagina As Integer) As Integer
-        Dim orden As Integer = 0
+        Dim numZonas As Integer = 0
         If m_Zonas IsNot Nothing Then
             For Each zona In m_Zonas
                 If zona.Pagina = pagina AndAlso zona.Tipo = CZona.ETipoZona.ZonaOCR Then
-                    orden += 1
+                    numZonas += 1
                 End If
             Next
         End If
-        Return orden
+        Return numZonas
     End Function
     ''' <summary>
     ''' Keeps only digits: " 12 34a" gives "1234". Char.IsNumber also accepts non-ASCII numerals.

@@ -922,15 +922,15 @@ Namespace DLLCOM
     End Function
 
     Private Function NumeroZonasOCRPag(ByVal pagina As Integer) As Integer
-        Dim tope As Integer = 0
+        Dim numZonas As Integer = 0
         If Not Me.m_Zonas(0) Is Nothing Then
             For Each zona As CZona In Me.m_Zonas
                 If zona.Pagina = pagina AndAlso zona.Tipo = CZona.ETipoZona.ZonaOCR Then
-                    tope += 1
+                    numZonas += 1
                 End If
             Next
         End If
-        Return tope
+        Return numZonas
     End Function
 
     Private Function ObtenerValorNumericoCampoLineaSuperior(ByVal texto As String) As String
