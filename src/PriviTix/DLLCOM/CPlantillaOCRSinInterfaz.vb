@@ -1057,13 +1057,13 @@ Namespace DLLCOM
 
                     'Ver si la línea está vacía con sólo carácteres de control. En este caso se ignora pues son caracteres de separación.
                     Dim lon As Integer = linea.Trim.Length
-                    Dim cp As Integer = 0
+                    Dim nCaracteresControl As Integer = 0
                     For Each c As Char In linea.Trim
-                        If Char.IsControl(c) Then cp += 1
+                        If Char.IsControl(c) Then nCaracteresControl += 1
                     Next
                     ' A line made only of control characters still advances CurrentLin, so the
                     ' lines after it keep their OCR order numbers.
-                    If lon > 0 AndAlso cp >= lon Then CurrentLin += 1 : Continue For
+                    If lon > 0 AndAlso nCaracteresControl >= lon Then CurrentLin += 1 : Continue For
 
                     ' A zone is matched by its OCR order, which is the line position within this
                     ' page's text. Lines with no zone go to the concepts text.
