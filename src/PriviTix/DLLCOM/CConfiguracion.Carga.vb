@@ -17,7 +17,7 @@ Partial Public Class CConfiguracion
         ' Set only by the processed-folder dialog. It decides whether GuardarCambios runs at the
         ' end.
         Dim ErrorDatos As Boolean = False
-        Dim bDatosCargadosCorrectamente As Boolean
+        Dim bGuardarCambios As Boolean
 
         Try
 
@@ -361,7 +361,7 @@ Partial Public Class CConfiguracion
                                 End Try
                         End Select
                     End While
-                    bDatosCargadosCorrectamente = False
+                    bGuardarCambios = False
 
                     If NivelLicencia = ENivelLicencia.Lite Then
                     End If
@@ -369,10 +369,10 @@ Partial Public Class CConfiguracion
                     ' Only a replacement processed folder chosen in the dialog marks the settings
                     ' for saving. Every other correction made above is kept in memory only.
                     If ErrorDatos Then
-                        bDatosCargadosCorrectamente = True
+                        bGuardarCambios = True
                     End If
 
-                    If bDatosCargadosCorrectamente Then
+                    If bGuardarCambios Then
                         GuardarCambios()
                     End If
 
