@@ -398,7 +398,7 @@ Partial Module M_Global
             Throw New CryptographicException("Fallo en la verificación: No se ha encontrado firma en el documento.")
         End If
 
-        Dim aux As XmlNode
+        Dim nodoFirma As XmlNode
         Dim bExist As Boolean
         For Each fr As XmlNode In nodeList
 
@@ -409,13 +409,13 @@ Partial Module M_Global
             ' With no IdNodo, only a signature whose Reference URI is empty is accepted.
             If Not String.IsNullOrEmpty(IdNodo) Then
                 If IdNodo = Reference Then
-                    aux = fr
+                    nodoFirma = fr
                     bExist = True
                     Exit For
                 End If
             Else
                 If String.IsNullOrEmpty(Reference) Then
-                    aux = fr
+                    nodoFirma = fr
                     bExist = True
                     Exit For
                 End If
@@ -428,7 +428,7 @@ Partial Module M_Global
 
         ' CheckSignature without arguments validates against the key in the signature's own
         ' KeyInfo.
-        signedXml.LoadXml(aux)
+        signedXml.LoadXml(nodoFirma)
         Dim valido As Boolean = signedXml.CheckSignature()
         Return valido
     End Function
