@@ -723,18 +723,18 @@ Partial Public Class CUserFact
         coldatos.Add(CDatoFactura.ETipoDato.Fecha, CDatoFactura.ETipoIntroduccion.ATravesERP, Fecha)
         coldatos.Add(CDatoFactura.ETipoDato.Total, CDatoFactura.ETipoIntroduccion.ATravesERP, Total)
 
-        Dim df As New CDatoFactura(coldatos, m_TiposDatos.Item(CDatoFactura.ETipoDato.Numero), CDatoFactura.ETipoIntroduccion.Manual, Nothing, Nothing, Numero)
-        Dim df1 As New CDatoFactura(coldatos, m_TiposDatos.Item(CDatoFactura.ETipoDato.Fecha), CDatoFactura.ETipoIntroduccion.Manual, Nothing, Nothing, Fecha)
-        Dim df2 As New CDatoFactura(coldatos, m_TiposDatos.Item(CDatoFactura.ETipoDato.Total), CDatoFactura.ETipoIntroduccion.Manual, Nothing, Nothing, Total)
+        Dim datoNumero As New CDatoFactura(coldatos, m_TiposDatos.Item(CDatoFactura.ETipoDato.Numero), CDatoFactura.ETipoIntroduccion.Manual, Nothing, Nothing, Numero)
+        Dim datoFecha As New CDatoFactura(coldatos, m_TiposDatos.Item(CDatoFactura.ETipoDato.Fecha), CDatoFactura.ETipoIntroduccion.Manual, Nothing, Nothing, Fecha)
+        Dim datoTotal As New CDatoFactura(coldatos, m_TiposDatos.Item(CDatoFactura.ETipoDato.Total), CDatoFactura.ETipoIntroduccion.Manual, Nothing, Nothing, Total)
 
         Dim datos() As CDatoFactura
 
         ReDim Preserve datos(0)
-        datos(0) = df
+        datos(0) = datoNumero
         ReDim Preserve datos(1)
-        datos(1) = df1
+        datos(1) = datoFecha
         ReDim Preserve datos(2)
-        datos(2) = df2
+        datos(2) = datoTotal
 
         Return datos
 
