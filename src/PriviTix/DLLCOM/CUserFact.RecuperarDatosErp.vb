@@ -216,8 +216,8 @@ Namespace DLLCOM
                     ' These defaults apply when an optional attribute is absent. factPagTotal
                     ' defaults to 1 and the other flags default to 0.
                     Dim pais As String = "ESP - ESPAÑA"
-                    Dim formato1 As String = ""
-                    Dim formato2 As String = ""
+                    Dim formatoNumero As String = ""
+                    Dim formatoFecha As String = ""
                     Dim filtroOcr As Integer = 0
                     Dim factBaseExenta As Integer = 0
                     Dim factRetencion As Integer = 0
@@ -236,10 +236,10 @@ Namespace DLLCOM
                         pais = nodoProveedor.Attributes.ItemOf("pais").Value.Trim()
                     End If
                     If Not nodoProveedor.Attributes.ItemOf("factformatonumero") Is Nothing Then
-                        formato1 = nodoProveedor.Attributes.ItemOf("factformatonumero").Value.Trim()
+                        formatoNumero = nodoProveedor.Attributes.ItemOf("factformatonumero").Value.Trim()
                     End If
                     If Not nodoProveedor.Attributes.ItemOf("factformatofecha") Is Nothing Then
-                        formato2 = nodoProveedor.Attributes.ItemOf("factformatofecha").Value.Trim()
+                        formatoFecha = nodoProveedor.Attributes.ItemOf("factformatofecha").Value.Trim()
                     End If
                     If Not nodoProveedor.Attributes.ItemOf("filtroocr") Is Nothing Then
                         ' A non-numeric value throws here and the import returns 500.
@@ -275,8 +275,8 @@ Namespace DLLCOM
                         auxSoc.Ciudad = ciudad
                         auxSoc.Provincia = provincia
                         auxSoc.Pais = pais
-                        auxSoc.FactFormatoFecha = formato2
-                        auxSoc.FactFormatoNumero = formato1
+                        auxSoc.FactFormatoFecha = formatoFecha
+                        auxSoc.FactFormatoNumero = formatoNumero
                         auxSoc.FiltroOCR = filtroOcr
                         auxSoc.FactBaseExenta = factBaseExenta
                         auxSoc.FactRetencion = factRetencion
