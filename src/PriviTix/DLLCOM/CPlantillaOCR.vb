@@ -1225,12 +1225,12 @@ Friend Class CPlantillaOCR
                 Me.m_Zonas(ord).CntrlZona.Dispose()
                 Me.m_Zonas(ord) = Nothing
                 ' Removing a non-Total zone rechecks the rest. When no remaining zone has an
-                ' accounting check, the calculated zone at slot actualizar is removed. actualizar
+                ' accounting check, the calculated zone at slot posTotal is removed. posTotal
                 ' ends as the slot of the first Total zone, counting null slots: for Numero,
                 ' Fecha, Nothing, Total it is 3.
                 If quitarCalc Then
                     calculado = False
-                    Dim actualizar As Integer = 0
+                    Dim posTotal As Integer = 0
                     For ind As Integer = 0 To m_Zonas.Length - 1
                         Dim zon As CZona = m_Zonas(ind)
                         If zon IsNot Nothing Then
@@ -1243,17 +1243,17 @@ Friend Class CPlantillaOCR
                             End If
                         End If
                         If quitarCalc Then
-                            actualizar += 1
+                            posTotal += 1
                         End If
                     Next
-                    ' With no Total at all, actualizar ends equal to the array length. The access
+                    ' With no Total at all, posTotal ends equal to the array length. The access
                     ' below then throws into the empty Catch and nothing more is removed.
                     If Not calculado Then
                         Try
-                            If Me.m_Zonas(actualizar).Tipo = CZona.ETipoZona.ZonaCalculada Then
-                                Me.m_Zonas(actualizar).CntrlZona.Dispose()
-                                Me.ColDatos.Remove(Me.m_Zonas(actualizar).Dato)
-                                Me.m_Zonas(actualizar) = Nothing
+                            If Me.m_Zonas(posTotal).Tipo = CZona.ETipoZona.ZonaCalculada Then
+                                Me.m_Zonas(posTotal).CntrlZona.Dispose()
+                                Me.ColDatos.Remove(Me.m_Zonas(posTotal).Dato)
+                                Me.m_Zonas(posTotal) = Nothing
                             End If
                         Catch
                         End Try
