@@ -743,16 +743,16 @@ Namespace DLLCOM
 
                 If bZonaEliminada Then
                     Dim etipo As CZona.ETipoZona
-                    ' EsBase is True for every type outside the five listed, so those zones become
+                    ' pasaAManual is True for every type outside the five listed, so those zones become
                     ' manual. The five listed types become calculated only when they have no
                     ' reference datum.
-                    Dim EsBase As Boolean = Me.Zonas(i).Dato.Tipo.idTipoDato <> CDatoFactura.ETipoDato.Base_Imponible _
+                    Dim pasaAManual As Boolean = Me.Zonas(i).Dato.Tipo.idTipoDato <> CDatoFactura.ETipoDato.Base_Imponible _
                         AndAlso Me.Zonas(i).Dato.Tipo.idTipoDato <> CDatoFactura.ETipoDato.Entidad_Emisora _
                         AndAlso Me.Zonas(i).Dato.Tipo.idTipoDato <> CDatoFactura.ETipoDato.CCC _
                         AndAlso Me.Zonas(i).Dato.Tipo.idTipoDato <> CDatoFactura.ETipoDato.PeriodoLiquidacion _
                         AndAlso Me.Zonas(i).Dato.Tipo.idTipoDato <> CDatoFactura.ETipoDato.LineasDetalle
 
-                    If EsBase Then
+                    If pasaAManual Then
                         etipo = CZona.ETipoZona.ZonaManual
                     Else
                         If m_Zonas(i).Dato.refDato <= -1 OrElse
