@@ -345,15 +345,15 @@ Partial Class FrmControlFacturasPro
                         ' Starts the search at 100000, so a pair whose positions differ by that
                         ' much or more is never chosen.
                         Dim DifMenor = 100000
-                        Dim PosMenorF = 0
-                        Dim PosMenorN = 0
+                        Dim PosMenorNum = 0
+                        Dim PosMenorFecha = 0
                         Dim contF = 0
                         Do While contF <= Pesos.Count - 1
                             Dim contPos = 0
                             Do While contPos <= PosFecha.Count - 1
                                 If Math.Abs(PosNum.Item(contF) - PosFecha.Item(contPos)) < DifMenor And Not Pesos.Item(contF).ToString.Contains(Fechas.Item(contPos)) Then
-                                    PosMenorF = contF
-                                    PosMenorN = contPos
+                                    PosMenorNum = contF
+                                    PosMenorFecha = contPos
                                     DifMenor = Math.Abs(PosNum.Item(contF) - PosFecha.Item(contPos))
                                 End If
                                 contPos += 1
@@ -362,9 +362,9 @@ Partial Class FrmControlFacturasPro
                         Loop
                         ' Replaces any number taken from OtrasFacturas(0) above with the number
                         ' from the closest pair.
-                        CUserFact.Numero = Pesos.Item(PosMenorF).ToString
+                        CUserFact.Numero = Pesos.Item(PosMenorNum).ToString
 
-                        CUserFact.Fecha = comprobarFecha(CStr(Fechas.Item(comprobarTamanioFecha(Fechas, PosFecha, PosMenorN, ult))))
+                        CUserFact.Fecha = comprobarFecha(CStr(Fechas.Item(comprobarTamanioFecha(Fechas, PosFecha, PosMenorFecha, ult))))
 
                     Else
                         ' Passes -1 when there are no number candidates, so the date index does
