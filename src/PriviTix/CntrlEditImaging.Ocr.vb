@@ -262,10 +262,7 @@ Partial Friend Class CntrlEditImaging
 
         Return True
     End Function
-    ''' <summary>
-    ''' Paginas is a single page number.
-    ''' </summary>
-    Public Function IniciarOCRPaginaCompleta(ByVal Paginas As Integer, ByRef FiltroOCR As TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar, ByRef OtrosResultados As List(Of TorneTra.ResultadoOcr), Optional ByVal HacerRestoFiltros As Boolean = False) As Boolean
+    Public Function IniciarOCRPaginaCompleta(ByVal pagina As Integer, ByRef FiltroOCR As TorneTra.OCRMultiple.RelacionConjuntoFiltrosEstandar, ByRef OtrosResultados As List(Of TorneTra.ResultadoOcr), Optional ByVal HacerRestoFiltros As Boolean = False) As Boolean
         QuararelLog.LogServidor("Iniciar OCR Pagina Completa")
         Try
             Me.Cursor = Cursors.WaitCursor
@@ -279,7 +276,7 @@ Partial Friend Class CntrlEditImaging
             ' leads to the local engine.
             bFail = Not DLLCOM.CUserFact.opcUsarOCRCognitivo
             If DLLCOM.CUserFact.opcUsarOCRCognitivo Then
-                bFail = Not Me.IniciarOCRCognitivoPaginaCompleta(Paginas, Nothing)
+                bFail = Not Me.IniciarOCRCognitivoPaginaCompleta(pagina, Nothing)
             End If
             If bFail Then
                 ' The filter is widened only when the remaining filters are not requested.
@@ -320,8 +317,8 @@ Partial Friend Class CntrlEditImaging
     ''' This also sets file mode and stores the page's JSON result, replacing any earlier entry for
     ''' the same page.
     ''' </summary>
-    Public Function IniciarOCRCognitivoPaginaCompleta(ByVal Paginas As Integer, Optional ByVal bitmap As Bitmap = Nothing) As Boolean
-        QuararelLog.LogServidor("Iniciar OCR Pagina Completa: " & Paginas.ToString)
+    Public Function IniciarOCRCognitivoPaginaCompleta(ByVal pagina As Integer, Optional ByVal bitmap As Bitmap = Nothing) As Boolean
+        QuararelLog.LogServidor("Iniciar OCR Pagina Completa: " & pagina.ToString)
         Try
             Me.Cursor = Cursors.WaitCursor
             RaiseEvent ProgresoOCR(1)
@@ -331,7 +328,7 @@ Partial Friend Class CntrlEditImaging
             Dim OcrCognitivo As New usezalvaLin
 
             If bitmap Is Nothing Then
-                seleccionarImagen(Paginas)
+                seleccionarImagen(pagina)
                 _ResultadoOCRCompleto = OcrCognitivo.ProcesarOcrBMP(Me.EditImageWpf.CurrentBitmap)
             Else
                 _ResultadoOCRCompleto = OcrCognitivo.ProcesarOcrBMP(bitmap)
@@ -373,7 +370,7 @@ Partial Friend Class CntrlEditImaging
                 ' The loop does not stop at the first match. If a page appears twice, the current
                 ' query ends up pointing at the last match.
                 For Each item In _ResultJsonOCRCompleto
-                    If item.pagina = Paginas Then
+                    If item.pagina = pagina Then
                         item.ResultJsonOCR = New usemelleTia(OcrCognitivo.JsonOCrCompleto)
                         _CurrentResultQueryJsonOcrCompleto = item.ResultJsonOCR
                         bExisteOcrjson = True
@@ -387,7 +384,7 @@ Partial Friend Class CntrlEditImaging
             If Not bExisteOcrjson Then
                 Dim itemnew As ResultJsonPagOcrCognitivo.ResultJsonPageOCR
                 itemnew = Nothing
-                itemnew.pagina = Paginas
+                itemnew.pagina = pagina
                 itemnew.ResultJsonOCR = New usemelleTia(OcrCognitivo.JsonOCrCompleto)
                 _ResultJsonOCRCompleto.Add(itemnew)
             End If
