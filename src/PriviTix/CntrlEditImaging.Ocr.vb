@@ -27,10 +27,10 @@ Partial Friend Class CntrlEditImaging
     End Sub
 
 
-    Public Sub AcercarImagenAviso(ByVal RutaImagen As Bitmap, ByVal PointControl As Point)
+    Public Sub AcercarImagenAviso(ByVal imagenAviso As Bitmap, ByVal PointControl As Point)
         Try
             If DLLCOM.CUserFact.m_Configuracion.MostrarCuadroZoomDatos Then
-                M_Global.HazAdvertenciaImagen(RutaImagen, PointControl)
+                M_Global.HazAdvertenciaImagen(imagenAviso, PointControl)
 
             End If
 
