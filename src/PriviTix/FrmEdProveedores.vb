@@ -2506,7 +2506,7 @@ terminoCodigoSubPrograma:
         End If
     End Sub
 
-    Private Sub notificarModificado(ByVal cuenta As CProveedor)
+    Private Sub notificarModificado(ByVal proveedor As CProveedor)
 
         lDesde.Text = "Este proveedor ha sido modificado"
         lDesde.BackColor = Color.DarkRed
@@ -2528,7 +2528,7 @@ terminoCodigoSubPrograma:
         Next
     End Sub
 
-    Private Sub notificarNormal(ByVal cuenta As CProveedor)
+    Private Sub notificarNormal(ByVal proveedor As CProveedor)
 
         lDesde.Text = ""
         lDesde.BackColor = Color.Transparent
