@@ -1241,19 +1241,19 @@ Friend Class FrmBusquedaAvanzada
 
     Private Sub tbTipoIva_LostFocus(sender As Object, e As EventArgs) Handles tbTipoIva.LostFocus
         If Not String.IsNullOrEmpty(tbTipoIva.Text) Then
-            Dim iTipo As Double
+            Dim tipoIva As Double
 
             ' Accepts 0 to 100 inclusive and rewrites the value with two decimals and "%". For
             ' example, 21 becomes "21.00%" or "21,00%" depending on the culture.
-            If Not Double.TryParse(M_Utilidades.EsNumero(tbTipoIva.Text), iTipo) Then
+            If Not Double.TryParse(M_Utilidades.EsNumero(tbTipoIva.Text), tipoIva) Then
                 M_Global.Advertencia("El tipo de IVA ha de ser un número real comprendido entre el 0 y el 100")
                 tbTipoIva.Text = ""
             Else
-                If iTipo < 0 OrElse iTipo > 100 Then
+                If tipoIva < 0 OrElse tipoIva > 100 Then
                     M_Global.Advertencia("El tipo de IVA ha de ser un número real comprendido entre el 0 y el 100")
                     tbTipoIva.Text = ""
                 Else
-                    tbTipoIva.Text = Format(iTipo, "##0.00") & "%"
+                    tbTipoIva.Text = Format(tipoIva, "##0.00") & "%"
                 End If
 
             End If
