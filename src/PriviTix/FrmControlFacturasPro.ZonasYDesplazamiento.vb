@@ -519,13 +519,13 @@ Partial Friend Class FrmControlFacturasPro
                 pnDerecha.Left += pnDerecha.Width - C_MinimoTamañoPnDerecha
                 pnDerecha.Width = C_MinimoTamañoPnDerecha
 
-                Dim RstAncho As Integer = btnDesplazamiento1.Left
+                Dim posAnteriorBoton As Integer = btnDesplazamiento1.Left
                 btnDesplazamiento1.Left = pnDerecha.Left - 7
 
                 ' pnDisplay grows by exactly the distance the splitter moved right. Example: a 389
                 ' wide panel shrinks by 100, and if the button sat 7 px left of it, it moves 100
                 ' and pnDisplay gains 100.
-                pnDisplay.Width += btnDesplazamiento1.Left - RstAncho
+                pnDisplay.Width += btnDesplazamiento1.Left - posAnteriorBoton
 
             End If
         End If
