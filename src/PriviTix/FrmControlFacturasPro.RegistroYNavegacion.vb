@@ -13,7 +13,7 @@ Partial Class FrmControlFacturasPro
 
     Private Sub btnRegistrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRegistrar.Click
         Try
-            Dim k As Integer
+            Dim codError As Integer
             Dim errorDatosValidacion As Boolean
             ' Messages are appended throughout this method, so the list starts empty on every
             ' attempt.
@@ -101,8 +101,8 @@ Partial Class FrmControlFacturasPro
                     Exit Sub
                 ElseIf zo.Dato.Valor Is Nothing AndAlso Not zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Numero AndAlso Not zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.Fecha AndAlso Not zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.PeriodoLiquidacion AndAlso Not zo.Dato.Tipo.idTipoDato = DLLCOM.CDatoFactura.ETipoDato.NumeroRegistroIVA Then
                     If zo.Dato.Tipo.tipoValor = DLLCOM.CTipoDato.ETipoValor.Moneda OrElse zo.Dato.Tipo.tipoValor = DLLCOM.CTipoDato.ETipoValor.Porcentaje Then
-                        k = zo.Dato.cambiarValor(0.0, DLLCOM.CDatoFactura.ETipoIntroduccion.Calculo)
-                        If k > 0 Then
+                        codError = zo.Dato.cambiarValor(0.0, DLLCOM.CDatoFactura.ETipoIntroduccion.Calculo)
+                        If codError > 0 Then
                             DLLCOM.CUserFact.MensajesError = DLLCOM.CUserFact.MensajesError & zo.Dato.Tipo.TextoExtendido & vbTab & zo.Dato.UltimaExcepcion & vbCrLf
                         End If
                         ' errorDatosValidacion is set for money, percentage, number and date
@@ -110,21 +110,21 @@ Partial Class FrmControlFacturasPro
                         ' confirmation dialog.
                         errorDatosValidacion = True
                     ElseIf zo.Dato.Tipo.tipoValor = DLLCOM.CTipoDato.ETipoValor.Numero Then
-                        k = zo.Dato.cambiarValor(0, DLLCOM.CDatoFactura.ETipoIntroduccion.Calculo)
-                        If k > 0 Then
+                        codError = zo.Dato.cambiarValor(0, DLLCOM.CDatoFactura.ETipoIntroduccion.Calculo)
+                        If codError > 0 Then
                             DLLCOM.CUserFact.MensajesError = DLLCOM.CUserFact.MensajesError & zo.Dato.Tipo.TextoExtendido & vbTab & zo.Dato.UltimaExcepcion & vbCrLf
                         End If
                         errorDatosValidacion = True
                     ElseIf zo.Dato.Tipo.tipoValor = DLLCOM.CTipoDato.ETipoValor.Cadena Then
                         If zo.Dato.Tipo.TextoExtendido <> "LineasDetalle" Then
-                            k = zo.Dato.cambiarValor("", DLLCOM.CDatoFactura.ETipoIntroduccion.Calculo)
-                            If k > 0 Then
+                            codError = zo.Dato.cambiarValor("", DLLCOM.CDatoFactura.ETipoIntroduccion.Calculo)
+                            If codError > 0 Then
                                 DLLCOM.CUserFact.MensajesError = DLLCOM.CUserFact.MensajesError & zo.Dato.Tipo.TextoExtendido & vbTab & zo.Dato.UltimaExcepcion & vbCrLf
                             End If
                         End If
                     ElseIf zo.Dato.Tipo.tipoValor = DLLCOM.CTipoDato.ETipoValor.Fecha Then
-                        k = zo.Dato.cambiarValor(Date.Today, DLLCOM.CDatoFactura.ETipoIntroduccion.Calculo)
-                        If k > 0 Then
+                        codError = zo.Dato.cambiarValor(Date.Today, DLLCOM.CDatoFactura.ETipoIntroduccion.Calculo)
+                        If codError > 0 Then
                             DLLCOM.CUserFact.MensajesError = DLLCOM.CUserFact.MensajesError & zo.Dato.Tipo.TextoExtendido & vbTab & zo.Dato.UltimaExcepcion & vbCrLf
                         End If
                         errorDatosValidacion = True
