@@ -271,7 +271,7 @@ Partial Friend Class FrmControlFacturasPro
             Else
                 reinicializarPantalla()
             End If
-            Dim rutaTxt As String
+            Dim dirArchivos As String
             Try
                 ImagenesTIFF = Nothing
                 CertificadoPDF = Nothing
@@ -315,7 +315,7 @@ Partial Friend Class FrmControlFacturasPro
             Dim resultado
             resultado = False
 
-            rutaTxt = M_Arrays.CreaRuta(IO.Path.Combine(CUserFact.m_Configuracion.NoProcesadas, TipoDoc.Tipo))
+            dirArchivos = M_Arrays.CreaRuta(IO.Path.Combine(CUserFact.m_Configuracion.NoProcesadas, TipoDoc.Tipo))
             ' The ADF form is shown only when NoMostrarForm is 0; cancelling it stops the scan.
             If CUserFact.m_Configuracion.NoMostrarForm = 0 Then
                 Dim formADF As New FrmUtilADF
@@ -417,7 +417,7 @@ Partial Friend Class FrmControlFacturasPro
 
                     ' A return above zero means failure; the scanner's last error is appended to
                     ' MensajesError and shown at the end of the handler. Zero means success.
-                    If xScan.AdquirirLoteCertificarPaginaSeparadora(CUserFact.m_Configuracion.APartirDE, CUserFact.m_Configuracion.Certificado, M_Global.CntCrr, False, metadatos, ImagenesTIFF, CertificadoPDF, rutaTxt, mycontador.Contador) > 0 Then
+                    If xScan.AdquirirLoteCertificarPaginaSeparadora(CUserFact.m_Configuracion.APartirDE, CUserFact.m_Configuracion.Certificado, M_Global.CntCrr, False, metadatos, ImagenesTIFF, CertificadoPDF, dirArchivos, mycontador.Contador) > 0 Then
                         CUserFact.MensajesError = CUserFact.MensajesError & xScan.UltimoError() & vbCrLf
                     Else
                         If CertificadoPDF IsNot Nothing Then
@@ -443,9 +443,9 @@ Partial Friend Class FrmControlFacturasPro
                     xScan.PaginaSeparacionCodigoDeBarras = True
                     xScan.ConfiguracionSeparacionPorCodigoDeBarras = ObtenerConfiguracionCodigoDeBarras.Obtener
                     EstablecerConfiguracionFirmaVisible.Establecer(xScan)
-                    xScan.AdquirirLoteCodigoDeBarras(0, ImagenesTIFF, CertificadoPDF, CUserFact.m_Configuracion.Certificado, metadatos, rutaTxt, True)
+                    xScan.AdquirirLoteCodigoDeBarras(0, ImagenesTIFF, CertificadoPDF, CUserFact.m_Configuracion.Certificado, metadatos, dirArchivos, True)
                 Else
-                    If xScan.AdquirirLoteCertificar(CUserFact.m_Configuracion.APartirDE, CUserFact.m_Configuracion.Certificado, M_Global.CntCrr, False, metadatos, ImagenesTIFF, CertificadoPDF, rutaTxt, False) > 0 Then
+                    If xScan.AdquirirLoteCertificar(CUserFact.m_Configuracion.APartirDE, CUserFact.m_Configuracion.Certificado, M_Global.CntCrr, False, metadatos, ImagenesTIFF, CertificadoPDF, dirArchivos, False) > 0 Then
                         CUserFact.MensajesError = CUserFact.MensajesError & xScan.UltimoError() & vbCrLf
                     End If
                 End If
@@ -487,7 +487,7 @@ Partial Friend Class FrmControlFacturasPro
                             Exit Sub
                         End If
                     End If
-                    Dim resultadoTemp = xScan.AdquirirLotePaginaSeparadora(CUserFact.m_Configuracion.APartirDE, ImagenesTIFF, rutaTxt, mycontador.Contador)
+                    Dim resultadoTemp = xScan.AdquirirLotePaginaSeparadora(CUserFact.m_Configuracion.APartirDE, ImagenesTIFF, dirArchivos, mycontador.Contador)
                     ' Zero means success; only then is the counter advanced and logged.
                     If resultadoTemp = 0 Then
                         If CUserFact.m_Configuracion.ContadorSeparador = 1 Then
@@ -511,7 +511,7 @@ Partial Friend Class FrmControlFacturasPro
                     End If
 
                 Else
-                    If xScan.AdquirirLote(CUserFact.m_Configuracion.APartirDE, ImagenesTIFF, rutaTxt) > 0 Then
+                    If xScan.AdquirirLote(CUserFact.m_Configuracion.APartirDE, ImagenesTIFF, dirArchivos) > 0 Then
                         CUserFact.MensajesError = CUserFact.MensajesError & xScan.UltimoError() & vbCrLf
                     End If
                 End If
