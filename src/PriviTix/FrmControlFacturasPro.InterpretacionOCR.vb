@@ -464,38 +464,38 @@ Partial Class FrmControlFacturasPro
             Dim bRecargarCombo As Boolean = False
 
             bEditandoProveedor = True
-            Dim NuevoProveedor As FrmEdProveedores
+            Dim frmEdProv As FrmEdProveedores
             ' Accepted argument shapes: a non-empty String (a provider name, which also forces a
             ' combo reload), a CProveedor, a three-element array of name and two flags, or an
             ' array of provider and flag. Anything else, including Nothing, opens the editor
             ' empty.
             If TypeOf NuevoProv Is String AndAlso Not String.IsNullOrEmpty(CType(NuevoProv, String)) Then
                 bRecargarCombo = True
-                NuevoProveedor = New FrmEdProveedores(CType(NuevoProv, String), True)
+                frmEdProv = New FrmEdProveedores(CType(NuevoProv, String), True)
             ElseIf TypeOf NuevoProv Is CProveedor AndAlso Not NuevoProv Is Nothing Then
-                NuevoProveedor = New FrmEdProveedores(CType(NuevoProv, CProveedor), True)
+                frmEdProv = New FrmEdProveedores(CType(NuevoProv, CProveedor), True)
             ElseIf TypeOf NuevoProv Is System.Array AndAlso CType(NuevoProv, System.Array).Length = 3 AndAlso TypeOf (NuevoProv(0)) Is String Then
-                NuevoProveedor = New FrmEdProveedores(CStr(NuevoProv(0)), CBool(NuevoProv(1)), CBool(NuevoProv(2)))
+                frmEdProv = New FrmEdProveedores(CStr(NuevoProv(0)), CBool(NuevoProv(1)), CBool(NuevoProv(2)))
             ElseIf TypeOf NuevoProv Is System.Array Then
-                NuevoProveedor = New FrmEdProveedores(CType(NuevoProv(0), CProveedor), CBool(NuevoProv(1)))
+                frmEdProv = New FrmEdProveedores(CType(NuevoProv(0), CProveedor), CBool(NuevoProv(1)))
             Else
-                NuevoProveedor = New FrmEdProveedores(True)
+                frmEdProv = New FrmEdProveedores(True)
 
             End If
             Try
                 ' Application.Run throws InvalidOperationException when a message loop is already
                 ' running on this thread. In that case the editor is shown modally instead.
-                System.Windows.Forms.Application.Run(NuevoProveedor)
+                System.Windows.Forms.Application.Run(frmEdProv)
             Catch ex As InvalidOperationException
-                NuevoProveedor.ShowDialog()
+                frmEdProv.ShowDialog()
             Catch ex As Exception
                 Log(ex)
             End Try
 
-            If NuevoProveedor.bCambiosGuardados OrElse bRecargarCombo = True Then
+            If frmEdProv.bCambiosGuardados OrElse bRecargarCombo = True Then
                 _cargarProveedores_()
             End If
-            If NuevoProveedor.bVisualizacionNIFNombreCambiada Then
+            If frmEdProv.bVisualizacionNIFNombreCambiada Then
                 _cambiarTipoVisualizacionComboCuentasExplotacion_(False)
                 _cambiarTipoVisualizacionComboProveedores_(True)
             End If
@@ -503,12 +503,12 @@ Partial Class FrmControlFacturasPro
             bEditandoProveedor = False
             ' Choice of provider to select, in order: a different provider selected in the editor,
             ' then the last listed provider when the current one was deleted.
-            If NuevoProveedor.cmbProveedores.SelectedItem IsNot Nothing AndAlso CType(NuevoProveedor.cmbProveedores.SelectedItem, CProveedor) IsNot Proveedor Then
-                ponerProveedor(CType(NuevoProveedor.cmbProveedores.SelectedItem, CProveedor))
-            ElseIf NuevoProveedor.bCambiosGuardados AndAlso NuevoProveedor.cmbProveedores.Items.Count > 0 AndAlso (Proveedor IsNot Nothing AndAlso NuevoProveedor.proveliminados.Contains(Proveedor.NIF)) Then
-                ponerProveedor(CType(NuevoProveedor.cmbProveedores.Items(NuevoProveedor.cmbProveedores.Items.Count - 1), CProveedor))
-            ElseIf NuevoProveedor.bCambiosGuardados AndAlso NuevoProveedor.cmbProveedoresNombre.SelectedItem IsNot Nothing Then
-                ponerProveedor(DirectCast(NuevoProveedor.cmbProveedoresNombre.SelectedItem, ItemEmpresa).Empresa)
+            If frmEdProv.cmbProveedores.SelectedItem IsNot Nothing AndAlso CType(frmEdProv.cmbProveedores.SelectedItem, CProveedor) IsNot Proveedor Then
+                ponerProveedor(CType(frmEdProv.cmbProveedores.SelectedItem, CProveedor))
+            ElseIf frmEdProv.bCambiosGuardados AndAlso frmEdProv.cmbProveedores.Items.Count > 0 AndAlso (Proveedor IsNot Nothing AndAlso frmEdProv.proveliminados.Contains(Proveedor.NIF)) Then
+                ponerProveedor(CType(frmEdProv.cmbProveedores.Items(frmEdProv.cmbProveedores.Items.Count - 1), CProveedor))
+            ElseIf frmEdProv.bCambiosGuardados AndAlso frmEdProv.cmbProveedoresNombre.SelectedItem IsNot Nothing Then
+                ponerProveedor(DirectCast(frmEdProv.cmbProveedoresNombre.SelectedItem, ItemEmpresa).Empresa)
             End If
 
         Catch ex As Exception
