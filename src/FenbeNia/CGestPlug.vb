@@ -784,16 +784,13 @@ Imports System.Reflection
             End If
             num += 1
         Next
-        ' Both "all" tests compare against num - 1, not num. With 3 connectors, 6 is returned when
-        ' exactly 2 report failure, and 3 failures give -3. A single failing connector also gives
-        ' -3.
-        If num > 1 AndAlso nFallos = num - 1 Then  'Fracasada la función en todos los casos
+        If num > 0 AndAlso nFallos = num Then  'Fracasada la función en todos los casos
             m_UltimaExcepcion = Excepciones(6)
             Return 6
         ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             m_UltimaExcepcion = Advertencias(3)
             Return -3
-        ElseIf num > 1 AndAlso nAvisos = num - 1 Then 'Ejecutada pero con mensaje de error en todos los casos
+        ElseIf num > 0 AndAlso nAvisos = num Then 'Ejecutada pero con mensaje de error en todos los casos
             m_UltimaExcepcion = Advertencias(4)
             Return -4
         ElseIf nAvisos > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
@@ -848,11 +845,11 @@ Imports System.Reflection
             End If
             num += 1
         Next
-        If num > 1 AndAlso nFallos = num - 1 Then  'Fracasada la función en todos los casos
+        If num > 0 AndAlso nFallos = num Then  'Fracasada la función en todos los casos
             Return 7
         ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             Return -3
-        ElseIf num > 1 AndAlso nAvisos = num - 1 Then 'Ejecutada pero con mensaje de error en todos los casos
+        ElseIf num > 0 AndAlso nAvisos = num Then 'Ejecutada pero con mensaje de error en todos los casos
             Return -4
         ElseIf nAvisos > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
             Return -5
@@ -948,11 +945,11 @@ Imports System.Reflection
             End If
             num += 1
         Next
-        If num > 1 AndAlso nFallos = num - 1 Then  'Fracasada la función en todos los casos
+        If num > 0 AndAlso nFallos = num Then  'Fracasada la función en todos los casos
             Return 7
         ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             Return -3
-        ElseIf num > 1 AndAlso nAvisos = num - 1 Then 'Ejecutada pero con mensaje de error en todos los casos
+        ElseIf num > 0 AndAlso nAvisos = num Then 'Ejecutada pero con mensaje de error en todos los casos
             Return -4
         ElseIf nAvisos > 0 Then   'Ejecutada pero con mensaje de error en al menos un caso
             Return -5

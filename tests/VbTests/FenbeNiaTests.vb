@@ -142,8 +142,19 @@ Public Class FenbeNiaTests
         Assert.Equal(-6, gestor.LoginUsuario("DESCONOCIDO"))
         gestor.AddConector(CopiaConector())
         Assert.Equal(0, gestor.LoginUsuario("DESCONOCIDO"))
-        Assert.Equal(-3, gestor.CargarDocumento(doc))
+        Assert.Equal(6, gestor.CargarDocumento(doc))
         Assert.Equal("0", gestor.ResultadoUltimoDocEnviado().SelectSingleNode("CONECTORES/CONECTOR").Attributes("exito").Value)
+    End Sub
+
+    <Fact>
+    Public Sub CargarDocumento_FallidoEnTodosLosConectoresDevuelve6()
+        Dim gestor As CGestPlug = GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
+        Dim doc As String = IO.Path.Combine(CarpetaTemporal(), "F001.pdf")
+        IO.File.WriteAllText(doc, "factura")
+        Assert.Equal(0, gestor.AddConector(CopiaConector()))
+        Assert.Equal(0, gestor.AddConector(CopiaConector()))
+        Assert.Equal(0, gestor.LoginUsuario("DESCONOCIDO"))
+        Assert.Equal(6, gestor.CargarDocumento(doc))
     End Sub
 
     <Fact>
