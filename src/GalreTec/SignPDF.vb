@@ -1945,7 +1945,8 @@ Public Class SignPdf
 
                     obmezaUseSignLibForPDF.metadatosObligatorios = Me.metadatosObligatoriosHomologacionDigiFactIn
                     ntnUsePdfNet.sRutaFijaMetadatos = Me.sRutaFijaMetadatos
-                    If obmezaUseSignLibForPDF.SetMetadata(pdfstream, opt.Password, opt.Metadatos, opt.MetadatosENI, "", Me.sRutaFijaMetadatos, arrayMetadatos, Nothing) Is Nothing Then
+                    pdfstream = obmezaUseSignLibForPDF.SetMetadata(pdfstream, opt.Password, opt.Metadatos, opt.MetadatosENI, "", Me.sRutaFijaMetadatos, arrayMetadatos, Nothing)
+                    If pdfstream Is Nothing Then
                         Return New RespuestaArchivoFirmado With {.Id = 501, .Error = "Error al introducir los metadatatos", .IdError = 4}
                     End If
 

@@ -146,4 +146,23 @@ Public Class GalreTecTests
         Assert.True(File.Exists(origen))
         Assert.Equal(2, New PdfReader(origen).NumberOfPages)
     End Sub
+
+    <Fact>
+    Public Sub SignPDF_ConOpcionesYMetadatos_ElFirmadoLlevaLosMetadatos()
+        Dim ini = Path.Combine(_dir, "Metadatos.ini")
+        File.WriteAllText(ini, "[Firma]" & vbCrLf & "RazonFirma=Pruebas" & vbCrLf)
+        RalraNix.ntnUsePdfNet.sRutaFijaMetadatos = ini
+        Dim sign = Validado(New SignPdf())
+        sign.CarpetaBase = _dir
+        sign.sRutaFijaMetadatos = ini
+
+        Dim respuesta = sign.SignPDF(New OpcionesFirmaDocumentos.Atributos With {.ExtensionArchivoOrigen = "pdf", .NombreDoc = "conmetadatos", .Metadatos = True,
+            .NumSerieCertificado = CrearPfx(Path.Combine(_dir, "c.pfx"), ""), .Archivo = File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "doc.pdf")))})
+        RalraNix.ntnUsePdfNet.sRutaFijaMetadatos = ""
+
+        Assert.Equal(200, respuesta.Id)
+        Dim firmado = Path.Combine(_dir, "conmetadatos.pdf")
+        Assert.Equal(1, FirmasValidas(firmado))
+        Assert.True(New PdfReader(firmado).Info.ContainsKey("Referencia de Homologacion"))
+    End Sub
 End Class
