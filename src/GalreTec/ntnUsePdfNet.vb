@@ -61,10 +61,12 @@ Public Module ntnUsePdfNet
             ElseIf start Then
                 ' A blank line or the next section header ends the collection.
                 If Trim(l) <> "" AndAlso Mid(l, 1, 1) <> "[" Then
-                    ' Splits at the first "=" only, so values may contain "=".
+                    ' Splits at the first "=" only, so values may contain "=". A line without "=" is skipped.
                     Dim semiparsed As String() = Strings.Split(l, "=", 2)
-                    aList.Add(semiparsed(0))
-                    aList.Add(semiparsed(1))
+                    If semiparsed.Length = 2 Then
+                        aList.Add(semiparsed(0))
+                        aList.Add(semiparsed(1))
+                    End If
                 Else : start = False ' Si la línea existe pero es \r\n dejamos de coger más datos.
                 End If
             End If

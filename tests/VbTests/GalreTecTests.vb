@@ -165,4 +165,12 @@ Public Class GalreTecTests
         Assert.Equal(1, FirmasValidas(firmado))
         Assert.True(New PdfReader(firmado).Info.ContainsKey("Referencia de Homologacion"))
     End Sub
+
+    <Fact>
+    Public Sub IniDeMetadatos_UnaLineaSinIgualNoCortaLaLectura()
+        Dim ini = Path.Combine(_dir, "m.ini")
+        File.WriteAllText(ini, "[Firma]" & vbCrLf & "; comentario" & vbCrLf & "RazonFirma=Pruebas" & vbCrLf)
+
+        Assert.Equal(New String() {"RazonFirma", "Pruebas"}, RalraNix.ntnUsePdfNet.ObtenerClavesValoresSeccionIni(ini, "Firma").ToArray())
+    End Sub
 End Class
