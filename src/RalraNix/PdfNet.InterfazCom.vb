@@ -650,12 +650,11 @@ Partial Public Class PdfNet
                             Try
 
                                 ' Using System.Drawing Design assembly to get the image from the byte[] array
-                                Using streamBytes As New MemoryStream(rawBytes)
-                                    streamBytes.Position = 0
-                                    Dim imagen As System.Drawing.Image = System.Drawing.Image.FromStream(streamBytes)
-                                    extractedImages.Add(imagen)
-
-                                End Using
+                                ' The stream stays open: GDI+ reads the image from it for as long as the image is used.
+                                Dim streamBytes As New MemoryStream(rawBytes)
+                                streamBytes.Position = 0
+                                Dim imagen As System.Drawing.Image = System.Drawing.Image.FromStream(streamBytes)
+                                extractedImages.Add(imagen)
 
                             Catch
                                 Continue For
