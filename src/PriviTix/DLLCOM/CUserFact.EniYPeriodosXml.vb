@@ -232,10 +232,12 @@ Namespace DLLCOM
                     enSeccion = True
                 ElseIf enSeccion AndAlso Trim(linea) <> "" AndAlso Mid(linea, 1, 1) <> "[" Then
                     ' The split is limited to two parts, so a value may contain "=". A line
-                    ' without "=" makes partes(1) throw.
+                    ' without "=" is skipped.
                     Dim partes() As String = Split(linea, "=", 2)
-                    clavesValores.Add(partes(0))
-                    clavesValores.Add(partes(1))
+                    If partes.Length = 2 Then
+                        clavesValores.Add(partes(0))
+                        clavesValores.Add(partes(1))
+                    End If
                 Else
                     ' A blank line also lands here, so the first blank line ends the section.
                     enSeccion = False
