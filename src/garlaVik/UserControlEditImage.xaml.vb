@@ -611,7 +611,7 @@ Public Class UserControlEditImage
             MessageBox.Show("No tiene zonas Seleccionadas para borrar")
             Exit Sub
         Else
-            inkCanvas.GetSelectedStrokes.Clear()
+            inkCanvas.Strokes.Remove(inkCanvas.GetSelectedStrokes)
 
         End If
     End Sub
