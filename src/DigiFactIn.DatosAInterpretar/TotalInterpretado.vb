@@ -210,21 +210,17 @@ Public Class TotalInterpretado
     Private Function CorregirMoneda(ByVal dato As String) As String
         dato = dato.Replace("$", "")
         dato = dato.Replace("€", "")
+        dato = dato.Replace("Euros", "")
+        dato = dato.Replace("Euro", "")
         dato = dato.Replace("Eur", "")
 
-        dato = dato.Replace("Euro", "")
-        dato = dato.Replace("Euros", "")
         dato = dato.Replace("euros", "")
-
+        dato = dato.Replace("euro", "")
         dato = dato.Replace("eur", "")
 
-        dato = dato.Replace("euro", "")
-
-
-
-        dato = dato.Replace("EUR", "")
-        dato = dato.Replace("EURO", "")
         dato = dato.Replace("EUROS", "")
+        dato = dato.Replace("EURO", "")
+        dato = dato.Replace("EUR", "")
         If String.IsNullOrEmpty(dato) = False AndAlso dato.Length > 1 Then
             If dato.ToUpper.EndsWith("E") OrElse dato.EndsWith("G") OrElse dato.ToUpper.EndsWith("I") Then
                 dato = dato.Substring(0, dato.Length - 1)

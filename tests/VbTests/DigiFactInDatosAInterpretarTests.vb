@@ -62,4 +62,10 @@ Public Class DigiFactInDatosAInterpretarTests
         Assert.Contains("1234", d.OtrasFacturas.Cast(Of String))
         Assert.Contains("2024", d.OtrasFacturas.Cast(Of String))
     End Sub
+
+    <Fact>
+    Public Sub Amounts_SplitNumberEndingInTheCurrencyWordIsRepaired()
+        Dim d = Interpretar(New DatosInterpretados, "TOTAL 1 234 56Euros")
+        Assert.Contains(1234.56R, d.Numeros.Cast(Of Double))
+    End Sub
 End Class
