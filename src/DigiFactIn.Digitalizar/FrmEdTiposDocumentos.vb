@@ -1,6 +1,6 @@
 Public Class FrmEdTiposDocumentos
     ''' <summary>
-    ''' Late-bound. Types added here go into this collection at once; Cancelar does not remove them.
+    ''' Late-bound. Types added or deleted here change this collection at once; Cancelar does not undo them.
     ''' </summary>
     Public TiposDocumentos
 
@@ -51,7 +51,8 @@ Public Class FrmEdTiposDocumentos
 
     Private Sub btnEliminar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If lstBTiposDocumentos.SelectedItem IsNot Nothing Then
-            If MessageBox.Show("Se va a eliminar un tipo de documento" & vbNewLine & "¿Está seguro que desea eliminar """ & lstBTiposDocumentos.SelectedItem & """?", "Eliminar Tipo de Documento", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.OK Then
+            If MessageBox.Show("Se va a eliminar un tipo de documento" & vbNewLine & "¿Está seguro que desea eliminar """ & lstBTiposDocumentos.SelectedItem.ToString & """?", "Eliminar Tipo de Documento", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.OK Then
+                TiposDocumentos.Remove(lstBTiposDocumentos.SelectedItem)
                 lstBTiposDocumentos.Items.Remove(lstBTiposDocumentos.SelectedItem)
             End If
         End If

@@ -109,4 +109,19 @@ Public Class DigiFactInDigitalizarTests
         Assert.NotSame(anterior, Global.DigiFactIn.Digitalizar.EsperaPlain.i)
         Assert.True(Global.DigiFactIn.Digitalizar.EsperaPlain.i.IsDisposed)
     End Sub
+
+    <Fact>
+    Public Sub EdTiposDocumentos_ElTipoEliminadoSaleDeLaColeccionDevuelta()
+        Dim tipos As New ColTiposDocumentos
+        tipos.Add(New CTipoDocumento("Albarán"))
+        tipos.Add(New CTipoDocumento("Pedido"))
+        Using frm As New Global.DigiFactIn.Digitalizar.FrmEdTiposDocumentos(tipos)
+            frm.lstBTiposDocumentos.SelectedItem = tipos.item("Pedido")
+            ' The user deletes the selected type and answers OK to the confirmation; the form returns its collection on OK.
+            PriviTixProcesoTests.Responder(Of Form)(Sub(d) d.DialogResult = DialogResult.OK)
+            GetType(Global.DigiFactIn.Digitalizar.FrmEdTiposDocumentos).GetMethod("btnEliminar_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {frm, EventArgs.Empty})
+            Assert.Equal(1, frm.lstBTiposDocumentos.Items.Count)
+            Assert.Equal(New String() {"Albarán"}, CType(frm.TiposDocumentos, ColTiposDocumentos).Select(Function(x) x.Tipo).ToArray())
+        End Using
+    End Sub
 End Class
