@@ -228,6 +228,15 @@ Public Class PriviTixConfiguracionTests
     End Sub
 
     <Fact>
+    Public Sub Opciones_ClaveDocDigitizer_SeGuardaCifradaYSeLeeEnElSiguienteInicio()
+        Sesion()
+        ConOpciones(Sub(frm) frm.txtKeyDocDigitizer.Text = "clave-docdigitizer", Function(f) False)
+
+        Assert.DoesNotContain("clave-docdigitizer", File.ReadAllText(M_Utilidades.ObtenerArchivoConfiguracion())) ' kept encrypted, as the OCR keys
+        Assert.Equal("clave-docdigitizer", New CConfiguracion().DocDigitizerPass)
+    End Sub
+
+    <Fact>
     Public Sub Opciones_FuenteDeHora_SelladoDeTiempoYRoa()
         ' ROA (hora.roa.es in the code) is asked through 004's NTPClient, which the tests' App.config (ServidorNTP,
         ' PuertoNTP) points at the SNTP stand-in started here.

@@ -279,7 +279,12 @@ Partial Public Class CConfiguracion
                             Case C_DOCDIGITIZER_URL
                                 m_DocDigitizerUrl = Atributo.Value
                             Case C_DOCDIGITIZER_PASS
-                                m_DocDigitizerPass = Atributo.Value
+                                ' Stored encrypted, as the OCR keys; a key saved in plain text before is read as it is.
+                                Try
+                                    m_DocDigitizerPass = M_Encriptar.Decriptar(Atributo.Value, "")
+                                Catch
+                                    m_DocDigitizerPass = Atributo.Value
+                                End Try
                             Case C_DOCDIGITIZER_CONCEPTOS
                                 m_DocDigitizerConceptos = Val(Atributo.Value)
                             Case C_PDFENCRIPTAR

@@ -279,7 +279,7 @@ Partial Public Class CConfiguracion
 
         XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_DOCDIGITIZER).Value = CStr(DocDigitizer)
         XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_DOCDIGITIZER_URL).Value = DocDigitizerUrl
-        XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_DOCDIGITIZER_PASS).Value = DocDigitizerPass
+        XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_DOCDIGITIZER_PASS).Value = M_Encriptar.Encriptar(If(DocDigitizerPass, ""), "")
         XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_DOCDIGITIZER_CONCEPTOS).Value = DocDigitizerConceptos
 
         XmlDoc.DocumentElement(C_OPCIONES).Attributes(C_CERTIFICADO).Value = Certificado
