@@ -453,8 +453,12 @@ Partial Module M_Global
                 For Each xNodo As XmlNode In xNl
                     ' Paths are trimmed and compared case-insensitively, so "C:\A.pfx " and
                     ' "c:\a.pfx" count as the same accepted certificate. An entry without a RUTA
-                    ' child throws, and the method returns False.
-                    If xNodo("RUTA").InnerText.Trim().ToLower = rutaCertificado.Trim().ToLower Then
+                    ' child throws, and the method returns False. The entry counts only when its
+                    ' Code is the one AceptaCertificado gives the i-th entry on this computer and
+                    ' its signature verifies; an entry without Code or signature throws as well.
+                    If xNodo("RUTA").InnerText.Trim().ToLower = rutaCertificado.Trim().ToLower AndAlso
+                        xNodo.Attributes("Code").Value = GartaRia.CalcularValoresHash.HashString_Str(My.Resources.datafile.Split(vbCrLf)(i Mod 45) & My.Computer.Name & My.Computer.Info.OSFullName, GartaRia.CalcularValoresHash.Algorithm.SHA1) AndAlso
+                        VerificarXML(oXDoc, xNodo.Attributes("Id").Value, Nothing) Then
                         Return True
                     End If
                     i += 1
