@@ -26,8 +26,7 @@ namespace ObdeMex
         }
         /// <summary>
         /// Returns the first indirect image XObject found on the page. The search follows forms and
-        /// groups, but it returns whatever the first such entry yields, even null, without checking
-        /// later entries.
+        /// groups; one that holds no image lets the search go on with the later entries.
         /// </summary>
         private PdfObject FindImageInPDFDictionary(PdfDictionary pg)
         {
@@ -35,6 +34,7 @@ namespace ObdeMex
             // a null check.
             PdfDictionary res = (PdfDictionary)PdfReader.GetPdfObject(pg.Get(PdfName.Resources));
             PdfDictionary xobj = (PdfDictionary)PdfReader.GetPdfObject(res.Get(PdfName.Xobject));
+            PdfObject hallado;
             if (xobj != null)
             {
                 foreach (PdfName name in xobj.Keys)
@@ -51,10 +51,10 @@ namespace ObdeMex
                         {
                             return obj;
                         }
-                        else if (PdfName.Form.Equals(type))
-                            return FindImageInPDFDictionary(tg);
-                        else if (PdfName.Group.Equals(type))
-                            return FindImageInPDFDictionary(tg);
+                        else if (PdfName.Form.Equals(type) && (hallado = FindImageInPDFDictionary(tg)) != null)
+                            return hallado;
+                        else if (PdfName.Group.Equals(type) && (hallado = FindImageInPDFDictionary(tg)) != null)
+                            return hallado;
                     }
                 }
             }

@@ -49,6 +49,36 @@ public class ObdeMexTests
     }
 
     [Fact]
+    public void GetDataFromPDF_ImageAfterAFormWithoutImage()
+    {
+        var jpeg = new MemoryStream();
+        using (var bmp = new Bitmap(300, 150))
+        {
+            using (var g = Graphics.FromImage(bmp)) g.Clear(Color.White);
+            bmp.Save(jpeg, ImageFormat.Jpeg);
+        }
+        var ms = new MemoryStream();
+        var doc = new iTextSharp.text.Document(new iTextSharp.text.Rectangle(144, 72), 0, 0, 0, 0);
+        var writer = PdfWriter.GetInstance(doc, ms);
+        doc.Open();
+        // A form XObject with a line only, placed on the page before the image.
+        var marco = writer.DirectContent.CreateTemplate(144, 72);
+        marco.MoveTo(0, 0);
+        marco.LineTo(144, 72);
+        marco.Stroke();
+        writer.DirectContent.AddTemplate(marco, 0, 0);
+        var imagen = iTextSharp.text.Image.GetInstance(jpeg.ToArray());
+        imagen.ScaleAbsolute(144, 72);
+        doc.Add(imagen);
+        doc.Close();
+
+        var datos = new Helpers().GetDataFromPDF(ms.ToArray(), "");
+
+        Assert.Null(datos.MsgError);
+        Assert.Equal(150, datos.DPI);
+    }
+
+    [Fact]
     public void GetDataFromPDF_ErrorWhenThereIsNoImageOrFile()
     {
         var ms = new MemoryStream();
