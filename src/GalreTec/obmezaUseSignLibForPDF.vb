@@ -54,6 +54,7 @@ Public Module obmezaUseSignLibForPDF
     Private Function FindImageInPDFDictionary(ByVal pg As PdfDictionary) As PdfObject
         Dim res As PdfDictionary = DirectCast(PdfReader.GetPdfObject(pg.Get(PdfName.RESOURCES)), PdfDictionary)
         Dim xobj As PdfDictionary = DirectCast(PdfReader.GetPdfObject(res.Get(PdfName.XOBJECT)), PdfDictionary)
+        Dim hallado As PdfObject
         If xobj IsNot Nothing Then
             For Each name As PdfName In xobj.Keys
                 Dim obj As PdfObject = xobj.Get(name)
@@ -65,12 +66,14 @@ Public Module obmezaUseSignLibForPDF
                         Return obj
                     Else
                         If PdfName.FORM.Equals(subtype) Then
-                            ' The first form or group XObject ends the search of this dictionary,
-                            ' and its result is returned even when it is Nothing.
-                            Return FindImageInPDFDictionary(tg)
+                            ' A form or group XObject without an image lets the search go on
+                            ' with the later entries of this dictionary.
+                            hallado = FindImageInPDFDictionary(tg)
+                            If hallado IsNot Nothing Then Return hallado
                         Else
                             If PdfName.GROUP.Equals(subtype) Then
-                                Return FindImageInPDFDictionary(tg)
+                                hallado = FindImageInPDFDictionary(tg)
+                                If hallado IsNot Nothing Then Return hallado
                             End If
                         End If
                     End If
