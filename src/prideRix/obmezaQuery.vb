@@ -424,7 +424,7 @@ Public Class obmezaQuery
     Public Function FindFirstWordRectangle(spalabra As String, Ultima As Boolean) As Rectangle
         Try
             Dim lst As List(Of Rectangle) = FindListWordRectangle(spalabra)
-            ' FindListWordRectangle sets IsResultOK only on a match and never clears it. With no
+            ' FindListWordRectangle clears IsResultOK and sets it only on a match. With no
             ' match, FirstOrDefault and LastOrDefault give an empty Rectangle, the same as the
             ' fallback below.
             If IsResultOK Then
@@ -443,6 +443,7 @@ Public Class obmezaQuery
     Public Function FindListWordRectangle(spalabra As String) As List(Of Rectangle)
         Dim result As New List(Of Rectangle)
         Try
+            IsResultOK = False
             For Each page As Pagina In _ResultadoDatos.FormRecognizerJsonPaginas
                 For Each palabra As Pagina.Word In page.Words
                     Dim rectpalabra As Rectangle = createRectFromListBounding(palabra.BoundingPolygon)

@@ -52,6 +52,15 @@ Public Class prideRixTests
     End Sub
 
     <Fact>
+    Public Sub FindFirstWordRectangle_AbsentWordAfterAFoundOne_Fails()
+        Dim q As New obmezaQuery(Analizar())
+        q.FindFirstWordRectangle("B12345678", False)
+        Assert.True(q.IsResultOK)
+        Assert.Equal(Rectangle.Empty, q.FindFirstWordRectangle("AUSENTE", False))
+        Assert.False(q.IsResultOK)
+    End Sub
+
+    <Fact>
     Public Sub EmptyModel_FailsWithMessage()
         Dim q As New obmezaQuery(New ObmezaFormRecognizerModel())
         Assert.Null(q.TodasLosParrafos())
