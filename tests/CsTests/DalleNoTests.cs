@@ -39,7 +39,7 @@ namespace CsTests
             Assert.Equal("2024/0153", xml.SelectSingleNode("//FACTURA/NUMEROFACTURA").InnerText);
             Assert.Equal("1210.00", xml.SelectSingleNode("//FACTURA/TOTAL").InnerText);
             Assert.Equal("21", xml.SelectSingleNode("//FACTURA/REGISTROIVA/TIPOIVA").InnerText);
-            Assert.StartsWith("2024-03-15", xml.SelectSingleNode("//FACTURA/FECHA/Value").InnerText);
+            Assert.StartsWith("2024-03-15", xml.SelectSingleNode("//FACTURA/FECHA").InnerText);
             Assert.Equal($"{DateTime.Now.Year}-{DateTime.Now.Month}", xml.SelectSingleNode("//CABECERA/PERIODO").InnerText);
 
             var revisados = (List<Document>)com.GetReviewedDocuments(DateTime.Now.AddHours(-1)).Result;
@@ -48,6 +48,14 @@ namespace CsTests
             // Each call closes its connection: none is left open for the stand-in's shutdown to answer unread.
             Assert.DoesNotContain(File.ReadAllLines("/proc/net/tcp").Select(l => l.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)),
                 c => c[2].EndsWith(":" + new Uri(url).Port.ToString("X4")) && c[3] == "01");
+        }
+
+        [Fact]
+        public void InvoiceXml_DateIsTheFechaText()
+        {
+            const string texto = "<XMLFACTURA><FACTURA><FECHA tipointroduccion=\"1\">2024-03-15</FECHA><TOTAL tipointroduccion=\"1\">1210.00</TOTAL></FACTURA></XMLFACTURA>";
+            var factura = (XMLFACTURA)new XmlSerializer(typeof(XMLFACTURA)).Deserialize(new StringReader(texto));
+            Assert.Equal(new DateTime(2024, 3, 15), factura.FACTURA.FECHA.Value);
         }
 
         [Fact]

@@ -465,8 +465,8 @@ namespace CalteNix.DigifactinModels
         private System.Int32 tipointroduccionField;
 
         /// <summary>
-        /// Nullable, so an unset date can stay null, but it is written as a child element rather
-        /// than as text.
+        /// Nullable, so an unset date can stay null; it is written as the element's text through
+        /// Texto, because XmlText cannot take a nullable value.
         /// </summary>
         private System.Nullable<System.DateTime> valueField;
 
@@ -485,6 +485,7 @@ namespace CalteNix.DigifactinModels
         }
 
         /// <remarks/>
+        [System.Xml.Serialization.XmlIgnoreAttribute()]
         public System.Nullable<System.DateTime> Value
         {
             get
@@ -494,6 +495,22 @@ namespace CalteNix.DigifactinModels
             set
             {
                 this.valueField = value;
+            }
+        }
+
+        /// <summary>
+        /// The date as the element's text, like the sibling elements; empty when Value is null.
+        /// </summary>
+        [System.Xml.Serialization.XmlTextAttribute()]
+        public string Texto
+        {
+            get
+            {
+                return this.valueField.HasValue ? System.Xml.XmlConvert.ToString(this.valueField.Value, System.Xml.XmlDateTimeSerializationMode.RoundtripKind) : null;
+            }
+            set
+            {
+                this.valueField = string.IsNullOrEmpty(value) ? (System.DateTime?)null : System.Xml.XmlConvert.ToDateTime(value, System.Xml.XmlDateTimeSerializationMode.RoundtripKind);
             }
         }
     }
