@@ -128,6 +128,7 @@ namespace Lorvivex.DigiFactIn.HotFolder.Config.Utilidades
             // Throws if the file is missing; the stream stays open if deserialization fails.
             System.IO.FileStream fs = new System.IO.FileStream(fileName, System.IO.FileMode.Open);
             System.Runtime.Serialization.Formatters.Binary.BinaryFormatter formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+            formatter.Binder = new TiposPropiosBinder();
             T result = (T)formatter.Deserialize(fs);
             fs.Close();
             return result;
@@ -136,6 +137,7 @@ namespace Lorvivex.DigiFactIn.HotFolder.Config.Utilidades
         public T BinaryDeserializeFromByteArray<T>(byte[] data)
         {
             System.Runtime.Serialization.Formatters.Binary.BinaryFormatter formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+            formatter.Binder = new TiposPropiosBinder();
             System.IO.MemoryStream Stream = new System.IO.MemoryStream(data);
             T result = (T)formatter.Deserialize(Stream);
             Stream.Close();
@@ -148,7 +150,33 @@ namespace Lorvivex.DigiFactIn.HotFolder.Config.Utilidades
         public T BinaryDeserializeFromStream<T>(System.IO.Stream fs)
         {
             System.Runtime.Serialization.Formatters.Binary.BinaryFormatter formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+            formatter.Binder = new TiposPropiosBinder();
             return Conversions.ToGenericParameter<T>(formatter.Deserialize(fs));
+        }
+
+        /// <summary>
+        /// Lets the binary reader build only this assembly's own types, with the strings,
+        /// primitives, lists and arrays their fields hold; any other type in the data throws.
+        /// </summary>
+        private sealed class TiposPropiosBinder : System.Runtime.Serialization.SerializationBinder
+        {
+            public override Type BindToType(string assemblyName, string typeName)
+            {
+                string nombre = new System.Reflection.AssemblyName(assemblyName).Name;
+                Type tipo = nombre == typeof(Serializer).Assembly.GetName().Name || nombre == typeof(string).Assembly.GetName().Name ? Type.GetType(typeName + ", " + assemblyName) : null;
+                if (tipo == null || !EsPropio(tipo))
+                    throw new System.Runtime.Serialization.SerializationException("Tipo no permitido: " + typeName);
+                return tipo;
+            }
+
+            private static bool EsPropio(Type tipo)
+            {
+                if (tipo.IsArray)
+                    return EsPropio(tipo.GetElementType());
+                if (tipo.IsGenericType)
+                    return tipo.GetGenericTypeDefinition() == typeof(System.Collections.Generic.List<>) && Array.TrueForAll(tipo.GetGenericArguments(), EsPropio);
+                return tipo.Assembly == typeof(Serializer).Assembly || tipo.IsPrimitive || tipo == typeof(string);
+            }
         }
     }
 }
