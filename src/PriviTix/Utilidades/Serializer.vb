@@ -104,6 +104,7 @@ Friend Class Serializer
         Dim fs As Object = New FileStream(fileName, FileMode.Open)
         Dim bf As Object = New BinaryFormatter
         Dim ret As Object
+        bf.Binder = New TiposPropiosBinder()
 
         Try
             ret = CType(bf.Deserialize(fs), T)
@@ -121,6 +122,7 @@ Friend Class Serializer
         Dim bf As Object
 
         bf = New BinaryFormatter
+        bf.Binder = New TiposPropiosBinder()
         ms = New MemoryStream(data)
         ret = CType(bf.Deserialize(ms), T)
 
@@ -132,8 +134,32 @@ Friend Class Serializer
     Public Function BinaryDeserializeFromStream(Of T)(ByVal fs As Stream) As T Implements ISerializer.BinaryDeserializeFromStream
 
         Dim bf As Object = New BinaryFormatter
+        bf.Binder = New TiposPropiosBinder()
         Return bf.Deserialize(fs)
     End Function
+
+    ''' <summary>
+    ''' Lets the binary reader build only this assembly's own types, with the strings, primitives,
+    ''' lists and arrays their fields hold; any other type in the data throws.
+    ''' </summary>
+    Private NotInheritable Class TiposPropiosBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim nombre As String = New System.Reflection.AssemblyName(assemblyName).Name
+            Dim tipo As Type = If(nombre = GetType(Serializer).Assembly.GetName().Name OrElse nombre = GetType(String).Assembly.GetName().Name, Type.GetType(typeName & ", " & assemblyName), Nothing)
+            If tipo Is Nothing OrElse Not EsPropio(tipo) Then
+                Throw New System.Runtime.Serialization.SerializationException("Tipo no permitido: " & typeName)
+            End If
+            Return tipo
+        End Function
+
+        Private Shared Function EsPropio(ByVal tipo As Type) As Boolean
+            If tipo.IsArray Then Return EsPropio(tipo.GetElementType())
+            If tipo.IsGenericType Then Return tipo.GetGenericTypeDefinition() Is GetType(List(Of )) AndAlso Array.TrueForAll(tipo.GetGenericArguments(), AddressOf EsPropio)
+            Return tipo.Assembly Is GetType(Serializer).Assembly OrElse tipo.IsPrimitive OrElse tipo Is GetType(String)
+        End Function
+    End Class
 #End Region
 
 End Class
