@@ -272,8 +272,8 @@ Partial Public Class PdfNet
                         End If
                         If usarServicioSelladoTiempo Then
                             Dim pfxTsp As Org.BouncyCastle.Pkcs.Pkcs12Store = CrearPkcs12Store()
-                            Dim nombreCertificado = chain(ultimoCertficado).SubjectDN.ToString()   ' la última entrada es el principal
-                            Dim certEntry As New Org.BouncyCastle.Pkcs.X509CertificateEntry(chain(ultimoCertficado))
+                            Dim nombreCertificado = chain(0).SubjectDN.ToString()   ' la primera entrada es la del firmante
+                            Dim certEntry As New Org.BouncyCastle.Pkcs.X509CertificateEntry(chain(0))
                             pfxTsp.SetCertificateEntry(nombreCertificado, certEntry)
                             pfxTsp.SetKeyEntry(nombreCertificado, New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(pk), {certEntry})
                             Dim random = New Org.BouncyCastle.Security.SecureRandom()

@@ -14,23 +14,29 @@ Friend Module PruebasPdf
         Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "pdf_" & Guid.NewGuid().ToString("N"))).FullName
     End Function
 
-    Friend Function CrearPfx(ruta As String, password As String) As String
+    ''' <param name="conEmisor">The signer's certificate is issued by a test authority, and the file holds both.</param>
+    Friend Function CrearPfx(ruta As String, password As String, Optional conEmisor As Boolean = False) As String
         Dim claves As New Org.BouncyCastle.Crypto.Generators.RsaKeyPairGenerator()
         claves.Init(New Org.BouncyCastle.Crypto.KeyGenerationParameters(New Org.BouncyCastle.Security.SecureRandom(), 2048))
         Dim par = claves.GenerateKeyPair()
+        Dim emisor = If(conEmisor, claves.GenerateKeyPair(), par)
         Dim nombre As New Org.BouncyCastle.Asn1.X509.X509Name("CN=Firmante de Pruebas,O=Lorvivex")
-        Dim gen As New Org.BouncyCastle.X509.X509V3CertificateGenerator()
-        gen.SetSerialNumber(Org.BouncyCastle.Math.BigInteger.ValueOf(Date.Now.Ticks))
-        gen.SetIssuerDN(nombre)
-        gen.SetSubjectDN(nombre)
-        gen.SetNotBefore(Date.UtcNow.AddDays(-1))
-        gen.SetNotAfter(Date.UtcNow.AddYears(1))
-        gen.SetPublicKey(par.Public)
-        Dim cert = gen.Generate(New Org.BouncyCastle.Crypto.Operators.Asn1SignatureFactory("SHA256WithRSA", par.Private))
+        Dim nombreEmisor = If(conEmisor, New Org.BouncyCastle.Asn1.X509.X509Name("CN=Emisor de Pruebas,O=Lorvivex"), nombre)
+        Dim certificar = Function(sujeto As Org.BouncyCastle.Asn1.X509.X509Name, clave As Org.BouncyCastle.Crypto.AsymmetricKeyParameter)
+                             Dim gen As New Org.BouncyCastle.X509.X509V3CertificateGenerator()
+                             gen.SetSerialNumber(New Org.BouncyCastle.Math.BigInteger(62, New Org.BouncyCastle.Security.SecureRandom()))
+                             gen.SetIssuerDN(nombreEmisor)
+                             gen.SetSubjectDN(sujeto)
+                             gen.SetNotBefore(Date.UtcNow.AddDays(-1))
+                             gen.SetNotAfter(Date.UtcNow.AddYears(1))
+                             gen.SetPublicKey(clave)
+                             Return New Org.BouncyCastle.Pkcs.X509CertificateEntry(gen.Generate(New Org.BouncyCastle.Crypto.Operators.Asn1SignatureFactory("SHA256WithRSA", emisor.Private)))
+                         End Function
         Dim tresDes = Org.BouncyCastle.Asn1.Pkcs.PkcsObjectIdentifiers.PbeWithShaAnd3KeyTripleDesCbc
         Dim almacen = New Org.BouncyCastle.Pkcs.Pkcs12StoreBuilder().SetCertAlgorithm(tresDes).SetKeyAlgorithm(tresDes).Build()
-        Dim entrada As New Org.BouncyCastle.Pkcs.X509CertificateEntry(cert)
-        almacen.SetKeyEntry("firmante", New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(par.Private), {entrada})
+        Dim entrada = certificar(nombre, par.Public)
+        Dim cadena = If(conEmisor, {entrada, certificar(nombreEmisor, emisor.Public)}, {entrada})
+        almacen.SetKeyEntry("firmante", New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(par.Private), cadena)
         Using fs As New FileStream(ruta, FileMode.Create)
             almacen.Save(fs, password.ToCharArray(), New Org.BouncyCastle.Security.SecureRandom())
         End Using
@@ -150,6 +156,26 @@ Public Class RalraNixTests
             Dim cms As New Org.BouncyCastle.Cms.CmsSignedData(Org.BouncyCastle.Asn1.Cms.ContentInfo.GetInstance(New Org.BouncyCastle.Asn1.Asn1InputStream(contenido).ReadObject()))
             Dim valorFirma = cms.GetSignerInfos().GetSigners().Cast(Of Org.BouncyCastle.Cms.SignerInformation)().Single().GetSignature()
             Assert.Equal(System.Security.Cryptography.SHA256.Create().ComputeHash(valorFirma), pkcs7.TimeStampToken.TimeStampInfo.GetMessageImprintDigest())
+        Finally
+            tsa.Detener()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FirmarTiff_ConSelladoYCadenaDeDosCertificados_FirmaVerificable()
+        Dim tsa As New TimeStampAuthority.Servidor(18796)
+        tsa.Iniciar()
+        Try
+            Dim pdfNet = Validado(New PdfNet())
+            pdfNet.usarServicioSelladoTiempo = True
+            pdfNet.WebSelladoTiempo = tsa.Url
+            Dim pdf = Guid.NewGuid().ToString("N") & ".pdf" ' a name alone lands in the program's folder
+            Dim tiff = CrearImagen(Path.Combine(_dir, "t.tif"), Imaging.ImageFormat.Tiff)
+
+            Assert.Equal(0, pdfNet.ConvertirYFirmarTiff(tiff, pdf, CrearPfx(Path.Combine(_dir, "cadena.pfx"), "clave", True), "clave"))
+
+            Assert.Equal(1, FirmasValidas(pdf))
+            File.Delete(pdf)
         Finally
             tsa.Detener()
         End Try
