@@ -898,6 +898,13 @@ Partial Public Class PdfNet
 
                 End Try
 
+                'Con el P12 el PDF queda firmado al cerrar el stamper en el Finally
+                If esP12 AndAlso codError <> 5 AndAlso codError <> 11 Then
+
+                    Return System.IO.File.ReadAllBytes(rutaPDF)
+
+                End If
+
             End If
 
         Catch ex As Exception

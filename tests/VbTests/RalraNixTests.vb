@@ -182,6 +182,17 @@ Public Class RalraNixTests
     End Sub
 
     <Fact>
+    Public Sub MultiImagenEnMemoria_ConPfx_DevuelveElPdfFirmado()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim imagenes As New List(Of Stream) From {File.OpenRead(CrearImagen(Path.Combine(_dir, "m.png"), Imaging.ImageFormat.Png))}
+
+        Dim bytes = pdfNet.ConvertirYFirmarFMultiImg(imagenes, Path.Combine(_dir, "m.pdf"), CrearPfx(Path.Combine(_dir, "m.pfx"), "clave"), "clave", False)
+
+        Assert.NotNull(bytes)
+        Assert.Single(New PdfReader(bytes).AcroFields.GetSignatureNames())
+    End Sub
+
+    <Fact>
     Public Sub GetTimestampToken_DevuelveUnTokenQueValidaConLaAutoridad()
         Dim tsa As New TimeStampAuthority.Servidor(18791)
         tsa.Iniciar()
