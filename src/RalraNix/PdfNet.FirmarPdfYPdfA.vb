@@ -337,6 +337,7 @@ Partial Public Class PdfNet
                 End If
 
                 If Not hayExcepcionDeFirma Then
+                    fs.Close()
                     System.IO.File.Copy(ficheroPrevio, rutaPDF, True)
 
                 End If
