@@ -148,8 +148,8 @@ Partial Public Class PdfNet
                     'Pasamos a byte para guardarlo temporalmente
                     Dim pkTemp As Pkcs12Store = CrearPkcs12Store()
 
-                    Dim nombreSujeto As String = chain(iChain).SubjectDN.ToString
-                    Dim entradaCertificado As New X509CertificateEntry(chain(iChain))
+                    Dim nombreSujeto As String = chain(0).SubjectDN.ToString
+                    Dim entradaCertificado As New X509CertificateEntry(chain(0))
 
                     pkTemp.SetCertificateEntry(nombreSujeto, entradaCertificado)
                     pkTemp.SetKeyEntry(nombreSujeto, New AsymmetricKeyEntry(pk), New X509CertificateEntry() {entradaCertificado})

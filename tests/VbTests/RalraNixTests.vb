@@ -182,6 +182,24 @@ Public Class RalraNixTests
     End Sub
 
     <Fact>
+    Public Sub FirmarPdf_ConSelladoYCadenaDeDosCertificados_FirmaVerificable()
+        Dim tsa As New TimeStampAuthority.Servidor(18797)
+        tsa.Iniciar()
+        Try
+            Dim pdfNet = Validado(New PdfNet())
+            pdfNet.usarServicioSelladoTiempo = True
+            pdfNet.WebSelladoTiempo = tsa.Url
+            Dim pdf = CrearPdf(Path.Combine(_dir, "cadena.pdf"))
+
+            Assert.Equal(0, pdfNet.firmarPDF(pdf, CrearPfx(Path.Combine(_dir, "cadena.pfx"), "clave", True), "clave", False))
+
+            Assert.Equal(1, FirmasValidas(pdf))
+        Finally
+            tsa.Detener()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MultiImagenEnMemoria_ConPfx_DevuelveElPdfFirmado()
         Dim pdfNet = Validado(New PdfNet())
         Dim imagenes As New List(Of Stream) From {File.OpenRead(CrearImagen(Path.Combine(_dir, "m.png"), Imaging.ImageFormat.Png))}
