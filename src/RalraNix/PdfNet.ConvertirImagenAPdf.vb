@@ -639,7 +639,7 @@ Partial Public Class PdfNet
                             ' byte ranges. RangeStream then yields every byte except the
                             ' placeholder, and those bytes are what gets hashed.
                             sap.PreClose(exc)
-                            Dim sha256 As HashAlgorithm = New SHA256Managed
+                            Dim sha256 As HashAlgorithm = New SHA1CryptoServiceProvider
                             Dim raf As Stream = sap.RangeStream
                             Dim n As Integer = 0
                             Dim buff As Byte() = New Byte(8191) {}

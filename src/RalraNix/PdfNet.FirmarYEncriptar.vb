@@ -120,7 +120,7 @@ Partial Public Class PdfNet
                         Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
                         exc(PdfName.CONTENTS) = estimatedSize * 2 + 2
                         appearance.PreClose(exc)
-                        Dim sha256 As HashAlgorithm = New SHA256Managed()
+                        Dim sha256 As HashAlgorithm = New SHA1CryptoServiceProvider()
                         Dim s As Stream = appearance.RangeStream
 
                         Dim num As Integer = 0
