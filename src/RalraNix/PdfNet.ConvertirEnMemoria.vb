@@ -219,12 +219,12 @@ Partial Public Class PdfNet
                         End If
 
                         If usarServicioSelladoTiempo Then
-                            ' For the timestamp path the key and a certificate are repackaged into
+                            ' For the timestamp path the key and the signer's certificate are repackaged into
                             ' an in-memory PKCS#12 under the same password, so that
                             ' X509Certificate2 can load them for TSASign.
                             Dim almacenSellado As Pkcs12Store = CrearPkcs12Store()
-                            Dim keyStore As String = vectorCertificates(limite).SubjectDN.ToString()
-                            Dim chainEntry As X509CertificateEntry = New X509CertificateEntry(vectorCertificates(limite))
+                            Dim keyStore As String = vectorCertificates(0).SubjectDN.ToString()
+                            Dim chainEntry As X509CertificateEntry = New X509CertificateEntry(vectorCertificates(0))
                             almacenSellado.SetCertificateEntry(keyStore, chainEntry)
                             almacenSellado.SetKeyEntry(keyStore, New AsymmetricKeyEntry(pk), New X509CertificateEntry() {chainEntry})
                             Dim r As Org.BouncyCastle.Security.SecureRandom = New Org.BouncyCastle.Security.SecureRandom()

@@ -550,11 +550,11 @@ Partial Public Class PdfNet
 
                         If usarServicioSelladoTiempo Then
                             Dim storeTemp As Org.BouncyCastle.Pkcs.Pkcs12Store = CrearPkcs12Store()
-                            ' Repackages the Bouncy Castle key with a chain certificate as PKCS#12
+                            ' Repackages the Bouncy Castle key with the signer's certificate as PKCS#12
                             ' bytes, protected with the same password, so it can be loaded as the
                             ' X509Certificate2 that TSASign.SignHashed takes.
-                            Dim m_alias As String = chain(length).SubjectDN.ToString()
-                            Dim entrada As New Org.BouncyCastle.Pkcs.X509CertificateEntry(chain(length))
+                            Dim m_alias As String = chain(0).SubjectDN.ToString()
+                            Dim entrada As New Org.BouncyCastle.Pkcs.X509CertificateEntry(chain(0))
                             storeTemp.SetCertificateEntry(m_alias, entrada)
                             storeTemp.SetKeyEntry(m_alias, New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(pk), New Org.BouncyCastle.Pkcs.X509CertificateEntry() {entrada})
 

@@ -140,8 +140,8 @@ Partial Public Class PdfNet
                         End If
                         If usarServicioSelladoTiempo Then
                             Dim store2 As Pkcs12Store = CrearPkcs12Store()
-                            Dim primerValorDiccionario As String = chain(nCerts).SubjectDN.ToString
-                            Dim primerValorEntrada As New X509CertificateEntry(chain(nCerts))
+                            Dim primerValorDiccionario As String = chain(0).SubjectDN.ToString
+                            Dim primerValorEntrada As New X509CertificateEntry(chain(0))
 
                             store2.SetCertificateEntry(primerValorDiccionario, primerValorEntrada)
                             store2.SetKeyEntry(primerValorDiccionario, New AsymmetricKeyEntry(pk), New X509CertificateEntry() {primerValorEntrada})

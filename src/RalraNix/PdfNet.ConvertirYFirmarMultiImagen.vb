@@ -257,9 +257,9 @@ Partial Public Class PdfNet
 
                             Dim tsa_store As Pkcs12Store = CrearPkcs12Store()
 
-                            Dim friendlyName As String = chain2(chain2.Length - 1).SubjectDN.ToString()
+                            Dim friendlyName As String = chain2(0).SubjectDN.ToString()
 
-                            Dim x_entry As X509CertificateEntry = New X509CertificateEntry(chain2(chain2.Length - 1))
+                            Dim x_entry As X509CertificateEntry = New X509CertificateEntry(chain2(0))
 
                             tsa_store.SetCertificateEntry(friendlyName, x_entry)
 
@@ -698,9 +698,9 @@ Partial Public Class PdfNet
 
                             Dim tsa_store As Pkcs12Store = CrearPkcs12Store()
 
-                            Dim friendlyName As String = chain2(chain2.Length - 1).SubjectDN.ToString()
+                            Dim friendlyName As String = chain2(0).SubjectDN.ToString()
 
-                            Dim x_entry As X509CertificateEntry = New X509CertificateEntry(chain2(chain2.Length - 1))
+                            Dim x_entry As X509CertificateEntry = New X509CertificateEntry(chain2(0))
 
                             tsa_store.SetCertificateEntry(friendlyName, x_entry)
 

@@ -155,11 +155,11 @@ Partial Public Class PdfNet
                     Dim nuevoPKS As Pkcs12Store = CrearPkcs12Store()
 
 
-                    ' The key and the last certificate of the chain are packed into an in-memory
+                    ' The key and the first certificate of the chain, the signer's, are packed into an in-memory
                     ' PKCS#12 under the same password. This yields an X509Certificate2 that
                     ' carries the private key for TSASign.
-                    Dim friendlyName As String = cadenaCertificados(ce.Length - 1).SubjectDN.ToString()
-                    Dim userEntry As New X509CertificateEntry(cadenaCertificados(ce.Length - 1))
+                    Dim friendlyName As String = cadenaCertificados(0).SubjectDN.ToString()
+                    Dim userEntry As New X509CertificateEntry(cadenaCertificados(0))
 
                     nuevoPKS.SetCertificateEntry(friendlyName, userEntry)
                     nuevoPKS.SetKeyEntry(friendlyName, New AsymmetricKeyEntry(pk), New X509CertificateEntry() {userEntry})
