@@ -7,8 +7,9 @@ using Xunit;
 
 public class ObdeMexTests
 {
-    // One page 144 pt (2 in) wide holding a 300 px wide JPEG across it: 150 dpi.
-    private static byte[] PdfConImagen()
+    // One page 144 pt (2 in) wide holding a 300 px wide JPEG across it: 150 dpi. With marcoAntes, a form XObject with a
+    // line only is placed on the page before the image.
+    private static byte[] PdfConImagen(bool marcoAntes = false)
     {
         var jpeg = new MemoryStream();
         using (var bmp = new Bitmap(300, 150))
@@ -18,8 +19,16 @@ public class ObdeMexTests
         }
         var ms = new MemoryStream();
         var doc = new iTextSharp.text.Document(new iTextSharp.text.Rectangle(144, 72), 0, 0, 0, 0);
-        PdfWriter.GetInstance(doc, ms);
+        var writer = PdfWriter.GetInstance(doc, ms);
         doc.Open();
+        if (marcoAntes)
+        {
+            var marco = writer.DirectContent.CreateTemplate(144, 72);
+            marco.MoveTo(0, 0);
+            marco.LineTo(144, 72);
+            marco.Stroke();
+            writer.DirectContent.AddTemplate(marco, 0, 0);
+        }
         var imagen = iTextSharp.text.Image.GetInstance(jpeg.ToArray());
         imagen.ScaleAbsolute(144, 72);
         doc.Add(imagen);
@@ -51,28 +60,7 @@ public class ObdeMexTests
     [Fact]
     public void GetDataFromPDF_ImageAfterAFormWithoutImage()
     {
-        var jpeg = new MemoryStream();
-        using (var bmp = new Bitmap(300, 150))
-        {
-            using (var g = Graphics.FromImage(bmp)) g.Clear(Color.White);
-            bmp.Save(jpeg, ImageFormat.Jpeg);
-        }
-        var ms = new MemoryStream();
-        var doc = new iTextSharp.text.Document(new iTextSharp.text.Rectangle(144, 72), 0, 0, 0, 0);
-        var writer = PdfWriter.GetInstance(doc, ms);
-        doc.Open();
-        // A form XObject with a line only, placed on the page before the image.
-        var marco = writer.DirectContent.CreateTemplate(144, 72);
-        marco.MoveTo(0, 0);
-        marco.LineTo(144, 72);
-        marco.Stroke();
-        writer.DirectContent.AddTemplate(marco, 0, 0);
-        var imagen = iTextSharp.text.Image.GetInstance(jpeg.ToArray());
-        imagen.ScaleAbsolute(144, 72);
-        doc.Add(imagen);
-        doc.Close();
-
-        var datos = new Helpers().GetDataFromPDF(ms.ToArray(), "");
+        var datos = new Helpers().GetDataFromPDF(PdfConImagen(true), "");
 
         Assert.Null(datos.MsgError);
         Assert.Equal(150, datos.DPI);

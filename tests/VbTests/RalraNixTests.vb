@@ -162,38 +162,23 @@ Public Class RalraNixTests
     End Sub
 
     <Fact>
-    Public Sub FirmarTiff_ConSelladoYCadenaDeDosCertificados_FirmaVerificable()
+    Public Sub ConSelladoYCadenaDeDosCertificados_TiffYPdfConFirmaVerificable()
         Dim tsa As New TimeStampAuthority.Servidor(18796)
         tsa.Iniciar()
         Try
             Dim pdfNet = Validado(New PdfNet())
             pdfNet.usarServicioSelladoTiempo = True
             pdfNet.WebSelladoTiempo = tsa.Url
-            Dim pdf = Guid.NewGuid().ToString("N") & ".pdf" ' a name alone lands in the program's folder
-            Dim tiff = CrearImagen(Path.Combine(_dir, "t.tif"), Imaging.ImageFormat.Tiff)
-
-            Assert.Equal(0, pdfNet.ConvertirYFirmarTiff(tiff, pdf, CrearPfx(Path.Combine(_dir, "cadena.pfx"), "clave", True), "clave"))
-
-            Assert.Equal(1, FirmasValidas(pdf))
-            File.Delete(pdf)
-        Finally
-            tsa.Detener()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub FirmarPdf_ConSelladoYCadenaDeDosCertificados_FirmaVerificable()
-        Dim tsa As New TimeStampAuthority.Servidor(18797)
-        tsa.Iniciar()
-        Try
-            Dim pdfNet = Validado(New PdfNet())
-            pdfNet.usarServicioSelladoTiempo = True
-            pdfNet.WebSelladoTiempo = tsa.Url
+            Dim cadena = CrearPfx(Path.Combine(_dir, "cadena.pfx"), "clave", True)
+            Dim desdeTiff = Guid.NewGuid().ToString("N") & ".pdf" ' a name alone lands in the program's folder
             Dim pdf = CrearPdf(Path.Combine(_dir, "cadena.pdf"))
 
-            Assert.Equal(0, pdfNet.firmarPDF(pdf, CrearPfx(Path.Combine(_dir, "cadena.pfx"), "clave", True), "clave", False))
+            Assert.Equal(0, pdfNet.ConvertirYFirmarTiff(CrearImagen(Path.Combine(_dir, "t.tif"), Imaging.ImageFormat.Tiff), desdeTiff, cadena, "clave"))
+            Assert.Equal(0, pdfNet.firmarPDF(pdf, cadena, "clave", False))
 
+            Assert.Equal(1, FirmasValidas(desdeTiff))
             Assert.Equal(1, FirmasValidas(pdf))
+            File.Delete(desdeTiff)
         Finally
             tsa.Detener()
         End Try
