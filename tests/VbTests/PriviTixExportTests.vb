@@ -87,4 +87,22 @@ Public Class PriviTixExportFacturaTests
         Assert.Equal("250.00", fe.SelectSingleNode("//Invoice/TaxesOutputs/Tax/TaxableBase/TotalAmount").InnerText)
         Assert.Equal("302.50", fe.SelectSingleNode("//InvoiceTotals/InvoiceTotal").InnerText)
     End Sub
+
+    <Fact>
+    Public Sub ExportarXML_ConConceptosDeFormRecognizerLlevaSusLineasDeDetalle()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 2, "B22222222", "F-2", #3/20/2024#, 250)
+        Dim factura As New CFactura(RutaFactura(Cuenta1, #3/20/2024#, "B22222222", "F-2"))
+        factura.ColLineasDetalle.Add("P-1", #3/20/2024#, "Papel", 2, 125, 2, 52.5, 302.5)
+        CUserFact.opcGetConceptosFormRecognition = True
+        Try
+            Assert.True(factura.ExportarXML(), CUserFact.MensajesError)
+        Finally
+            CUserFact.opcGetConceptosFormRecognition = False
+        End Try
+        ' The export is written beside the document, under its name.
+        Dim xml As New Xml.XmlDocument
+        xml.Load(Path.ChangeExtension(factura.RutaDocumento, ".xml"))
+        Assert.Equal("Papel", xml.SelectSingleNode("//FACTURA/LINEADETALLE/DESCRIPCION").InnerText)
+    End Sub
 End Class

@@ -1842,67 +1842,67 @@ Namespace DLLCOM
 
                 If CUserFact.opcGetConceptosFormRecognition Then
                     For Each LineaDetalle As CLineaDetalleFactura In m_ColLineasDetalle
-                        Dim nodoLinDetallePadre As XmlNode = nodoF.AppendChild(xmlFactura.CreateElement(C_LINEADETALLE))
+                        Dim nodoLinDetallePadre As XmlNode = nodoF.AppendChild(nodoDoc.CreateElement(C_LINEADETALLE))
 
-                        nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_CodigoProducto))
+                        nodoLinDetallePadre.AppendChild(nodoDoc.CreateElement(C_CodigoProducto))
                         nodoLinDetallePadre.Item(C_CodigoProducto).InnerText = LineaDetalle.CodigoProducto
 
-                        Dim nodo_tipointroduccion As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
+                        Dim nodo_tipointroduccion As XmlAttribute = nodoDoc.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_CodigoProducto).Attributes.Append(nodo_tipointroduccion)
                         nodoLinDetallePadre.Item(C_CodigoProducto).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
-                        nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_FECHA))
+                        nodoLinDetallePadre.AppendChild(nodoDoc.CreateElement(C_FECHA))
                         nodoLinDetallePadre.Item(C_FECHA).InnerText = LineaDetalle.Fecha
 
-                        Dim nodoInstroduccion1 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
+                        Dim nodoInstroduccion1 As XmlAttribute = nodoDoc.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_FECHA).Attributes.Append(nodoInstroduccion1)
                         nodoLinDetallePadre.Item(C_FECHA).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
-                        nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_Descripcion))
+                        nodoLinDetallePadre.AppendChild(nodoDoc.CreateElement(C_Descripcion))
                         nodoLinDetallePadre.Item(C_Descripcion).InnerText = LineaDetalle.Descripcion
 
-                        Dim nodo_tipointroduccion2 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
+                        Dim nodo_tipointroduccion2 As XmlAttribute = nodoDoc.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_Descripcion).Attributes.Append(nodo_tipointroduccion2)
                         nodoLinDetallePadre.Item(C_Descripcion).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
-                        nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_Cantidad))
+                        nodoLinDetallePadre.AppendChild(nodoDoc.CreateElement(C_Cantidad))
                         nodoLinDetallePadre.Item(C_Cantidad).InnerText = LineaDetalle.Cantidad.ToString.Replace(".", ",")
 
-                        Dim nodoInstroduccion2 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
+                        Dim nodoInstroduccion2 As XmlAttribute = nodoDoc.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_Cantidad).Attributes.Append(nodoInstroduccion2)
                         nodoLinDetallePadre.Item(C_Cantidad).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
-                        nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_Unidades))
+                        nodoLinDetallePadre.AppendChild(nodoDoc.CreateElement(C_Unidades))
                         nodoLinDetallePadre.Item(C_Unidades).InnerText = LineaDetalle.Unidades.ToString.Replace(".", ",")
 
-                        Dim nodoInstroduccion3 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
+                        Dim nodoInstroduccion3 As XmlAttribute = nodoDoc.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_Unidades).Attributes.Append(nodoInstroduccion3)
                         nodoLinDetallePadre.Item(C_Unidades).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
-                        nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_ImporteUnitario))
+                        nodoLinDetallePadre.AppendChild(nodoDoc.CreateElement(C_ImporteUnitario))
                         nodoLinDetallePadre.Item(C_ImporteUnitario).InnerText = LineaDetalle.ImporteUnitario.ToString.Replace(".", ",")
 
-                        Dim nodoInstroduccion4 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
+                        Dim nodoInstroduccion4 As XmlAttribute = nodoDoc.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_ImporteUnitario).Attributes.Append(nodoInstroduccion4)
                         nodoLinDetallePadre.Item(C_ImporteUnitario).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
 
-                        nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(C_ImporteIVA))
+                        nodoLinDetallePadre.AppendChild(nodoDoc.CreateElement(C_ImporteIVA))
                         nodoLinDetallePadre.Item(C_ImporteIVA).InnerText = LineaDetalle.ImporteIva.ToString.Replace(".", ",")
 
-                        Dim nodoInstroduccion5 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
+                        Dim nodoInstroduccion5 As XmlAttribute = nodoDoc.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(C_ImporteIVA).Attributes.Append(nodoInstroduccion5)
                         nodoLinDetallePadre.Item(C_ImporteIVA).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
-                        nodoLinDetallePadre.AppendChild(xmlFactura.CreateElement(CImporteTotal))
+                        nodoLinDetallePadre.AppendChild(nodoDoc.CreateElement(CImporteTotal))
                         nodoLinDetallePadre.Item(CImporteTotal).InnerText = LineaDetalle.Total.ToString.Replace(".", ",")
 
-                        Dim nodoInstroduccion6 As XmlAttribute = xmlFactura.CreateAttribute("tipointroduccion")
+                        Dim nodoInstroduccion6 As XmlAttribute = nodoDoc.CreateAttribute("tipointroduccion")
                         nodoLinDetallePadre.Item(CImporteTotal).Attributes.Append(nodoInstroduccion6)
                         nodoLinDetallePadre.Item(CImporteTotal).Attributes("tipointroduccion").Value = CDatoFactura.ETipoIntroduccion.Manual
 
