@@ -72,11 +72,11 @@ End Property
             m_FechaFactura = value
         End Set
     End Property
-    Public Property NCentroDestino As Integer
+    Public Property NCentroDestino As String
         Get
             Return m_NCentroDestino
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As String)
             m_NCentroDestino = value
         End Set
     End Property

@@ -28,4 +28,14 @@ Public Class PriviTixPlantillasTests
         Assert.False(leida.SinCalcular())
     End Sub
 
+    <Fact>
+    Public Sub ProcesarTxtSAP_ElCentroDestinoConservaSuCeroInicial()
+        ' The SAP box as OCR reads it, the centre on top and the total at the bottom.
+        Dim archivo = Path.GetTempFileName()
+        File.WriteAllLines(archivo, {"0123", "F-1", "05.03.2024", "5100000123", "2024", "RE", "2024", "B11111111", "Papeleria Sur", "100"})
+        Dim sap As New ClsProcesarTxtSAP
+        Assert.True(sap.ProcesarTxtSAPObmeza(archivo))
+        Assert.Equal(Of String)("0123", sap.NCentroDestino)
+    End Sub
+
 End Class
