@@ -240,6 +240,12 @@ Public Class FormCertificar
     ''' <param name="mensaje"></param>
     Public Sub MostrarDocNoSubido(mensaje As GestionMensajesProcesamiento)
         Try
+            ' Called from the processing thread. The list and its box are changed on the form's
+            ' thread only, where the retry of the uploads also changes them.
+            If InvokeRequired Then
+                Invoke(Sub() MostrarDocNoSubido(mensaje))
+                Exit Sub
+            End If
             'Mostramos el mensaje en la barra de notificación 
             If ChkNotificacionesNoSubidos.Checked Then
                 MostrarNotificacion(mensaje.MensajeMostrar)
@@ -268,6 +274,10 @@ Public Class FormCertificar
     ''' <param name="mensaje"></param>
     Public Sub MostrarDocSubido(mensaje As GestionMensajesProcesamiento)
         Try
+            If InvokeRequired Then
+                Invoke(Sub() MostrarDocSubido(mensaje))
+                Exit Sub
+            End If
             If chkNotificacionesSubidos.Checked Then
                 MostrarNotificacion(mensaje.MensajeMostrar)
             End If
@@ -595,13 +605,17 @@ Public Class FormCertificar
             ' retry are not in the snapshot and stay pending, which the closing message at the end
             ' reports.
             Dim ListMensajesNoSubidosTemp As New List(Of GestionMensajesProcesamiento)
-            For Each miMensaje As GestionMensajesProcesamiento In ListMensajesNoSubido
-                ListMensajesNoSubidosTemp.Add(miMensaje)
+            ' The lists and boxes are read and changed on the form's thread, as the notices of the
+            ' processing thread are; only the uploads run on this one.
+            Invoke(Sub()
+                       For Each miMensaje As GestionMensajesProcesamiento In ListMensajesNoSubido
+                           ListMensajesNoSubidosTemp.Add(miMensaje)
 
-            Next
+                       Next
 
-            'Limpiamos la selección de la lista
-            ListBoxNoSubidos.ClearSelected()
+                       'Limpiamos la selección de la lista
+                       ListBoxNoSubidos.ClearSelected()
+                   End Sub)
             Dim numDocNoSubidos As Integer = 0
             For Each miMensaje As GestionMensajesProcesamiento In ListMensajesNoSubidosTemp
                 ' Keep the displayed name, because the list box entry is removed by its text, not
@@ -615,31 +629,33 @@ Public Class FormCertificar
                     MostrarAviso("Error Reintendo subida documento: " & UseUserfact.CUSerF.UltimaExcepcion & ":" & miMensaje.PdfCertificado, False)
                 Else
                     'Lo hemos reintentado subir con éxito
-                    If My.Settings.NotificacionesSubidos OrElse My.Settings.Subidos Then
-                        Dim MensajeModificado As New GestionMensajesProcesamiento
-                        ' GestionMensajesProcesamiento is a reference type, since it is tested
-                        ' with IsNot Nothing. This assignment therefore discards the new instance
-                        ' and points at miMensaje itself. The text changes below, and the
-                        ' TipoMensaje that MostrarDocSubido sets, alter the same object that is
-                        ' removed from the pending list further down.
-                        MensajeModificado = miMensaje
-                        MensajeModificado.MensajeMostrar = "Se ha reintentado la subida a DigiFactIn.webApi correctamente."
-                        MensajeModificado.MensajeResultadoProceso = "Se ha reintentado la subida a DigiFactIn.webApi correctamente."
+                    Invoke(Sub()
+                               If My.Settings.NotificacionesSubidos OrElse My.Settings.Subidos Then
+                                   Dim MensajeModificado As New GestionMensajesProcesamiento
+                                   ' GestionMensajesProcesamiento is a reference type, since it is tested
+                                   ' with IsNot Nothing. This assignment therefore discards the new instance
+                                   ' and points at miMensaje itself. The text changes below, and the
+                                   ' TipoMensaje that MostrarDocSubido sets, alter the same object that is
+                                   ' removed from the pending list further down.
+                                   MensajeModificado = miMensaje
+                                   MensajeModificado.MensajeMostrar = "Se ha reintentado la subida a DigiFactIn.webApi correctamente."
+                                   MensajeModificado.MensajeResultadoProceso = "Se ha reintentado la subida a DigiFactIn.webApi correctamente."
 
-                        MostrarAviso("Subida documento correcta: " & miMensaje.PdfCertificado, False)
+                                   MostrarAviso("Subida documento correcta: " & miMensaje.PdfCertificado, False)
 
-                        ' 13/02/2020: He correguido el método antiguo de mostrar el documento para que sea compatible con los sistemas operativos de servidor.  Esta variable la tengo que modificar. Desde el form principal.
-                        FormCert.UseFormCer.MostrarDocSubido(MensajeModificado)
+                                   ' 13/02/2020: He correguido el método antiguo de mostrar el documento para que sea compatible con los sistemas operativos de servidor.  Esta variable la tengo que modificar. Desde el form principal.
+                                   FormCert.UseFormCer.MostrarDocSubido(MensajeModificado)
 
-                    End If
+                               End If
 
-                    ' The counter is decremented by one per successful upload rather than
-                    ' recounted. Double-clicking it elsewhere resynchronises it with the box.
-                    lbContadorNoSubidos.Text = CInt(lbContadorNoSubidos.Text) - 1
-                    ListBoxNoSubidos.Items.Remove(strDevuelto)
-                    ListMensajesNoSubido.Remove(miMensaje)
-                    ListBoxNoSubidos.Update()
-                    ListBoxNoSubidos.Refresh()
+                               ' The counter is decremented by one per successful upload rather than
+                               ' recounted. Double-clicking it elsewhere resynchronises it with the box.
+                               lbContadorNoSubidos.Text = CInt(lbContadorNoSubidos.Text) - 1
+                               ListBoxNoSubidos.Items.Remove(strDevuelto)
+                               ListMensajesNoSubido.Remove(miMensaje)
+                               ListBoxNoSubidos.Update()
+                               ListBoxNoSubidos.Refresh()
+                           End Sub)
 
                 End If
 
@@ -666,7 +682,7 @@ Public Class FormCertificar
 
         ' Reached on both success and failure, since the catch does not rethrow, so the wait
         ' cursor set by the button is always restored.
-        Me.Cursor = Cursors.Arrow
+        If InvokeRequired Then Invoke(Sub() Me.Cursor = Cursors.Arrow) Else Me.Cursor = Cursors.Arrow
 
         Return True
 
@@ -769,6 +785,10 @@ Public Class FormCertificar
 
         Try
 
+            If InvokeRequired Then
+                Invoke(Sub() MostrarAviso(sText, MostrarBoton))
+                Exit Sub
+            End If
             ' The notice panel is shared, so a new message replaces any previous one.
             GroupBoxAvisos.Visible = True
             tbaviso.Text = sText
