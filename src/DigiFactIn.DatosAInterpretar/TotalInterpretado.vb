@@ -43,6 +43,7 @@ Public Class TotalInterpretado
         'sin problemas de cifra mal leída por ejemplo en el caso de que solo se lean 2 cifras al principio de las millones
         If dividirEuro.Length > 1 AndAlso dividirEuro(1).Length = 2 AndAlso Integer.TryParse(dividirEuro(0), cantidadIzquierda) Then
             dividirEuro(0) = dividirEuro(0) + "," + dividirEuro(1)
+            dividirEuro(1) = String.Empty
         ElseIf dividirEuro.Length = 3 AndAlso dividirEuro(1).Length = 3 AndAlso Integer.TryParse(dividirEuro(0), cantidadIzquierda) Then
             dividirEuro(2) = CorregirMoneda(dividirEuro(2))
             Dim cantidadFinal As Double

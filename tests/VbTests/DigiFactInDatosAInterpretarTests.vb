@@ -37,6 +37,12 @@ Public Class DigiFactInDatosAInterpretarTests
     End Sub
 
     <Fact>
+    Public Sub Amounts_DecimalsSplitOffAreNotReadAgainAsCents()
+        Dim d = Interpretar(New DatosInterpretados, "TOTAL 1234 56")
+        Assert.Equal(New Object() {1234.56R}, d.Numeros.ToArray())
+    End Sub
+
+    <Fact>
     Public Sub FormatoFecha_RestoresMisreadSeparators_AndWeighsUnlabelledDates()
         Dim d = Interpretar(New DatosInterpretados With {.formatoFecha = "dd/MM/yyyy"}, "Vencimiento 15I04I2024 y 3/4/2024")
         Assert.Equal(New Object() {"15/04/2024"}, d.OtrasFechas.ToArray())
