@@ -67,6 +67,14 @@ namespace CsTests
         }
 
         [Fact]
+        public void SendInvoiceAndGetTask_NoAnswerIsAnErrorResult()
+        {
+            var com = new Communications("clave", "http://127.0.0.1:9");
+            Assert.Equal(0, com.SendInvoice(CymeRixTests.FacturaJpeg()).Result.status);
+            Assert.Equal(0, com.GetTask("t1").Result.status);
+        }
+
+        [Fact]
         public void LocalDatabase_SavesFindsAndMarksDownloaded()
         {
             string bd = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".db");

@@ -68,6 +68,11 @@ namespace DalleNo
             var response = client.Execute(request);
             client.Dispose();
 
+            // The body, when there is one, gives the result; the codes below are then set over its
+            // status. A request that fails with no body keeps status 0.
+            if (!string.IsNullOrEmpty(response.Content))
+                res = JsonSerializer.Deserialize<Result>(response.Content);
+
             if (response.StatusCode.Equals(HttpStatusCode.Unauthorized))
                 res.status = 401;
 
@@ -76,10 +81,6 @@ namespace DalleNo
 
             if (response.StatusCode.Equals(HttpStatusCode.InternalServerError))
                 res.status = 500;
-
-            // The status codes set above are discarded here because res is replaced by the
-            // deserialized body; a null or empty Content makes Deserialize throw.
-            res = JsonSerializer.Deserialize<Result>(response.Content);
 
             return res;
         }
@@ -101,7 +102,8 @@ namespace DalleNo
             var response = await clientLess.ExecuteAsync(request);
             clientLess.Dispose();
 
-            return JsonSerializer.Deserialize<Result>(response.Content);
+            // With no body (the request failed) the task is returned as not done, status 0.
+            return string.IsNullOrEmpty(response.Content) ? new Result() : JsonSerializer.Deserialize<Result>(response.Content);
         }
 
         /// <summary>
