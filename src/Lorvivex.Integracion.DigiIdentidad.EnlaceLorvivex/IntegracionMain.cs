@@ -25,6 +25,15 @@ namespace Lorvivex.Integracion.DigiIdentidad.EnlaceLorvivex
         private DigiIdentidadMain _digiIdentidad;
 
 
+        /// <summary>
+        /// For COM clients, which create the class through its ClassId with no arguments. Only
+        /// whether Enlace and DigiIdentidad are installed, and their versions, are asked, which
+        /// needs no update list.
+        /// </summary>
+        public IntegracionMain() : this(new EnlaceMain(), new DigiIdentidadMain(null))
+        {
+        }
+
         public IntegracionMain(EnlaceMain enlace, DigiIdentidadMain digiIdentidad)
         {
             this._enlace = enlace;

@@ -32,6 +32,15 @@ namespace Lorvivex.Integracion.DigiIdentidad.EscanIdentidad
             this._digiIdentidad = digiIdentidad;
         }
 
+        /// <summary>
+        /// For COM clients, which create the class through its ClassId or ProgID with no arguments.
+        /// Branch only asks DigiIdentidad whether it is installed and its version, which needs no
+        /// update list.
+        /// </summary>
+        public IntegracionMain() : this(new DigiIdentidadMain(null))
+        {
+        }
+
         public static string NombreProductoShared
         {
             get
