@@ -102,28 +102,32 @@ Partial Friend Class FrmVerificacionPeriodos
     End Sub
 
     Private Sub Cargarperiodos()
-        CambiarEstiloBarraProgreso(True)
-        Try
-            Thread.Sleep(250)
-            LPeriodos()
+        ' One load at a time: a later selection's thread waits here, then reads the selection
+        ' then current, so loads never share Periodos or add to the grid together.
+        SyncLock Me
+            CambiarEstiloBarraProgreso(True)
+            Try
+                Thread.Sleep(250)
+                LPeriodos()
 
-            Thread.Sleep(250)
-            LimpiarDgv()
-            Thread.Sleep(250)
-            ' Only periods with Estado 1 are shown.
-            For Each Periodo In Periodos
-                If Periodo.Estado = EstadoPeriodo.Verificado Then
-                    AddPeriodo(Periodo)
-                    ' Each added period waits 250 ms, on top of 750 ms of fixed pauses, so 20
-                    ' closed periods take at least 5.75 s to list.
-                    Threading.Thread.Sleep(250)
-                End If
-            Next
-        Finally
-            ' In Finally so the bar leaves marquee mode even if loading throws.
-            CambiarEstiloBarraProgreso(False)
+                Thread.Sleep(250)
+                LimpiarDgv()
+                Thread.Sleep(250)
+                ' Only periods with Estado 1 are shown.
+                For Each Periodo In Periodos
+                    If Periodo.Estado = EstadoPeriodo.Verificado Then
+                        AddPeriodo(Periodo)
+                        ' Each added period waits 250 ms, on top of 750 ms of fixed pauses, so 20
+                        ' closed periods take at least 5.75 s to list.
+                        Threading.Thread.Sleep(250)
+                    End If
+                Next
+            Finally
+                ' In Finally so the bar leaves marquee mode even if loading throws.
+                CambiarEstiloBarraProgreso(False)
 
-        End Try
+            End Try
+        End SyncLock
     End Sub
 
     Private Sub LPeriodos()

@@ -448,4 +448,23 @@ Public Class PriviTixPeriodosTests
             Assert.False(f.btnEnviarPlug.Enabled)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub FrmVerificacionPeriodos_DosCambiosDeCuentaSeguidosListanUnaVezLosPeriodosDeLaUltima()
+        Dim dir = Preparar()
+        Registrar(dir, Cuenta1, 1, "B11111111", "F-1", #3/5/2024#, 100)
+        Assert.Equal(0, New CPeriodoLiquidacion(Cuenta1, 3, 2024).Firmar())
+        Using f As New FrmVerificacionPeriodos()
+            f.Show()
+            ' The second choice comes while the first one's load is still running.
+            f.cmbCuentasExplotacion.SelectedItem = f.cmbCuentasExplotacion.Items.Cast(Of ItemEmpresa).Single(Function(i) i.Empresa.NIF = Cuenta2.NIF)
+            f.cmbCuentasExplotacion.SelectedItem = f.cmbCuentasExplotacion.Items.Cast(Of ItemEmpresa).Single(Function(i) i.Empresa.NIF = Cuenta1.NIF)
+            Dim limite = Date.Now.AddSeconds(4)
+            Do While Date.Now < limite
+                Application.DoEvents()
+                Thread.Sleep(20)
+            Loop
+            Assert.Equal({"2024-03"}, f.dgvPeriodosVerificados.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray())
+        End Using
+    End Sub
 End Class
