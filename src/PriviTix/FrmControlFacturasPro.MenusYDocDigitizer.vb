@@ -383,7 +383,7 @@ Partial Friend Class FrmControlFacturasPro
                                     End If
 
                                 Else
-                                    MessageBox.Show(CUserFact.MensajesError & vbCr & "Este archivo no será procesado. Deberá eliminarlo de la carpeta " & Dir(), "Archivo Incorrecto para " & Me.TipoDoc.Tipo, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                                    MessageBox.Show(CUserFact.MensajesError & vbCr & "Este archivo no será procesado. Deberá eliminarlo de la carpeta " & Path.GetDirectoryName(ruta), "Archivo Incorrecto para " & Me.TipoDoc.Tipo, MessageBoxButtons.OK, MessageBoxIcon.Information)
                                     ' The error text is cleared after it is shown so that it is
                                     ' not repeated for the next file.
                                     CUserFact.MensajesError = ""
