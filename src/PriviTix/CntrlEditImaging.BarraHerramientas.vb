@@ -184,7 +184,8 @@ Partial Friend Class CntrlEditImaging
             SaveFileDialog1.Title = "Indique directorio y nombre de archivo"
             SaveFileDialog1.Filter = "Imagen TIFF (*.tif)|*.tif|Imagen JPEG (*.jpg)|*.jpg|Imagen BMP (*.bmp)|*.bmp"
             If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                Me.EditImageWpf.CurrentBitmap.Save(SaveFileDialog1.FileName)
+                ' The file is written in the format of the filter picked (1-based), not the image's own.
+                Me.EditImageWpf.CurrentBitmap.Save(SaveFileDialog1.FileName, New ImageFormat() {ImageFormat.Tiff, ImageFormat.Jpeg, ImageFormat.Bmp}(SaveFileDialog1.FilterIndex - 1))
             End If
 
 
