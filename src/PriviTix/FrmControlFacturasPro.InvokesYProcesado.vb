@@ -318,13 +318,14 @@ Partial Class FrmControlFacturasPro
             'llamamos a un formularios para seleccionar cual es los archivos se quieren procesar
             frmAbDoc = New FrmSeleccionarArchivo(TipoDoc)
             If frmAbDoc.ShowDialog() = DialogResult.OK Then
+                CertificadoPDF = Nothing
                 'ControlArchivoOrigenPorTipoDocumento
                 If Path.GetExtension(frmAbDoc.rutaImagenTiff).ToUpper().Contains(".TIF") Then
                     If ControlArchivoOrigenPorTipoDocumento.ExistePDFdelTIFF(frmAbDoc.rutaImagenTiff) Then
                         If TipoDoc = "Factura Certificada" OrElse TipoDoc = "Factura Electrónica" OrElse TipoDoc = "Nota de Gasto Certificada" Then
 
 
-                            ' For the certified types, the array is cut down to one entry holding
+                            ' For the certified types, the array gets one entry holding
                             ' the PDF found beside this TIFF.
                             ReDim Preserve CertificadoPDF(0)
                             CertificadoPDF(0) = ControlArchivoOrigenPorTipoDocumento.GetRutaPDFdesdeTIFF(frmAbDoc.rutaImagenTiff)

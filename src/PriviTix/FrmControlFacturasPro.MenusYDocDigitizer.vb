@@ -356,6 +356,8 @@ Partial Friend Class FrmControlFacturasPro
         cont = 0
         Dim descarga As New CUserFact
         If col.Count > 0 Then
+            Me.ImagenesTIFF = Nothing
+            Me.CertificadoPDF = Nothing
             For Each f As CFactura In col.ArrayFacturas
                 Dim ruta = f.RutaDocumento
                 ' This match is case-sensitive, unlike the lowercased .tif check below, so a name
