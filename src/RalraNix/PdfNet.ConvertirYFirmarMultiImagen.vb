@@ -139,8 +139,6 @@ Partial Public Class PdfNet
 
                             pdfImg.SetAbsolutePosition(0, 0)
                             cb.AddImage(pdfImg, True)
-
-                            FreeImage.Unload(fEntrada)
                         End If
                     Next
 

@@ -196,6 +196,22 @@ Public Class RalraNixTests
     End Sub
 
     <Fact>
+    Public Sub MultiImagenDeBitmaps_ElLlamadorConservaSusBitmaps()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim pagina As FreeImageAPI.FIBITMAP
+        Using bmp As New Bitmap(300, 200)
+            pagina = FreeImageAPI.FreeImage.CreateFromBitmap(bmp)
+        End Using
+        Dim pdf = Guid.NewGuid().ToString("N") & ".pdf" ' a name alone lands in the program's folder
+
+        Assert.Equal(0, pdfNet.ConvertirYFirmarFMultiImg({pagina}, pdf, CrearPfx(Path.Combine(_dir, "b.pfx"), "clave"), "clave", False))
+
+        Assert.Equal(300UI, FreeImageAPI.FreeImage.GetWidth(pagina))
+        FreeImageAPI.FreeImage.Unload(pagina)
+        File.Delete(pdf)
+    End Sub
+
+    <Fact>
     Public Sub GetTimestampToken_DevuelveUnTokenQueValidaConLaAutoridad()
         Dim tsa As New TimeStampAuthority.Servidor(18791)
         tsa.Iniciar()
