@@ -181,7 +181,7 @@ Public Class Separador
             parametrosLeerCodActual.LocalizacionBusqueda = LocalizacionBarCode
             parametrosLeerCodActual.ExpresionRegular = ExpresionRegular
             Dim Codigo As String = cod.LeerCodigoDeBarras(bmp, parametrosLeerCodActual)
-            If encoder.Frames.Count.Equals(1) And String.IsNullOrEmpty(Codigo) Then Codigo = Date.Now.ToString("ddMMyyyyHHmmssfff")
+            If page.Equals(0) And String.IsNullOrEmpty(Codigo) Then Codigo = Date.Now.ToString("ddMMyyyyHHmmssfff")
             If Not String.IsNullOrEmpty(Codigo) Then
                 ' Frames were gathered backwards, and reversing restores page order. Pages 0..5
                 ' with codes on 0 and 3 give [3,4,5] first and then [0,1,2], so result lists
