@@ -346,6 +346,7 @@ Public Class UserControlEditImage
         Try
             If NumPag > _TotalPaginas OrElse NumPag < 1 Then
                 MessageBox.Show("Número Páginas incorrecto")
+                Return False
             End If
             _PaginaActual = NumPag
             ' Bitmaps last returned by ListaZonasBitmap are disposed on every page change, so
