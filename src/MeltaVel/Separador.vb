@@ -236,7 +236,7 @@ Public Class Separador
         MetaENIOrgano = ENIOrgano
         MetaENITipoDocumental = ENITipoDocumental
         RutaImagen = strRutaImagen
-        PorCodigoDeBarras(ms, codeType, LocalizacionBarcode, ExpresionRegular, firmar, OpcionesFirma, MetadataAdicional)
+        Resultado = PorCodigoDeBarras(ms, codeType, LocalizacionBarcode, ExpresionRegular, firmar, OpcionesFirma, MetadataAdicional)
         If eliminarArchivoOrigen Then File.Delete(strRutaImagen)
         Return Resultado
     End Function
