@@ -682,7 +682,7 @@ Public Class FormCertificar
 
         ' Reached on both success and failure, since the catch does not rethrow, so the wait
         ' cursor set by the button is always restored.
-        If InvokeRequired Then Invoke(Sub() Me.Cursor = Cursors.Arrow) Else Me.Cursor = Cursors.Arrow
+        Invoke(Sub() Me.Cursor = Cursors.Arrow)
 
         Return True
 
