@@ -65,6 +65,9 @@ Public Class FrmEnviaraPlugins
         iconos(12) = My.Resources.icono0013
 
 
+        ' The window handle is created before the sending thread starts, so that Acciones hands
+        ' every step to the form's thread (InvokeRequired is False while there is no handle).
+        Dim hForm As IntPtr = Me.Handle
         ' The apartment state must be set before Start. IsBackground means the process does not
         ' wait for this thread on exit.
         Dim th As New System.Threading.Thread(AddressOf EnviarDocs)

@@ -112,6 +112,22 @@ Public Class PriviTixProceso3Tests
     End Sub
 
     <Fact>
+    Public Sub EnviarAPlugins_SusPasosCorrenEnElHiloDelFormularioYSeCierraSolo()
+        ' Nothing to send: the sending thread only runs the form's steps (animation, final label, auto-close).
+        Using fep As New FrmEnviaraPlugins(True, True, New ColFacturas)
+            Threading.Thread.Sleep(1500)
+            Assert.NotEqual("Proceso de envío completado", fep.lbInfo.Text)
+            fep.Show()
+            Dim limite = Date.Now.AddSeconds(30)
+            Do While fep.Visible AndAlso Date.Now < limite
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+            Assert.False(fep.Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FinDeLote_EntregaLasFacturasEnColaAlEnvioEnSegundoPlano()
         ' With the plug-ins extended but not run at registering, btnRegistrar queues the registered certified invoice and
         ' the batch end (finalizarDigiAndOCR; that form does not load here) hands the queue to IniciarEnvioBG, all to be sent.
