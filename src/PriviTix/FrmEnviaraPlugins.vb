@@ -118,6 +118,8 @@ Public Class FrmEnviaraPlugins
         iconos(12) = My.Resources.icono0013
 
 
+        ' As in New(enviarTodos, facts): the handle first, so that Acciones runs on the form's thread.
+        Dim hForm As IntPtr = Me.Handle
         Dim th As New System.Threading.Thread(AddressOf EnviarPeriodosLiq)
         th.SetApartmentState(Threading.ApartmentState.STA)
         th.IsBackground = True
