@@ -584,7 +584,9 @@ Public Class FormCertificar
 
             ' 18/09/2020: Pasado a segundo plano
             Dim TCert As New Threading.Thread(AddressOf ReSubir)
-            ' The retry runs on its own thread, and its Boolean result is never read.
+            ' The retry runs on its own thread, and its Boolean result is never read. The button
+            ' stays disabled until it ends, so a second press cannot upload the same documents again.
+            btnSubirListaNoSubidos.Enabled = False
             TCert.Start()
 
         Catch ex As Exception
@@ -681,8 +683,9 @@ Public Class FormCertificar
         End Try
 
         ' Reached on both success and failure, since the catch does not rethrow, so the wait
-        ' cursor set by the button is always restored.
+        ' cursor set by the button is always restored and the button enabled again.
         Invoke(Sub() Me.Cursor = Cursors.Arrow)
+        Invoke(Sub() btnSubirListaNoSubidos.Enabled = True)
 
         Return True
 

@@ -88,6 +88,45 @@ Public Class LorvivexDigiFactInHotFolderCertificarTests
             servidor.Detener()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ReintentarSubida_PulsadoDosVecesSubeCadaDocumentoUnaVez()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "HotFolderCerti_" & Guid.NewGuid.ToString("N"))
+        Dim servidor As New WebApi.Servidor(New Random().Next(20000, 40000), Path.Combine(dir, "servidor"), "ana", "secreto")
+        servidor.Iniciar()
+        Try
+            My.Computer.Registry.SetValue(Clave, "URLSERVICE", servidor.Url)
+            My.Computer.Registry.SetValue(Clave, "USERSERVICE", "ana")
+            My.Computer.Registry.SetValue(Clave, "PASSSERVICE", "secreto")
+            My.Computer.Registry.SetValue(Clave, "SIGN", True)
+            PriviTixProcesoTests.PrepararSesion()
+            Dim pdf As String = Path.Combine(dir, "Pruebas_FC_1.pdf")
+            EscribirEscaneado(pdf)
+            Para.ProcesarParametros.RutaPdfOrigen = "Vacio.pdf"
+            Dim form As FormCertificar = Nothing
+            PriviTixComTests.CerrandoMensajes(Sub()
+                                                  UsepriviTix.UseUserfact = New ntnUsepriviTix
+                                                  form = New FormCertificar
+                                              End Sub)
+            Using form
+                form.Show()
+                ' A certified PDF that the processing could not upload; the user presses the retry button twice.
+                form.MostrarDocNoSubido(New GestionMensajesProcesamiento With {.PdfCertificado = pdf})
+                form.btnSubirListaNoSubidos.PerformClick()
+                form.btnSubirListaNoSubidos.PerformClick()
+                Dim limite = Date.Now.AddSeconds(60)
+                Do While Date.Now < limite
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(50)
+                    If form.tbaviso.Text.Contains("Finalizado") AndAlso limite > Date.Now.AddSeconds(3) Then limite = Date.Now.AddSeconds(3)
+                Loop
+                Assert.Equal("0", form.lbContadorNoSubidos.Text)
+                Assert.Single(Directory.GetFiles(servidor.Carpeta, "*.pdf", SearchOption.AllDirectories))
+            End Using
+        Finally
+            servidor.Detener()
+        End Try
+    End Sub
     Private Shared Function Pdf(nombre As String) As String
         Dim carpeta As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "HotFolderCerti_" & Guid.NewGuid.ToString("N"))
         System.IO.Directory.CreateDirectory(carpeta)
