@@ -816,7 +816,7 @@ Imports System.Reflection
 
     ''' <summary>
     ''' Unlike CargarDocumento, no send log is written, logged-in state is not checked, and
-    ''' m_UltimaExcepcion is left unchanged. The first case returns 7.
+    ''' m_UltimaExcepcion is left unchanged.
     ''' </summary>
     Private Function CargarCarpetaDocumentos(ByVal RutaCarpeta As String, ByVal args As Object()) As Integer
         If Not bDllCargada Then
@@ -846,7 +846,7 @@ Imports System.Reflection
             num += 1
         Next
         If num > 0 AndAlso nFallos = num Then  'Fracasada la función en todos los casos
-            Return 7
+            Return 6
         ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             Return -3
         ElseIf num > 0 AndAlso nAvisos = num Then 'Ejecutada pero con mensaje de error en todos los casos

@@ -158,6 +158,15 @@ Public Class FenbeNiaTests
     End Sub
 
     <Fact>
+    Public Sub CargarCarpetaYBuscarDocumento_FallidosEnTodosLosConectoresDevuelven6()
+        Dim gestor As CGestPlug = GestorCargado("Pruebas" & Guid.NewGuid.ToString("N"))
+        Assert.Equal(0, gestor.AddConector(CopiaConector()))
+        Assert.Equal(0, gestor.AddConector(CopiaConector()))
+        Assert.Equal(0, gestor.LoginUsuario("DESCONOCIDO"))
+        Assert.Equal(6, gestor.CargarCarpetaDocumentos(CarpetaTemporal(), "*.pdf"))
+    End Sub
+
+    <Fact>
     Public Sub CargarDocumento_ParaPriviTixTomaElIdDeOrdenRecepcion()
         Dim gestor As CGestPlug = GestorCargado("PriviTix")
         gestor.AddConector(CopiaConector())
