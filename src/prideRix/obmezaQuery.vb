@@ -467,9 +467,9 @@ Public Class obmezaQuery
 #Region "FINDS Title-Mark-Firmas-Table-Logo-Etc"
     Public Function FindFirsRectangleParrafo() As Rectangle
         Try
-            ' Any failure here, including a paragraph list too short for the index used, is
-            ' caught. The caller then gets an empty Rectangle and IsResultOK is False.
-            Dim r As Rectangle = createRectFromListBounding(_ResultadoDatos.FormRecognizerJsonParrafos(20).BoundingRegions(0).BoundingPolygon)
+            ' Any failure here, including a document without paragraphs, is caught. The caller
+            ' then gets an empty Rectangle and IsResultOK is False.
+            Dim r As Rectangle = createRectFromListBounding(_ResultadoDatos.FormRecognizerJsonParrafos(0).BoundingRegions(0).BoundingPolygon)
             IsResultOK = True
             Return r
         Catch ex As Exception

@@ -52,6 +52,14 @@ Public Class prideRixTests
     End Sub
 
     <Fact>
+    Public Sub FindFirsRectangleParrafo_GivesTheFirstParagraph()
+        Dim q As New obmezaQuery(Analizar())
+        Dim r As Rectangle = q.FindFirsRectangleParrafo()
+        Assert.True(q.IsResultOK)
+        Assert.Equal("FACTURA 2024/0153", q.GetParrafoTextIncludedInRectangle(Rectangle.Inflate(r, 2, 2)))
+    End Sub
+
+    <Fact>
     Public Sub FindFirstWordRectangle_AbsentWordAfterAFoundOne_Fails()
         Dim q As New obmezaQuery(Analizar())
         q.FindFirstWordRectangle("B12345678", False)
