@@ -370,7 +370,8 @@ Public Class ScanDoc
     Public Sub New(NombreEscaner As String)
         ' Matches the trimmed product name exactly and case-sensitively. If several devices share
         ' a name the last one wins; if none matches, Dispositivo stays unset. The constructor
-        ' throws only when no list could be obtained at all, and an empty list is not an error.
+        ' throws when no list could be obtained at all or the chosen device's probe fails; an
+        ' empty list is not an error.
         Dim devices() As TWAIN.TW_IDENTITY = Nothing
         ObtenerDispositivos(devices)
         If devices Is Nothing Then
@@ -1943,8 +1944,8 @@ Public Class ScanDoc
     ''' <param name="tDispositivo">Dispositivo Twain propio de Twain que devuelve un array con todas las capacidades que tiene</param>
     Private Sub ComprobarCap(tDispositivo As TWAIN.TW_IDENTITY)
         ' Probes the device in a modal proxy window and copies its capabilities into this
-        ' instance. Errors are only logged; the flags then keep their previous values and the
-        ' caller is not told.
+        ' instance. Errors are logged and passed on to the caller; the flags then keep their
+        ' previous values.
         Try
             If wProxy IsNot Nothing Then wProxy.Dispose()
             wProxy = New ProxyWnd
@@ -1971,6 +1972,7 @@ Public Class ScanDoc
             bModificaDT = wProxy.ActivaSoloUI
         Catch ex As Exception
             Log(ex.ToString())
+            Throw
         End Try
     End Sub
     Private Function cargaPropiedades() As String
