@@ -946,7 +946,7 @@ Imports System.Reflection
             num += 1
         Next
         If num > 0 AndAlso nFallos = num Then  'Fracasada la función en todos los casos
-            Return 7
+            Return 6
         ElseIf nFallos > 0 Then   'Fracasada al menos en un caso
             Return -3
         ElseIf num > 0 AndAlso nAvisos = num Then 'Ejecutada pero con mensaje de error en todos los casos

@@ -164,6 +164,7 @@ Public Class FenbeNiaTests
         Assert.Equal(0, gestor.AddConector(CopiaConector()))
         Assert.Equal(0, gestor.LoginUsuario("DESCONOCIDO"))
         Assert.Equal(6, gestor.CargarCarpetaDocumentos(CarpetaTemporal(), "*.pdf"))
+        Assert.Equal(6, gestor.BuscarDocumento("F001", New ColItem))
     End Sub
 
     <Fact>
