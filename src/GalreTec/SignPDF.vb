@@ -439,7 +439,7 @@ Public Class SignPdf
                     End If
 
                     If CInt(arrayFecha(1)) < mes Or CInt(arrayFecha(1)) > mesDesde Or Not CInt(arrayFecha(2)) = anyo Then
-                        lastError = "VERIFIQUE LA FECHA DE LA FACTURA ('DD/MM/YYYY'). Fecha incorrecta en factura " & node.Attributes("numerofactura").Value & New Date(anyo, mes, 1) & "--" & node.Attributes("fecha").Value & "--" & New Date(anyo, mesDesde + 1, 1).ToString
+                        lastError = "VERIFIQUE LA FECHA DE LA FACTURA ('DD/MM/YYYY'). Fecha incorrecta en factura " & node.Attributes("numerofactura").Value & New Date(anyo, mes, 1) & "--" & node.Attributes("fecha").Value & "--" & New Date(anyo, mesDesde, 1).AddMonths(1).ToString
                         Return Nothing
                     End If
 

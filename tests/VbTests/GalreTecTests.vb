@@ -167,6 +167,24 @@ Public Class GalreTecTests
     End Sub
 
     <Fact>
+    Public Sub ImportarXML_FacturaFueraDeUnPeriodoDeDiciembreSeRechaza()
+        Dim ini = Path.Combine(_dir, "Metadatos.ini")
+        File.WriteAllText(ini, "[Firma]" & vbCrLf & "RazonFirma=Pruebas" & vbCrLf)
+        RalraNix.ntnUsePdfNet.sRutaFijaMetadatos = ini
+        Dim sign = Validado(New SignPdf())
+        sign.CarpetaBase = _dir
+        sign.sRutaFijaMetadatos = ini
+        sign.SignPDF(New OpcionesFirmaDocumentos.Atributos With {.ExtensionArchivoOrigen = "pdf", .NombreDoc = "f", .Metadatos = True,
+            .NumSerieCertificado = CrearPfx(Path.Combine(_dir, "c.pfx"), ""), .Archivo = File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "doc.pdf")))})
+        RalraNix.ntnUsePdfNet.sRutaFijaMetadatos = ""
+        Dim indice As New Xml.XmlDocument()
+        indice.LoadXml("<FACTURAS><FACTURA pdffirmado=""" & Path.Combine(_dir, "f.pdf") & """ numerofactura=""F1"" numeroregistro=""1"" fecha=""01/11/2024"" total=""121""/></FACTURAS>")
+
+        Assert.Null(sign.ImportarXML(indice, New CCuentaExplotacionSignPDF(), "", 12, 2024))
+        Assert.StartsWith("VERIFIQUE LA FECHA", sign.lastError)
+    End Sub
+
+    <Fact>
     Public Sub IniDeMetadatos_UnaLineaSinIgualNoCortaLaLectura()
         Dim ini = Path.Combine(_dir, "m.ini")
         File.WriteAllText(ini, "[Firma]" & vbCrLf & "; comentario" & vbCrLf & "RazonFirma=Pruebas" & vbCrLf)
