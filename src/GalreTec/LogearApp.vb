@@ -67,13 +67,13 @@ Module LogearApp
     End Function
 
     ''' <summary>
-    ''' Replaces the whole content of the file at RutaLog with strcad.
+    ''' Replaces the whole content of the configuration file, apart from the log, with strcad.
     ''' </summary>
     Public Sub AñadirConfig(ByVal strcad As String)
         Try
             SNumCertificado = ""
             Dim rutaFic As String = ""
-            rutaFic = RutaLog()
+            rutaFic = System.IO.Path.Combine(RutaConfiguracionAppdata(), "ConfigGalreTec.txt")
             If File.Exists(rutaFic) Then
                 BorrarArchivo(rutaFic)
             End If
@@ -112,7 +112,7 @@ Module LogearApp
                 Return SNumCertificado
             End If
 
-            Dim rutaFic = RutaLog()
+            Dim rutaFic = System.IO.Path.Combine(RutaConfiguracionAppdata(), "ConfigGalreTec.txt")
             sreader = New StreamReader(rutaFic, System.Text.Encoding.Default)
             sCertificadoLeido = sreader.ReadLine
             If Not String.IsNullOrEmpty(sCertificadoLeido) Then

@@ -185,6 +185,18 @@ Public Class GalreTecTests
     End Sub
 
     <Fact>
+    Public Sub LogearApp_GuardarLaConfiguracionNoBorraElLogNiLeeSusLineas()
+        Dim logearApp = GetType(SignPdf).Assembly.GetType("GalreTec.LogearApp")
+        Dim llamar = Function(nombre As String, args As Object()) logearApp.GetMethod(nombre).Invoke(Nothing, args)
+        llamar("AñadirLog", {"antes de guardar", ""})
+        llamar("AñadirConfig", {"0BADC0FFEE"})
+        llamar("AñadirLog", {"despues de guardar", ""})
+
+        Assert.Equal("0BADC0FFEE", llamar("LeerConfig", {}))
+        Assert.Contains("antes de guardar", File.ReadAllText(CStr(llamar("RutaLog", {}))))
+    End Sub
+
+    <Fact>
     Public Sub IniDeMetadatos_UnaLineaSinIgualNoCortaLaLectura()
         Dim ini = Path.Combine(_dir, "m.ini")
         File.WriteAllText(ini, "[Firma]" & vbCrLf & "; comentario" & vbCrLf & "RazonFirma=Pruebas" & vbCrLf)
