@@ -50,6 +50,8 @@ Partial Public Class PdfNet
         outputIntent.Put(PdfName.DESTOUTPUTPROFILE, writer.AddToBody(destProf).IndirectReference)
         writer.ExtraCatalog.Put(PdfName.OUTPUTINTENTS, New PdfArray(outputIntent))
         Dim cb As PdfContentByte = writer.DirectContent
+        ' PDF/A requires embedded fonts: text is written in Arial, embedded, made when the first text is written.
+        Dim fuente As New Lazy(Of Font)(Function() New Font(BaseFont.CreateFont(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "..\Fonts\arial.ttf"), BaseFont.CP1252, BaseFont.EMBEDDED)))
         '#####################################################################################################################
 
         Try
@@ -63,7 +65,7 @@ Partial Public Class PdfNet
                             Try
                                 documento.SetPageSize(PageSize.A4)
                                 documento.NewPage()
-                                documento.Add(New Paragraph(sr.ReadToEnd))
+                                documento.Add(New Paragraph(sr.ReadToEnd, fuente.Value))
                                 documento.NewPage()
                             Catch
                                 codError = 2
@@ -119,11 +121,11 @@ Partial Public Class PdfNet
                             bmp.Dispose()
                             bmp = Nothing
                         Case Else
-                            documento.Add(New Paragraph(nodo))
+                            documento.Add(New Paragraph(nodo, fuente.Value))
                             documento.NewPage()
                     End Select
                 Else
-                    documento.Add(New Paragraph(nodo))
+                    documento.Add(New Paragraph(nodo, fuente.Value))
                     documento.NewPage()
                 End If
             Next

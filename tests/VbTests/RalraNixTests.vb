@@ -277,4 +277,26 @@ Public Class RalraNixTests
         Assert.Equal(2, reader.NumberOfPages)
         Assert.Equal(reader.GetPageSize(2).Width / 2, reader.GetPageSize(1).Width, 0) ' 300 px and 600 px at one resolution
     End Sub
+
+    <Fact>
+    Public Sub ListaAPdfA_TextoYRutaInexistenteConFuenteIncrustada()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim texto = Path.Combine(_dir, "nota.txt")
+        File.WriteAllText(texto, "Nota de entrega")
+        Dim ruta = Guid.NewGuid().ToString("N") & ".pdf" ' a name alone lands in the program's folder
+        ' PDF/A reads the sRGB profile and Arial through paths relative to the current folder on Mono.
+        Dim icc = Directory.CreateDirectory(Path.Combine(Environment.CurrentDirectory, "spool", "drivers", "color")).FullName
+        File.Copy(Environment.GetFolderPath(Environment.SpecialFolder.System) & "\spool\drivers\color\sRGB Color Space Profile.icm", Path.Combine(icc, "sRGB Color Space Profile.icm"), True)
+        Dim fuentes = Directory.CreateDirectory(Path.Combine(Environment.CurrentDirectory, "..", "Fonts")).FullName
+        File.Copy("/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf", Path.Combine(fuentes, "arial.ttf"), True)
+
+        Assert.Equal(0, pdfNet.ConvertirPDFA({texto, Path.Combine(_dir, "no existe")}, ruta))
+
+        GC.Collect() ' the list conversion leaves its output stream to the finalizer
+        GC.WaitForPendingFinalizers()
+        Dim reader As New PdfReader(ruta)
+        Assert.Equal(2, reader.NumberOfPages)
+        Assert.Contains("Nota de entrega", Text.Encoding.Default.GetString(reader.GetPageContent(1)))
+        File.Delete(ruta)
+    End Sub
 End Class
