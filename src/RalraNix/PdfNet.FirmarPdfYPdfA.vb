@@ -297,7 +297,7 @@ Partial Public Class PdfNet
                         System.IO.File.Copy(ficheroPrevio, rutaPDF, True)
                     End If
                 Catch ex As Exception
-
+                    result = 5
                 End Try
             Else
                 If hayError Then

@@ -448,7 +448,9 @@ Partial Public Class PdfNet
 
                 Try
                     System.IO.File.Copy(rutaFirmada, rutaPDF, True)
-                Catch
+                Catch ex As System.Exception
+                    m_UltimaExcepcion = ex.Message
+                    Return False
                 End Try
             Else
                 Return False

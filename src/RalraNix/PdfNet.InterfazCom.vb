@@ -283,6 +283,7 @@ Partial Public Class PdfNet
                     ' copies it in Finally, after the stamper is closed.
                     If Not haycertificado Then archivoAuxiliar.Close() : File.Copy(rutaAuxiliar, rutaPDF, True)
                 Catch ex As Exception
+                    codError = 5
                 End Try
             Else
                 If errorSellado Then
