@@ -613,7 +613,7 @@ Partial Public Class PdfNet
                     "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\PDFConversor.exe").GetValue("").ToString
 
                 Dim procesoConversor As New Process
-                procesoConversor.StartInfo.Arguments = rutaPdf
+                procesoConversor.StartInfo.Arguments = """" & rutaPdf & """"
                 procesoConversor.StartInfo.FileName = strMyPath
                 ' True means only that the process started. It is not waited for, so the result
                 ' says nothing about whether the conversion succeeded.

@@ -299,4 +299,26 @@ Public Class RalraNixTests
         Assert.Contains("Nota de entrega", Text.Encoding.Default.GetString(reader.GetPageContent(1)))
         File.Delete(ruta)
     End Sub
+
+    <Fact>
+    Public Sub PdfATif_RutaConEspaciosLlegaAlConversorComoUnArgumento()
+        Dim pdfNet = Validado(New PdfNet())
+        Dim pdf = CrearPdf(Path.Combine(_dir, "factura de marzo.pdf"))
+        Dim conversor = Path.Combine(_dir, "conversor.sh") ' records the arguments it is given
+        File.WriteAllText(conversor, "#!/bin/sh" & vbLf & "printf '%s\n' ""$@"" > ""$0.tmp"" && mv ""$0.tmp"" ""$0.args""" & vbLf)
+        Process.Start("chmod", "+x " & conversor).WaitForExit()
+        Dim clave = "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\PDFConversor.exe"
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(clave).SetValue("", conversor)
+        Try
+            Assert.True(CBool(GetType(PdfNet).GetMethod("ConvertirPdfATif", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(pdfNet, {pdf})))
+
+            Dim hasta = Date.Now.AddSeconds(10)
+            While Not File.Exists(conversor & ".args") AndAlso Date.Now < hasta
+                Threading.Thread.Sleep(100)
+            End While
+            Assert.Equal({pdf}, File.ReadAllLines(conversor & ".args"))
+        Finally
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(clave)
+        End Try
+    End Sub
 End Class
