@@ -317,6 +317,18 @@ Public Class PriviTixPeriodosTests
     End Sub
 
     <Fact>
+    Public Sub CFactura_DeUnPeriodoCerradoLeeCadaRegistroIvaConSuBaseYSuCuota()
+        Dim dir = Preparar()
+        CUserFact.m_Configuracion.GestionPeriodosCerrados = 1
+        Dim ruta = Path.Combine(Directory.CreateDirectory(Path.Combine(dir, "2024-03")).FullName, "PeriodoCerrado.xml")
+        File.WriteAllText(ruta, "<CIERRE><RECEPTOR><NIF>A00000000</NIF></RECEPTOR><FACTURAS><FACTURA><ORDEN_RECEPCION>1</ORDEN_RECEPCION><EMISOR><NIF>B11111111</NIF></EMISOR>" &
+                                "<FECHA>05/03/2024</FECHA><NUMEROFACTURA>F-1</NUMEROFACTURA><TOTAL>176</TOTAL><REGISTROSIVA><REGISTROIVA><TIPOIVA>21</TIPOIVA><BASEIMPONIBLE>100</BASEIMPONIBLE>" &
+                                "<IMPORTEIVA>21</IMPORTEIVA></REGISTROIVA><REGISTROIVA><TIPOIVA>10</TIPOIVA><BASEIMPONIBLE>50</BASEIMPONIBLE><IMPORTEIVA>5</IMPORTEIVA></REGISTROIVA></REGISTROSIVA></FACTURA></FACTURAS></CIERRE>")
+        Dim factura As New CFactura(ruta, "Factura Certificada", "F-1")
+        Assert.Equal({"21:100:21", "10:50:5"}, factura.RegistrosIva.Cast(Of CRegistroIva).Select(Function(r) $"{r.Tipo}:{r.BaseImponible}:{r.IVA}").ToArray())
+    End Sub
+
+    <Fact>
     Public Sub FrmGestionPeriodosCerrados_ImportaDelErpExportaBorraYFirmaTrasLaLicencia()
         Dim dir = Preparar()
         Dim c = CUserFact.m_Configuracion

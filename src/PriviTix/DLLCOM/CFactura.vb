@@ -624,8 +624,8 @@ Namespace DLLCOM
                                 End Try
                             Next
                         Next
-                        m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Base_Imponible), CDatoFactura.ETipoIntroduccion.Automatico, tipoIvaCtrl, Nothing, nodoCabecera.SelectSingleNode("REGISTROSIVA/REGISTROIVA/BASEIMPONIBLE").InnerText)
-                        m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Impuesto), CDatoFactura.ETipoIntroduccion.Automatico, tipoIvaCtrl, Nothing, nodoCabecera.SelectSingleNode("REGISTROSIVA/REGISTROIVA/IMPORTEIVA").InnerText)
+                        m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Base_Imponible), CDatoFactura.ETipoIntroduccion.Automatico, tipoIvaCtrl, Nothing, nodo.SelectSingleNode("BASEIMPONIBLE").InnerText)
+                        m_Datos.Add(CUserFact.m_TiposDatos.Item(CDatoFactura.ETipoDato.Impuesto), CDatoFactura.ETipoIntroduccion.Automatico, tipoIvaCtrl, Nothing, nodo.SelectSingleNode("IMPORTEIVA").InnerText)
                     Next
 
                     Try
