@@ -471,9 +471,9 @@ Namespace DLLCOM
                             Return 500
                         End Try
                     End If
+                    FacturasDigitalizadas = FacturasScaneadas
 
                 End If
-                FacturasDigitalizadas = FacturasScaneadas
 
                 ' Licence counters grow by the number of files returned; with no files, nothing is
                 ' counted.
