@@ -34,6 +34,27 @@ Public Class PriviTixERPTests
     End Sub
 
     <Fact>
+    Public Sub RecuperarDatosDocumentosERP_ControlDeDuplicadosBuscaElPdfJuntoAlXml()
+        Dim dir = Preparar()
+        Dim c = CUserFact.m_Configuracion
+        Dim uf As CUserFact = Nothing
+        Aceptando(Sub() uf = New CUserFact())
+        CUserFact.m_Configuracion = c
+        c.ControlDuplicados = M_Constantes.e_Todos
+        CrearPdf(Path.Combine(dir, "E-1.pdf"), "E-1")
+        Dim erp = Path.Combine(dir, "erp.xml")
+        File.WriteAllText(erp, "<FACTURAS><FACTURA periodo=""2024-05"" numerofactura=""E-1"" fecha=""09/05/2024"" total=""121"" numeroregistro=""R1"" pdffirmado=""E-1.pdf"">" &
+                               "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B11111111"" /></FACTURA><FACTURA periodo=""2024-05"" numerofactura=""E-2"" fecha=""10/05/2024"" total=""242"" numeroregistro=""R2"">" &
+                               "<CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B11111111"" /></FACTURA></FACTURAS>")
+        Dim r As Integer
+        Aceptando(Sub() r = uf.RecuperarDatosDocumentosERP(erp), DialogResult.No)
+        ' Each invoice reaches its own checks: E-1's PDF (beside the XML) is not one the program made, E-2 has none.
+        Assert.Equal(16, r)
+        Assert.Contains("""" & Path.Combine(dir, "E-1.pdf") & """ no ha sido realizado", uf.UltimaExcepcion)
+        Assert.Contains("Número: ""E-2""", uf.UltimaExcepcion)
+    End Sub
+
+    <Fact>
     Public Sub FirmarPeriodoXML_CuentaDesconocidaOtroProductoYLicenciaDelFirmante()
         Dim dir = Preparar()
         Dim c = CUserFact.m_Configuracion

@@ -179,8 +179,13 @@ Namespace DLLCOM
                         Dim i As Integer = 0
                         Dim PdfFirmados As New List(Of String)
                         For i = 0 To nodosFactura.Count - 1
-                            Dim hashPdf As String = CalcularValoresHash.HashArchivo_Str(nodosFactura(i).Attributes("pdffirmado").Value, CalcularValoresHash.Algorithm.SHA1)
-                            If PdfFirmados.Contains(hashPdf) Then
+                            ' The PDF is looked for as the import below looks for it: a path without a drive is
+                            ' taken from the import file's folder. An invoice without a PDF file gets no hash.
+                            Dim hashPdf As String = ""
+                            Dim rutaPdf As String = If(nodosFactura(i).Attributes("pdffirmado") Is Nothing, "", nodosFactura(i).Attributes("pdffirmado").Value.Replace("/", "\"))
+                            If rutaPdf <> "" AndAlso Not rutaPdf.Contains(":\") Then rutaPdf = IO.Path.Combine(IO.Path.GetDirectoryName(ArchivoXML), rutaPdf.TrimStart("\"c))
+                            If File.Exists(rutaPdf) Then hashPdf = CalcularValoresHash.HashArchivo_Str(rutaPdf, CalcularValoresHash.Algorithm.SHA1)
+                            If hashPdf <> "" AndAlso PdfFirmados.Contains(hashPdf) Then
                                 ' Lo borro 
                                 nodosFactura(PdfFirmados.FindIndex(Function(h) h = hashPdf)).RemoveAll()
                             End If
