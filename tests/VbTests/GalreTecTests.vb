@@ -148,7 +148,7 @@ Public Class GalreTecTests
     End Sub
 
     <Fact>
-    Public Sub SignPDF_ConOpcionesYMetadatos_ElFirmadoLlevaLosMetadatos()
+    Public Sub SignPDF_ConOpcionesYMetadatos_ElFirmadoLlevaLosMetadatosYUnPeriodoDeDiciembreRevisaSuFecha()
         Dim ini = Path.Combine(_dir, "Metadatos.ini")
         File.WriteAllText(ini, "[Firma]" & vbCrLf & "RazonFirma=Pruebas" & vbCrLf)
         RalraNix.ntnUsePdfNet.sRutaFijaMetadatos = ini
@@ -164,22 +164,9 @@ Public Class GalreTecTests
         Dim firmado = Path.Combine(_dir, "conmetadatos.pdf")
         Assert.Equal(1, FirmasValidas(firmado))
         Assert.True(New PdfReader(firmado).Info.ContainsKey("Referencia de Homologacion"))
-    End Sub
-
-    <Fact>
-    Public Sub ImportarXML_FacturaFueraDeUnPeriodoDeDiciembreSeRechaza()
-        Dim ini = Path.Combine(_dir, "Metadatos.ini")
-        File.WriteAllText(ini, "[Firma]" & vbCrLf & "RazonFirma=Pruebas" & vbCrLf)
-        RalraNix.ntnUsePdfNet.sRutaFijaMetadatos = ini
-        Dim sign = Validado(New SignPdf())
-        sign.CarpetaBase = _dir
-        sign.sRutaFijaMetadatos = ini
-        sign.SignPDF(New OpcionesFirmaDocumentos.Atributos With {.ExtensionArchivoOrigen = "pdf", .NombreDoc = "f", .Metadatos = True,
-            .NumSerieCertificado = CrearPfx(Path.Combine(_dir, "c.pfx"), ""), .Archivo = File.ReadAllBytes(CrearPdf(Path.Combine(_dir, "doc.pdf")))})
-        RalraNix.ntnUsePdfNet.sRutaFijaMetadatos = ""
+        ' Importing it into a December period with a November date refuses it.
         Dim indice As New Xml.XmlDocument()
-        indice.LoadXml("<FACTURAS><FACTURA pdffirmado=""" & Path.Combine(_dir, "f.pdf") & """ numerofactura=""F1"" numeroregistro=""1"" fecha=""01/11/2024"" total=""121""/></FACTURAS>")
-
+        indice.LoadXml("<FACTURAS><FACTURA pdffirmado=""" & firmado & """ numerofactura=""F1"" numeroregistro=""1"" fecha=""01/11/2024"" total=""121""/></FACTURAS>")
         Assert.Null(sign.ImportarXML(indice, New CCuentaExplotacionSignPDF(), "", 12, 2024))
         Assert.StartsWith("VERIFIQUE LA FECHA", sign.lastError)
     End Sub

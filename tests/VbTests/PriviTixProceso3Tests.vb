@@ -85,6 +85,9 @@ Public Class PriviTixProceso3Tests
         Dim cols As New ColFacturas
         cols.Add(factura)
         Using fep As New FrmEnviaraPlugins(True, True, cols)
+            ' The sending thread hands its steps to the form's thread, so nothing is finished before the form shows.
+            Threading.Thread.Sleep(1500)
+            Assert.NotEqual("Proceso de envío completado", fep.lbInfo.Text)
             fep.Show()
             Dim limite = Date.Now.AddSeconds(30)
             Do While fep.Visible AndAlso Date.Now < limite
@@ -109,22 +112,6 @@ Public Class PriviTixProceso3Tests
             Assert.Equal(factura.RutaDocumento, encontrado.RutaArchivo)
         End Using
         CUserFact.oGestorPlugins.EliminarConector(New PririLia.CItem("ConectorCarpeta", conector))
-    End Sub
-
-    <Fact>
-    Public Sub EnviarAPlugins_SusPasosCorrenEnElHiloDelFormularioYSeCierraSolo()
-        ' Nothing to send: the sending thread only runs the form's steps (animation, final label, auto-close).
-        Using fep As New FrmEnviaraPlugins(True, True, New ColFacturas)
-            Threading.Thread.Sleep(1500)
-            Assert.NotEqual("Proceso de envío completado", fep.lbInfo.Text)
-            fep.Show()
-            Dim limite = Date.Now.AddSeconds(30)
-            Do While fep.Visible AndAlso Date.Now < limite
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            Loop
-            Assert.False(fep.Visible)
-        End Using
     End Sub
 
     <Fact>
