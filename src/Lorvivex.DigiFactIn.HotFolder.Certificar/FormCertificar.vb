@@ -684,8 +684,10 @@ Public Class FormCertificar
 
         ' Reached on both success and failure, since the catch does not rethrow, so the wait
         ' cursor set by the button is always restored and the button enabled again.
-        Invoke(Sub() Me.Cursor = Cursors.Arrow)
-        Invoke(Sub() btnSubirListaNoSubidos.Enabled = True)
+        Invoke(Sub()
+                   Me.Cursor = Cursors.Arrow
+                   btnSubirListaNoSubidos.Enabled = True
+               End Sub)
 
         Return True
 
