@@ -46,12 +46,12 @@ Public Class TSASign
 
         sap.CryptoDictionary = dic
         ' Bytes reserved for the encoded CMS signature, including the timestamp token.
-        Dim contentEstimated As Integer = 6000
+        Dim contentEstimated As Integer = 16384
 
         'Preserve space for the signature
         Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
-        ' Hex writing doubles the byte count, plus two for the angle brackets: 6000 bytes give
-        ' 12002 characters.
+        ' Hex writing doubles the byte count, plus two for the angle brackets: 16384 bytes give
+        ' 32770 characters.
         exc(PdfName.CONTENTS) = contentEstimated * 2 + 2
         sap.PreClose(exc)
 

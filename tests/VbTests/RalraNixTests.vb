@@ -185,6 +185,26 @@ Public Class RalraNixTests
     End Sub
 
     <Fact>
+    Public Sub ConSelladoDeUnaAutoridadConCadena_FirmaVerificable()
+        ' The token carries the authority's chain (a root and two intermediates): with the signer's certificate the
+        ' signature passes 6000 bytes.
+        Dim tsa As New TimeStampAuthority.Servidor(18797, 3)
+        tsa.Iniciar()
+        Try
+            Dim pdfNet = Validado(New PdfNet())
+            pdfNet.usarServicioSelladoTiempo = True
+            pdfNet.WebSelladoTiempo = tsa.Url
+            Dim pdf = CrearPdf(Path.Combine(_dir, "cadenatsa.pdf"))
+
+            Assert.Equal(0, pdfNet.firmarPDF(pdf, CrearPfx(Path.Combine(_dir, "t.pfx"), "clave"), "clave", False))
+
+            Assert.Equal(1, FirmasValidas(pdf))
+        Finally
+            tsa.Detener()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MultiImagenEnMemoria_ConPfx_DevuelveElPdfFirmado()
         Dim pdfNet = Validado(New PdfNet())
         Dim imagenes As New List(Of Stream) From {File.OpenRead(CrearImagen(Path.Combine(_dir, "m.png"), Imaging.ImageFormat.Png))}
