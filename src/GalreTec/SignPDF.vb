@@ -400,6 +400,7 @@ Public Class SignPdf
                     xmlSubMain("EMISOR").AppendChild(xmlDom.CreateElement("CODPOSTAL"))
                     xmlSubMain("EMISOR").AppendChild(xmlDom.CreateElement("CIUDAD"))
                     xmlSubMain("EMISOR").AppendChild(xmlDom.CreateElement("PROVINCIA"))
+                    xmlSubMain("EMISOR").AppendChild(xmlDom.CreateElement("PAIS"))
                     xmlSubMain.AppendChild(xmlDom.CreateElement("FECHA"))
                     xmlSubMain.AppendChild(xmlDom.CreateElement("NUMEROFACTURA"))
                     xmlSubMain.AppendChild(xmlDom.CreateElement("NUMEROPEDIDO"))

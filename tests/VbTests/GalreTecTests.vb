@@ -169,6 +169,12 @@ Public Class GalreTecTests
         indice.LoadXml("<FACTURAS><FACTURA pdffirmado=""" & firmado & """ numerofactura=""F1"" numeroregistro=""1"" fecha=""01/11/2024"" total=""121""/></FACTURAS>")
         Assert.Null(sign.ImportarXML(indice, New CCuentaExplotacionSignPDF(), "", 12, 2024))
         Assert.StartsWith("VERIFIQUE LA FECHA", sign.lastError)
+        ' In its own month, a supplier with a country keeps the country and the invoice's tax records.
+        indice.LoadXml("<FACTURAS><FACTURA pdffirmado=""" & firmado & """ numerofactura=""F1"" numeroregistro=""1"" fecha=""01/11/2024"" total=""121""><PROVEEDOR nif=""B1"" pais=""ES""/><REGISTROSIVA><REGISTROIVA tipo=""21"" baseimponible=""100"" iva=""21""/></REGISTROSIVA></FACTURA></FACTURAS>")
+        Dim cierre As New Xml.XmlDocument()
+        cierre.Load(New MemoryStream(sign.ImportarXML(indice, New CCuentaExplotacionSignPDF(), "", 11, 2024).ToArray()))
+        Assert.Equal("ES", cierre.SelectSingleNode("//FACTURA/EMISOR/PAIS")?.InnerText)
+        Assert.Equal("100", cierre.SelectSingleNode("//FACTURA/REGISTROSIVA/REGISTROIVA/BASEIMPONIBLE")?.InnerText)
     End Sub
 
     <Fact>
