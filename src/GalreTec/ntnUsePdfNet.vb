@@ -213,8 +213,8 @@ Public Module ntnUsePdfNet
                     certs(i) = chain(i).Certificate
                 Next
                 Dim temppks As Org.BouncyCastle.Pkcs.Pkcs12Store = CrearPkcs12Store()
-                Dim newalias = certs(count).SubjectDN.ToString
-                Dim certent As New Org.BouncyCastle.Pkcs.X509CertificateEntry(certs(count))
+                Dim newalias = certs(0).SubjectDN.ToString
+                Dim certent As New Org.BouncyCastle.Pkcs.X509CertificateEntry(certs(0))
                 temppks.SetCertificateEntry(newalias, certent)
                 Dim kentry As New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(pvtkey)
                 temppks.SetKeyEntry(newalias, kentry, New Org.BouncyCastle.Pkcs.X509CertificateEntry() {certent})

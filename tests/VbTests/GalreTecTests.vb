@@ -196,4 +196,15 @@ Public Class GalreTecTests
 
         Assert.Equal(New String() {"RazonFirma", "Pruebas"}, RalraNix.ntnUsePdfNet.ObtenerClavesValoresSeccionIni(ini, "Firma").ToArray())
     End Sub
+
+    <Fact>
+    Public Sub HashDelCertificadoParaElCsv_EsElDelFirmanteConCadena()
+        Dim pfx = CrearPfx(Path.Combine(_dir, "cadena.pfx"), "clave", True)
+        Dim almacen = New Org.BouncyCastle.Pkcs.Pkcs12StoreBuilder().Build()
+        almacen.Load(File.OpenRead(pfx), "clave".ToCharArray())
+        Dim firmante = almacen.GetCertificateChain("firmante")(0).Certificate
+        Dim hash = GetType(RalraNix.ntnUsePdfNet).GetMethod("obtenerHashCertificado", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {pfx, "clave"})
+
+        Assert.Equal(New System.Security.Cryptography.X509Certificates.X509Certificate2(firmante.GetEncoded()).GetCertHashString(), hash)
+    End Sub
 End Class
