@@ -626,12 +626,15 @@ Imports System.Reflection
                     End If
                 Next
             End If
-            If Not IsNothing(Conectores) AndAlso Conectores_Sesion.Length < Conectores.Count Then AvisoDev = 7
+            If Not IsNothing(Conectores) AndAlso Conectores_Sesion.Length < Conectores.Count Then AvisoDev = -7
             resultado = LoginUsuario(Conectores_Sesion, CodUsuario)
             ' A nonzero login result takes precedence over AvisoDev. When both are zero the
             ' function ends with the default 0.
             If resultado Then Return resultado
-            If AvisoDev Then Return AvisoDev
+            If AvisoDev Then
+                m_UltimaExcepcion = Advertencias(-AvisoDev)
+                Return AvisoDev
+            End If
         End If
     End Function
 
@@ -714,10 +717,13 @@ Imports System.Reflection
                     End If
                 Next
             End If
-            If Not IsNothing(Conectores) AndAlso Conectores_Sesion.Length < Conectores.Count Then AvisoDev = 7
+            If Not IsNothing(Conectores) AndAlso Conectores_Sesion.Length < Conectores.Count Then AvisoDev = -7
             resultado = LogOut(Conectores_Sesion)
             If resultado Then Return resultado
-            If AvisoDev Then Return AvisoDev
+            If AvisoDev Then
+                m_UltimaExcepcion = Advertencias(-AvisoDev)
+                Return AvisoDev
+            End If
         End If
     End Function
 

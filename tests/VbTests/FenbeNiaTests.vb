@@ -132,6 +132,13 @@ Public Class FenbeNiaTests
         Assert.Equal(2, CType(encontrados.Item("ConectorCarpeta").Valor, ColItem).Count)
         Assert.Equal(0, gestor.LogOut())
         Assert.Single(gestor.DocEnviados().ChildNodes.Cast(Of Xml.XmlNode))
+        Dim lista As New ColItem
+        lista.Add(New CItem("ConectorCarpeta", dll))
+        lista.Add(New CItem("NoCargado", dll & "x"))
+        Assert.Equal(-7, gestor.LoginUsuario(lista, "COD1"))
+        Assert.Equal(gestor.CasoExcepcion(-7), gestor.UltimaExcepcion)
+        Assert.Equal(-7, gestor.LogOut(lista))
+        Assert.Equal(gestor.CasoExcepcion(-7), gestor.UltimaExcepcion)
     End Sub
 
     <Fact>
