@@ -565,7 +565,7 @@ Public Class Separador
                     FreeImage.UnlockPage(img, paginaBloqueada, True)
                 End If
             Next
-            GuardarArchivo(result, tiffAdded, OpcionesFirma, firmar, encoder, archivoOriginal, facturas, ENI, ENIOrgano, ENITipoDocumental)
+            Resultado = GuardarArchivo(result, tiffAdded, OpcionesFirma, firmar, encoder, archivoOriginal, facturas, ENI, ENIOrgano, ENITipoDocumental)
 
             FreeImage.CloseMultiBitmapEx(img)
             ' Removes a .fispool cache file next to the source, if one is there.
