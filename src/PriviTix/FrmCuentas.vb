@@ -63,10 +63,10 @@ Friend Class FrmCuentas
         Else
           ' A code whose control digits check out is added with factoring off if the supplier
           ' lacks it.
-          If Not Proveedor.ContieneCuenta(AproximacionCuenta) Then
-            Proveedor.AddCuenta(New DLLCOM.CProveedor.CCodigoCuentaCliente(AproximacionCuenta, False))
+          If Not Proveedor.ContieneCuenta(CuentaAnalizar) Then
+            Proveedor.AddCuenta(New DLLCOM.CProveedor.CCodigoCuentaCliente(CuentaAnalizar, False))
           End If
-          CuentaSeleccionada = Proveedor.ObtenCuenta(AproximacionCuenta)
+          CuentaSeleccionada = Proveedor.ObtenCuenta(CuentaAnalizar)
         End If
 
       End If

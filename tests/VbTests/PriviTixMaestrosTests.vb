@@ -198,6 +198,17 @@ Public Class PriviTixMaestrosTests
     End Sub
 
     <Fact>
+    Public Sub FrmCuentas_UnaCuentaLeidaConSeparadoresSeGuardaEnCifras()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim prov As New CProveedor(CEmpresa.Persona.Juridica, CEmpresa.Residencia.Residente, PriviTixProcesoTests.NifProveedor, "SUMINISTROS NORTE SL")
+        Dim dc = M_Global.CalcularDigitosControl("2080", "0001", "0000123456")
+        Using f As New FrmCuentas(prov, "2080-0001-" & dc & "-0000123456")
+            Assert.Equal("20800001" & dc & "0000123456", f.CuentaSeleccionada.Cuenta)
+        End Using
+        Assert.Equal("20800001" & dc & "0000123456", Assert.Single(prov.Cuentas).Cuenta)
+    End Sub
+
+    <Fact>
     Public Sub FrmEdProveedores_AnnadirOtroNoCambiaLaRetencionDelMostrado()
         PriviTixProcesoTests.PrepararSesion()
         Dim provs As New ColProveedores
