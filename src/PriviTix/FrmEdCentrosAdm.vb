@@ -169,6 +169,11 @@ Friend Class FrmEdCentrosAdm
                     CodigoAnterior = Nothing
                 End If
 
+                If Not SinonimosAnteriores Is Nothing Then
+                    centromodif.Sinonimos = SinonimosAnteriores
+                    SinonimosAnteriores = Nothing
+                End If
+
                 bCambiosCentroSelec = False
 
             End If
@@ -219,10 +224,11 @@ Friend Class FrmEdCentrosAdm
                 bCambiosCentroSelec = False
             End If
 
-            ' Switching centres discards any unsaved name or code edit on the previously selected
-            ' centre by writing back the values saved before the edit.
+            ' Switching centres discards any unsaved name, code or synonym edit on the previously
+            ' selected centre by writing back the values saved before the edit.
             PonerValoresAnterioresEnCentroModif(CentroAnterior)
             CodigoAnterior = Nothing
+            SinonimosAnteriores = Nothing
 
 
         End If
@@ -523,7 +529,7 @@ Friend Class FrmEdCentrosAdm
         If f.ShowDialog = DialogResult.OK Then
             ' The centre's synonyms are captured only before the first synonym change. There is no
             ' check here for empty or repeated text.
-            If SinonimosAnteriores Is Nothing Then SinonimosAnteriores = Centro_Sel.Sinonimos
+            If SinonimosAnteriores Is Nothing Then SinonimosAnteriores = If(Centro_Sel.Sinonimos, New String() {})
 
             lstSinonimos.Items.Add(f.txtEntrada.Text)
             Centro_Sel.AddSinonimo(f.txtEntrada.Text)
@@ -537,7 +543,7 @@ Friend Class FrmEdCentrosAdm
         If Not lstSinonimos.SelectedItem Is Nothing Then
             If System.Windows.Forms.MessageBox.Show("Realmente desea quitar el sinónimo " & lstSinonimos.SelectedItem.ToString & " de la lista de sinónimos", "DigiFactIn", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
 
-                If SinonimosAnteriores Is Nothing Then SinonimosAnteriores = Centro_Sel.Sinonimos
+                If SinonimosAnteriores Is Nothing Then SinonimosAnteriores = Centro_Sel.Sinonimos.Clone
                 ' The list item is removed only when the centre confirms the removal, keeping the
                 ' list and the centre in step.
                 If Centro_Sel.EliminarSinonimo(lstSinonimos.SelectedItem) Then
@@ -550,8 +556,8 @@ Friend Class FrmEdCentrosAdm
     End Sub
 
     Private Sub FrmEdCentrosAdm_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' The prompt is shown only for user closes. Answering No reverts a pending name or code
-        ' edit on the current centre.
+        ' The prompt is shown only for user closes. Answering No reverts a pending name, code or
+        ' synonym edit on the current centre.
         If e.CloseReason = CloseReason.UserClosing Then
             If bHayCambios Or bCambiosCentroSelec Then
                 If System.Windows.Forms.MessageBox.Show("Hay cambios por guardar" & vbCrLf & "Desea guardar los cambios que se han efectuado", "DigiFactIn", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then

@@ -280,6 +280,38 @@ Public Class PriviTixMaestrosTests
     End Sub
 
     <Fact>
+    Public Sub FrmEdCentrosAdm_LosSinonimosCambiadosSinGuardarSeDeshacen()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim cuenta As New CCuentaExplotacion(CEmpresa.Persona.Juridica, CCuentaExplotacion.EPeriodoTributario.Mensual, "B11111119", "EMPRESA PRUEBA SL")
+        Dim centro As New CCuentaExplotacion.CCentro("CENTRAL MADRID", "C01")
+        centro.AddSinonimo("MADRID")
+        centro.AddSinonimo("SEDE")
+        cuenta.AddCentro(centro)
+        ' A synonym is removed (Yes), another added, then the form is closed without saving (No).
+        Dim respuestas As New Queue(Of DialogResult)({DialogResult.Yes, DialogResult.No})
+        Dim preguntas As New Timer With {.Interval = 100}
+        AddHandler preguntas.Tick, Sub()
+                                       For Each m In FormulariosAbiertos().Where(Function(x) x.GetType().Name = "MessageBoxForm" AndAlso x.DialogResult = DialogResult.None).ToList()
+                                           m.DialogResult = respuestas.Dequeue()
+                                       Next
+                                   End Sub
+        preguntas.Start()
+        Using f As New FrmEdCentrosAdm(cuenta)
+            f.Show()
+            f.lstSinonimos.SelectedItem = "MADRID"
+            f.btnQuitar.PerformClick()
+            PriviTixProcesoTests.Responder(Of TormeNia.FrmInputBox)(Sub(d)
+                                                   d.txtEntrada.Text = "CENTRO"
+                                                   d.DialogResult = DialogResult.OK
+                                               End Sub)
+            f.BtnAdd.PerformClick()
+            f.Close()
+        End Using
+        preguntas.Stop()
+        Assert.Equal({"MADRID", "SEDE"}, centro.Sinonimos)
+    End Sub
+
+    <Fact>
     Public Sub FrmEdCuentasExplotacion_MuestraLaCuentaSinNifQueSeLePasa()
         PriviTixProcesoTests.PrepararSesion()
         Dim cuentas As New ColCuentasExplotacion
