@@ -159,13 +159,13 @@ Public Class FrmDocDigitizer
     End Sub
 
     Private Sub btnCargarSeleccionados_Click(sender As Object, e As EventArgs) Handles btnCargarSeleccionados.Click
-        LoadDocumentos()
+        LoadDocumentos(DataGridView1.SelectedRows.Cast(Of DataGridViewRow).Select(Function(fila) _documents(fila.Index)))
         Me.Close()
     End Sub
 
-    Private Sub LoadDocumentos()
+    Private Sub LoadDocumentos(documentos As IEnumerable(Of Document))
         DocumentosSQLite.Clear()
-        For Each document In _documents
+        For Each document In documentos
             SaveXmlfactura(document)
             Dim documentoSql = _localSqliteDB.FindDocument(document.Id)
             DocumentosSQLite.Add(documentoSql)
@@ -200,7 +200,7 @@ Public Class FrmDocDigitizer
         ' matched.
         Await FindPendingDocuments()
         Await FindReviewedDocuments()
-        LoadDocumentos()
+        LoadDocumentos(_documents)
         Dim Facturas As New DLLCOM.ColFacturas
         For Each documentSQLITE As DocumentSQLite In DocumentosSQLite
             If File.Exists(Path.ChangeExtension(documentSQLITE.PdfPath, "xml")) Then

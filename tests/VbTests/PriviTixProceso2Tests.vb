@@ -72,6 +72,11 @@ Public Class PriviTixProceso2Tests
                 Assert.Equal("B11111119", fac.CuentaExplotacion.NIF)
                 Assert.Equal("F-2024-0153", fac.NumeroFactura)
                 Assert.Equal(PriviTixProcesoTests.NifProveedor, fac.Proveedor.NIF)
+                ' "Cargar seleccionados" with the listed document left unselected loads none.
+                frm.Show()
+                frm.DataGridView1.ClearSelection()
+                frm.btnCargarSeleccionados.PerformClick()
+                Assert.Empty(frm.DocumentosSQLite)
             End Using
         End Using
     End Sub
