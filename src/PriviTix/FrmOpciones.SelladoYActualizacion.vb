@@ -273,8 +273,7 @@ Partial Friend Class FrmOpciones
 
     Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
         If keyData = Keys.Escape Then
-            ' ExitThread ends the message loop of the whole UI thread, not only this dialog.
-            Application.ExitThread()
+            Close()
             Return True
         ElseIf keyData = Keys.F1 Then
             pctAyuda_Click(PctAyuda, New System.EventArgs)

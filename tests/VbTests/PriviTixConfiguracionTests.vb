@@ -47,6 +47,25 @@ Public Class PriviTixConfiguracionTests
     End Sub
 
     <Fact>
+    Public Sub Opciones_EscapeCierraElDialogoSinGuardarLoCambiado()
+        Sesion()
+        Dim cognitivo = CUserFact.m_Configuracion.UtilizarOCRcognitivo
+        ' The options on a thread of their own, as the panel runs them: a box is ticked, then Escape is pressed.
+        Dim hilo As New Threading.Thread(Sub()
+                                             Dim frm As New FrmOpciones()
+                                             AddHandler frm.Shown, Sub()
+                                                                       frm.ocrCognitivoCheckBox.Checked = Not cognitivo
+                                                                       GetType(FrmOpciones).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {Keys.Escape})
+                                                                   End Sub
+                                             Application.Run(frm)
+                                         End Sub)
+        hilo.SetApartmentState(Threading.ApartmentState.STA)
+        hilo.Start()
+        Assert.True(hilo.Join(60000))
+        Assert.Equal(cognitivo, CUserFact.m_Configuracion.UtilizarOCRcognitivo)
+    End Sub
+
+    <Fact>
     Public Sub ArchivoInaccesible_SeRestauraDeLaCopiaDeSeguridad()
         Dim dir = Path.Combine(Path.GetTempPath(), "PriviTixCfg" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(dir)
