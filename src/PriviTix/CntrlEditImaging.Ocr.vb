@@ -701,9 +701,8 @@ Partial Friend Class CntrlEditImaging
 
         If DLLCOM.CUserFact.opcUsarOCRCognitivo Then
             If Not IsNothing(Me.ResultJsonOCRCompleto) Then
-                ' The cognitive result is searched only when results for more than one page are
-                ' held.
-                If Me.ResultJsonOCRCompleto.Count > 1 Then
+                ' The cognitive result of the page shown is searched when one is held.
+                If Not IsNothing(Me.CurrentResultQueryJsonOcrCompleto) Then
 
                     retrec = Me.CurrentResultQueryJsonOcrCompleto.FindRectanguloPorValor(spala, vres, ultima)
                 End If
