@@ -463,8 +463,8 @@ Partial Public Class PdfNet
 
                 clavePrivada = entradaClave.Key()
                 cadenaCertificados = stConstructor.GetCertificateChain(aliasClave)
-                ' nParentCertIndex points at the last certificate of the chain. That certificate
-                ' is the one re-packaged and hashed below.
+                ' nParentCertIndex points at the last certificate of the chain. The signer's
+                ' certificate, the first of the chain, is the one re-packaged and hashed below.
                 nParentCertIndex = cadenaCertificados.Length() - 1
                 ReDim certificadosBouncyCastle(nParentCertIndex)
                 '''''''''''''Certifico si tiene Cadena de certificacios'''''''''
@@ -483,8 +483,8 @@ Partial Public Class PdfNet
                 nCerFicheroPfx = CrearPkcs12Store()
                 ' Builds an in-memory PKCS#12 holding only that certificate and the key, under the
                 ' same password, so it can be loaded as an X509Certificate2.
-                certAlias = certificadosBouncyCastle(nParentCertIndex).SubjectDN.ToString
-                certEntry = New Org.BouncyCastle.Pkcs.X509CertificateEntry(certificadosBouncyCastle(nParentCertIndex))
+                certAlias = certificadosBouncyCastle(0).SubjectDN.ToString
+                certEntry = New Org.BouncyCastle.Pkcs.X509CertificateEntry(certificadosBouncyCastle(0))
                 nCerFicheroPfx.SetCertificateEntry(certAlias, certEntry)
                 nCerFicheroPfx.SetKeyEntry(certAlias, New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(clavePrivada), New Org.BouncyCastle.Pkcs.X509CertificateEntry() {certEntry})
                 OSecureRandom = New Org.BouncyCastle.Security.SecureRandom()

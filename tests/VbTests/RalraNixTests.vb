@@ -174,7 +174,14 @@ Public Class RalraNixTests
             Dim pdf = CrearPdf(Path.Combine(_dir, "cadena.pdf"))
 
             Assert.Equal(0, pdfNet.ConvertirYFirmarTiff(CrearImagen(Path.Combine(_dir, "t.tif"), Imaging.ImageFormat.Tiff), desdeTiff, cadena, "clave"))
+            ' The CSV pairs the document's hash with the signer's certificate, not its issuer's.
+            pdfNet.ponerMetadatoCSV = True
+            Dim almacen = New Org.BouncyCastle.Pkcs.Pkcs12StoreBuilder().Build()
+            almacen.Load(New MemoryStream(File.ReadAllBytes(cadena)), "clave".ToCharArray())
+            Dim firmante = New System.Security.Cryptography.X509Certificates.X509Certificate2(almacen.GetCertificateChain("firmante")(0).Certificate.GetEncoded())
+            Dim csv = GartaRia.CalcularValoresHash.HashString_Str(GartaRia.CalcularValoresHash.HashArchivo_Str(pdf, GartaRia.CalcularValoresHash.Algorithm.SHA256) & firmante.GetCertHashString(), GartaRia.CalcularValoresHash.Algorithm.SHA256)
             Assert.Equal(0, pdfNet.firmarPDF(pdf, cadena, "clave", False))
+            Assert.Equal(csv, New PdfReader(pdf).Info("Valor CSV"))
 
             Assert.Equal(1, FirmasValidas(desdeTiff))
             Assert.Equal(1, FirmasValidas(pdf))
