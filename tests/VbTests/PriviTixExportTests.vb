@@ -86,6 +86,13 @@ Public Class PriviTixExportFacturaTests
         Assert.Equal("Juan Perez", fe.SelectSingleNode("//SellerParty/Individual/Name").InnerText)
         Assert.Equal("250.00", fe.SelectSingleNode("//Invoice/TaxesOutputs/Tax/TaxableBase/TotalAmount").InnerText)
         Assert.Equal("302.50", fe.SelectSingleNode("//InvoiceTotals/InvoiceTotal").InnerText)
+
+        ' With three VAT registers each one goes out on a line of its own.
+        factura.RegistrosIva.Add(10, 50, 5)
+        factura.RegistrosIva.Add(4, 20, 0.8)
+        Assert.True(factura.ExportarXMLFacturaE(Path.Combine(dir, "f3.xml")))
+        fe.Load(Path.Combine(dir, "f3.xml"))
+        Assert.Equal({"Base Imponible 21", "Base Imponible 10", "Base Imponible 4"}, fe.SelectNodes("//Items/InvoiceLine/ItemDescription").Cast(Of Xml.XmlNode).Select(Function(n) n.InnerText).ToArray())
     End Sub
 
     <Fact>

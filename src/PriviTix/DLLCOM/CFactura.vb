@@ -1568,7 +1568,7 @@ Namespace DLLCOM
                         importeIVA += (reg.m_IVA)
                         i += 1
 
-                        If i > 1 Then nodoFactura.Item("Items").AppendChild(nodo_i)
+                        If i > 1 Then nodoFactura.Item("Items").AppendChild(nodo_i.Clone)
 
 
                         Dim nodoLineaConcepto As XmlNode = nodoFactura.Item("Items").LastChild
@@ -1612,7 +1612,7 @@ Namespace DLLCOM
 
                     ' i counts the VAT registers written. When there were any, the template line
                     ' is already used and the exempt base writes into the appended one.
-                    If i > 0 Then nodoFactura.Item("Items").AppendChild(nodo_i)
+                    If i > 0 Then nodoFactura.Item("Items").AppendChild(nodo_i.Clone)
 
                     Dim nodoLineaConcepto As XmlNode = nodoFactura.Item("Items").LastChild
 
