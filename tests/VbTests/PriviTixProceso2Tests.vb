@@ -147,6 +147,20 @@ Public Class PriviTixProceso2Tests
     End Sub
 
     <Fact>
+    Public Sub DatoConPorcentajeFijo_SeRecalculaDeSuReferenciaCuandoEstaCambia()
+        PriviTixProcesoTests.PrepararSesion()
+        Dim tImporte As New CTipoDato("Importe", "Imp.", CTipoDato.ETipoValor.Moneda, CTipoDato.ETipoComprobacion.NoInterfiere)
+        Dim tRecargo As New CTipoDato("Recargo", "Rec.", CTipoDato.ETipoValor.Moneda, CTipoDato.ETipoComprobacion.NoInterfiere, tImporte, 15)
+        Dim datos As New ColDatosFactura(True)
+        Dim importe = datos.Add(tImporte, CDatoFactura.ETipoIntroduccion.OCR, 1000.0)
+        Dim recargo = datos.Add(tRecargo, CDatoFactura.ETipoIntroduccion.Calculo, 150.0)
+        Assert.True(recargo.AsignarDatoRef(importe))
+        M_Global.bRealizandoOCR = False ' no OCR runs while the value changes (an OCR job of an earlier test leaves it set)
+        importe.cambiarValor(2000.0, CDatoFactura.ETipoIntroduccion.OCR)
+        Assert.Equal(300.0, CDbl(recargo.Valor))
+    End Sub
+
+    <Fact>
     Public Sub LineasDetalle_UnaListaHechaDeLaColeccionRecibeSusLineasYLaDejaIgual()
         Dim lineas As New ColLineasDetalle()
         Dim primera As New CLineaDetalleFactura()

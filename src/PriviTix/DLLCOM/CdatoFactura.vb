@@ -1259,10 +1259,10 @@ Partial Public Class CDatoFactura
                         End If
                     Else
                         Dim dPorcentaje As Double
-                        ' Fixed percentage: amount = Total * percentage / 100, so 1000 at 15 gives
-                        ' 150. The Total argument is used here, not the reference value.
+                        ' Fixed percentage: amount = value * percentage / 100, so 1000 at 15 gives
+                        ' 150. The value is the reference dato's, or the Total argument without one.
                         If Double.TryParse(Tipo.Porcentaje, dPorcentaje) Then
-                            Dim ValorCalculadoRef As Double = Total * dPorcentaje * 0.01
+                            Dim ValorCalculadoRef As Double = ValorCalculado * dPorcentaje * 0.01
                             If Math.Abs(ValorCalculadoRef - Valor) > 0.02 Then
                                 If ColDatos.bForzarCambios Then
                                     cambiarValor(ValorCalculadoRef, ETipoIntroduccion.Calculo)
