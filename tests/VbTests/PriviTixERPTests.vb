@@ -52,6 +52,13 @@ Public Class PriviTixERPTests
         Assert.Equal(16, r)
         Assert.Contains("""" & Path.Combine(dir, "E-1.pdf") & """ no ha sido realizado", uf.UltimaExcepcion)
         Assert.Contains("Número: ""E-2""", uf.UltimaExcepcion)
+
+        ' Three invoices on the same PDF: the two earlier copies are dropped, and only the last one meets the checks.
+        Dim copia = "<FACTURA periodo=""2024-05"" numerofactura=""E-1"" fecha=""09/05/2024"" total=""121"" numeroregistro=""R1"" pdffirmado=""E-1.pdf""><CUENTAEXPLOTACION nif=""99999999R"" /><PROVEEDOR nif=""B11111111"" /></FACTURA>"
+        File.WriteAllText(erp, "<FACTURAS>" & copia & copia & copia & "</FACTURAS>")
+        Aceptando(Sub() r = uf.RecuperarDatosDocumentosERP(erp), DialogResult.No)
+        Assert.Equal(16, r)
+        Assert.Contains("no importados: 1" & vbCrLf, uf.UltimaExcepcion)
     End Sub
 
     <Fact>

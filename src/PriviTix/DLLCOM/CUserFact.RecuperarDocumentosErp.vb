@@ -186,11 +186,13 @@ Namespace DLLCOM
                             If rutaPdf <> "" AndAlso Not rutaPdf.Contains(":\") Then rutaPdf = IO.Path.Combine(IO.Path.GetDirectoryName(ArchivoXML), rutaPdf.TrimStart("\"c))
                             If File.Exists(rutaPdf) Then hashPdf = CalcularValoresHash.HashArchivo_Str(rutaPdf, CalcularValoresHash.Algorithm.SHA1)
                             If hashPdf <> "" AndAlso PdfFirmados.Contains(hashPdf) Then
-                                ' Lo borro 
-                                nodosFactura(PdfFirmados.FindIndex(Function(h) h = hashPdf)).RemoveAll()
+                                ' Lo borro: the previous copy leaves the document, so only the last one is imported
+                                Dim duplicado As XmlNode = nodosFactura(PdfFirmados.FindLastIndex(Function(h) h = hashPdf))
+                                duplicado.ParentNode.RemoveChild(duplicado)
                             End If
                             PdfFirmados.Add(hashPdf)
                         Next
+                        nodosFactura = doc.DocumentElement.SelectNodes("FACTURA")
                     End If
                     For Each factura As XmlNode In nodosFactura
                         Try
