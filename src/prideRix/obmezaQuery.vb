@@ -253,7 +253,7 @@ Public Class obmezaQuery
             ' Example for page 1 with a lowest line top of 900: the offset becomes 910, the page
             ' label goes at 910, and the next page starts at 915. The label and the extra 5 are
             ' added only when there is more than one page.
-            incremento += maxTop + 10
+            incremento = maxTop + 10
             If _ResultadoDatos.FormRecognizerJsonPaginas.Count > 1 Then
                 sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px""> PÁGINA {5}</div>", vbTab, vbTab, incremento, 20, 18, page.PageNumber))
                 incremento += 5
