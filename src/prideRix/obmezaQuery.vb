@@ -297,7 +297,7 @@ Public Class obmezaQuery
                 If newtop > maxTop Then maxTop = newtop
                 sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2} ;left:{3};font-size:{4}px"">{5}</div>", vbTab, vbTab, newtop, rect.Left, rect.Height, System.Net.WebUtility.HtmlEncode(palabra.Content)))
             Next
-            incremento += maxTop + 10
+            incremento = maxTop + 10
             If _ResultadoDatos.FormRecognizerJsonPaginas.Count > 1 Then
                 sb.AppendLine(String.Format("{0}{1}<div style=""position:absolute;top:{2};left:{3};font-size:{4}px""> PÁGINA {5}</div>", vbTab, vbTab, incremento, 20, 18, page.PageNumber))
                 incremento += 5

@@ -53,12 +53,14 @@ Public Class prideRixTests
 
     <Fact>
     Public Sub HtmlOfThreePages_EachPageFollowsTheOneBefore()
-        ' Three pages, each with one line at top 100. Page 1 ends at 100 (label 110), page 2 starts at 115 (line at
-        ' 215, label 225), page 3 at 230 (line at 330).
+        ' Three pages, each with one line and one word at top 100. Page 1 ends at 100 (label 110), page 2 starts at 115
+        ' (its line at 215, label 225), page 3 at 230 (its line at 330).
         Dim caja = Function() New List(Of BoundingPolygon) From {New BoundingPolygon With {.X = 50, .Y = 100}, New BoundingPolygon With {.X = 250, .Y = 100}, New BoundingPolygon With {.X = 250, .Y = 120}}
         Dim q As New obmezaQuery(New ObmezaFormRecognizerModel With {.FormRecognizerJsonPaginas = Enumerable.Range(1, 3).Select(Function(n) New FormRecognizerJsonPaginas.Pagina With {.PageNumber = n,
-            .Lines = New List(Of FormRecognizerJsonPaginas.Pagina.Line) From {New FormRecognizerJsonPaginas.Pagina.Line With {.Content = "L" & n, .BoundingPolygon = caja()}}}).ToList()})
+            .Lines = New List(Of FormRecognizerJsonPaginas.Pagina.Line) From {New FormRecognizerJsonPaginas.Pagina.Line With {.Content = "L" & n, .BoundingPolygon = caja()}},
+            .Words = New List(Of FormRecognizerJsonPaginas.Pagina.Word) From {New FormRecognizerJsonPaginas.Pagina.Word With {.Content = "P" & n, .BoundingPolygon = caja()}}}).ToList()})
         Assert.Contains("top:330;left:50;font-size:20px"">L3</div>", q.LineasToHtml())
+        Assert.Contains("top:330 ;left:50;font-size:20px"">P3</div>", q.PalabrasToHtml())
     End Sub
 
     <Fact>
