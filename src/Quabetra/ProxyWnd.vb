@@ -1579,6 +1579,8 @@ Partial Friend Class ProxyWnd
 
                                 If iterador > 0 Then
                                     gArchivo = Path.Combine(Path.GetDirectoryName(NombreArchivo), Path.GetFileNameWithoutExtension(NombreArchivo) & Format(iterador, "0000") & Path.GetExtension(NombreArchivo))
+                                Else
+                                    gArchivo = NombreArchivo
                                 End If
 
                                 'Here we'll try to get file info

@@ -94,6 +94,15 @@ Public Class QuabetraTests
     End Function
 
     <Fact>
+    Public Sub Adquirir_AJpegGuardaLaPrimeraPaginaConElNombreDado()
+        Dim carpeta As String = Alimentador({Texto}, {Texto})
+        ' A name relative to the program's folder, which Adquirir completes.
+        Dim nombre As String = String.Concat(Enumerable.Repeat("../", Application.StartupPath.Count(Function(c) c = "/"c))) & carpeta & "/salida/factura.jpg"
+        EnEspañol(Sub() Assert.Equal(0, EscanerValidado().Adquirir(nombre)))
+        Assert.Equal({"factura.jpg", "factura0001.jpg"}, IO.Directory.GetFiles(IO.Path.Combine(carpeta, "salida")).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub AdquirirLote_SinLicenciaDevuelveCodigo7()
         ' No licence has been validated (the agent refuses here): every acquisition answers 7.
         Dim sd As New ScanDoc
