@@ -353,7 +353,7 @@ Public Class UserControlEditImage
             ' callers must not use them afterwards.
             If Not _ListaZonasBitmap Is Nothing Then
                 For Each ZonasBmp As Bitmap In _ListaZonasBitmap
-                    ZonasBmp.Dispose()
+                    If Not ZonasBmp Is Nothing Then ZonasBmp.Dispose()
                 Next
             End If
             If Not _DocumentoGrande Then
