@@ -411,7 +411,7 @@ Public Class UserControlEditImage
         inkCanvas.UpdateLayout()
         If Not _ListaZonasBitmap Is Nothing Then
             For Each ZonaBm As Bitmap In _ListaZonasBitmap
-                ZonaBm.Dispose()
+                If Not ZonaBm Is Nothing Then ZonaBm.Dispose()
             Next
         End If
         If Not _CurrentBitmap Is Nothing Then
