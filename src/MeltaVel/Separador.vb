@@ -565,7 +565,7 @@ Public Class Separador
                     FreeImage.UnlockPage(img, paginaBloqueada, True)
                 End If
             Next
-            Resultado = GuardarArchivo(result, tiffAdded, OpcionesFirma, firmar, encoder, archivoOriginal, facturas, ENI, ENIOrgano, ENITipoDocumental)
+            Resultado = GuardarArchivo(result, tiffAdded, OpcionesFirma, firmar, encoder, archivoOriginal, facturas, ENI, ENIOrgano, ENITipoDocumental, MetadataAdicional)
 
             FreeImage.CloseMultiBitmapEx(img)
             ' Removes a .fispool cache file next to the source, if one is there.
